@@ -1,0 +1,7 @@
+Imports CustCommon.Banking
+Imports RkBaseCommon.Entities
+Imports RKbaseCommon.Enums
+
+Namespace Banking
+
+End Namespace

@@ -1,0 +1,3 @@
+Imports System.ServiceModel
+Imports CustAuthClient.CustAuth
+Imports RKbaseFiscDev

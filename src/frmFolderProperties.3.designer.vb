@@ -1,0 +1,4 @@
+Partial Class frmFolderProperties
+    Inherits System.Windows.Forms.Form
+
+End Class
