@@ -1,6 +1,6 @@
 Option Compare Text
-Imports TelvaRaCommon
-Imports TelvaRaCommon.FunctionsDB 'Empty, New, Join etc.
+Imports RKbaseCommon
+Imports RKbaseCommon.FunctionsDB 'Empty, New, Join etc.
 Imports CustCommon.TelrariaCommon
 Imports System.Data.SqlClient
 Imports System.Windows.Forms
@@ -48,7 +48,7 @@ Partial Public Class AlrenorCommon
         End If
     End Function
 
-    Public Shared Function SupplInvoiceCounting(ByVal ds As TelvaRaDataSet) As Boolean
+    Public Shared Function SupplInvoiceCounting(ByVal ds As RKbaseDataSet) As Boolean
         Dim DimGroupJrnlDt, DimJrnlDt As Object
         Dim mainJrnlHead As JournalHeader
         Dim isDistrib As Boolean
@@ -151,7 +151,7 @@ Partial Public Class AlrenorCommon
 
     End Function
 
-    Public Shared Sub SupplInvVOPImportCounting(ByVal ds As TelvaRaDataSet, ByVal CompanyID As Integer, ByVal isDistrib As Boolean, ByVal dimGroups As JournalDetailAttributeCollection, ByVal dimPart As JournalDetailAttributeCollection)
+    Public Shared Sub SupplInvVOPImportCounting(ByVal ds As RKbaseDataSet, ByVal CompanyID As Integer, ByVal isDistrib As Boolean, ByVal dimGroups As JournalDetailAttributeCollection, ByVal dimPart As JournalDetailAttributeCollection)
 
         ' Runs before the invoice-type check, so it also runs for types that leave at the exit
         ' below.

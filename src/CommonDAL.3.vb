@@ -1,6 +1,6 @@
 Option Compare Text
-Imports TelvaRaCommon
-Imports TelvaRaCommon.MSSqlHelper
+Imports RKbaseCommon
+Imports RKbaseCommon.MSSqlHelper
 Partial Public Class CommonDAL
 
     Public Shared Sub DeleteFormula(id As Integer)

@@ -2,9 +2,9 @@ Option Compare Text
 
 Imports System.Data.SqlClient
 Imports System.Math
-Imports TelvaRaCommon
-Imports TelvaRaControlLib
-Imports TelvaRaFiscDev
+Imports RKbaseCommon
+Imports RKbaseControlLib
+Imports RKbaseFiscDev
 Imports System.Net.Mail
 Imports Itenso.TimePeriod
 Imports CsvHelper

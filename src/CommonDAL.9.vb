@@ -1,9 +1,9 @@
 Option Compare Text
 
-Imports TelvaRaCommon
-Imports TelvaRaCommon.CommonRes
-Imports TelvaRaCommon.ExternalFunc
-Imports TelvaRaCommon.MSSqlHelper
+Imports RKbaseCommon
+Imports RKbaseCommon.CommonRes
+Imports RKbaseCommon.ExternalFunc
+Imports RKbaseCommon.MSSqlHelper
 Imports Itenso.TimePeriod
 
 Partial Public Class CommonDAL
@@ -56,7 +56,7 @@ Partial Public Class CommonDAL
 
         ' The record manager shares the global connection and transaction, so its saves belong to
         ' the same transaction as the queries here.
-        Dim ds As New TelvaRaDSManager(GlobalMSSqlHelper.Connection, GlobalMSSqlHelper.Transaction)
+        Dim ds As New RKbaseDSManager(GlobalMSSqlHelper.Connection, GlobalMSSqlHelper.Transaction)
         ds.Init("Manufacturing", "InventoryOperations", New CommonCalcs)
         ds.LoadRecord(0)
 

@@ -1,10 +1,10 @@
 Option Compare Text
 
 Imports System.Windows.Forms
-Imports TelvaRaControlLib
+Imports RKbaseControlLib
 
 Public Class CustUIHelper
-    Inherits TelvaRaUIHelper
+    Inherits RKbaseUIHelper
 
     ''' <summary>
     ''' Orders tree nodes ascending by the serial in the sixth tag field, read as a number.
@@ -316,7 +316,7 @@ Public Class CustUIHelper
     ''' must name a data column. Existing colours are not cleared; call RestoreGrid first to start
     ''' over.
     ''' </summary>
-    Public Shared Sub ColorGrid(grid As TelvaRaGrid, c As Color, column As String, value As Object, equals As Boolean, contains As Boolean, Optional entireRow As Boolean = True)
+    Public Shared Sub ColorGrid(grid As RKbaseGrid, c As Color, column As String, value As Object, equals As Boolean, contains As Boolean, Optional entireRow As Boolean = True)
         If Not grid.Columns.Contains(column) And Not entireRow Then Exit Sub
         For Each r As DataGridViewRow In grid.Rows
             If contains Then
@@ -346,7 +346,7 @@ Public Class CustUIHelper
     ''' <summary>
     ''' Resets only row-level colours; cell colours set with entireRow False remain.
     ''' </summary>
-    Public Shared Sub RestoreGrid(grid As TelvaRaGrid)
+    Public Shared Sub RestoreGrid(grid As RKbaseGrid)
         For Each r As DataGridViewRow In grid.Rows
             r.DefaultCellStyle.BackColor = SystemColors.Window
         Next

@@ -1,18 +1,18 @@
 Option Compare Text
 
-Imports TelvaRaCommon.TelvaRaDAL
-Imports TelvaRaCommon.TelvaRaDSManager
+Imports RKbaseCommon.RKbaseDAL
+Imports RKbaseCommon.RKbaseDSManager
 Imports CustCommon.CommonDAL
 Imports System.ServiceModel
-Imports TelvaRaCommon
-Imports TelvaRaCommon.ContextSten
+Imports RKbaseCommon
+Imports RKbaseCommon.ContextSten
 
-Imports TelvaRaCommon.SystemEnum
-Imports TelvaRaCommon.MSSqlHelper
+Imports RKbaseCommon.SystemEnum
+Imports RKbaseCommon.MSSqlHelper
 Imports System.ServiceModel.Description
 Imports System.Security.Cryptography
 Imports CsvHelper
-Imports TelvaRaCommon.TelvaRaCommonDAL
+Imports RKbaseCommon.RKbaseCommonDAL
 Imports RenciSshNetSample
 Imports FiscDev
 Imports System.Windows.Forms
@@ -25,7 +25,7 @@ Partial Public Class DravovexCommon
     ''' group, then statuses. Lines in tblDel have their lots and operations cleaned up. Returns
     ''' False if the invoice or PO request posting fails.
     ''' </summary>
-    Public Function ReceiptPosting_Old(ds As TelvaRaDataSet, tblDel As DataTable) As Boolean
+    Public Function ReceiptPosting_Old(ds As RKbaseDataSet, tblDel As DataTable) As Boolean
 
 
         Dim dr As DataRow, drDel As DataRow
@@ -36,7 +36,7 @@ Partial Public Class DravovexCommon
         Dim EntityToSupplierID As Integer
         Dim VendorCode As String
         Dim VendorDesc As String
-        Dim dsManager As New TelvaRaDSManager(Connection, Transaction)
+        Dim dsManager As New RKbaseDSManager(Connection, Transaction)
         Dim drsLotNrs() As DataRow
         Dim quality As New List(Of Integer), EntityRel As New List(Of String)
         Dim j As Integer

@@ -1,8 +1,8 @@
 Option Compare Text
 
-Imports TelvaRaCommon
+Imports RKbaseCommon
 Imports Itenso.TimePeriod
-Imports TelvaRaFiscDev
+Imports RKbaseFiscDev
 
 Partial Public Class DravovexCommon
     Inherits AlrenorCommon
@@ -377,7 +377,7 @@ WHERE cp.CustomerID=@PARAM0 AND cp.BankStatementNo='IMPORT'"
             Next
         End If
 
-        Dim man As New TelvaRaCommon.TelvaRaDSManager
+        Dim man As New RKbaseCommon.RKbaseDSManager
         ' The manager shares the helper's connection and transaction, so the save joins
         ' whatever transaction the helper holds.
         man.Conn = MSSqlHelper.GlobalMSSqlHelper.Connection
@@ -428,7 +428,7 @@ WHERE sp.SupplierID=@PARAM0 AND sp.BankStatementNo='IMPORT'"
             Next
         End If
 
-        Dim man As New TelvaRaCommon.TelvaRaDSManager
+        Dim man As New RKbaseCommon.RKbaseDSManager
         man.Conn = MSSqlHelper.GlobalMSSqlHelper.Connection
         man.Trans = MSSqlHelper.GlobalMSSqlHelper.Transaction
 

@@ -2,7 +2,7 @@ Option Compare Text
 
 Imports System.Data
 Imports System.Data.SqlClient
-Imports TelvaRaCommon
+Imports RKbaseCommon
 
 Public Class JournalHeader
 
@@ -233,7 +233,7 @@ Public Class JournalHeader
       attrs = jd.Attributes
       ' Client-specific tags are added only when that AttrID is not already on the line, so values
       ' set by the caller are kept.
-      If CommonRes.CurrentClient.Client = CommonRes.TelvaRaClients.AlriDor Then
+      If CommonRes.CurrentClient.Client = CommonRes.RKbaseClients.AlriDor Then
         If GetInt(jd.ExpenseCenterID) <> 0 Then
           ' Centers 1, 7 and 8 tag AD_PROJECT and 2 to 6 tag AD_EXPCENT, both with the center ID.
           ' Other centers tag AD_TC with the first 5 characters of the center name, and only when
@@ -267,7 +267,7 @@ Public Class JournalHeader
             End If
           End If
         End If
-      ElseIf CommonRes.CurrentClient.Client = CommonRes.TelvaRaClients.ValdeNia_ Then
+      ElseIf CommonRes.CurrentClient.Client = CommonRes.RKbaseClients.ValdeNia_ Then
         If jd.EntityID <> sNull Then
           If attrs Is Nothing OrElse Not attrs.Exists(Function(x) x.AttrID = "AD_ENTITY") Then
             attr = jd.AddAttribute("AD_ENTITY", jd.EntityID)

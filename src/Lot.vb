@@ -26,16 +26,16 @@ Public Class Lot
     Private mContainerNo As String
     Private mUnitCost As Double
     Public Property NetWeightQty As Double
-    Private mLocalSqlHelper As TelvaRaCommon.MSSqlHelper
+    Private mLocalSqlHelper As RKbaseCommon.MSSqlHelper
 
-    Public Property LocalSqlHelper As TelvaRaCommon.MSSqlHelper
+    Public Property LocalSqlHelper As RKbaseCommon.MSSqlHelper
         Get
             ' When no helper has been assigned, or it is set back to Nothing, the global helper is
             ' used.
-            If mLocalSqlHelper Is Nothing Then Return TelvaRaCommon.MSSqlHelper.GlobalMSSqlHelper
+            If mLocalSqlHelper Is Nothing Then Return RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper
             Return mLocalSqlHelper
         End Get
-        Set(value As TelvaRaCommon.MSSqlHelper)
+        Set(value As RKbaseCommon.MSSqlHelper)
             mLocalSqlHelper = value
         End Set
     End Property
@@ -45,23 +45,23 @@ Public Class Lot
     ''' <summary>
     ''' This stores the helper only and loads no lot data.
     ''' </summary>
-    Public Sub New(sqlHelper As TelvaRaCommon.MSSqlHelper)
+    Public Sub New(sqlHelper As RKbaseCommon.MSSqlHelper)
         LocalSqlHelper = sqlHelper
     End Sub
     Public Sub New(LotID As Integer)
-        InitLotByID(TelvaRaCommon.MSSqlHelper.GlobalMSSqlHelper, LotID)
+        InitLotByID(RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper, LotID)
     End Sub
-    Public Sub New(sqlHelper As TelvaRaCommon.MSSqlHelper, LotID As Integer)
+    Public Sub New(sqlHelper As RKbaseCommon.MSSqlHelper, LotID As Integer)
         InitLotByID(sqlHelper, LotID)
     End Sub
-    Public Sub New(sqlHelper As TelvaRaCommon.MSSqlHelper, r As DataRow)
+    Public Sub New(sqlHelper As RKbaseCommon.MSSqlHelper, r As DataRow)
         InitLotByRow(sqlHelper, r)
     End Sub
     Public Sub New(r As DataRow)
-        InitLotByRow(TelvaRaCommon.MSSqlHelper.GlobalMSSqlHelper, r)
+        InitLotByRow(RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper, r)
     End Sub
 
-    Private Sub InitLotByID(sqlHelper As TelvaRaCommon.MSSqlHelper, LotID As Integer)
+    Private Sub InitLotByID(sqlHelper As RKbaseCommon.MSSqlHelper, LotID As Integer)
         LocalSqlHelper = sqlHelper
         mLotID = LotID
         Dim dt As New DataTable
@@ -70,63 +70,63 @@ Public Class Lot
         ' When no row matches, only mLotID is set and every other field keeps its default.
         If dt.Rows.Count > 0 Then
             Dim r As DataRow = dt.Rows(0)
-            mLotNo = TelvaRaCommon.CommonRes.GetStr(r("LotNo"))
-            mQty = TelvaRaCommon.CommonRes.GetDbl(r("Qty"))
-            mLocation = TelvaRaCommon.CommonRes.GetStr(r("Location"))
-            mEntityID = TelvaRaCommon.CommonRes.GetStr(r("EntityID"))
-            mEntityType = TelvaRaCommon.CommonRes.GetStr(r("EntityType"))
-            mWHMasterID = TelvaRaCommon.CommonRes.GetInt(r("WarehouseMasterID"))
-            mClosed = TelvaRaCommon.CommonRes.GetStr(r("Closed"))
-            mStatus = TelvaRaCommon.CommonRes.GetStr(r("OTKStatus"))
-            mQuality = TelvaRaCommon.CommonRes.GetInt(r("Quality"))
-            mApprovedBy = TelvaRaCommon.CommonRes.GetInt(r("OTKApprovedBy"))
-            mApprovedOn = TelvaRaCommon.CommonRes.GetDate(r("OTKApprovedOn"))
-            mOTKNotes = TelvaRaCommon.CommonRes.GetStr(r("OTKNotes"))
-            mCreatedBy = TelvaRaCommon.CommonRes.GetInt(r("CreatedBy"))
-            mIncompatibilityID = TelvaRaCommon.CommonRes.GetStr(r("IncompatibilityID"))
-            mUnitCode = TelvaRaCommon.CommonRes.GetStr(r("UnitCode"))
-            mMfgLotID = TelvaRaCommon.CommonRes.GetLong(r("MfgLotID"))
+            mLotNo = RKbaseCommon.CommonRes.GetStr(r("LotNo"))
+            mQty = RKbaseCommon.CommonRes.GetDbl(r("Qty"))
+            mLocation = RKbaseCommon.CommonRes.GetStr(r("Location"))
+            mEntityID = RKbaseCommon.CommonRes.GetStr(r("EntityID"))
+            mEntityType = RKbaseCommon.CommonRes.GetStr(r("EntityType"))
+            mWHMasterID = RKbaseCommon.CommonRes.GetInt(r("WarehouseMasterID"))
+            mClosed = RKbaseCommon.CommonRes.GetStr(r("Closed"))
+            mStatus = RKbaseCommon.CommonRes.GetStr(r("OTKStatus"))
+            mQuality = RKbaseCommon.CommonRes.GetInt(r("Quality"))
+            mApprovedBy = RKbaseCommon.CommonRes.GetInt(r("OTKApprovedBy"))
+            mApprovedOn = RKbaseCommon.CommonRes.GetDate(r("OTKApprovedOn"))
+            mOTKNotes = RKbaseCommon.CommonRes.GetStr(r("OTKNotes"))
+            mCreatedBy = RKbaseCommon.CommonRes.GetInt(r("CreatedBy"))
+            mIncompatibilityID = RKbaseCommon.CommonRes.GetStr(r("IncompatibilityID"))
+            mUnitCode = RKbaseCommon.CommonRes.GetStr(r("UnitCode"))
+            mMfgLotID = RKbaseCommon.CommonRes.GetLong(r("MfgLotID"))
             ' These columns are read only when the view exposes them. Otherwise the fields keep
             ' their prior values.
             If r.Table.Columns.Contains("ContainerNo") Then
-                mContainerNo = TelvaRaCommon.CommonRes.GetStr(r("ContainerNo"))
+                mContainerNo = RKbaseCommon.CommonRes.GetStr(r("ContainerNo"))
             End If
             If r.Table.Columns.Contains("UnitCost") Then
-                mUnitCost = TelvaRaCommon.CommonRes.GetDbl(r("UnitCost"))
+                mUnitCost = RKbaseCommon.CommonRes.GetDbl(r("UnitCost"))
             End If
             If r.Table.Columns.Contains("NetWeightQty") Then
-                NetWeightQty = TelvaRaCommon.CommonRes.GetDbl(r("NetWeightQty"))
+                NetWeightQty = RKbaseCommon.CommonRes.GetDbl(r("NetWeightQty"))
             End If
         End If
     End Sub
 
-    Private Sub InitLotByRow(sqlHelper As TelvaRaCommon.MSSqlHelper, r As DataRow)
+    Private Sub InitLotByRow(sqlHelper As RKbaseCommon.MSSqlHelper, r As DataRow)
         LocalSqlHelper = sqlHelper
-        mLotID = TelvaRaCommon.CommonRes.GetInt(r("LotMasterID"))
-        mLotNo = TelvaRaCommon.CommonRes.GetStr(r("LotNo"))
-        mLocation = If(r.Table.Columns.Contains("Location"), TelvaRaCommon.CommonRes.GetStr(r("Location")), Nothing)
-        mEntityID = TelvaRaCommon.CommonRes.GetStr(r("EntityID"))
-        mEntityType = If(r.Table.Columns.Contains("EntityType"), TelvaRaCommon.CommonRes.GetStr(r("EntityType")), Nothing)
-        mWHMasterID = TelvaRaCommon.CommonRes.GetInt(r("WarehouseMasterID"))
-        mClosed = If(r.Table.Columns.Contains("Closed"), TelvaRaCommon.CommonRes.GetStr(r("Closed")), Nothing)
-        mStatus = If(r.Table.Columns.Contains("OTKStatus"), TelvaRaCommon.CommonRes.GetStr(r("OTKStatus")), Nothing)
+        mLotID = RKbaseCommon.CommonRes.GetInt(r("LotMasterID"))
+        mLotNo = RKbaseCommon.CommonRes.GetStr(r("LotNo"))
+        mLocation = If(r.Table.Columns.Contains("Location"), RKbaseCommon.CommonRes.GetStr(r("Location")), Nothing)
+        mEntityID = RKbaseCommon.CommonRes.GetStr(r("EntityID"))
+        mEntityType = If(r.Table.Columns.Contains("EntityType"), RKbaseCommon.CommonRes.GetStr(r("EntityType")), Nothing)
+        mWHMasterID = RKbaseCommon.CommonRes.GetInt(r("WarehouseMasterID"))
+        mClosed = If(r.Table.Columns.Contains("Closed"), RKbaseCommon.CommonRes.GetStr(r("Closed")), Nothing)
+        mStatus = If(r.Table.Columns.Contains("OTKStatus"), RKbaseCommon.CommonRes.GetStr(r("OTKStatus")), Nothing)
         ' With an Integer target, Nothing yields 0. In the same way, the Date branch below yields
         ' DateTime.MinValue when the column is absent.
-        mQuality = If(r.Table.Columns.Contains("Quality"), TelvaRaCommon.CommonRes.GetInt(r("Quality")), Nothing)
-        mApprovedBy = If(r.Table.Columns.Contains("OTKApprovedBy"), TelvaRaCommon.CommonRes.GetInt(r("OTKApprovedBy")), Nothing)
-        mApprovedOn = If(r.Table.Columns.Contains("OTKApprovedOn"), TelvaRaCommon.CommonRes.GetDate(r("OTKApprovedOn")), Nothing)
-        mOTKNotes = If(r.Table.Columns.Contains("OTKNotes"), TelvaRaCommon.CommonRes.GetStr(r("OTKNotes")), Nothing)
-        mQualityNotes = If(r.Table.Columns.Contains("QualityNotes"), TelvaRaCommon.CommonRes.GetStr(r("QualityNotes")), Nothing)
-        mCreatedBy = If(r.Table.Columns.Contains("CreatedBy"), TelvaRaCommon.CommonRes.GetInt(r("CreatedBy")), Nothing)
-        mIncompatibilityID = If(r.Table.Columns.Contains("IncompatibilityID"), TelvaRaCommon.CommonRes.GetStr(r("IncompatibilityID")), Nothing)
-        mUnitCode = If(r.Table.Columns.Contains("UnitCode"), TelvaRaCommon.CommonRes.GetStr(r("UnitCode")), Nothing)
-        mUnitCost = If(r.Table.Columns.Contains("UnitCost"), TelvaRaCommon.CommonRes.GetDbl(r("UnitCost")), 0)
+        mQuality = If(r.Table.Columns.Contains("Quality"), RKbaseCommon.CommonRes.GetInt(r("Quality")), Nothing)
+        mApprovedBy = If(r.Table.Columns.Contains("OTKApprovedBy"), RKbaseCommon.CommonRes.GetInt(r("OTKApprovedBy")), Nothing)
+        mApprovedOn = If(r.Table.Columns.Contains("OTKApprovedOn"), RKbaseCommon.CommonRes.GetDate(r("OTKApprovedOn")), Nothing)
+        mOTKNotes = If(r.Table.Columns.Contains("OTKNotes"), RKbaseCommon.CommonRes.GetStr(r("OTKNotes")), Nothing)
+        mQualityNotes = If(r.Table.Columns.Contains("QualityNotes"), RKbaseCommon.CommonRes.GetStr(r("QualityNotes")), Nothing)
+        mCreatedBy = If(r.Table.Columns.Contains("CreatedBy"), RKbaseCommon.CommonRes.GetInt(r("CreatedBy")), Nothing)
+        mIncompatibilityID = If(r.Table.Columns.Contains("IncompatibilityID"), RKbaseCommon.CommonRes.GetStr(r("IncompatibilityID")), Nothing)
+        mUnitCode = If(r.Table.Columns.Contains("UnitCode"), RKbaseCommon.CommonRes.GetStr(r("UnitCode")), Nothing)
+        mUnitCost = If(r.Table.Columns.Contains("UnitCost"), RKbaseCommon.CommonRes.GetDbl(r("UnitCost")), 0)
         ' Quantity is always read from the database via fGetLotQty, never from the row. This costs
         ' one query per lot built from a row.
-        mQty = TelvaRaCommon.CommonRes.GetDbl(sqlHelper.ExecuteScalar("SELECT exact.fGetLotQty(@PARAM0)", mLotID))
+        mQty = RKbaseCommon.CommonRes.GetDbl(sqlHelper.ExecuteScalar("SELECT exact.fGetLotQty(@PARAM0)", mLotID))
         ' NetWeightQty is loaded here only for the TelmeRel client. For other clients it stays 0.
-        If TelvaRaCommon.CommonRes.CurrentClient.Client = TelvaRaCommon.CommonRes.TelvaRaClients.TelmeRel Then
-            NetWeightQty = TelvaRaCommon.CommonRes.GetDbl(sqlHelper.ExecuteScalar("SELECT exact.fGetLotWeight(@PARAM0)", mLotID))
+        If RKbaseCommon.CommonRes.CurrentClient.Client = RKbaseCommon.CommonRes.RKbaseClients.TelmeRel Then
+            NetWeightQty = RKbaseCommon.CommonRes.GetDbl(sqlHelper.ExecuteScalar("SELECT exact.fGetLotWeight(@PARAM0)", mLotID))
         End If
     End Sub
 
@@ -302,7 +302,7 @@ Public Class Lot
     ''' has to be approved or not </param>
     ''' <param name="Qty">Optional param, defaults to the quantity of the current lot, use incase of partial changing of warehouse </param>
     Public Function ChangeStore(NewWHMasterID As Integer, NewLocation As String, ApproveOper As Boolean, Optional Qty As Double = Nothing) As Integer
-        Dim mLotR As TelvaRaCommon.TelvaRaDataSet
+        Dim mLotR As RKbaseCommon.RKbaseDataSet
         Dim mOper As New WHOperation(LocalSqlHelper)
         ' Qty is a Double, so comparing it to Nothing tests for 0. An explicit 0 is therefore
         ' treated like an omitted argument and moves the lot's full current Qty.
@@ -341,14 +341,14 @@ Public Class Lot
 
     Public Sub UpdateLocation(NewLocation As String)
         ' Every mutator checks the WrhTempLocked setting and throws before issuing any write.
-        If TelvaRaCommon.CommonRes.SettingBool("WrhTempLocked") Then
+        If RKbaseCommon.CommonRes.SettingBool("WrhTempLocked") Then
             Throw New Exception("Warehouse and inventroy operations are temporary locked!")
         End If
         Dim strSQL As String = "UPDATE LotMaster SET Location=@PARAM0 WHERE LotMasterID=@PARAM1"
         LocalSqlHelper.ExecuteNonQuery(strSQL, NewLocation, mLotID)
     End Sub
     Public Sub UpdateQuality()
-        If TelvaRaCommon.CommonRes.SettingBool("WrhTempLocked") Then
+        If RKbaseCommon.CommonRes.SettingBool("WrhTempLocked") Then
             Throw New Exception("Warehouse and inventroy operations are temporary locked!")
         End If
         Dim strSQL As String = "UPDATE LotMaster SET Quality=@PARAM0 WHERE LotMasterID=@PARAM1"
@@ -356,7 +356,7 @@ Public Class Lot
         LocalSqlHelper.ExecuteNonQuery(strSQL, Quality, mLotID)
     End Sub
     Public Sub UpdateStatus()
-        If TelvaRaCommon.CommonRes.SettingBool("WrhTempLocked") Then
+        If RKbaseCommon.CommonRes.SettingBool("WrhTempLocked") Then
             Throw New Exception("Warehouse and inventroy operations are temporary locked!")
         End If
         Dim strSQL As String
@@ -372,7 +372,7 @@ Public Class Lot
         LocalSqlHelper.ExecuteNonQuery(strSQL, Math.Round(n, 5), mLotID)
     End Sub
     Public Sub UpdateEntityID()
-        If TelvaRaCommon.CommonRes.SettingBool("WrhTempLocked") Then
+        If RKbaseCommon.CommonRes.SettingBool("WrhTempLocked") Then
             Throw New Exception("Warehouse and inventroy operations are temporary locked!")
         End If
         Dim strSQL As String = "UPDATE LotMaster SET EntityID=@PARAM0,EntityType=@PARAM1 WHERE LotMasterID=@PARAM2"
@@ -380,14 +380,14 @@ Public Class Lot
         LocalSqlHelper.ExecuteNonQuery(strSQL, EntityID, EntityType, mLotID)
     End Sub
     Public Sub UpdateWarehouseID()
-        If TelvaRaCommon.CommonRes.SettingBool("WrhTempLocked") Then
+        If RKbaseCommon.CommonRes.SettingBool("WrhTempLocked") Then
             Throw New Exception("Warehouse and inventroy operations are temporary locked!")
         End If
         Dim strSQL As String = "UPDATE LotMaster SET WarehouseMasterID=@PARAM0 WHERE LotMasterID=@PARAM1"
         LocalSqlHelper.ExecuteNonQuery(strSQL, WHMasterID, mLotID)
     End Sub
     Public Sub DeleteLot()
-        If TelvaRaCommon.CommonRes.SettingBool("WrhTempLocked") Then
+        If RKbaseCommon.CommonRes.SettingBool("WrhTempLocked") Then
             Throw New Exception("Warehouse and inventroy operations are temporary locked!")
         End If
         ' Operations are deleted before the LotMaster row, so no operations are left referring to
@@ -440,7 +440,7 @@ Public Class Lot
             o.OperationCode in ('InProcRecv','Receipt','Balance','Manufac','WHRecv','DeptRecv') 
             WHERE ISNULL(o.Status,'0')=1 and o.LotMasterID=@PARAM1 
             AND r.ReceiptToReleaseID is NULL"
-        Return TelvaRaCommon.CommonRes.GetDbl(LocalSqlHelper.ExecuteScalar(strSQL, ReceiptID, LotMasterID))
+        Return RKbaseCommon.CommonRes.GetDbl(LocalSqlHelper.ExecuteScalar(strSQL, ReceiptID, LotMasterID))
     End Function
 
 End Class

@@ -1,5 +1,5 @@
-Imports TelvaRaCommon
-Imports TelvaRaControlLib
+Imports RKbaseCommon
+Imports RKbaseControlLib
 
 Public Class Postings
 
@@ -7,7 +7,7 @@ Public Class Postings
     ''' Expects dp to hold at least two pickers (period start and end) and lk at least four lookups;
     ''' only lk(2) and lk(3) are sent, as the third and fourth procedure parameters.
     ''' </summary>
-    Public Sub CoopOpersByAttributeShortToExcell(tb() As TextBox, dp() As TelvaRaControlLib.TelvaRaDatePicker, lk() As TelvaRaControlLib.TelvaRaLookup)
+    Public Sub CoopOpersByAttributeShortToExcell(tb() As TextBox, dp() As RKbaseControlLib.RKbaseDatePicker, lk() As RKbaseControlLib.RKbaseLookup)
         Try
             Dim prm = "EXEC procCoopOpers2 @PARAM0, @PARAM1, @PARAM2, @PARAM3"
             Dim dt = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(prm, True, dp(0).Value, dp(1).Value, lk(2).Text, lk(3).Text)
@@ -67,7 +67,7 @@ Public Class Postings
     End Sub
 
     Public Sub UpdCls_Posting(it As CommonRes.PostingItem)
-        Dim inp As New TelvaRaControlLib.frmInputBox
+        Dim inp As New RKbaseControlLib.frmInputBox
         inp.InputDataType = "DateTime"
         inp.Text = "Промяна на приключен период"
         ' The dialog opens pre-filled with ClosedPeriod(1).

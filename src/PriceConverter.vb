@@ -1,4 +1,4 @@
-Imports TelvaRaCommon
+Imports RKbaseCommon
 
 ''' <summary>
 ''' Keeps three prices of a row consistent: per piece = per metre × length per piece = per kg ×

@@ -1,4 +1,4 @@
-Imports TelvaRaCommon
+Imports RKbaseCommon
 
 ''' <summary>
 ''' One component's entry in a price list, with its price in list and local currency.

@@ -1,6 +1,6 @@
 Option Compare Text
 
-Imports TelvaRaCommon
+Imports RKbaseCommon
 
 Public Class RoutesDispatcher
     Protected mWC As New Generic.Dictionary(Of String, ZALDEREXWorkCenter)

@@ -80,7 +80,7 @@ Public Class SerialPortManager : Implements IDisposable
             RaiseEvent NewSerialDataRecieved(Me, New SerialDataEventArgs(data))
 
         Catch ex As Exception
-            TelvaRaCommon.ErrHandler.LogErr(ex)
+            RKbaseCommon.ErrHandler.LogErr(ex)
         End Try
     End Sub
 

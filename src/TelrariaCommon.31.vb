@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports CsvHelper
 Imports CsvHelper.Configuration.Attributes
 Imports CsvHelper.Configuration
-Imports TelvaRaCommon
+Imports RKbaseCommon
 
 Partial Public Class TelrariaCommon
 

@@ -3,9 +3,9 @@ Option Compare Text
 Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
 Imports ComponentMatching
-Imports TelvaRaCommon
-Imports TelvaRaCommon.MSSqlHelper
-Imports TelvaRaCommon.CommonRes
+Imports RKbaseCommon
+Imports RKbaseCommon.MSSqlHelper
+Imports RKbaseCommon.CommonRes
 Imports System.ServiceModel.Channels
 
 

@@ -1,11 +1,11 @@
 Option Compare Text
 Imports Renci.SshNet
 Imports System.Text.RegularExpressions
-Imports TelvaRaCommon.CommonRes
+Imports RKbaseCommon.CommonRes
 Imports System.Security.Cryptography
-Imports TelvaRaCommon
+Imports RKbaseCommon
 Imports System.Linq
-Imports TelvaRaFiscDev
+Imports RKbaseFiscDev
 
 Partial Public Class TelrariaCommon
     Protected mConn As SqlClient.SqlConnection
@@ -559,7 +559,7 @@ LEFT JOIN exact.ProductCategory pc ON ca.ProductCategoryID=pc.ID", groupsQuery)
         Return MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(qry, False)
     End Function
 
-    Public Shared Sub CreateOrUpdateEntityGroupComponent(ds As TelvaRaDataSet)
+    Public Shared Sub CreateOrUpdateEntityGroupComponent(ds As RKbaseDataSet)
     End Sub
 
 #End Region

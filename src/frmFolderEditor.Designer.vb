@@ -29,7 +29,7 @@ Partial Class frmFolderEditor
         Me.btnToolEdit = New System.Windows.Forms.ToolStripButton()
         Me.btnToolDelete = New System.Windows.Forms.ToolStripButton()
         Me.cboTables = New System.Windows.Forms.ComboBox()
-        Me.treeFolder = New TelvaRaControlLib.ctlFolderTree()
+        Me.treeFolder = New RKbaseControlLib.ctlFolderTree()
         Me.ToolStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -89,5 +89,5 @@ Partial Class frmFolderEditor
     Friend WithEvents btnToolEdit As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnToolDelete As System.Windows.Forms.ToolStripButton
     Friend WithEvents cboTables As System.Windows.Forms.ComboBox
-    Friend WithEvents treeFolder As TelvaRaControlLib.ctlFolderTree
+    Friend WithEvents treeFolder As RKbaseControlLib.ctlFolderTree
 End Class

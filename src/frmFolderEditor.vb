@@ -1,8 +1,8 @@
 Option Compare Text
 
-Imports TelvaRaCommon
-Imports TelvaRaCommon.MSSqlHelper
-Imports TelvaRaControlLib
+Imports RKbaseCommon
+Imports RKbaseCommon.MSSqlHelper
+Imports RKbaseControlLib
 Imports System.Data.SqlClient
 
 ''' <summary>
@@ -32,7 +32,7 @@ Public Class frmFolderEditor
         dt.Rows.Add("ProductConfigurationFolder", My.Resources.strProd)
         dt.Rows.Add("GoodsFolders", My.Resources.strMisc)
         dt.Rows.Add("ProductCategory", "Продуктови категории")
-        TelvaRaControlLib.TelvaRaUIHelper.BindComboBox(cboTables, dt, "Name", "ID", Me.TreeName)
+        RKbaseControlLib.RKbaseUIHelper.BindComboBox(cboTables, dt, "Name", "ID", Me.TreeName)
 
         ' A selection here means TreeName matched one of the IDs above, so that tree is fixed and
         ' loaded at once.
@@ -72,7 +72,7 @@ Public Class frmFolderEditor
                     Me.treeFolder.FieldID = "ID"
                     Me.treeFolder.FieldParentID = "ParentID"
                     ' ObnoLor shows the Name column; every other client shows NameBG.
-                    If CommonRes.CurrentClient.Client = CommonRes.TelvaRaClients.ObnoLor Then
+                    If CommonRes.CurrentClient.Client = CommonRes.RKbaseClients.ObnoLor Then
                         Me.treeFolder.FieldName = "Name"
                     Else
                         Me.treeFolder.FieldName = "NameBG"

@@ -23,7 +23,7 @@ Partial Class frmFormulaUse
 	<System.Diagnostics.DebuggerStepThrough()> _
 	Private Sub InitializeComponent()
 Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmFormulaUse))
-Me.dgUsage = New TelvaRaControlLib.TelvaRaGrid()
+Me.dgUsage = New RKbaseControlLib.RKbaseGrid()
 Me.btnClose = New System.Windows.Forms.Button()
 Me.btnSave = New System.Windows.Forms.Button()
 Me.btnClone = New System.Windows.Forms.Button()
@@ -116,7 +116,7 @@ Me.ResumeLayout(false)
 Me.PerformLayout
 
 End Sub
-	Friend WithEvents dgUsage As TelvaRaControlLib.TelvaRaGrid
+	Friend WithEvents dgUsage As RKbaseControlLib.RKbaseGrid
     Friend WithEvents btnClose As System.Windows.Forms.Button
     Friend WithEvents btnSave As System.Windows.Forms.Button
     Friend WithEvents btnClone As System.Windows.Forms.Button

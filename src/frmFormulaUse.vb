@@ -1,9 +1,9 @@
 Imports System.Data.SqlClient
-Imports TelvaRaControlLib.TelvaRaDynHolder
-Imports TelvaRaControlLib.TelvaRaGrid
-Imports TelvaRaControlLib
-Imports TelvaRaCommon
-Imports TelvaRaCommon.MSSqlHelper
+Imports RKbaseControlLib.RKbaseDynHolder
+Imports RKbaseControlLib.RKbaseGrid
+Imports RKbaseControlLib
+Imports RKbaseCommon
+Imports RKbaseCommon.MSSqlHelper
 
 ''' <summary>
 ''' Lists every record that references one formula. The caller reads the outcome from DialogResult:

@@ -1,0 +1,248 @@
+' Stand-in for the ERP's common resources module (RKbaseCommon.CommonRes): value conversions, the host's
+' settings (appSettings of the running program's config file; the company settings table of the database),
+' the current user and client, the server's date and the table counters.
+Imports System.Configuration
+Imports System.Data.SqlClient
+
+Namespace RKbaseCommon
+
+    Public Module CommonRes
+
+        Public Enum RKBaseClients
+            None = 0
+            Alrenor = 1
+            Dravovex = 2
+            Telraria = 4
+            Lorrobex = 8
+            Renlalor = 16
+            VelreTor = 32
+            DL = 64
+            freshmen = 128
+            VELVIMEX = 256
+            TELVITOR = 512
+            SolneVo = 1024
+            Priravia = 2048
+            MaverextDOO = 4096
+            Jaldalor = 8192
+            Elnono = 16384
+            Dalraren = 32768
+            AME = 65536
+            AlriDor = 131072
+            ValdeNia_ = 262144
+            TelmeRel = 524288
+            ObnoLor = 1048576
+        End Enum
+
+        <Flags>
+        Public Enum EntityType
+            ProductGraph = 1
+            Material = 2
+            Service = 4
+            Instrument = 8
+            MeasInst = 16
+            Component = 32
+            Formula = 64
+            Operation = 128
+            Route = 256
+        End Enum
+
+        ''' <summary>The client the host runs for: the setting Client (a name of RKBaseClients or a number).</summary>
+        Public Class ClientInfo
+            Public Property Client As RKBaseClients
+        End Class
+
+        ''' <summary>The user logged into the host: the settings User.EmployeeID, User.Name, User.IsAdmin.</summary>
+        Public Class UserInfo
+            Public Property EmployeeID As Integer
+            Public Property UserFullName As String = ""
+            Public Property UserGroupName As String = ""
+            Public Property IsAdmin As Boolean
+
+            ''' <summary>A role the user holds in the users' database (appmgr.tblUserRoles); an admin holds all when allowAdmin.</summary>
+            Public Function IsInRole(ByVal role As String, Optional ByVal allowAdmin As Boolean = True) As Boolean
+                If allowAdmin AndAlso IsAdmin Then Return True
+                Return GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(
+                    "SELECT COUNT(*) FROM appmgr.tblUserRoles WHERE EmployeeID=@PARAM0 AND RoleName=@PARAM1", EmployeeID, role)) > 0
+            End Function
+        End Class
+
+        Private mUser As UserInfo
+        Private mClient As ClientInfo
+        Private mSettings As Dictionary(Of String, Object)
+
+        Public Property CurrentUser As UserInfo
+            Get
+                If mUser Is Nothing Then mUser = New UserInfo With {.EmployeeID = ConfigInt("User.EmployeeID", 0),
+                    .UserFullName = ConfigStr("User.Name", ""), .IsAdmin = ConfigBool("User.IsAdmin", False)}
+                Return mUser
+            End Get
+            Set(value As UserInfo)
+                mUser = value
+            End Set
+        End Property
+
+        Public Property CurrentClient As ClientInfo
+            Get
+                If mClient Is Nothing Then
+                    Dim c As RKBaseClients
+                    [Enum].TryParse(ConfigStr("Client", "None"), True, c)
+                    mClient = New ClientInfo With {.Client = c}
+                End If
+                Return mClient
+            End Get
+            Set(value As ClientInfo)
+                mClient = value
+            End Set
+        End Property
+
+        ' ---- conversions: DBNull and Nothing give the default
+        Public Function GetStr(ByVal o As Object) As String
+            If o Is Nothing OrElse IsDBNull(o) Then Return ""
+            Return o.ToString()
+        End Function
+
+        Public Function GetDbl(ByVal o As Object, Optional ByVal def As Double = 0) As Double
+            If o Is Nothing OrElse IsDBNull(o) Then Return def
+            If TypeOf o Is String Then
+                Dim d As Double
+                Return If(Double.TryParse(CStr(o).Replace(",", "."), Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture, d), d, def)
+            End If
+            Return Convert.ToDouble(o)
+        End Function
+
+        Public Function GetDecimal(ByVal o As Object, Optional ByVal def As Decimal = 0) As Decimal
+            If o Is Nothing OrElse IsDBNull(o) Then Return def
+            If TypeOf o Is String Then Return CDec(GetDbl(o, def))
+            Return Convert.ToDecimal(o)
+        End Function
+
+        Public Function GetInt(ByVal o As Object, Optional ByVal def As Integer = 0) As Integer
+            If o Is Nothing OrElse IsDBNull(o) Then Return def
+            If TypeOf o Is String Then
+                Dim i As Integer
+                Return If(Integer.TryParse(CStr(o), i), i, def)
+            End If
+            If TypeOf o Is Boolean Then Return If(CBool(o), 1, 0)
+            Return Convert.ToInt32(o)
+        End Function
+
+        Public Function GetLong(ByVal o As Object, Optional ByVal def As Long = 0) As Long
+            If o Is Nothing OrElse IsDBNull(o) Then Return def
+            If TypeOf o Is String Then
+                Dim i As Long
+                Return If(Long.TryParse(CStr(o), i), i, def)
+            End If
+            Return Convert.ToInt64(o)
+        End Function
+
+        Public Function GetBool(ByVal o As Object) As Boolean
+            If o Is Nothing OrElse IsDBNull(o) Then Return False
+            If TypeOf o Is String Then
+                Dim s = CStr(o).Trim()
+                Return s = "1" OrElse s.Equals("true", StringComparison.OrdinalIgnoreCase)
+            End If
+            Return Convert.ToBoolean(o)
+        End Function
+
+        Public Function GetDate(ByVal o As Object) As Date
+            If o Is Nothing OrElse IsDBNull(o) Then Return Nothing
+            If TypeOf o Is String Then
+                Dim d As Date
+                Return If(Date.TryParse(CStr(o), d), d, Nothing)
+            End If
+            Return Convert.ToDateTime(o)
+        End Function
+
+        ''' <summary>Nothing (or an empty Date) as DBNull, for a parameter or a field.</summary>
+        Public Function GetForParam2(ByVal o As Object) As Object
+            If o Is Nothing Then Return DBNull.Value
+            If TypeOf o Is Date AndAlso CDate(o) = Date.MinValue Then Return DBNull.Value
+            Return o
+        End Function
+
+        ''' <summary>Like GetForParam2, and an empty string is DBNull too.</summary>
+        Public Function GetForParam(ByVal o As Object) As Object
+            If TypeOf o Is String AndAlso CStr(o) = "" Then Return DBNull.Value
+            Return GetForParam2(o)
+        End Function
+
+        Public Function InList(ByVal value As Object, ByVal ParamArray list() As Object) As Boolean
+            If list.Length = 1 AndAlso TypeOf list(0) Is IEnumerable AndAlso Not TypeOf list(0) Is String Then
+                list = CType(list(0), IEnumerable).Cast(Of Object).ToArray()
+            End If
+            For Each o In list
+                If Object.Equals(value, o) Then Return True
+                If value IsNot Nothing AndAlso o IsNot Nothing AndAlso String.Equals(value.ToString(), o.ToString(), StringComparison.OrdinalIgnoreCase) Then Return True
+            Next
+            Return False
+        End Function
+
+        ' ---- the program's config file (appSettings)
+        Public Function ConfigStr(ByVal key As String, Optional ByVal def As String = "") As String
+            Dim v = ConfigurationManager.AppSettings(key)
+            If v Is Nothing AndAlso ConfigurationManager.ConnectionStrings(key.Replace(".ConnectionString", "")) IsNot Nothing Then
+                v = ConfigurationManager.ConnectionStrings(key.Replace(".ConnectionString", "")).ConnectionString
+            End If
+            Return If(v, def)
+        End Function
+
+        Public Function ConfigBool(ByVal key As String, Optional ByVal def As Boolean = False) As Boolean
+            Dim v = ConfigurationManager.AppSettings(key)
+            Return If(v Is Nothing, def, GetBool(v))
+        End Function
+
+        Public Function ConfigInt(ByVal key As String, Optional ByVal def As Integer = 0) As Integer
+            Return GetInt(ConfigurationManager.AppSettings(key), def)
+        End Function
+
+        ' ---- the company's settings: the table Settings (Name, Value) of the database
+        Public Property GlobalSettings As Dictionary(Of String, Object)
+            Get
+                If mSettings Is Nothing Then
+                    mSettings = New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+                    For Each r As DataRow In MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("SELECT Name, Value FROM Settings", False).Rows
+                        mSettings(CStr(r("Name"))) = r("Value")
+                    Next
+                End If
+                Return mSettings
+            End Get
+            Set(value As Dictionary(Of String, Object))
+                mSettings = value
+            End Set
+        End Property
+
+        Public Function SettingStr(ByVal key As String, Optional ByVal def As String = "") As String
+            Return If(GlobalSettings.ContainsKey(key), GetStr(GlobalSettings(key)), def)
+        End Function
+
+        Public Function SettingInt(ByVal key As String, Optional ByVal def As Integer = 0) As Integer
+            Return If(GlobalSettings.ContainsKey(key), GetInt(GlobalSettings(key), def), def)
+        End Function
+
+        Public Function SettingDbl(ByVal key As String, Optional ByVal def As Double = 0) As Double
+            Return If(GlobalSettings.ContainsKey(key), GetDbl(GlobalSettings(key), def), def)
+        End Function
+
+        Public Function SettingBool(ByVal key As String, Optional ByVal def As Boolean = False) As Boolean
+            Return If(GlobalSettings.ContainsKey(key), GetBool(GlobalSettings(key)), def)
+        End Function
+
+        ' ---- the database server
+        Public Function GetServerDate() As Date
+            Return CDate(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT LOCALTIMESTAMP"))
+        End Function
+
+        Public Function GetServerDatePart() As Date
+            Return GetServerDate().Date
+        End Function
+
+        ''' <summary>The next ID of a table, counted in the table TableCounters on the helper that owns the connection.</summary>
+        Public Function GetTableCounter(ByVal table As String, ByVal conn As SqlConnection, ByVal trans As SqlTransaction) As Integer
+            Return GetInt(MSSqlHelper.FromConnection(conn).ExecuteScalar(
+                "INSERT INTO TableCounters (TableName, Counter) VALUES (@PARAM0, 1) " &
+                "ON CONFLICT (TableName) DO UPDATE SET Counter = TableCounters.Counter + 1 RETURNING Counter", table))
+        End Function
+
+    End Module
+
+End Namespace

@@ -1,0 +1,67 @@
+' Part of the stand-in for the ERP's SQL helper: turns the SQL Server forms that the project's SQL uses into
+' PostgreSQL. What a function or operator in stubs/db can do (ISNULL, GETDATE, LEN, + on strings, IIF,
+' DATEADD, ...) is done there; this only rewrites what PostgreSQL can't be taught.
+Imports System.Text
+Imports System.Text.RegularExpressions
+
+Namespace RKbaseCommon
+
+    Public Module SqlRewrite
+
+        Private ReadOnly Literal As New Regex("N?'(?:[^']|'')*'", RegexOptions.Compiled)
+
+        Public Function ToPostgres(ByVal sql As String) As String
+            If String.IsNullOrEmpty(sql) Then Return sql
+            ' String literals are set aside, so that nothing below touches their text.
+            Dim literals As New List(Of String)
+            Dim s = Literal.Replace(sql, Function(m)
+                                             literals.Add(If(m.Value.StartsWith("N"), m.Value.Substring(1), m.Value))
+                                             Return ChrW(1) & (literals.Count - 1) & ChrW(2)
+                                         End Function)
+            s = Regex.Replace(s, "\[([^\]\u0001]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
+            s = Regex.Replace(s, "@@IDENTITY|SCOPE_IDENTITY\s*\(\s*\)", "lastval()", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bWITH\s*\(\s*NOLOCK\s*\)", "", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bn?varchar\s*\(\s*(max|\d+)\s*\)", "text", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bCROSS\s+APPLY\b", "CROSS JOIN LATERAL", RegexOptions.IgnoreCase)
+            s = Top(s)
+            ' The literals go back in place.
+            Return Regex.Replace(s, "\u0001(\d+)\u0002", Function(m) literals(CInt(m.Groups(1).Value)))
+        End Function
+
+        ''' <summary>SELECT [DISTINCT] TOP n ... becomes SELECT [DISTINCT] ... LIMIT n at the end of its scope.</summary>
+        Private Function Top(ByVal s As String) As String
+            Dim re As New Regex("\bSELECT(\s+DISTINCT)?\s+TOP\s*(\(\s*([^)]+?)\s*\)|(\d+))(\s+PERCENT)?", RegexOptions.IgnoreCase)
+            Dim m = re.Match(s)
+            While m.Success
+                Dim n = If(m.Groups(3).Success, m.Groups(3).Value, m.Groups(4).Value)
+                Dim sb As New StringBuilder(s)
+                sb.Remove(m.Index, m.Length)
+                sb.Insert(m.Index, "SELECT" & m.Groups(1).Value)
+                s = sb.ToString()
+                Dim scopeStop = ScopeEnd(s, m.Index)
+                s = s.Substring(0, scopeStop).TrimEnd() & " LIMIT " & n & s.Substring(scopeStop)
+                m = re.Match(s)
+            End While
+            Return s
+        End Function
+
+        ''' <summary>Where the statement that starts at pos ends: its closing parenthesis, a ';' or the end.</summary>
+        Private Function ScopeEnd(ByVal s As String, ByVal pos As Integer) As Integer
+            Dim depth = 0
+            For i = pos To s.Length - 1
+                Select Case s(i)
+                    Case "("c : depth += 1
+                    Case ")"c
+                        If depth = 0 Then Return i
+                        depth -= 1
+                    Case ";"c
+                        If depth = 0 Then Return i
+                End Select
+            Next
+            Return s.Length
+        End Function
+
+    End Module
+
+End Namespace
