@@ -27,4 +27,55 @@ Partial Public Class CommonDAL
         MeasurementInstrument = 13
     End Enum
 
+
+    ''' <summary>How many set-ups a route is planned with (stored as the ID of the strategy).</summary>
+    Public Enum SetupCountStrategyEnum
+        Normal = 0
+        Optimistic = 1
+        Risky = 2
+        Zero = 3
+    End Enum
+
+    ''' <summary>What a warning asks of its receiver: to open the record, to read a message, to run a program.</summary>
+    Public Enum WarningType
+        View = 0
+        Message = 1
+        Program = 2
+    End Enum
+
+    ''' <summary>The state of an operation of a lot (GetOperationDetailStatus); None when no rule applies.</summary>
+    Public Enum OperationStatus
+        None = 0
+        Waiting
+        Active
+        Running
+        SetupRejected
+        SetupApp
+        SetupStarted
+        SetupQC
+        Ready
+        Closed
+    End Enum
+
+    ''' <summary>The quality control an entity's stock gets (exact.GetEntityOTKControl): none, or waiting for approval.</summary>
+    Public Enum OTKStatus
+        None = 0
+        WAIT = 1
+    End Enum
+
 End Class
+
+''' <summary>Component.Type codes of the component tree (GetAllFolders reads folders as Type=6).</summary>
+Public Enum ComponentTypeENUM
+    GROUP = CommonDAL.NodeType.Group
+    FOLDER = CommonDAL.NodeType.GroupClassFolder
+End Enum
+
+''' <summary>Bits of the position of an operation in its route (exact.fGetOperRoutePosition).</summary>
+<Flags>
+Public Enum MFGOPERpos
+    POS_START = 1
+    POS_FIN2ND = 2
+    POS_LAST = 4
+    POS_FINSEC_LASTTOFIN2ND = 8
+End Enum

@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports CommonDAL
 Imports RKbaseCommon.CommonRes
-Imports CommonDAL.CommonDAL
+Imports CustCommon.CommonDAL
 Imports RKbaseCommon.MSSqlHelper
 Public Class RouteMap
     Public Event OnComponentCountChanged As EventHandler

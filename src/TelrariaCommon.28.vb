@@ -16,7 +16,6 @@ Imports RKbaseControlLib.RKForm
 
 Partial Public Class TelrariaCommon
 
-    Public Property LocalSqlHelper As RKbaseCommon.MSSqlHelper
 
     ''' <summary>
     ''' Looks for an existing warehouse operation with the same operation code, source and lot. If

@@ -95,6 +95,38 @@ Namespace RKbaseCommon
             End Set
         End Property
 
+        ''' <summary>A keyed collection that keeps the order items were added in.</summary>
+        Public Class RKbaseDictionary
+            Public ReadOnly Property Dictionary As New Specialized.OrderedDictionary()
+
+            Public Sub Add(ByVal item As Object, ByVal key As Object)
+                Dictionary.Add(key, item)
+            End Sub
+
+            Public Function Exist(ByVal key As Object) As Boolean
+                Return Dictionary.Contains(key)
+            End Function
+
+            Default Public Property Item(ByVal key As Object) As Object
+                Get
+                    Return Dictionary(key)
+                End Get
+                Set(value As Object)
+                    Dictionary(key) = value
+                End Set
+            End Property
+
+            Public ReadOnly Property Count As Integer
+                Get
+                    Return Dictionary.Count
+                End Get
+            End Property
+        End Class
+
+        ''' <summary>A menu posting the host hands its handler.</summary>
+        Public Class PostingItem
+        End Class
+
         ' ---- conversions: DBNull and Nothing give the default
         Public Function GetStr(ByVal o As Object) As String
             If o Is Nothing OrElse IsDBNull(o) Then Return ""
