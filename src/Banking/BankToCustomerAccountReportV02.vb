@@ -5,7 +5,7 @@ Imports System
 Imports System.Diagnostics
 Imports System.Xml.Serialization
 
-Namespace Banking
+Namespace BankingSchemas
 	
 	
 	''' <summary>

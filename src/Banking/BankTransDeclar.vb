@@ -1,4 +1,4 @@
-Namespace Banking
+Namespace BankingSchemas
 ''' <summary>
 ''' XmlSerializer writes elements in the order the properties are declared, so reordering properties
 ''' changes the element order that receivers may validate. The same holds for every class in this

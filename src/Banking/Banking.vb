@@ -1,7 +1,7 @@
-Imports CustCommon.Banking
+Imports CustCommon.BankingSchemas
 Imports RkBaseCommon.Entities
 Imports RKbaseCommon.Enums
 
-Namespace Banking
+Namespace BankingSchemas
 
 End Namespace

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Xml
 Imports System.Xml.Serialization
 
-Namespace Banking
+Namespace BankingSchemas
 
 ''' <summary>
 ''' Message header. Serializable also exposes the private field names to binary serialization, so

@@ -1,4 +1,4 @@
-Namespace Banking
+Namespace BankingSchemas
 
     ''' <summary>
     ''' Holds exactly one amount condition at a time through the Item and ItemElementName pair. The

@@ -9,7 +9,7 @@ Imports System.Xml.Serialization
 ' a statement file in urn:iso:std:iso:20022:tech:xsd:camt.053.001.10 has to be read with its
 ' namespace dropped (or the serializer given that namespace for all types) before it binds.
 
-Namespace Banking
+Namespace BankingSchemas
 
 ' ---- Statement
 

@@ -1,6 +1,6 @@
 Imports System.Xml.Serialization
 
-Namespace Banking
+Namespace BankingSchemas
 
 '''<remarks/>
 <System.SerializableAttribute(), _

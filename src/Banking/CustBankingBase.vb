@@ -2,7 +2,7 @@ Imports System.Xml
 Imports System.Xml.Serialization
 Imports System.ComponentModel
 
-Namespace Banking
+Namespace BankingSchemas
     ''' <remarks/>
     <System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.8.3928.0"),
    System.SerializableAttribute(),

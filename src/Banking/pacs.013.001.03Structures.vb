@@ -3,7 +3,7 @@ Option Strict On
 
 Imports System.Xml.Serialization
 
-Namespace Banking
+Namespace BankingSchemas
 '''<remarks/>
 <System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.8.3928.0"),  _
  System.SerializableAttribute(),  _
