@@ -1,0 +1,107 @@
+' Stand-in for the ERP's parameter prompt (RKbaseControlLib.ParamPrompt): a WinForms dialog with one editor
+' per RKbaseCommon.Parameter in Parameters (its Prompt, else its Name, as the label; a date picker for a Date
+' value, a check box for a Boolean, else a text box). OK writes the entered values back into the
+' parameters (SetValue); a mandatory parameter left empty keeps the dialog open.
+Imports System.Windows.Forms
+Imports System.Drawing
+
+Namespace RKbaseControlLib
+
+    Public Class ParamPrompt
+        Inherits Form
+
+        Public Event ParamValueChanged(ByVal prompt As ParamPrompt, ByVal par As RKbaseCommon.Parameter, ByVal newValue As Object, ByVal oldValue As Object)
+
+        Private ReadOnly mTable As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True, .Padding = New Padding(8)}
+        Private ReadOnly mEditors As New Dictionary(Of RKbaseCommon.Parameter, Control)
+
+        Public ReadOnly Property Parameters As New List(Of RKbaseCommon.Parameter)
+
+        Public Sub New()
+            FormBorderStyle = FormBorderStyle.FixedDialog
+            StartPosition = FormStartPosition.CenterParent
+            MaximizeBox = False
+            MinimizeBox = False
+            ClientSize = New Size(420, 120)
+            Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 36}
+            Dim btnCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
+            Dim btnOK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
+            buttons.Controls.Add(btnCancel)
+            buttons.Controls.Add(btnOK)
+            Controls.Add(mTable)
+            Controls.Add(buttons)
+            AcceptButton = btnOK
+            CancelButton = btnCancel
+        End Sub
+
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+            MyBase.OnLoad(e)
+            mTable.Controls.Clear()
+            mEditors.Clear()
+            mTable.RowCount = Parameters.Count
+            For i = 0 To Parameters.Count - 1
+                Dim p = Parameters(i)
+                Dim label As New Label With {.AutoSize = True, .Anchor = AnchorStyles.Left,
+                    .Text = If(String.IsNullOrEmpty(p.Prompt), p.Name, p.Prompt) & If(p.Mandatory, " *", "")}
+                Dim editor = MakeEditor(p)
+                mTable.Controls.Add(label, 0, i)
+                mTable.Controls.Add(editor, 1, i)
+                mEditors(p) = editor
+            Next
+            ClientSize = New Size(420, Math.Min(600, 60 + 30 * Parameters.Count))
+        End Sub
+
+        Private Function MakeEditor(ByVal p As RKbaseCommon.Parameter) As Control
+            Dim value = p.GetValue()
+            Dim editor As Control
+            If TypeOf value Is Date Then
+                Dim picker As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 160}
+                Dim d = CDate(value)
+                If d >= picker.MinDate AndAlso d <= picker.MaxDate Then picker.Value = d
+                AddHandler picker.ValueChanged, Sub() Changed(p, picker.Value)
+                editor = picker
+            ElseIf TypeOf value Is Boolean Then
+                Dim box As New CheckBox With {.Checked = CBool(value), .AutoSize = True}
+                AddHandler box.CheckedChanged, Sub() Changed(p, box.Checked)
+                editor = box
+            Else
+                Dim box As New TextBox With {.Text = RKbaseCommon.CommonRes.GetStr(value), .Width = 260}
+                AddHandler box.TextChanged, Sub() Changed(p, box.Text)
+                editor = box
+            End If
+            Return editor
+        End Function
+
+        Private Sub Changed(ByVal p As RKbaseCommon.Parameter, ByVal newValue As Object)
+            RaiseEvent ParamValueChanged(Me, p, newValue, p.GetValue())
+        End Sub
+
+        Private Shared Function EditorValue(ByVal editor As Control) As Object
+            If TypeOf editor Is DateTimePicker Then Return DirectCast(editor, DateTimePicker).Value.Date
+            If TypeOf editor Is CheckBox Then Return DirectCast(editor, CheckBox).Checked
+            Return editor.Text
+        End Function
+
+        Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
+            If DialogResult = DialogResult.OK Then
+                For Each p In Parameters
+                    Dim v = EditorValue(mEditors(p))
+                    If p.Mandatory AndAlso RKbaseCommon.CommonRes.GetStr(v).Trim() = "" Then
+                        MsgBox(If(String.IsNullOrEmpty(p.Prompt), p.Name, p.Prompt) & ": " & ControlsRes.MandatoryEntryMsg, MsgBoxStyle.Exclamation)
+                        mEditors(p).Focus()
+                        e.Cancel = True
+                        Exit For
+                    End If
+                Next
+                If Not e.Cancel Then
+                    For Each p In Parameters
+                        p.SetValue(EditorValue(mEditors(p)))
+                    Next
+                End If
+            End If
+            MyBase.OnFormClosing(e)
+        End Sub
+
+    End Class
+
+End Namespace
