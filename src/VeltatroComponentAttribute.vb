@@ -14,7 +14,7 @@ Public Class VeltatroComponentAttribute
     Public Property Comment As String
     Public Property BriteTecNo As String
 
-    Public Sub New(index As Integer, description As String, type As System.Type, length As Integer, startPosition As Integer, comment As String, britetecNo As String)
+    Public Sub New(index As Integer, description As String, type As System.Type, length As Integer, startPosition As Integer, Optional comment As String = Nothing, Optional britetecNo As String = Nothing)
         Me.Index = index
         Me.Description = description
         Me.Type = type
