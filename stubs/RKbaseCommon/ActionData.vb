@@ -24,12 +24,59 @@ Namespace RKbaseCommon
         End Function
     End Class
 
+    ''' <summary>How the prompt asks for a parameter.</summary>
+    Public Enum PromptType
+        Text
+        StringBox
+        Number
+        Checkbox
+        [Date]
+        Date1
+        DateOnly
+        DateCalendar
+        KDatePeriod
+        DropDown
+        DropDown_List
+        SelectList
+        LookupSparse
+    End Enum
+
+    ''' <summary>A choice of a drop-down parameter.</summary>
+    Public Class DropDownItem
+        Public Property Value As Object
+        Public Property Text As String
+
+        Public Sub New(ByVal value As Object, ByVal text As String)
+            Me.Value = value
+            Me.Text = text
+        End Sub
+
+        Public Overrides Function ToString() As String
+            Return Text
+        End Function
+    End Class
+
     ''' <summary>A parameter the ERP asks for before it runs an action.</summary>
     Public Class Parameter
         Public Property Name As String
         Public Property Prompt As String
         Public Property Mandatory As Boolean
+        Public Property PromptType As PromptType
+        ''' <summary>The choices of a DropDown or SelectList parameter.</summary>
+        Public Property DropDownItems As New List(Of DropDownItem)
+        ''' <summary>The look-up a LookupSparse parameter chooses from (table or SQL) and its filter.</summary>
+        Public Property RowMember As String
+        Public Property Filter As String
         Protected mValue As Object
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal prompt As String, ByVal type As PromptType)
+            Me.Name = prompt
+            Me.Prompt = prompt
+            Me.PromptType = type
+        End Sub
 
         Public Overridable Function GetValue() As Object
             Return mValue
@@ -43,9 +90,25 @@ Namespace RKbaseCommon
     Public Class Parameter(Of T)
         Inherits Parameter
 
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal prompt As String, ByVal type As PromptType)
+            MyBase.New(prompt, type)
+        End Sub
+
         Public Shadows Function GetValue() As T
-            Return If(mValue Is Nothing, Nothing, CType(mValue, T))
+            Return If(mValue Is Nothing OrElse IsDBNull(mValue), Nothing, CType(mValue, T))
         End Function
+
+        Public Property Value As T
+            Get
+                Return GetValue()
+            End Get
+            Set(value As T)
+                mValue = value
+            End Set
+        End Property
     End Class
 
 End Namespace

@@ -68,7 +68,7 @@ Namespace RKbaseCommon
 
         Private mUser As UserInfo
         Private mClient As ClientInfo
-        Private mSettings As Dictionary(Of String, Object)
+        Private mSettings As Hashtable
 
         Public Property CurrentUser As UserInfo
             Get
@@ -228,17 +228,17 @@ Namespace RKbaseCommon
         End Function
 
         ' ---- the company's settings: the table Settings (Name, Value) of the database
-        Public Property GlobalSettings As Dictionary(Of String, Object)
+        Public Property GlobalSettings As Hashtable
             Get
                 If mSettings Is Nothing Then
-                    mSettings = New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+                    mSettings = New Hashtable(StringComparer.OrdinalIgnoreCase)
                     For Each r As DataRow In MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("SELECT Name, Value FROM Settings", False).Rows
                         mSettings(CStr(r("Name"))) = r("Value")
                     Next
                 End If
                 Return mSettings
             End Get
-            Set(value As Dictionary(Of String, Object))
+            Set(value As Hashtable)
                 mSettings = value
             End Set
         End Property
@@ -260,13 +260,143 @@ Namespace RKbaseCommon
         End Function
 
         ' ---- the database server
-        Public Function GetServerDate() As Date
-            Return CDate(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT LOCALTIMESTAMP"))
+        Public Function GetServerDate(Optional ByVal sqlHelper As MSSqlHelper = Nothing) As Date
+            Return CDate(If(sqlHelper, MSSqlHelper.GlobalMSSqlHelper).ExecuteScalar("SELECT LOCALTIMESTAMP"))
         End Function
 
-        Public Function GetServerDatePart() As Date
-            Return GetServerDate().Date
+        Public Function GetServerDatePart(Optional ByVal sqlHelper As MSSqlHelper = Nothing) As Date
+            Return GetServerDate(sqlHelper).Date
         End Function
+
+        ' ---- the company's constants: exact.FormulaConst (Name, Type, Value), shared with the formulas
+        Public Function ConstInt(ByVal name As String, Optional ByVal def As Integer = 0) As Integer
+            Return GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT Value FROM exact.FormulaConst WHERE Name=@PARAM0", name), def)
+        End Function
+
+        Public Function ConstDecimal(ByVal name As String, Optional ByVal def As Decimal = 0) As Decimal
+            Return GetDecimal(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT Value FROM exact.FormulaConst WHERE Name=@PARAM0", name), def)
+        End Function
+
+        ' ---- progress of long jobs
+        Public Class ProgressFeedBackEventArgs
+            Inherits EventArgs
+            Public Property Message As String
+            Public Property Total As Integer
+            Public Property CurrentValue As Integer
+
+            Public Sub New(ByVal message As String, ByVal total As Integer, ByVal current As Integer)
+                Me.Message = message
+                Me.Total = total
+                Me.CurrentValue = current
+            End Sub
+        End Class
+
+        Public Event ProgressFeedBack(ByVal sender As Object, ByVal e As ProgressFeedBackEventArgs)
+
+        Public Sub OnProgresFeedBack(ByVal sender As Object, ByVal e As ProgressFeedBackEventArgs)
+            RaiseEvent ProgressFeedBack(sender, e)
+        End Sub
+
+        ' ---- the host's programs: classes of the loaded assemblies, found by name (there is no host here)
+        Public Interface IRKbaseAction
+            Function DoAction(ByVal action As String, ByVal ParamArray args() As Object) As Object
+        End Interface
+
+        Public Interface IRKbaseItemObject
+        End Interface
+
+        ''' <summary>The host program of that name: a class of a loaded assembly implementing IRKbaseAction.</summary>
+        Public Function LoadProgram(ByVal name As String, ByVal moduleName As String) As Object
+            For Each asm In AppDomain.CurrentDomain.GetAssemblies()
+                Dim t = asm.GetTypes().FirstOrDefault(Function(x) String.Equals(x.Name, name, StringComparison.OrdinalIgnoreCase) AndAlso GetType(IRKbaseAction).IsAssignableFrom(x))
+                If t IsNot Nothing Then Return Activator.CreateInstance(t)
+            Next
+            Throw New InvalidOperationException("The program " & moduleName & "." & name & " is not loaded.")
+        End Function
+
+        ''' <summary>A counter value the manager's CountersGetting handler hands back.</summary>
+        Public Class DBCounter
+            Public Property CounterName As String
+            Public Property CounterVal As Integer
+        End Class
+
+        ''' <summary>The lot strategy the host plans with: the setting MfgLotStrategy.</summary>
+        Public ReadOnly Property MfgLotStrategy As String
+            Get
+                Return SettingStr("MfgLotStrategy")
+            End Get
+        End Property
+
+        ' ---- per-user values, in the user's registry (HKCU\Software\RKbase\section)
+        Public Function GetValueFromRegistry(ByVal section As String, ByVal key As String) As String
+            Using k = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\RKbase\" & section)
+                Return If(k Is Nothing, Nothing, CStr(k.GetValue(key)))
+            End Using
+        End Function
+
+        Public Function RegistryStr(ByVal section As String, ByVal key As String, Optional ByVal def As String = "") As String
+            Return If(GetValueFromRegistry(section, key), def)
+        End Function
+
+        Public Sub SaveValueInRegistry(ByVal section As String, ByVal key As String, ByVal value As Object)
+            Using k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\RKbase\" & section)
+                k.SetValue(key, GetStr(value))
+            End Using
+        End Sub
+
+        Public Sub SaveFormPos(ByVal frm As System.Windows.Forms.Form, ByVal name As String)
+            SaveValueInRegistry(name, "Bounds", String.Join(",", frm.Left, frm.Top, frm.Width, frm.Height))
+        End Sub
+
+        Public Sub LoadFormPos(ByVal frm As System.Windows.Forms.Form, ByVal name As String)
+            Dim v = GetStr(GetValueFromRegistry(name, "Bounds")).Split(","c)
+            If v.Length = 4 Then frm.SetBounds(GetInt(v(0)), GetInt(v(1)), GetInt(v(2)), GetInt(v(3)))
+        End Sub
+
+        ' ---- text helpers
+        ''' <summary>The number a value holds; 0 when it is empty or holds none.</summary>
+        Public Function GetDoubleOrEmpty(ByVal o As Object) As Double
+            Return GetDbl(o, 0)
+        End Function
+
+        Public Function ParseDouble(ByVal s As Object, Optional ByVal def As Double = 0) As Double
+            Return GetDbl(s, def)
+        End Function
+
+        Public Function ParseDecimal(ByVal s As Object, Optional ByVal def As Decimal = 0) As Decimal
+            Return GetDecimal(s, def)
+        End Function
+
+        Public Function CheckForNum(ByVal s As Object) As Boolean
+            Return IsNumeric(s)
+        End Function
+
+        ''' <summary>How often sub occurs in text between the positions start and stop.</summary>
+        Public Function NumberOfOccurrence(ByVal text As String, ByVal [sub] As String, ByVal start As Integer, ByVal [stop] As Integer) As Integer
+            Dim n = 0
+            Dim i = text.IndexOf([sub], start, StringComparison.Ordinal)
+            While i >= 0 AndAlso i < [stop]
+                n += 1
+                i = text.IndexOf([sub], i + [sub].Length, StringComparison.Ordinal)
+            End While
+            Return n
+        End Function
+
+        Public Function JSONSerialize(ByVal o As Object) As String
+            Return New System.Web.Script.Serialization.JavaScriptSerializer().Serialize(o)
+        End Function
+
+        ''' <summary>Gives a data adapter the commands that write its table back, the key field identifying rows.</summary>
+        Public Sub SetUpdateCommands(ByVal da As SqlDataAdapter, ByVal dt As DataTable, ByVal keyField As String, ByVal conn As SqlConnection, ByVal trans As SqlTransaction)
+            da.SelectCommand = New SqlCommand("SELECT * FROM " & dt.TableName & " WHERE " & keyField & " IS NULL", conn, trans)
+            Dim cb As New SqlCommandBuilder(da)
+            da.InsertCommand = cb.GetInsertCommand()
+            da.UpdateCommand = cb.GetUpdateCommand()
+            da.DeleteCommand = cb.GetDeleteCommand()
+            For Each c In {da.InsertCommand, da.UpdateCommand, da.DeleteCommand}
+                c.Transaction = trans
+            Next
+        End Sub
 
         ''' <summary>The next ID of a table, counted in the table TableCounters on the helper that owns the connection.</summary>
         Public Function GetTableCounter(ByVal table As String, ByVal conn As SqlConnection, ByVal trans As SqlTransaction) As Integer

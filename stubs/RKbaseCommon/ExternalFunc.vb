@@ -21,9 +21,8 @@ Namespace RKbaseCommon
             Return If(str.Length <= n, str, str.Substring(0, n))
         End Function
 
-        Public Function sNull(ByVal o As Object) As Object
-            Return If(o Is Nothing OrElse IsDBNull(o), "", o)
-        End Function
+        ''' <summary>The empty value of a text field.</summary>
+        Public Const sNull As String = ""
 
         ''' <summary>
         ''' Reads fields of the row of a table whose key field has the key value. One field gives its value,

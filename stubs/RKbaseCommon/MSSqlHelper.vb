@@ -275,9 +275,11 @@ Namespace RKbaseCommon
             Return prm
         End Function
 
-        Public Sub BeginTransaction()
+        ''' <summary>Starts the helper's transaction; gives the Transaction token back.</summary>
+        Public Function BeginTransaction() As SqlTransaction
             If mTrans Is Nothing Then mTrans = Conn().BeginTransaction()
-        End Sub
+            Return Transaction
+        End Function
 
         Public Sub CommitTransaction()
             If mTrans IsNot Nothing Then mTrans.Commit()

@@ -1,18 +1,33 @@
 ' Stand-in for the ERP's document manager (RKbaseCommon.RKbaseDSManager). The ERP keeps each form's tables in
-' its metadata; here they are rows of the table FormTables (Module, Form, Ord, TableName, SelectSql): the
-' first table is the document's header, each SelectSql reads its rows for the document ID @PARAM0. A table
-' whose SelectSql reads no table (VIEW) holds the form's own fields and is not saved.
+' its metadata; here they are rows of the table FormTables (Module, Form, Ord, TableName, SelectSql, KeyField,
+' CounterField): the first table is the document's header, each SelectSql reads its rows for the document ID
+' @PARAM0. KeyField is the column holding the document ID (the header's gets a new ID from the table counter
+' on AddNew; the other tables' get the header's on Save); CounterField is a number the document gets on its
+' first Save. A table whose SelectSql reads no table (VIEW) holds the form's own fields and is not saved.
 Imports System.Data.SqlClient
 
 Namespace RKbaseCommon
 
     Public Class RKbaseDSManager
 
-        Public Delegate Sub CountersEventHandler(ByVal sender As Object, ByVal ds As RKbaseDataSet)
-        ''' <summary>Raised before a new document is saved, so the caller can number it.</summary>
+        Public Delegate Sub CountersEventHandler(ByVal sender As Object, ByVal e As CountersEventArgs)
+        ''' <summary>Raised for each numbered table of a new document before it is saved, so the caller can number it.</summary>
         Public Event CountersGetting As CountersEventHandler
 
-        Private ReadOnly mHelper As MSSqlHelper
+        ''' <summary>The connection the manager works on (the token of an MSSqlHelper).</summary>
+        Public Property Conn As SqlConnection
+            Get
+                Return mHelper.Connection
+            End Get
+            Set(value As SqlConnection)
+                mHelper = MSSqlHelper.FromConnection(value)
+                DS.LocalSqlHelper = mHelper
+            End Set
+        End Property
+
+        Public Property Trans As SqlTransaction
+
+        Private mHelper As MSSqlHelper
         Private mTables As DataTable
         Public Property DS As RKbaseDataSet
         Public Property ModuleName As String
@@ -36,7 +51,7 @@ Namespace RKbaseCommon
             Me.ModuleName = moduleName
             Me.FormName = formName
             DS.ThisViewCalcs = calcs
-            mTables = mHelper.LoadDataTable("SELECT TableName, SelectSql FROM FormTables WHERE Module=@PARAM0 AND Form=@PARAM1 ORDER BY Ord", False, moduleName, formName)
+            mTables = mHelper.LoadDataTable("SELECT TableName, SelectSql, KeyField, CounterField FROM FormTables WHERE Module=@PARAM0 AND Form=@PARAM1 ORDER BY Ord", False, moduleName, formName)
             If mTables.Rows.Count = 0 Then Throw New InvalidOperationException("No tables are defined for the form " & moduleName & "." & formName)
         End Sub
 
@@ -58,7 +73,12 @@ Namespace RKbaseCommon
         Public Function AddNew(Optional ByVal withDefaults As Boolean = True) As Boolean
             LoadRecord(DBNull.Value)
             RecordID = Nothing
-            DS.Tables(0).Rows.Add(DS.Tables(0).NewRow())
+            Dim head = DS.Tables(0).NewRow()
+            Dim key = CommonRes.GetStr(mTables.Rows(0)("KeyField"))
+            If key <> "" AndAlso head.Table.Columns.Contains(key) AndAlso Not head.Table.Columns(key).AutoIncrement Then
+                head(key) = CommonRes.GetTableCounter(head.Table.TableName, mHelper.Connection, Nothing)
+            End If
+            DS.Tables(0).Rows.Add(head)
             Return True
         End Function
 
@@ -68,10 +88,20 @@ Namespace RKbaseCommon
 
         ''' <summary>Writes every changed table of the form back to the database.</summary>
         Public Function Save() As Boolean
-            If RecordID Is Nothing Then RaiseEvent CountersGetting(Me, DS)
+            If RecordID Is Nothing Then Number()
+            Dim headKey = CommonRes.GetStr(mTables.Rows(0)("KeyField"))
             For Each t As DataRow In mTables.Rows
-                If Not IsView(t) Then mHelper.Update(DS.Tables(CStr(t("TableName"))))
+                If IsView(t) Then Continue For
+                Dim dt = DS.Tables(CStr(t("TableName")))
+                Dim key = CommonRes.GetStr(t("KeyField"))
+                If dt IsNot DS.Tables(0) AndAlso key <> "" AndAlso dt.Columns.Contains(key) Then
+                    For Each r As DataRow In dt.Rows
+                        If r.RowState <> DataRowState.Deleted AndAlso r.IsNull(key) Then r(key) = DS.Tables(0).Rows(0)(headKey)
+                    Next
+                End If
+                mHelper.Update(dt)
             Next
+            If headKey <> "" Then RecordID = DS.Tables(0).Rows(0)(headKey)
             Return True
         End Function
 
@@ -81,6 +111,34 @@ Namespace RKbaseCommon
             Return res
         End Function
 
+        ''' <summary>
+        ''' Numbers a new document: each table whose CounterField is empty asks the CountersGetting
+        ''' handler; what the handler doesn't give comes from the table's counter.
+        ''' </summary>
+        Private Sub Number()
+            For Each t As DataRow In mTables.Rows
+                Dim field = CommonRes.GetStr(t("CounterField"))
+                Dim dt = DS.Tables(CStr(t("TableName")))
+                If field = "" OrElse dt.Rows.Count = 0 OrElse Not dt.Columns.Contains(field) OrElse Not dt.Rows(0).IsNull(field) Then Continue For
+                Dim e As New CountersEventArgs With {.TableName = dt.TableName}
+                RaiseEvent CountersGetting(Me, e)
+                If e.Handled Then
+                    For Each c As CommonRes.DBCounter In e.Counters
+                        If dt.Columns.Contains(c.CounterName) Then dt.Rows(0)(c.CounterName) = c.CounterVal
+                    Next
+                End If
+                If dt.Rows(0).IsNull(field) Then dt.Rows(0)(field) = CommonRes.GetTableCounter(dt.TableName & "." & field, mHelper.Connection, Nothing)
+            Next
+        End Sub
+
+    End Class
+
+    Public Class CountersEventArgs
+        Inherits EventArgs
+        Public Property TableName As String
+        Public Property Handled As Boolean
+        ''' <summary>The DBCounter values the handler gives, keyed by counter name.</summary>
+        Public Property Counters As New Collection()
     End Class
 
 End Namespace

@@ -21,6 +21,25 @@ Namespace RKbaseCommon
             Return t.Rows(row)(column)
         End Function
 
+        ''' <summary>A field of a row; DBNull when the row lacks the column.</summary>
+        Public Function SafeGet(ByVal column As String, ByVal row As DataRow) As Object
+            If row Is Nothing OrElse Not row.Table.Columns.Contains(column) OrElse row.RowState = DataRowState.Deleted Then Return DBNull.Value
+            Return row(column)
+        End Function
+
+        ''' <summary>Like SafeGet, with Nothing in place of DBNull.</summary>
+        Public Function SafeGet2(ByVal table As String, ByVal column As String, Optional ByVal row As Integer = 0) As Object
+            Dim v = SafeGet(table, column, row)
+            Return If(IsDBNull(v), Nothing, v)
+        End Function
+
+        ''' <summary>The calculations object of the document (the one handed to the manager's Init).</summary>
+        Public ReadOnly Property CommonCalcs As Object
+            Get
+                Return ThisViewCalcs
+            End Get
+        End Property
+
         ''' <summary>Sets a field of a row of a table; Nothing is written as DBNull. False when it can't be set.</summary>
         Public Function SafeSet(ByVal value As Object, ByVal table As String, ByVal column As String, Optional ByVal row As Integer = 0) As Boolean
             If Not Tables.Contains(table) OrElse row < 0 OrElse row >= Tables(table).Rows.Count Then Return False

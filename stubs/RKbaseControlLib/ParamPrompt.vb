@@ -16,6 +16,10 @@ Namespace RKbaseControlLib
         Private ReadOnly mEditors As New Dictionary(Of RKbaseCommon.Parameter, Control)
 
         Public ReadOnly Property Parameters As New List(Of RKbaseCommon.Parameter)
+        ''' <summary>A text shown above the parameters.</summary>
+        Public Property PromptText As String = ""
+        ''' <summary>Whether earlier entries are offered; this prompt keeps none.</summary>
+        Public Property HistoryVisible As Boolean
 
         Public Sub New()
             FormBorderStyle = FormBorderStyle.FixedDialog
@@ -38,30 +42,42 @@ Namespace RKbaseControlLib
             MyBase.OnLoad(e)
             mTable.Controls.Clear()
             mEditors.Clear()
-            mTable.RowCount = Parameters.Count
+            mTable.RowCount = Parameters.Count + 1
+            If PromptText <> "" Then
+                Dim text As New Label With {.AutoSize = True, .Text = PromptText}
+                mTable.Controls.Add(text, 0, 0)
+                mTable.SetColumnSpan(text, 2)
+            End If
             For i = 0 To Parameters.Count - 1
                 Dim p = Parameters(i)
                 Dim label As New Label With {.AutoSize = True, .Anchor = AnchorStyles.Left,
                     .Text = If(String.IsNullOrEmpty(p.Prompt), p.Name, p.Prompt) & If(p.Mandatory, " *", "")}
                 Dim editor = MakeEditor(p)
-                mTable.Controls.Add(label, 0, i)
-                mTable.Controls.Add(editor, 1, i)
+                mTable.Controls.Add(label, 0, i + 1)
+                mTable.Controls.Add(editor, 1, i + 1)
                 mEditors(p) = editor
             Next
-            ClientSize = New Size(420, Math.Min(600, 60 + 30 * Parameters.Count))
+            ClientSize = New Size(420, Math.Min(600, 90 + 30 * Parameters.Count))
         End Sub
 
         Private Function MakeEditor(ByVal p As RKbaseCommon.Parameter) As Control
             Dim value = p.GetValue()
             Dim editor As Control
-            If TypeOf value Is Date Then
+            Dim isDate = TypeOf value Is Date OrElse {RKbaseCommon.PromptType.Date, RKbaseCommon.PromptType.DateOnly, RKbaseCommon.PromptType.DateCalendar, RKbaseCommon.PromptType.KDatePeriod}.Contains(p.PromptType)
+            If p.DropDownItems.Count > 0 Then
+                Dim box As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 260}
+                box.Items.AddRange(p.DropDownItems.ToArray())
+                box.SelectedItem = p.DropDownItems.FirstOrDefault(Function(i) Object.Equals(RKbaseCommon.CommonRes.GetStr(i.Value), RKbaseCommon.CommonRes.GetStr(value)))
+                AddHandler box.SelectedIndexChanged, Sub() Changed(p, EditorValue(box))
+                editor = box
+            ElseIf isDate Then
                 Dim picker As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 160}
-                Dim d = CDate(value)
+                Dim d = RKbaseCommon.CommonRes.GetDate(value)
                 If d >= picker.MinDate AndAlso d <= picker.MaxDate Then picker.Value = d
                 AddHandler picker.ValueChanged, Sub() Changed(p, picker.Value)
                 editor = picker
-            ElseIf TypeOf value Is Boolean Then
-                Dim box As New CheckBox With {.Checked = CBool(value), .AutoSize = True}
+            ElseIf TypeOf value Is Boolean OrElse p.PromptType = RKbaseCommon.PromptType.Checkbox Then
+                Dim box As New CheckBox With {.Checked = RKbaseCommon.CommonRes.GetBool(value), .AutoSize = True}
                 AddHandler box.CheckedChanged, Sub() Changed(p, box.Checked)
                 editor = box
             Else
@@ -79,6 +95,7 @@ Namespace RKbaseControlLib
         Private Shared Function EditorValue(ByVal editor As Control) As Object
             If TypeOf editor Is DateTimePicker Then Return DirectCast(editor, DateTimePicker).Value.Date
             If TypeOf editor Is CheckBox Then Return DirectCast(editor, CheckBox).Checked
+            If TypeOf editor Is ComboBox Then Return If(TryCast(DirectCast(editor, ComboBox).SelectedItem, RKbaseCommon.DropDownItem)?.Value, "")
             Return editor.Text
         End Function
 
