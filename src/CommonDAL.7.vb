@@ -35,7 +35,7 @@ Partial Public Class CommonDAL
                 mfgDate = GetDate(GlobalMSSqlHelper.ExecuteScalar(qry, ds.SafeGet("MfgLot", "MfgLotID", 0)))
                 ' When the value equals the default Date, MfgDate is left unchanged.
                 If mfgDate <> Nothing Then
-                    mfgDate = DateCorrected(mfgDate)
+                    mfgDate = TelrariaCommon.DateCorrected(mfgDate)
                     GlobalMSSqlHelper.ExecuteNonQuery("update MfgLot set MfgDate=@PARAM1 where MfgLotID=@PARAM0", ds.SafeGet("MfgLot", "MfgLotID", 0), mfgDate)
                 End If
             Else

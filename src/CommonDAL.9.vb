@@ -36,7 +36,7 @@ Partial Public Class CommonDAL
 
         ' Earlier ManufacComp rows for this detail are cleared first, so a rerun replaces them
         ' instead of adding a second set.
-        ClearOperDetlInventory(OperationDetailID, "ManufacComp", )
+        ClearOperDetlInventory(OperationDetailID, "ManufacComp")
 
         'получено в производство от ManufacComp = ProcessQty- ActualQty !!!!
         currComp = ProcessQty - ActualQty

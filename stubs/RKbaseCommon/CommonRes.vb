@@ -277,6 +277,26 @@ Namespace RKbaseCommon
             Return GetDecimal(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT Value FROM exact.FormulaConst WHERE Name=@PARAM0", name), def)
         End Function
 
+        Public Function ConstDbl(ByVal name As String, Optional ByVal def As Double = 0) As Double
+            Return GetDbl(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT Value FROM exact.FormulaConst WHERE Name=@PARAM0", name), def)
+        End Function
+
+        ''' <summary>The file name of a stored path, without its folder.</summary>
+        Public Function GetFileName(ByVal path As String) As String
+            Return IO.Path.GetFileName(path.Replace("\"c, IO.Path.DirectorySeparatorChar))
+        End Function
+
+        ''' <summary>The bytes a binary field holds; Nothing for DBNull.</summary>
+        Public Function GetObject(ByVal o As Object) As Byte()
+            If o Is Nothing OrElse IsDBNull(o) Then Return Nothing
+            Return CType(o, Byte())
+        End Function
+
+        ''' <summary>The host's view of that name: a view form that opens the view's documents.</summary>
+        Public Function LoadView(ByVal viewName As String, ByVal moduleName As String) As Object
+            Return New RKbaseControlLib.frmView With {.ViewName = viewName, .ModuleName = moduleName}
+        End Function
+
         ' ---- progress of long jobs
         Public Class ProgressFeedBackEventArgs
             Inherits EventArgs

@@ -206,13 +206,14 @@ Namespace RKbaseCommon
 
         ''' <summary>
         ''' Writes the changed rows of a table read by a SELECT from one table back to that table. Hidden
-        ''' columns and columns the table lacks are skipped; an inserted row gets its identity values back.
+        ''' columns and columns the table lacks are skipped; an inserted row leaves the identity columns to
+        ''' the database and gets their values back.
         ''' </summary>
         Public Function Update(ByVal dt As DataTable) As Integer
             Dim table = TableOf(dt)
             Dim cols = TableColumns(table)
             Dim keys = If(dt.PrimaryKey.Length > 0, dt.PrimaryKey.Select(Function(c) c.ColumnName).ToList(), KeyColumns(table))
-            Dim usable = dt.Columns.Cast(Of DataColumn).Where(Function(c) c.ColumnMapping <> MappingType.Hidden AndAlso cols.Contains(c.ColumnName)).ToList()
+            Dim usable = dt.Columns.Cast(Of DataColumn).Where(Function(c) c.ColumnMapping <> MappingType.Hidden AndAlso cols.ContainsKey(c.ColumnName)).ToList()
             Dim count = 0
             For Each row As DataRow In dt.Rows.Cast(Of DataRow).ToList()
                 Dim prms As New List(Of Object)
@@ -223,16 +224,22 @@ Namespace RKbaseCommon
                 Dim keyWhere = Function(version As DataRowVersion) String.Join(" AND ", keys.Select(Function(k) k & "=" & arg(row(k, version))))
                 Select Case row.RowState
                     Case DataRowState.Added
-                        Dim given = usable.Where(Function(c) Not row.IsNull(c)).ToList()
+                        Dim given = usable.Where(Function(c) Not row.IsNull(c) AndAlso Not cols(c.ColumnName)).ToList()
                         Dim sql = If(given.Count = 0, "INSERT INTO " & table & " DEFAULT VALUES RETURNING *",
                             "INSERT INTO " & table & " (" & String.Join(",", given.Select(Function(c) c.ColumnName)) & ") VALUES (" &
                             String.Join(",", given.Select(Function(c) arg(row(c)))) & ") RETURNING *")
                         Dim back = LoadDataTable(sql, False, prms.ToArray())
                         For Each c As DataColumn In back.Columns
-                            If dt.Columns.Contains(c.ColumnName) AndAlso row.IsNull(c.ColumnName) AndAlso Not dt.Columns(c.ColumnName).ReadOnly Then row(c.ColumnName) = back.Rows(0)(c)
+                            If dt.Columns.Contains(c.ColumnName) AndAlso (cols(c.ColumnName) OrElse row.IsNull(c.ColumnName)) Then
+                                Dim target = dt.Columns(c.ColumnName)
+                                Dim wasReadOnly = target.ReadOnly
+                                target.ReadOnly = False
+                                row(target) = back.Rows(0)(c)
+                                target.ReadOnly = wasReadOnly
+                            End If
                         Next
                     Case DataRowState.Modified
-                        Dim sets = String.Join(",", usable.Where(Function(c) Not keys.Contains(c.ColumnName, StringComparer.OrdinalIgnoreCase)).Select(Function(c) c.ColumnName & "=" & arg(row(c))))
+                        Dim sets = String.Join(",", usable.Where(Function(c) Not keys.Contains(c.ColumnName, StringComparer.OrdinalIgnoreCase) AndAlso Not cols(c.ColumnName)).Select(Function(c) c.ColumnName & "=" & arg(row(c))))
                         If sets <> "" Then ExecuteNonQuery("UPDATE " & table & " SET " & sets & " WHERE " & keyWhere(DataRowVersion.Original), prms.ToArray())
                     Case DataRowState.Deleted
                         ExecuteNonQuery("DELETE FROM " & table & " WHERE " & keyWhere(DataRowVersion.Original), prms.ToArray())
@@ -252,11 +259,17 @@ Namespace RKbaseCommon
             Return dt.TableName
         End Function
 
-        Private Function TableColumns(ByVal table As String) As HashSet(Of String)
+        ''' <summary>The columns of a table, each with whether the database gives its value (identity).</summary>
+        Private Function TableColumns(ByVal table As String) As Dictionary(Of String, Boolean)
             Dim parts = table.Split("."c)
-            Dim dt = LoadDataTable("SELECT column_name FROM information_schema.columns WHERE table_name=lower(@PARAM0) AND (@PARAM1='' OR table_schema=lower(@PARAM1))",
+            Dim dt = LoadDataTable("SELECT column_name, is_identity='YES' OR coalesce(column_default,'') LIKE 'nextval%' FROM information_schema.columns " &
+                                   "WHERE table_name=lower(@PARAM0) AND (@PARAM1='' OR table_schema=lower(@PARAM1))",
                                    False, parts.Last(), If(parts.Length > 1, parts(0), ""))
-            Return New HashSet(Of String)(dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))), StringComparer.OrdinalIgnoreCase)
+            Dim res As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
+            For Each r As DataRow In dt.Rows
+                res(CStr(r(0))) = CBool(r(1))
+            Next
+            Return res
         End Function
 
         Private Function KeyColumns(ByVal table As String) As List(Of String)
