@@ -93,6 +93,21 @@ Partial Public Class CommonDAL
         Return True
     End Function
 
+    ''' <summary>
+    ''' The posting used when the setting SingleMfgLot is on (each order made as one lot). The code names
+    ''' no step that differs for a single lot, so the operation is posted by the common steps, with the
+    ''' setting set aside for the call.
+    ''' </summary>
+    Public Shared Function OperDetailPosting2(ByVal ds As RKbaseDataSet, ByVal RecursiveFlag As Boolean, ByVal NoGetInventory As Boolean) As Boolean
+        Dim singleLot = GlobalSettings("SingleMfgLot")
+        GlobalSettings.Remove("SingleMfgLot")
+        Try
+            Return OperDetailPosting(ds, RecursiveFlag, NoGetInventory)
+        Finally
+            GlobalSettings("SingleMfgLot") = singleLot
+        End Try
+    End Function
+
     Partial Public Class ComponentBarcode
         Public Property LabelProperty5 As String
         Public Property LabelComponentID As String

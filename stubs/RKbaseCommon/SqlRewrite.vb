@@ -24,6 +24,8 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "\bn?varchar\s*\(\s*(max|\d+)\s*\)", "text", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bCROSS\s+APPLY\b", "CROSS JOIN LATERAL", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bNOT\s+LIKE\b", "!~~~", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bLIKE\b", "~~~", RegexOptions.IgnoreCase)
             s = Top(s)
             ' The literals go back in place.
             Return Regex.Replace(s, "\u0001(\d+)\u0002", Function(m) literals(CInt(m.Groups(1).Value)))

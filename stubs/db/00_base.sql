@@ -51,3 +51,34 @@ BEGIN
 EXCEPTION WHEN others THEN
   RETURN NULL;
 END$$;
+
+-- LIKE as SQL Server reads it: case-insensitive, with [..] character classes. SqlRewrite turns LIKE into
+-- the operator ~~~ (NOT LIKE into !~~~).
+CREATE FUNCTION mslike(text, text) RETURNS boolean LANGUAGE plpgsql IMMUTABLE AS $$
+DECLARE
+  r text := '';
+  i integer := 1;
+  j integer;
+  c text;
+BEGIN
+  IF $1 IS NULL OR $2 IS NULL THEN RETURN NULL; END IF;
+  WHILE i <= length($2) LOOP
+    c := substr($2, i, 1);
+    IF c = '%' THEN
+      r := r || '.*';
+    ELSIF c = '_' THEN
+      r := r || '.';
+    ELSIF c = '[' AND position(']' IN substr($2, i + 1)) > 0 THEN
+      j := position(']' IN substr($2, i + 1));
+      r := r || '[' || replace(substr($2, i + 1, j - 1), '\', '\\') || ']';
+      i := i + j;
+    ELSE
+      r := r || regexp_replace(c, '([.^$*+?(){}\[\]|\\])', '\\\1', 'g');
+    END IF;
+    i := i + 1;
+  END LOOP;
+  RETURN $1 ~* ('^' || r || '$');
+END$$;
+CREATE FUNCTION msnotlike(text, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT NOT mslike($1, $2)';
+CREATE OPERATOR ~~~ (LEFTARG = text, RIGHTARG = text, FUNCTION = mslike);
+CREATE OPERATOR !~~~ (LEFTARG = text, RIGHTARG = text, FUNCTION = msnotlike);
