@@ -644,7 +644,7 @@ Public Class DocumentLookup
     End Property
 
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public ReadOnly Property EditingPanelCursor() As Cursor
+    Public ReadOnly Property EditingPanelCursor() As Cursor Implements IDataGridViewEditingControl.EditingPanelCursor
         Get
             Return MyBase.Cursor
         End Get

@@ -28,9 +28,9 @@ Public Class frmFolderEditor
         dt = New DataTable
         dt.Columns.Add("ID", GetType(String))
         dt.Columns.Add("Name", GetType(String))
-        dt.Rows.Add("MaterialFolders", My.Resources.strMatl)
-        dt.Rows.Add("ProductConfigurationFolder", My.Resources.strProd)
-        dt.Rows.Add("GoodsFolders", My.Resources.strMisc)
+        dt.Rows.Add("MaterialFolders", My.Resources.CustCommon.strMatl)
+        dt.Rows.Add("ProductConfigurationFolder", My.Resources.CustCommon.strProd)
+        dt.Rows.Add("GoodsFolders", My.Resources.CustCommon.strMisc)
         dt.Rows.Add("ProductCategory", "Продуктови категории")
         RKbaseControlLib.RKbaseUIHelper.BindComboBox(cboTables, dt, "Name", "ID", Me.TreeName)
 
@@ -81,7 +81,7 @@ Public Class frmFolderEditor
                 Case Else
                     ' Any other value, including no selection, is reported through ErrHandler and
                     ' no tree is built.
-                    Throw New Exception("frmFolderEditor: " & My.Resources.strUnknownTable)
+                    Throw New Exception("frmFolderEditor: " & My.Resources.CustCommon.strUnknownTable)
             End Select
 
             treeFolder.BuildTree(Nothing)
@@ -150,7 +150,7 @@ Public Class frmFolderEditor
                 End If
 
             Case Else
-                Throw New Exception("frmFolderEditor: " & My.Resources.strUnknownTable)
+                Throw New Exception("frmFolderEditor: " & My.Resources.CustCommon.strUnknownTable)
         End Select
     End Sub
 

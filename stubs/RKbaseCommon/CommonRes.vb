@@ -31,6 +31,7 @@ Namespace RKbaseCommon
             ValdeNia_ = 262144
             TelmeRel = 524288
             ObnoLor = 1048576
+            Amalgam = 2097152
         End Enum
 
         <Flags>
@@ -57,6 +58,8 @@ Namespace RKbaseCommon
             Public Property UserFullName As String = ""
             Public Property UserGroupName As String = ""
             Public Property IsAdmin As Boolean
+            ''' <summary>The user's rights flag ("Y": may change what is locked).</summary>
+            Public Property UserRights As String = ""
 
             ''' <summary>A role the user holds in the users' database (appmgr.tblUserRoles); an admin holds all when allowAdmin.</summary>
             Public Function IsInRole(ByVal role As String, Optional ByVal allowAdmin As Boolean = True) As Boolean
@@ -73,7 +76,7 @@ Namespace RKbaseCommon
         Public Property CurrentUser As UserInfo
             Get
                 If mUser Is Nothing Then mUser = New UserInfo With {.EmployeeID = ConfigInt("User.EmployeeID", 0),
-                    .UserFullName = ConfigStr("User.Name", ""), .IsAdmin = ConfigBool("User.IsAdmin", False)}
+                    .UserFullName = ConfigStr("User.Name", ""), .IsAdmin = ConfigBool("User.IsAdmin", False), .UserRights = ConfigStr("User.Rights", "")}
                 Return mUser
             End Get
             Set(value As UserInfo)

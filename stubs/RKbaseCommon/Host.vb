@@ -13,6 +13,12 @@ Namespace RKbaseCommon
         Sub AfterReport_MyReport(ByVal colFilters As Collection, ByVal Conn As SqlConnection)
     End Interface
 
+    ''' <summary>What the host's warnings indicator calls: the count of new warnings, and the window showing them.</summary>
+    Public Interface IWarningMgr
+        Event StatusChanged As Action(Of Integer)
+        Sub ShowUI()
+    End Interface
+
     ''' <summary>The host's texts, by key: the table HostStrings (Name, Value); the key itself when missing.</summary>
     Public Class CommonResManager
         Public Shared Function GetString(ByVal key As String) As String

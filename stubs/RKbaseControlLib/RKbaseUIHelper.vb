@@ -6,6 +6,15 @@ Namespace RKbaseControlLib
 
     Public Class RKbaseUIHelper
 
+        ''' <summary>Sets a property of a control by name, on the control's own thread.</summary>
+        Public Shared Sub SetControlPropertyThreadSafe(ByVal ctl As Control, ByVal propertyName As String, ByVal value As Object)
+            If ctl.InvokeRequired Then
+                ctl.Invoke(New Action(Of Control, String, Object)(AddressOf SetControlPropertyThreadSafe), ctl, propertyName, value)
+            Else
+                ctl.GetType().GetProperty(propertyName).SetValue(ctl, value, Nothing)
+            End If
+        End Sub
+
         Public Enum KeyboardLayout
             [Default] = 0
             none = 1
