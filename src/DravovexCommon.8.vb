@@ -65,11 +65,11 @@ WHERE i.Qty>0
             Dim baseUnitPrice As Decimal
 
             If Not salePrice.BasePrice Is Nothing Then
-                baseUnitPrice = salePrice.BasePrice.ia.GetValueOrDefault
+                baseUnitPrice = salePrice.BasePrice.UnitCost.GetValueOrDefault
             End If
-            dRow("UnitCost") = salePrice.ia.GetValueOrDefault()
+            dRow("UnitCost") = salePrice.UnitCost.GetValueOrDefault()
             ' AmountCost is unit price times quantity, so 12.5 × 4 gives 50.
-            dRow("AmountCost") = Convert.ToDouble(salePrice.ia.GetValueOrDefault()) * CommonRes.GetDbl(dRow("Qty"))
+            dRow("AmountCost") = Convert.ToDouble(salePrice.UnitCost.GetValueOrDefault()) * CommonRes.GetDbl(dRow("Qty"))
             ' Quantity is always positive here, so a zero amount means no price was found or the
             ' price is zero.
             If CommonRes.GetDecimal(dRow("AmountCost")) = 0 Then

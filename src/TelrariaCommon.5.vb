@@ -231,7 +231,7 @@ Partial Public Class TelrariaCommon
         If RKbaseCommon.CommonRes.CurrentClient.Client = RKBaseClients.DRAVOVEX Then
             DravovexCommon.InvoicePosting(dsm.DS, New DataTable)
         Else
-            UpdateInvoiceStatus(dsm.DS.SafeGet("InvoiceMaster", "InvoiceID"), dsm.DS.SafeGet("InvoiceMaster", "InvoiceType"))
+            CommonDAL.UpdateInvoiceStatus(dsm.DS.SafeGet("InvoiceMaster", "InvoiceID"), dsm.DS.SafeGet("InvoiceMaster", "InvoiceType"))
         End If
         Return dsm.DS
     End Function
@@ -322,7 +322,7 @@ Partial Public Class TelrariaCommon
         If CurrentClient.Client = RKBaseClients.DRAVOVEX Then
             DravovexCommon.InvoicePosting(dsm.DS, New DataTable)
         Else
-            UpdateInvoiceStatus(dsm.DS.SafeGet("InvoiceMaster", "InvoiceID"), dsm.DS.SafeGet("InvoiceMaster", "InvoiceType"))
+            CommonDAL.UpdateInvoiceStatus(dsm.DS.SafeGet("InvoiceMaster", "InvoiceID"), dsm.DS.SafeGet("InvoiceMaster", "InvoiceType"))
         End If
 
         Return dsm.DS

@@ -167,8 +167,8 @@ Partial Public Class TelrariaCommon
     Public Shared Sub SendEmailNotification(recepient As String, subject As String, body As String)
         Dim smtp As New System.Net.Mail.SmtpClient
 
-        smtp.Host = "10.16.160.23"
-        smtp.Port = 25
+        smtp.Host = RKbaseCommon.CommonRes.ConfigStr("Smtp.Host", "10.16.160.23")
+        smtp.Port = RKbaseCommon.CommonRes.ConfigInt("Smtp.Port", 25)
         smtp.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
         smtp.EnableSsl = False
         smtp.UseDefaultCredentials = False
@@ -179,8 +179,8 @@ Partial Public Class TelrariaCommon
     End Sub
     Public Shared Sub SendEmailNotification(sender As String, recepient As String, subject As String, body As String, senderPassword As String, Optional useDefault As Boolean = False)
         Dim smtp As New System.Net.Mail.SmtpClient
-        smtp.Host = "10.16.160.23"
-        smtp.Port = 25
+        smtp.Host = RKbaseCommon.CommonRes.ConfigStr("Smtp.Host", "10.16.160.23")
+        smtp.Port = RKbaseCommon.CommonRes.ConfigInt("Smtp.Port", 25)
         smtp.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
         smtp.EnableSsl = False
         ' With useDefault set, senderPassword is ignored.

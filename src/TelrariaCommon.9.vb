@@ -24,14 +24,14 @@ Partial Public Class TelrariaCommon
     Protected Shared Sub DistribInvoice(ds As RKbaseDataSet, companyID As Integer, dimGroups As JournalDetailAttributeCollection)
         Dim jh = New JournalHeader("SupplInv", ds.SafeGet("SupplierInvoiceMaster", "SupplierInvoiceID", 0), ds.SafeGet("SupplierInvoiceMaster", "InvoiceDate", 0), companyID:=companyID)
 
-        jh.AddDetail(AccountHelper.CreditStr, ds.SafeGet("VIEW", "SupplAccKey", 0), ds.SafeGet("VIEW", "SupplAmtCt", 0), ds.SafeGet("VIEW", "SupplQtyCt", 0), Entity:=Nothing, attributes:=dimGroups)
+        jh.AddDetail(AccountHelper.CreditStr, ds.SafeGet("VIEW", "SupplAccKey", 0), ds.SafeGet("VIEW", "SupplAmtCt", 0), ds.SafeGet("VIEW", "SupplQtyCt", 0), EntityID:=Nothing, dimensions:=dimGroups)
 
         ' VAT is debited only for "BG" counting types, and not when DCType is "N".
         If InList(ds.SafeGet("SupplierInvoiceMaster", "CountingType", 0), "BG") And ds.SafeGet("SupplierInvoiceMaster", "DCType", 0) <> "N" Then
             jh.AddDetail(AccountHelper.DebitStr, CompanyAccInfo.PurchaseVATAccKey(ds.SafeGet("SupplierInvoiceMaster", "CompanyID", 0)), ds.SafeGet("VIEW", "VATAmtDCBG", 0), ds.SafeGet("VIEW", "VATAmtDCBG", 0), "", 0, "", Nothing)
         End If
         ' The advance line is posted only when an advance amount is present.
-        If ds.SafeGet("VIEW", "SupplAdvAmtDt", 0) <> Nothing Then jh.AddDetail(AccountHelper.DebitStr, ds.SafeGet("VIEW", "SupplAdvAccKey", 0), ds.SafeGet("VIEW", "SupplAdvAmtDt", 0), ds.SafeGet("VIEW", "SupplAdvQtyDt", 0), Entity:=Nothing, attributes:=dimGroups)
+        If ds.SafeGet("VIEW", "SupplAdvAmtDt", 0) <> Nothing Then jh.AddDetail(AccountHelper.DebitStr, ds.SafeGet("VIEW", "SupplAdvAccKey", 0), ds.SafeGet("VIEW", "SupplAdvAmtDt", 0), ds.SafeGet("VIEW", "SupplAdvQtyDt", 0), EntityID:=Nothing, dimensions:=dimGroups)
 
         For Each dr As DataRow In ds.Tables("InvoicesToDist").Rows
             ' A fresh manager on the global connection and transaction per main invoice, so each
@@ -94,8 +94,8 @@ Partial Public Class TelrariaCommon
         Dim jh = New JournalHeader(jh0.JournalCode, jh0.ReferenceID, jh0.OrderDate, jh0.Description,
                 jh0.Reference, jh0.CompanyID)
 
-        jh.AddDetail(AccountHelper.CreditStr, jd0.AccountKey, jd0.Amount + AddAmount, jd0.Qty, jd0.Notes, GetInt(jd0.ExpenseCenterID), jd0.EntityID, attributes:=jd0.Attributes)
-        jh.AddDetail(AccountHelper.DebitStr, FinishAccKey, jd0.Amount + AddAmount, jd0.Qty, jd0.Notes, GetInt(jd0.ExpenseCenterID), jd0.EntityID, attributes:=jd0.Attributes)
+        jh.AddDetail(AccountHelper.CreditStr, jd0.AccountKey, jd0.Amount + AddAmount, jd0.Qty, jd0.Notes, GetInt(jd0.ExpenseCenterID), jd0.EntityID, dimensions:=jd0.Attributes)
+        jh.AddDetail(AccountHelper.DebitStr, FinishAccKey, jd0.Amount + AddAmount, jd0.Qty, jd0.Notes, GetInt(jd0.ExpenseCenterID), jd0.EntityID, dimensions:=jd0.Attributes)
 
         jh.Save()
     End Sub
