@@ -33,7 +33,7 @@ Partial Public Class LorrobexCommon
                 Dim drTrans As DataRow
                 For i As Integer = 0 To mtbTrans.Rows.Count - 1
                     drTrans = mtbTrans.Rows(i)
-                    ExecuteNonQuery(sQuery, GetDbl(drTrans("Quantity")), GetInt(drTrans("SourceID")))
+                    GlobalMSSqlHelper.ExecuteNonQuery(sQuery, GetDbl(drTrans("Quantity")), GetInt(drTrans("SourceID")))
                     bSkipPost = False
                 Next
                 cmd.Parameters.AddWithValue("@PARAM1", MasterID)
@@ -52,7 +52,7 @@ Partial Public Class LorrobexCommon
                 Dim drTrans As DataRow
                 For i As Integer = 0 To mtbTrans.Rows.Count - 1
                     drTrans = mtbTrans.Rows(i)
-                    ExecuteNonQuery(sQuery, GetDbl(drTrans("Quantity")), GetInt(drTrans("SourceID")))
+                    GlobalMSSqlHelper.ExecuteNonQuery(sQuery, GetDbl(drTrans("Quantity")), GetInt(drTrans("SourceID")))
                     bSkipPost = False
                 Next
                 cmd.Parameters.AddWithValue("@PARAM1", MasterID)
@@ -129,7 +129,7 @@ Partial Public Class LorrobexCommon
                 ' qualify, and Status DESC takes Y lines before N lines. Rounding both sides to 5
                 ' places stops a tiny float remainder from keeping a line open.
                 sQuery = "SELECT pd.* FROM PORequestDetail  as pd JOIN PORequestMaster as pm ON pd.PORequestMasterID=pm.PORequestMasterID WHERE EntityID=@PARAM0 and not pm.ApprovedOn is null and (pd.Status='N' or pd.Status='Y') and round(isnull(pd.ReceivedQty,0),5)<round(pd.Qty,5) ORDER BY pd.Status DESC"
-                FillDataTable(dtPORequest, sQuery, False, ds.SafeGet("EntityID", drRelease))
+                GlobalMSSqlHelper.FillDataTable(dtPORequest, sQuery, False, ds.SafeGet("EntityID", drRelease))
                 dRemainingQtytoIssue = ds.SafeGet("Qty", drRelease)
                 For Each drPORequest In dtPORequest.Rows
                     dPORequestRemainingQty = GetDbl(drPORequest("Qty")) - GetDbl(drPORequest("ReceivedQty"))
@@ -137,7 +137,7 @@ Partial Public Class LorrobexCommon
                     ' issues 6 and then 4, which leaves 4 open on the second line.
                     dIssued = Math.Min(dPORequestRemainingQty, dRemainingQtytoIssue)
                     sQuery = "UPDATE PORequestDetail SET ReceivedQty=isnull(ReceivedQty,0) + @PARAM0 WHERE PORequestDetailID=@PARAM1"
-                    ExecuteNonQuery(sQuery, dIssued, GetInt(drPORequest("PORequestDetailID")))
+                    GlobalMSSqlHelper.ExecuteNonQuery(sQuery, dIssued, GetInt(drPORequest("PORequestDetailID")))
 
                     ' Each allocation is logged under "POReq" so UndoTrans can reverse exactly the
                     ' amount given to each line.
@@ -168,7 +168,7 @@ Partial Public Class LorrobexCommon
     ''' </summary>
     Public Shared Sub UpdateOperationDetailRawMaterials(ByVal operationDetailID As Int64)
         Dim sQuery As String = "select l.ComponentFinish, od.OperationID from OperationDetail od join MfgLot l on l.MfgLotID=od.MfgLotID where od.ID=@PARAM0"
-        Dim dtComponent As DataTable = LoadDataTable(sQuery, False, operationDetailID)
+        Dim dtComponent As DataTable = GlobalMSSqlHelper.LoadDataTable(sQuery, False, operationDetailID)
         If dtComponent.Rows.Count <> 1 Then
             Exit Sub
         End If
@@ -269,17 +269,17 @@ Partial Public Class LorrobexCommon
 
     Public Shared Function UpdateMaterialsDescription()
         Dim sQuery As String = "SELECT * FROM StandartMaterialMaster"
-        Dim dtMaterials = LoadDataTable(sQuery, True)
+        Dim dtMaterials = GlobalMSSqlHelper.LoadDataTable(sQuery, True)
         For Each material As DataRow In dtMaterials.Rows
             UpdateMaterialDescription(material)
         Next
-        Update(dtMaterials)
+        GlobalMSSqlHelper.Update(dtMaterials)
     End Function
 
 
     Public Shared Sub UpdateMaterialDescription(ByVal material As DataRow)
         Dim sQuery As String = "SELECT * FROM StandartMaterialOptions smm JOIN StandartMaterialTypeOptions smto ON smm.OptionKey=smto.OptionKey WHERE smm.StandartMaterialMasterID=@PARAM0"
-        Dim dtOptions As DataTable = LoadDataTable(sQuery, False, material("ID"))
+        Dim dtOptions As DataTable = GlobalMSSqlHelper.LoadDataTable(sQuery, False, material("ID"))
 
         material("MaterialDescription") = GenerateMaterialDescription(
             GetMaterialTypeDescription(material("TypeID").ToString()),
@@ -292,7 +292,7 @@ Partial Public Class LorrobexCommon
             GetDecimal(material("Tolerance")), dtOptions)
 
         ' Arguments bind in order, so MaterialID goes to @PARAM0 and the description to @PARAM1.
-        ExecuteNonQuery("UPDATE Materials SET Description = @PARAM1 WHERE MaterialCode=@PARAM0", material("MaterialID"), material("MaterialDescription"))
+        GlobalMSSqlHelper.ExecuteNonQuery("UPDATE Materials SET Description = @PARAM1 WHERE MaterialCode=@PARAM0", material("MaterialID"), material("MaterialDescription"))
     End Sub
 
     Private Shared Function GetMaterialTypeDescription(ByVal typeID As String) As String
@@ -391,7 +391,7 @@ Partial Public Class LorrobexCommon
     Public Shared Sub RemoveWHOperationFromRequest(ByVal id As Integer)
         Try
             Dim sQuery As String = "select wo.SignQty, wo.OperationCode, wo.SourceID, lm.LotMasterID, lm.Closed from WarehouseOperations wo join LotMaster lm on lm.LotMasterID=wo.LotMasterID where wo.WarehouseOperationID=@PARAM0"
-            Dim dt As DataTable = LoadDataTable(sQuery, False, id)
+            Dim dt As DataTable = GlobalMSSqlHelper.LoadDataTable(sQuery, False, id)
             If dt.Rows.Count <> 1 Then Exit Sub
 
             sQuery = "delete from WarehouseOperations where WarehouseOperationID=@PARAM0"
@@ -429,7 +429,7 @@ Partial Public Class LorrobexCommon
         Dim fp As New RKbaseCommon.FoxProHelper(SettingStr("M2M"))
         Dim sQuery As String
         Dim defLocation As String
-        Dim dtOperationDetail As DataTable = LoadDataTable("select EstWorkUnitsID, MfgOrderID from vOperationDetail where ID=@PARAM0", False, operationID)
+        Dim dtOperationDetail As DataTable = GlobalMSSqlHelper.LoadDataTable("select EstWorkUnitsID, MfgOrderID from vOperationDetail where ID=@PARAM0", False, operationID)
         Dim EstWorkUnitsID As Integer
         Dim MfgOrderID As Integer
         ' Without a vOperationDetail row both IDs stay 0, and the job reference becomes "x0-0".

@@ -141,6 +141,11 @@ Namespace RKbaseCommon
     End Class
 
     Public Class DimensionHelper
+        ''' <summary>The AttrID=Value pairs of a key of GetDimensionsAttrKey.</summary>
+        Public Shared Function GetDimensionsDictionary(ByVal attrKey As String) As Dictionary(Of String, String)
+            Return JournalDetailAttributeCollection.FromAttrKey(attrKey).ToDictionary()
+        End Function
+
         ''' <summary>A key for a set of dimensions: AttrID=Value pairs sorted by AttrID, joined by ';'.</summary>
         Public Shared Function GetDimensionsAttrKey(ByVal dims As Dictionary(Of String, String)) As String
             Return String.Join(";", dims.OrderBy(Function(kv) kv.Key, StringComparer.OrdinalIgnoreCase).Select(Function(kv) kv.Key & "=" & kv.Value))
