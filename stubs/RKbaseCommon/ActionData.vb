@@ -20,7 +20,7 @@ Namespace RKbaseCommon
         End Sub
 
         Public Function GetParameter(ByVal name As String) As Parameter
-            Return Parameters.FirstOrDefault(Function(p) String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase))
+            Return Parameters.FirstOrDefault(Function(p) String.Equals(p.Name.Value, name, StringComparison.OrdinalIgnoreCase))
         End Function
     End Class
 
@@ -58,7 +58,7 @@ Namespace RKbaseCommon
 
     ''' <summary>A parameter the ERP asks for before it runs an action.</summary>
     Public Class Parameter
-        Public Property Name As String
+        Public Property Name As ParameterName
         Public Property Prompt As String
         Public Property Mandatory As Boolean
         Public Property PromptType As PromptType

@@ -116,6 +116,7 @@ Namespace RKbaseCommon
 
         Private Shared Function ToDbValue(ByVal v As Object) As Object
             If v Is Nothing Then Return DBNull.Value
+            If TypeOf v Is StringAsVarChar Then Return If(DirectCast(v, StringAsVarChar).Value, CObj(DBNull.Value))
             If TypeOf v Is [Enum] Then Return Convert.ToInt32(v)
             If TypeOf v Is Char Then Return v.ToString()
             If TypeOf v Is UInteger OrElse TypeOf v Is UShort Then Return Convert.ToInt64(v)

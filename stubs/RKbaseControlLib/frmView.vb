@@ -72,6 +72,59 @@ Namespace RKbaseControlLib
             End Try
         End Sub
 
+
+        ''' <summary>
+        ''' Opens a module's view on the document whose keyField ("Table.Column") is keyValue: the column is the
+        ''' view's document ID (the KeyField of its first table in FormTables), or the document's ID is looked up
+        ''' in that table. modal waits until the form is closed; selectedTab is the tab shown first.
+        ''' </summary>
+        Public Shared Function OpenView(ByVal viewName As String, ByVal moduleName As String, ByVal keyField As String, ByVal keyValue As Object,
+                                        Optional ByVal modal As Boolean = False, Optional ByVal selectedTab As Integer = 0,
+                                        Optional ByVal state As FormWindowState = FormWindowState.Normal) As frmView
+            Dim helper = RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper
+            Dim head = helper.LoadDataTable("SELECT KeyField FROM FormTables WHERE Module=@PARAM0 AND Form=@PARAM1 ORDER BY Ord", False, moduleName, viewName)
+            If head.Rows.Count = 0 Then Throw New InvalidOperationException("No tables are defined for the form " & moduleName & "." & viewName)
+            Dim idField = RKbaseCommon.CommonRes.GetStr(head.Rows(0)("KeyField"))
+            Dim parts = keyField.Split("."c)
+            Dim column = parts(parts.Length - 1)
+            Dim id As Object = keyValue
+            If parts.Length > 1 AndAlso Not String.Equals(column, idField, StringComparison.OrdinalIgnoreCase) Then
+                id = helper.ExecuteScalar(String.Format("SELECT [{0}] FROM [{1}] WHERE [{2}]=@PARAM0", idField, parts(0), column), keyValue)
+                If id Is Nothing OrElse IsDBNull(id) Then Throw New InvalidOperationException(String.Format("No {0} = {1}", keyField, keyValue))
+            End If
+            Dim f As New frmView(viewName, moduleName)
+            f.ItemProperties("InputKeyVal") = id
+            f.WindowState = state
+            f.Execute()
+            If selectedTab > 0 AndAlso selectedTab < f.mTabs.TabPages.Count Then f.mTabs.SelectedIndex = selectedTab
+            If modal Then
+                f.Hide()
+                f.ShowDialog()
+            End If
+            Return f
+        End Function
+
+        ''' <summary>
+        ''' Opens a module's view on a new document whose fields get the values given, keyed by "Table.Column"
+        ''' (keyField among them: the field that ties the new document to its source).
+        ''' </summary>
+        Public Shared Function OpenViewAsNew(ByVal viewName As String, ByVal moduleName As String, ByVal keyField As String,
+                                             ByVal values As RKbaseCommon.CommonRes.RKbaseDictionary) As frmView
+            Dim f As New frmView(viewName, moduleName)
+            f.Execute()
+            If values IsNot Nothing Then
+                For Each key As Object In values.Dictionary.Keys
+                    Dim parts = CStr(key).Split("."c)
+                    Dim table = If(parts.Length > 1, f.DS.Tables(parts(0)), f.DS.Tables(0))
+                    Dim column = parts(parts.Length - 1)
+                    If table Is Nothing OrElse Not table.Columns.Contains(column) Then Throw New InvalidOperationException(String.Format("The view {0} has no field {1}", viewName, key))
+                    If table.Rows.Count = 0 Then table.Rows.Add(table.NewRow())
+                    table.Rows(0)(column) = If(values(key), DBNull.Value)
+                Next
+            End If
+            Return f
+        End Function
+
     End Class
 
 End Namespace
