@@ -71,7 +71,7 @@ Partial Public Class LorrobexCommon
                 Dim drTrans As DataRow
                 For i As Integer = 0 To mtbTrans.Rows.Count - 1
                     drTrans = mtbTrans.Rows(i)
-                    ExecuteNonQuery(sQuery, GetDbl(drTrans("Quantity")), GetInt(drTrans("SourceID")))
+                    GlobalMSSqlHelper.ExecuteNonQuery(sQuery, GetDbl(drTrans("Quantity")), GetInt(drTrans("SourceID")))
                     bSkipPost = False
                 Next
                 cmd.Parameters.AddWithValue("@PARAM1", MasterID)

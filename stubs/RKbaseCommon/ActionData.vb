@@ -68,6 +68,7 @@ Namespace RKbaseCommon
         Public Property RowMember As String
         Public Property Filter As String
         Protected mValue As Object
+        Protected mValue2 As Object
 
         Public Sub New()
         End Sub
@@ -84,6 +85,15 @@ Namespace RKbaseCommon
 
         Public Overridable Sub SetValue(ByVal value As Object)
             mValue = value
+        End Sub
+
+        ''' <summary>The second value of a period (KDatePeriod): its end.</summary>
+        Public Function GetValue2() As Object
+            Return mValue2
+        End Function
+
+        Public Sub SetValue2(ByVal value As Object)
+            mValue2 = value
         End Sub
     End Class
 

@@ -1,8 +1,9 @@
 ' Stand-in for the ERP's SQL helper (RKbaseCommon.MSSqlHelper). The ERP talks to SQL Server; here every
 ' statement is turned into PostgreSQL by SqlRewrite and run through Npgsql. Connection and Transaction keep
 ' the SqlClient types that the callers declare: they are tokens that lead back to this helper, not open
-' SQL Server connections.
+' SQL Server connections. fillSchema is optional before the parameters, as callers of the ERP's helper omit it.
 Imports System.Data.SqlClient
+Imports System.Runtime.InteropServices
 Imports System.Text.RegularExpressions
 Imports Npgsql
 
@@ -150,7 +151,7 @@ Namespace RKbaseCommon
             Return LoadDataTable(sql, False)
         End Function
 
-        Public Function LoadDataTable(ByVal sql As String, ByVal fillSchema As Boolean, ByVal ParamArray p() As Object) As DataTable
+        Public Function LoadDataTable(ByVal sql As String, <[Optional], DefaultParameterValue(False)> ByVal fillSchema As Boolean, ByVal ParamArray p() As Object) As DataTable
             Dim dt As New DataTable()
             FillDataTable(dt, sql, fillSchema, p)
             Return dt

@@ -14,6 +14,8 @@ Namespace RKbaseControlLib
 
         Private ReadOnly mTable As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True, .Padding = New Padding(8)}
         Private ReadOnly mEditors As New Dictionary(Of RKbaseCommon.Parameter, Control)
+        ''' <summary>The end of a period (KDatePeriod) parameter.</summary>
+        Private ReadOnly mEnds As New Dictionary(Of RKbaseCommon.Parameter, DateTimePicker)
 
         Public ReadOnly Property Parameters As New List(Of RKbaseCommon.Parameter)
         ''' <summary>A text shown above the parameters.</summary>
@@ -42,6 +44,7 @@ Namespace RKbaseControlLib
             MyBase.OnLoad(e)
             mTable.Controls.Clear()
             mEditors.Clear()
+            mEnds.Clear()
             mTable.RowCount = Parameters.Count + 1
             If PromptText <> "" Then
                 Dim text As New Label With {.AutoSize = True, .Text = PromptText}
@@ -76,6 +79,16 @@ Namespace RKbaseControlLib
                 If d >= picker.MinDate AndAlso d <= picker.MaxDate Then picker.Value = d
                 AddHandler picker.ValueChanged, Sub() Changed(p, picker.Value)
                 editor = picker
+                If p.PromptType = RKbaseCommon.PromptType.KDatePeriod Then
+                    Dim last As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 160}
+                    Dim d2 = RKbaseCommon.CommonRes.GetDate(p.GetValue2())
+                    If d2 >= last.MinDate AndAlso d2 <= last.MaxDate Then last.Value = d2
+                    mEnds(p) = last
+                    Dim pair As New FlowLayoutPanel With {.AutoSize = True}
+                    pair.Controls.Add(picker)
+                    pair.Controls.Add(last)
+                    Return pair
+                End If
             ElseIf TypeOf value Is Boolean OrElse p.PromptType = RKbaseCommon.PromptType.Checkbox Then
                 Dim box As New CheckBox With {.Checked = RKbaseCommon.CommonRes.GetBool(value), .AutoSize = True}
                 AddHandler box.CheckedChanged, Sub() Changed(p, box.Checked)
@@ -93,6 +106,7 @@ Namespace RKbaseControlLib
         End Sub
 
         Private Shared Function EditorValue(ByVal editor As Control) As Object
+            If TypeOf editor Is FlowLayoutPanel Then editor = editor.Controls(0)
             If TypeOf editor Is DateTimePicker Then Return DirectCast(editor, DateTimePicker).Value.Date
             If TypeOf editor Is CheckBox Then Return DirectCast(editor, CheckBox).Checked
             If TypeOf editor Is ComboBox Then Return If(TryCast(DirectCast(editor, ComboBox).SelectedItem, RKbaseCommon.DropDownItem)?.Value, "")
@@ -113,6 +127,7 @@ Namespace RKbaseControlLib
                 If Not e.Cancel Then
                     For Each p In Parameters
                         p.SetValue(EditorValue(mEditors(p)))
+                        If mEnds.ContainsKey(p) Then p.SetValue2(mEnds(p).Value.Date)
                     Next
                 End If
             End If
