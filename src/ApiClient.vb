@@ -93,6 +93,9 @@ Module ApiClient
             Case "DateTime"
                 ' Round-trip ISO 8601 format, e.g. "2020-01-02T03:04:05.0000000".
                 paramValue = String.Format("{0:o}", sourceParam)
+            Case "Single", "Byte", "SByte", "UInt16", "UInt32", "UInt64", "Char"
+                ' The other primitive types pass the filter above too; written culture-free.
+                paramValue = Convert.ToString(sourceParam, Globalization.CultureInfo.InvariantCulture)
             Case "Boolean"
                 If CBool(sourceParam) Then paramValue = "1" Else paramValue = "0"
             Case "String"

@@ -88,7 +88,7 @@ Public Class FileTransferHelper
             If Not bw Is Nothing Then bw.Close()
             If Not fs Is Nothing Then fs.Close()
 
-            If Not br Is Nothing Then ftpStream.Close()
+            If Not br Is Nothing Then br.Close()
             If Not ftpStream Is Nothing Then ftpStream.Close()
             If Not response Is Nothing Then response.Close()
 
@@ -228,8 +228,8 @@ Public Class FileTransferHelper
             ftpRequest.Timeout = TIMEOUT
 
         Else
-            ftpRequest.Credentials.GetCredential(ftpRequest.RequestUri, "basic").UserName = CommonRES.GlobalSettings("arch_usr")
-            ftpRequest.Credentials.GetCredential(ftpRequest.RequestUri, "basic").Password = CommonRES.GlobalSettings("arch_psw")
+            ' A new request has no credentials to fill in, so they are set as a whole.
+            ftpRequest.Credentials = New NetworkCredential(CommonRES.GetStr(CommonRES.GlobalSettings("arch_usr")), CommonRES.GetStr(CommonRES.GlobalSettings("arch_psw")))
         End If
     End Sub
     Public Shared Function FileExists(ByVal fileName As String) As Boolean
@@ -293,6 +293,7 @@ Public Class FileTransferHelper
         dirName = dirName.Replace("\", "/")
         Dim response As FtpWebResponse = Nothing
         Dim ftpRequest As FtpWebRequest = WebRequest.Create(CommonRES.GlobalSettings("arch_url_ftp") & dirName)
+        ftpRequest.Timeout = TIMEOUT
         SetCredetials(ftpRequest)
 
         ftpRequest.Method = WebRequestMethods.Ftp.MakeDirectory
@@ -319,12 +320,13 @@ Public Class FileTransferHelper
         End Try
     End Sub
     Public Shared Sub Rename(ByVal oldName As String, ByVal newName As String)
-        oldName = oldName.Replace("/", "\")
-        newName = newName.Replace("/", "\")
-        ' Prefixes one "..\" per folder level after the first, so the new name is given from the
-        ' archive root. Example: "a\b\c.pdf" splits into 3 parts, giving "..\" + newName. oldName
+        ' "/" like every other member: a backslash is no separator in an FTP path.
+        oldName = oldName.Replace("\", "/")
+        newName = newName.Replace("\", "/")
+        ' Prefixes one "../" per folder level after the first, so the new name is given from the
+        ' archive root. Example: "a/b/c.pdf" splits into 3 parts, giving "../" + newName. oldName
         ' must contain at least one separator, because Space of a negative count throws.
-        newName = Space(oldName.Split("\").Length - 2).Replace(" ", "..\") + newName
+        newName = Space(oldName.Split("/").Length - 2).Replace(" ", "../") + newName
         Dim response As FtpWebResponse = Nothing
         Dim ftpRequest As FtpWebRequest = WebRequest.Create(CommonRES.GlobalSettings("arch_url_ftp") & oldName)
         ftpRequest.Timeout = TIMEOUT
@@ -392,6 +394,7 @@ Public Class FileTransferHelper
     Private Shared Sub ShowLocalDocument(ByVal remoteFile As String, ByVal remoteFolder As String)
 
         Dim strFolder As String = My.Application.Info.DirectoryPath & "\temp\"
+        Directory.CreateDirectory(strFolder)
 
         ' A random name keeps the download from clashing with an earlier copy that may still be
         ' open. Keeping the original extension lets Process.Start choose the associated program.

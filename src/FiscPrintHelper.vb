@@ -20,6 +20,8 @@ Public Class FiscPrintHelper
     Private mPrtSerialID As String
 
     Private Sub InitConn()
+        ' The printer driver of the host's fiscal device library; each receipt opens and closes it.
+        If mPrt Is Nothing Then mPrt = New RKbaseFiscDev.FiscalPrinter()
         Dim ret As Integer = mPrt.InitEx(115200, 0, 0, "", "")
         ' mPrtSerialID is set only here, so GetSalesUID depends on InitConn having run.
         mPrtSerialID = mPrt.GetSerialNumber()

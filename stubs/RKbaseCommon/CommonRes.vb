@@ -402,8 +402,35 @@ Namespace RKbaseCommon
             Return n
         End Function
 
+        ''' <summary>
+        ''' The value as JSON. A DataSet (an RKbaseDataSet too) is written as {"Table": [row, ...], ...} and
+        ''' a DataTable as [row, ...], each row {"Column": value} (DBNull as null, deleted rows left out).
+        ''' </summary>
         Public Function JSONSerialize(ByVal o As Object) As String
-            Return New System.Web.Script.Serialization.JavaScriptSerializer().Serialize(o)
+            Return New System.Web.Script.Serialization.JavaScriptSerializer() With {.MaxJsonLength = Integer.MaxValue}.Serialize(JsonShape(o))
+        End Function
+
+        ' Tables and rows as dictionaries and lists: the serializer can't walk a DataSet's object graph.
+        Private Function JsonShape(ByVal o As Object) As Object
+            If TypeOf o Is DataSet Then
+                Dim tables As New Dictionary(Of String, Object)
+                For Each t As DataTable In CType(o, DataSet).Tables
+                    tables(t.TableName) = JsonShape(t)
+                Next
+                Return tables
+            ElseIf TypeOf o Is DataTable Then
+                Dim rows As New List(Of Dictionary(Of String, Object))
+                For Each r As DataRow In CType(o, DataTable).Rows
+                    If r.RowState = DataRowState.Deleted Then Continue For
+                    Dim row As New Dictionary(Of String, Object)
+                    For Each c As DataColumn In r.Table.Columns
+                        row(c.ColumnName) = If(IsDBNull(r(c)), Nothing, r(c))
+                    Next
+                    rows.Add(row)
+                Next
+                Return rows
+            End If
+            Return o
         End Function
 
         ''' <summary>Gives a data adapter the commands that write its table back, the key field identifying rows.</summary>
