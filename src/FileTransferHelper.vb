@@ -125,7 +125,7 @@ Public Class FileTransferHelper
 
 
         Finally
-            If Not br Is Nothing Then br.Close()
+            If Not br Is Nothing Then ftpStream.Close()
             If Not bw Is Nothing Then bw.Close()
 
             If Not ftpStream Is Nothing Then ftpStream.Close()
@@ -228,8 +228,8 @@ Public Class FileTransferHelper
             ftpRequest.Timeout = TIMEOUT
 
         Else
-            ftpRequest.Credentials.GetCredential(ftpRequest.RequestUri, "basic").UserName = CommonRES.GlobalSettings("arch_usr")
-            ftpRequest.Credentials.GetCredential(ftpRequest.RequestUri, "basic").Password = CommonRES.GlobalSettings("arch_psw")
+            ' A new request has no credentials to fill in, so they are set as a whole.
+            ftpRequest.Credentials = New NetworkCredential(CommonRES.GetStr(CommonRES.GlobalSettings("arch_usr")), CommonRES.GetStr(CommonRES.GlobalSettings("arch_psw")))
         End If
     End Sub
     Public Shared Function FileExists(ByVal fileName As String) As Boolean
@@ -392,6 +392,7 @@ Public Class FileTransferHelper
     Private Shared Sub ShowLocalDocument(ByVal remoteFile As String, ByVal remoteFolder As String)
 
         Dim strFolder As String = My.Application.Info.DirectoryPath & "\temp\"
+        Directory.CreateDirectory(strFolder)
 
         ' A random name keeps the download from clashing with an earlier copy that may still be
         ' open. Keeping the original extension lets Process.Start choose the associated program.
