@@ -1,4 +1,0 @@
-Partial Class frmFolderProperties
-    Inherits System.Windows.Forms.Form
-
-End Class
