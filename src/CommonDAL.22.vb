@@ -31,15 +31,6 @@ Partial Public Class CommonDAL
         Next
     End Sub
 
-    ''' <summary>A stored value takes precedence; the formula is evaluated only when the value is DBNull.</summary>
-    Public Shared Function CalcValue(ByVal value As Object, ByVal formula As String, ByVal calc As BaseFormulaCalc) As Double
-        If value Is DBNull.Value AndAlso Not formula = "" Then
-            Return calc.EvaluateDouble(formula)
-        Else
-            Return GetDoubleOrEmpty(value)
-        End If
-    End Function
-
     ''' <summary>Makes the supplier the default supplier of a material, instrument or measuring instrument.</summary>
     Public Shared Sub SetEntityDefSuppl(ByVal EntityType As String, ByVal EntityID As String, ByVal SupplierID As Integer)
         Dim sql As String
