@@ -26,9 +26,16 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "\bCROSS\s+APPLY\b", "CROSS JOIN LATERAL", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bNOT\s+LIKE\b", "!~~~", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bLIKE\b", "~~~", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bEXEC(?:UTE)?\s+([\w\.""]+)\s*([^;]*)", AddressOf Exec, RegexOptions.IgnoreCase)
             s = Top(s)
             ' The literals go back in place.
             Return Regex.Replace(s, "\u0001(\d+)\u0002", Function(m) literals(CInt(m.Groups(1).Value)))
+        End Function
+
+        ''' <summary>EXEC proc args becomes SELECT * FROM proc(args): the procedures are functions; @name= is named notation.</summary>
+        Private Function Exec(ByVal m As Match) As String
+            Dim args = Regex.Replace(m.Groups(2).Value.Trim(), "@(\w+)\s*=(?!=)\s*", "$1 => ")
+            Return "SELECT * FROM " & m.Groups(1).Value & "(" & args & ")"
         End Function
 
         ''' <summary>SELECT [DISTINCT] TOP n ... becomes SELECT [DISTINCT] ... LIMIT n at the end of its scope.</summary>
