@@ -1,16 +1,14 @@
+Imports System.CodeDom.Compiler
+Imports System.ComponentModel
 Imports System.Xml.Serialization
 
 ' Types of the customs message BG415A that BG415A.vb refers to and does not declare, in the same
 ' xsd.exe 4.8 form: anonymous types named after their path, every leaf a text element, every
 ' child group a repeated element without a wrapper.
 '
-' One copy of the GOODITEM subtree: the leaf groups of a goods item (ORIGIN, PACKAGING, PRODDOC,
-' GOVERNMENTPROCEDURE, the commodity's DUTYTAXFEE and INVOICELINE and the classification's
-' ADDTARICCODE and ADDCOMMODITYCODE) are declared here once, in the root namespace. The older
-' generation in CustomsDeclarations\Werteliste415B.Designer.vb sits in the child namespace
-' CustomsDeclarations and finds them here, so both generations write the same elements for them.
-' The commodity's CLASSIFICATION and GOODSMEASURE are declared once, in Werteliste415B.Designer.vb,
-' and the commodity below uses those.
+' One copy of the GOODITEM subtree is built: this one. The older generation in
+' CustomsDeclarations\Werteliste415B.Designer.vb (xsd 4.6) stays out of the build; its commodity
+' CLASSIFICATION and GOODSMEASURE, which this message uses too, stand at the end of this file.
 
 <System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.8.3928.0"), _
  System.SerializableAttribute(), _
@@ -253,7 +251,7 @@ Public Class BG415AGOODSSHIPMENTGOODITEMCommodity
     ''' with leading zeros loses them when written.
     ''' </summary>
     <System.Xml.Serialization.XmlElementAttribute("CLASSIFICATION", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
-    Public Property CLASSIFICATION() As CustomsDeclarations.BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATION()
+    Public Property CLASSIFICATION() As BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATION()
         Get
             Return Me.cLASSIFICATIONField
         End Get
@@ -262,7 +260,7 @@ Public Class BG415AGOODSSHIPMENTGOODITEMCommodity
         End Set
     End Property
 
-    Private cLASSIFICATIONField() As CustomsDeclarations.BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATION
+    Private cLASSIFICATIONField() As BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATION
 
     <System.Xml.Serialization.XmlElementAttribute("DUTYTAXFEE", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
     Public Property DUTYTAXFEE() As BG415AGOODSSHIPMENTGOODITEMCOMMODITYDUTYTAXFEE()
@@ -281,7 +279,7 @@ Public Class BG415AGOODSSHIPMENTGOODITEMCommodity
     ''' Decimal and are always written, SupplementaryUnits only when SupplementaryUnitsSpecified is True.
     ''' </summary>
     <System.Xml.Serialization.XmlElementAttribute("GOODSMEASURE", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
-    Public Property GOODSMEASURE() As CustomsDeclarations.BG415AGOODSSHIPMENTGOODITEMCOMMODITYGOODSMEASURE()
+    Public Property GOODSMEASURE() As BG415AGOODSSHIPMENTGOODITEMCOMMODITYGOODSMEASURE()
         Get
             Return Me.gOODSMEASUREField
         End Get
@@ -290,7 +288,7 @@ Public Class BG415AGOODSSHIPMENTGOODITEMCommodity
         End Set
     End Property
 
-    Private gOODSMEASUREField() As CustomsDeclarations.BG415AGOODSSHIPMENTGOODITEMCOMMODITYGOODSMEASURE
+    Private gOODSMEASUREField() As BG415AGOODSSHIPMENTGOODITEMCOMMODITYGOODSMEASURE
 
     <System.Xml.Serialization.XmlElementAttribute("INVOICELINE", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
     Public Property INVOICELINE() As BG415AGOODSSHIPMENTGOODITEMCOMMODITYINVOICELINE()
@@ -792,86 +790,117 @@ Public Class BG415AGOODSSHIPMENTGOODITEMVALUATIONADJUSTMENT
 
 End Class
 
-''' <summary>
-''' Produced document or certificate of the older GOODITEM generation (Werteliste415B.Designer.vb).
-''' </summary>
-<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.8.3928.0"), _
- System.SerializableAttribute(), _
- System.Diagnostics.DebuggerStepThroughAttribute(), _
- System.ComponentModel.DesignerCategoryAttribute("code"), _
- System.Xml.Serialization.XmlTypeAttribute(AnonymousType:=True)> _
-Public Class BG415AGOODSSHIPMENTGOODITEMPRODDOC
+<Serializable(), _
+ GeneratedCode("xsd", "4.6.1055.0"), _
+ DebuggerStepThrough(), _
+ DesignerCategory("code"), _
+ XmlType(AnonymousType:=True)> _
+Public Class BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATION
+    Private commodityCodeField As UInteger
 
-    <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
-    Public Property DocumentType() As String
+    Private taricCodeField As Integer
+
+    Private aDDTARICCODEField() As BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATIONADDTARICCODE
+
+    Private aDDCOMMODITYCODEField As BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATIONADDCOMMODITYCODE
+
+    Public Property CommodityCode() As UInteger
         Get
-            Return Me.documentTypeField
+            Return Me.commodityCodeField
         End Get
-        Set
-            Me.documentTypeField = value
+        Set(value As UInteger)
+            Me.commodityCodeField = value
         End Set
     End Property
 
-    Private documentTypeField As String
-
-    <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
-    Public Property DocumentReference() As String
+    Public Property TaricCode() As Integer
         Get
-            Return Me.documentReferenceField
+            Return Me.taricCodeField
         End Get
-        Set
-            Me.documentReferenceField = value
+        Set(value As Integer)
+            Me.taricCodeField = value
         End Set
     End Property
 
-    Private documentReferenceField As String
-
-    <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
-    Public Property ComplementOfInformation() As String
+    <XmlElementAttribute("ADDTARICCODE")>
+    Public Property ADDTARICCODE() As BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATIONADDTARICCODE()
         Get
-            Return Me.complementOfInformationField
+            Return Me.aDDTARICCODEField
         End Get
-        Set
-            Me.complementOfInformationField = value
+        Set(value As BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATIONADDTARICCODE())
+            Me.aDDTARICCODEField = value
         End Set
     End Property
 
-    Private complementOfInformationField As String
-
+    Public Property ADDCOMMODITYCODE() As BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATIONADDCOMMODITYCODE
+        Get
+            Return Me.aDDCOMMODITYCODEField
+        End Get
+        Set(value As BG415AGOODSSHIPMENTGOODITEMCOMMODITYCLASSIFICATIONADDCOMMODITYCODE)
+            Me.aDDCOMMODITYCODEField = value
+        End Set
+    End Property
 End Class
 
-''' <summary>
-''' Procedure codes of the older GOODITEM generation (Werteliste415B.Designer.vb).
-''' </summary>
-<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.8.3928.0"), _
- System.SerializableAttribute(), _
- System.Diagnostics.DebuggerStepThroughAttribute(), _
- System.ComponentModel.DesignerCategoryAttribute("code"), _
- System.Xml.Serialization.XmlTypeAttribute(AnonymousType:=True)> _
-Public Class BG415AGOODSSHIPMENTGOODITEMGOVERNMENTPROCEDURE
+<Serializable(), _
+ GeneratedCode("xsd", "4.6.1055.0"), _
+ DebuggerStepThrough(), _
+ DesignerCategory("code"), _
+ XmlType(AnonymousType:=True)> _
+Public Class BG415AGOODSSHIPMENTGOODITEMCOMMODITYGOODSMEASURE
+    Private grossMassKgField As Decimal
 
-    <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
-    Public Property RequestedProcedure() As String
+    Private netMassKgField As Decimal
+
+    Private supplementaryUnitsField As Decimal
+
+    Private supplementaryUnitsFieldSpecified As Boolean
+
+    Private supplementaryUnitsCodeField As String
+
+    Public Property GrossMassKg() As Decimal
         Get
-            Return Me.requestedProcedureField
+            Return Me.grossMassKgField
         End Get
-        Set
-            Me.requestedProcedureField = value
+        Set(value As Decimal)
+            Me.grossMassKgField = value
         End Set
     End Property
 
-    Private requestedProcedureField As String
-
-    <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
-    Public Property PreviousProcedure() As String
+    Public Property NetMassKg() As Decimal
         Get
-            Return Me.previousProcedureField
+            Return Me.netMassKgField
         End Get
-        Set
-            Me.previousProcedureField = value
+        Set(value As Decimal)
+            Me.netMassKgField = value
         End Set
     End Property
 
-    Private previousProcedureField As String
+    Public Property SupplementaryUnits() As Decimal
+        Get
+            Return Me.supplementaryUnitsField
+        End Get
+        Set(value As Decimal)
+            Me.supplementaryUnitsField = value
+        End Set
+    End Property
 
+    <XmlIgnoreAttribute()>
+    Public Property SupplementaryUnitsSpecified() As Boolean
+        Get
+            Return Me.supplementaryUnitsFieldSpecified
+        End Get
+        Set(value As Boolean)
+            Me.supplementaryUnitsFieldSpecified = value
+        End Set
+    End Property
+
+    Public Property SupplementaryUnitsCode() As String
+        Get
+            Return Me.supplementaryUnitsCodeField
+        End Get
+        Set(value As String)
+            Me.supplementaryUnitsCodeField = value
+        End Set
+    End Property
 End Class
