@@ -274,8 +274,10 @@ Namespace RKbaseCommon
             Return res
         End Function
 
+        ''' <summary>The primary key's columns; without one, the identity columns.</summary>
         Private Function KeyColumns(ByVal table As String) As List(Of String)
             Dim dt = LoadDataTable("SELECT a.attname FROM pg_index i JOIN pg_attribute a ON a.attrelid=i.indrelid AND a.attnum=ANY(i.indkey) WHERE i.indisprimary AND i.indrelid=lower(@PARAM0)::regclass", False, table)
+            If dt.Rows.Count = 0 Then dt = LoadDataTable("SELECT attname FROM pg_attribute WHERE attrelid=lower(@PARAM0)::regclass AND attidentity<>''", False, table)
             Return dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToList()
         End Function
 

@@ -341,7 +341,7 @@ ALTER TABLE RouteDefToOperDef
   ADD COLUMN IF NOT EXISTS OperDefID integer,
   ADD COLUMN IF NOT EXISTS RouteDefID integer,
   ADD COLUMN IF NOT EXISTS IsOptional integer,
-  ADD COLUMN IF NOT EXISTS Type citext,
+  ADD COLUMN IF NOT EXISTS Type integer,
   ADD COLUMN IF NOT EXISTS Rank integer;
 
 CREATE TABLE IF NOT EXISTS SamplingPlan ();

@@ -70,21 +70,12 @@ CREATE TABLE IF NOT EXISTS EmployeeMaster (
 
 -- Component attributes (read as exact.ComponentAttr and as ComponentAttr), the texts of attribute
 -- values and the formula constants.
-CREATE TABLE IF NOT EXISTS exact.ComponentAttr (
-  ComponentID citext,
-  AttrID citext,
-  Value citext,
-  AttrValueSetID integer
-);
-CREATE OR REPLACE VIEW ComponentAttr AS SELECT * FROM exact.ComponentAttr;
-CREATE TABLE IF NOT EXISTS exact.AttrValueSetValues (
-  AttrValueSetID integer,
-  Value citext,
-  Description citext,
-  DescriptionEng citext
-);
-CREATE TABLE IF NOT EXISTS exact.FormulaConst (
-  Name citext,
-  Type integer,
-  Value citext
-);
+CREATE TABLE IF NOT EXISTS exact.ComponentAttr ();
+ALTER TABLE exact.ComponentAttr ADD COLUMN IF NOT EXISTS ComponentID citext, ADD COLUMN IF NOT EXISTS AttrID citext,
+  ADD COLUMN IF NOT EXISTS Value citext, ADD COLUMN IF NOT EXISTS AttrValueSetID integer;
+CREATE TABLE IF NOT EXISTS exact.AttrValueSetValues ();
+ALTER TABLE exact.AttrValueSetValues ADD COLUMN IF NOT EXISTS AttrValueSetID integer, ADD COLUMN IF NOT EXISTS Value citext,
+  ADD COLUMN IF NOT EXISTS Description citext, ADD COLUMN IF NOT EXISTS DescriptionEng citext;
+CREATE TABLE IF NOT EXISTS exact.FormulaConst ();
+ALTER TABLE exact.FormulaConst ADD COLUMN IF NOT EXISTS Name citext, ADD COLUMN IF NOT EXISTS Type integer,
+  ADD COLUMN IF NOT EXISTS Value citext;
