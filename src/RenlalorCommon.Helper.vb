@@ -913,7 +913,7 @@ OperationCode='Manufac' AND SourceID=@PARAM0 AND ContainerID>0"
         Next
 
         For Each kvpDuplicate As KeyValuePair(Of String, Integer) In dctComponentCnt.Where(Function(d) d.Value > 1)
-            sbWarn &= String.Format("Изделие {0} е въведено {1} пъти.", kvpDuplicate.Key, kvpDuplicate.Value) & sLineSep
+            sbWarn &= sLineSep & String.Format("Изделие {0} е въведено {1} пъти.", kvpDuplicate.Key, kvpDuplicate.Value)
         Next
         resMsgTpl = New Tuple(Of String, String)(sbErr, sbWarn)
         Return resMsgTpl

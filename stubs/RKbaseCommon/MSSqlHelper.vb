@@ -194,6 +194,11 @@ Namespace RKbaseCommon
         ''' column of the table read) gets that spelling back, as SQL Server would return it.
         ''' </summary>
         Private Sub NameColumnsAsWritten(ByVal dt As DataTable, ByVal sql As String)
+            ' New rows number their identity columns below zero, so the keys the database gives back on
+            ' Update never meet a key another new row holds.
+            For Each c As DataColumn In dt.Columns
+                If c.AutoIncrement Then c.AutoIncrementSeed = -1 : c.AutoIncrementStep = -1
+            Next
             Dim spelled As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             For Each m As Match In Regex.Matches(sql, "[A-Za-z_][A-Za-z0-9_]*")
                 If Not spelled.ContainsKey(m.Value) AndAlso m.Value <> m.Value.ToLowerInvariant() Then spelled(m.Value) = m.Value

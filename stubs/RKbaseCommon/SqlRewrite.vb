@@ -26,6 +26,8 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "\bCROSS\s+APPLY\b", "CROSS JOIN LATERAL", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bNOT\s+LIKE\b", "!~~~", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bLIKE\b", "~~~", RegexOptions.IgnoreCase)
+            ' DELETE table WHERE (no FROM) is SQL Server's short form.
+            s = Regex.Replace(s, "\bDELETE\s+(?!FROM\b)([\w\.""]+)\s+WHERE\b", "DELETE FROM $1 WHERE", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bEXEC(?:UTE)?\s+([\w\.""]+)\s*([^;]*)", AddressOf Exec, RegexOptions.IgnoreCase)
             s = Top(s)
             ' The literals go back in place.

@@ -1,0 +1,66 @@
+Imports System.Windows.Forms
+Imports CustCommon
+Imports RKbaseCommon
+
+<Collection("db")>
+Public Class RenlalorTests
+    Private ReadOnly db As Database
+
+    Public Sub New(db As Database)
+        Me.db = db
+    End Sub
+
+    Private Function Table(ds As DataSet, name As String, columns As String, ParamArray rows As Object()()) As DataTable
+        Return LorrobexTests.Table(ds, name, columns, rows)
+    End Function
+
+    <Fact>
+    Public Sub CreateSupplInvFromReceiptPricesTheLinesFromTheScaleNoteAndLinksTheReceipt()
+        db.Sql.ExecuteNonQuery("DELETE FROM SupplierInvoiceMaster; DELETE FROM SupplierInvoiceDetail; DELETE FROM Receipt; DELETE FROM ReceiptToRelease; DELETE FROM ScaleNote; DELETE FROM Component")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description) VALUES ('S1', 'Skeleton'), ('S2', 'Scrap'); INSERT INTO ScaleNote (ID, UnitPrice, UnitPrice2) VALUES (77, 1.5, 0.7)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Receipt (ReceiptID, ReceiptType) VALUES (5, 'C'); INSERT INTO ReceiptToRelease (ReceiptToReleaseID, ReceiptID) VALUES (11, 5), (12, 5)")
+        Dim ds As New RKbaseDataSet()
+        Table(ds, "Receipt", "ReceiptID,SupplierID,ScaleNoteID,Date", {5, 300, 77, #2024-04-02#})
+        Table(ds, "ReceiptToRelease", "ReceiptToReleaseID,EntityID,EntityType,Qty,SupplierInvoiceDetailID", {12, "S2", "Comp", 40, DBNull.Value}, {11, "S1", "Comp", 100, DBNull.Value})
+        Dim id = RenlalorCommon.CreateSupplInvFromReceipt(ds, Nothing)
+        Assert.Equal("77 C CLOSE 30 300", db.Sql.ExecuteScalar("SELECT SupplierInvoiceNo || ' ' || InvoiceType || ' ' || ReceivedStatus || ' ' || TermsCode || ' ' || SupplierID FROM SupplierInvoiceMaster WHERE SupplierInvoiceID=@PARAM0", id))
+        Dim lines = db.Sql.LoadDataTable("SELECT r.ReceiptToReleaseID, d.GoodName, d.Qty, d.UnitPrice, d.Status FROM ReceiptToRelease r JOIN SupplierInvoiceDetail d ON d.SupplierInvoiceDetailID=r.SupplierInvoiceDetailID WHERE d.SupplierInvoiceID=@PARAM0 ORDER BY 1", False, id)
+        Assert.Equal({"11 Skeleton 100 1.5 CLOSE", "12 Scrap 40 0.7 CLOSE"}, lines.Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)} {r(1)} {CDbl(r(2))} {CDbl(r(3))} {r(4)}"))
+        Assert.Equal($"I {id}", db.Sql.ExecuteScalar("SELECT ReceiptType || ' ' || SupplierInvoiceID FROM Receipt WHERE ReceiptID=5"))
+    End Sub
+
+    <Fact>
+    Public Sub FillInvoiceDetailsTakesTheTickedRequestLinesWithAQuantity()
+        Dim ds As New RKbaseDataSet()
+        Table(ds, "InvoiceDetail", "SalesOrderReleaseID,WarehouseRequestDetailID,Qty,EntityID,EntityType")
+        Dim req = Table(Nothing, "WarehouseRequestDetail", "Choose,Qty,SalesOrderReleaseID,WarehouseRequestDetailID,EntityID,EntityType",
+                        {True, 3, "R1", 1, "P1", "Comp"}, {False, 5, "R2", 2, "P2", "Comp"}, {True, 0, "R3", 3, "P3", "Comp"})
+        RenlalorCommon.FillInvoiceDetailsFromWarehouseRequests(ds, req)
+        Assert.Equal({"R1 1 3 P1 Comp"}, ds.Tables("InvoiceDetail").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
+    End Sub
+
+    <Fact>
+    Public Sub ValidateSalesSeparatesErrorsFromWarnings()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; INSERT INTO Component (ID, Status) VALUES ('P1', 1), ('OLD', 2)")
+        Dim ds As New RKbaseDataSet()
+        Dim dt = Table(ds, "InvoiceDetail", "EntityID,Qty,UnitPrice,DiscountPct", {"P1", 2, 10, 0}, {"P1", 1, 0, 0}, {"OLD", 0, DBNull.Value, 120})
+        Dim res = RenlalorCommon.ValidateSales(ds, True, False, "InvoiceDetail", "EntityID", "Qty", "UnitPrice", Nothing, Nothing, Nothing, Nothing, "DiscountPct", Nothing, Nothing, Nothing)
+        Dim errors = res.Item1.Split({vbNewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal({"Изделие P1 е с нулева цена", "Липсва количество за OLD", "Изделие OLD е с отстъпка по-голяма от 100%.", "Изделие OLD е архивно и не може да бъде използвано."}, errors)
+        Assert.Equal({"Липсва ед. цена за OLD", "Изделие P1 е въведено 2 пъти."}, res.Item2.Split({vbNewLine}, StringSplitOptions.RemoveEmptyEntries))
+    End Sub
+
+    <Fact>
+    Public Sub ApproveSupplInvoiceNeedsTheRoleAndApprovesTheSelection()
+        db.Sql.ExecuteNonQuery("DELETE FROM SupplierInvoiceMaster; DELETE FROM appmgr.tblUserRoles; INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID) VALUES (1), (2), (3)")
+        Dim grid = Table(Nothing, "SI", "SupplierInvoiceID", {1}, {2})
+        Dim result As Boolean
+        Dialogs.Answering(DialogResult.OK, Sub() result = RenlalorCommon.ApproveSupplInvoice(New ActionData(grid.DefaultView)))
+        Assert.False(result)
+        Assert.Equal(0L, db.Sql.ExecuteScalar("SELECT COUNT(*) FROM SupplierInvoiceMaster WHERE SecurityStatus='APPR'"))
+        db.Sql.ExecuteNonQuery("INSERT INTO appmgr.tblUserRoles VALUES (1, 'APPROVE_SUPPLINV')")
+        Dialogs.Answering(DialogResult.Yes, Sub() result = RenlalorCommon.ApproveSupplInvoice(New ActionData(grid.DefaultView)))
+        Assert.True(result)
+        Assert.Equal("1 APPR 1,2 APPR 1", String.Join(",", db.Sql.LoadDataTable("SELECT SupplierInvoiceID || ' ' || SecurityStatus || ' ' || AcctApprovedBy FROM SupplierInvoiceMaster WHERE AcctApprovedOn IS NOT NULL ORDER BY 1", False).Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+    End Sub
+End Class
