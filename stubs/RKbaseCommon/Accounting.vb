@@ -73,13 +73,16 @@ Namespace RKbaseCommon
 
         ''' <summary>
         ''' Takes the dimensions of other that this set lacks. A dimension both have keeps its value when
-        ''' keepExisting, else takes other's.
+        ''' keepExisting, else takes other's. Without keepExisting, every value this set lacks is added, so one
+        ''' dimension can hold several weighted values (AD_UNIT MAN and COM, TelrariaCommon.12/.13).
         ''' </summary>
-        Public Sub MergeDimensions(ByVal other As JournalDetailAttributeCollection, Optional ByVal keepExisting As Boolean = True)
+        Public Sub MergeDimensions(ByVal other As JournalDetailAttributeCollection, Optional ByVal keepExisting As Boolean? = Nothing)
             If other Is Nothing Then Return
             For Each a In other
                 Dim mine = Me.Where(Function(x) String.Equals(x.AttrID, a.AttrID, StringComparison.OrdinalIgnoreCase)).ToList()
-                If mine.Count = 0 Then
+                If Not keepExisting.HasValue Then
+                    If Not mine.Any(Function(x) String.Equals(x.Value, a.Value, StringComparison.OrdinalIgnoreCase)) Then Add(a)
+                ElseIf mine.Count = 0 Then
                     Add(a)
                 ElseIf Not keepExisting Then
                     For Each m In mine

@@ -12,25 +12,28 @@ Namespace RKbaseCommon
         Public Property ChangeDescription As String = ""
         Public Property Tag As Object
 
-        ''' <summary>A field of a row of a table; DBNull when the table, column or row is missing.</summary>
+        ''' <summary>
+        ''' A field of a row of a table; Nothing when it is NULL or the table, column or row is missing (the
+        ''' callers compare it with Nothing and hand it to String parameters, TelrariaCommon.12-16).
+        ''' </summary>
         Public Function SafeGet(ByVal table As String, ByVal column As String, Optional ByVal row As Integer = 0) As Object
-            If Not Tables.Contains(table) Then Return DBNull.Value
+            If Not Tables.Contains(table) Then Return Nothing
             Dim t = Tables(table)
-            If Not t.Columns.Contains(column) OrElse row < 0 OrElse row >= t.Rows.Count Then Return DBNull.Value
-            If t.Rows(row).RowState = DataRowState.Deleted Then Return DBNull.Value
-            Return t.Rows(row)(column)
+            If Not t.Columns.Contains(column) OrElse row < 0 OrElse row >= t.Rows.Count Then Return Nothing
+            If t.Rows(row).RowState = DataRowState.Deleted Then Return Nothing
+            Return SafeGet(column, t.Rows(row))
         End Function
 
-        ''' <summary>A field of a row; DBNull when the row lacks the column.</summary>
+        ''' <summary>A field of a row; Nothing when it is NULL or the row lacks the column.</summary>
         Public Function SafeGet(ByVal column As String, ByVal row As DataRow) As Object
-            If row Is Nothing OrElse Not row.Table.Columns.Contains(column) OrElse row.RowState = DataRowState.Deleted Then Return DBNull.Value
-            Return row(column)
+            If row Is Nothing OrElse Not row.Table.Columns.Contains(column) OrElse row.RowState = DataRowState.Deleted Then Return Nothing
+            Dim v = row(column)
+            Return If(IsDBNull(v), Nothing, v)
         End Function
 
-        ''' <summary>Like SafeGet, with Nothing in place of DBNull.</summary>
+        ''' <summary>Like SafeGet.</summary>
         Public Function SafeGet2(ByVal table As String, ByVal column As String, Optional ByVal row As Integer = 0) As Object
-            Dim v = SafeGet(table, column, row)
-            Return If(IsDBNull(v), Nothing, v)
+            Return SafeGet(table, column, row)
         End Function
 
         ''' <summary>The calculations object of the document (the one handed to the manager's Init).</summary>
