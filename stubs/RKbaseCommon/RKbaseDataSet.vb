@@ -28,10 +28,9 @@ Namespace RKbaseCommon
             Return If(IsDBNull(v), Nothing, v)
         End Function
 
-        ''' <summary>Like SafeGet, with Nothing in place of DBNull.</summary>
+        ''' <summary>Like SafeGet.</summary>
         Public Function SafeGet2(ByVal table As String, ByVal column As String, Optional ByVal row As Integer = 0) As Object
-            Dim v = SafeGet(table, column, row)
-            Return If(IsDBNull(v), Nothing, v)
+            Return SafeGet(table, column, row)
         End Function
 
         ''' <summary>The calculations object of the document (the one handed to the manager's Init).</summary>
