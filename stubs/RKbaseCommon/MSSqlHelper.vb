@@ -126,8 +126,8 @@ Namespace RKbaseCommon
 
         Public Function ExecuteScalar(ByVal sql As String, ByVal ParamArray p() As Object) As Object
             Using cmd = NewCommand(sql, p)
-                Dim res = cmd.ExecuteScalar()
-                Return If(res Is Nothing, DBNull.Value, res)
+                ' As SqlCommand: Nothing when no row comes back, DBNull for a NULL value.
+                Return cmd.ExecuteScalar()
             End Using
         End Function
 

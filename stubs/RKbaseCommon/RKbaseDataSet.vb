@@ -12,19 +12,22 @@ Namespace RKbaseCommon
         Public Property ChangeDescription As String = ""
         Public Property Tag As Object
 
-        ''' <summary>A field of a row of a table; DBNull when the table, column or row is missing.</summary>
+        ''' <summary>
+        ''' A field of a row of a table; DBNull when the table, column or row is missing. A NULL field is Nothing: the
+        ''' callers test fields with "&lt;&gt; Nothing" and take them as numbers and texts.
+        ''' </summary>
         Public Function SafeGet(ByVal table As String, ByVal column As String, Optional ByVal row As Integer = 0) As Object
             If Not Tables.Contains(table) Then Return DBNull.Value
             Dim t = Tables(table)
             If Not t.Columns.Contains(column) OrElse row < 0 OrElse row >= t.Rows.Count Then Return DBNull.Value
-            If t.Rows(row).RowState = DataRowState.Deleted Then Return DBNull.Value
-            Return t.Rows(row)(column)
+            Return SafeGet(column, t.Rows(row))
         End Function
 
-        ''' <summary>A field of a row; DBNull when the row lacks the column.</summary>
+        ''' <summary>A field of a row; DBNull when the row lacks the column, Nothing when the field is NULL.</summary>
         Public Function SafeGet(ByVal column As String, ByVal row As DataRow) As Object
             If row Is Nothing OrElse Not row.Table.Columns.Contains(column) OrElse row.RowState = DataRowState.Deleted Then Return DBNull.Value
-            Return row(column)
+            Dim v = row(column)
+            Return If(IsDBNull(v), Nothing, v)
         End Function
 
         ''' <summary>Like SafeGet, with Nothing in place of DBNull.</summary>

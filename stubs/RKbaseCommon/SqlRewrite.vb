@@ -26,6 +26,11 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "\bCROSS\s+APPLY\b", "CROSS JOIN LATERAL", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bNOT\s+LIKE\b", "!~~~", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bLIKE\b", "~~~", RegexOptions.IgnoreCase)
+            ' UPDATE alias SET ... FROM Table alias WHERE (the one table) becomes UPDATE Table alias SET ... WHERE.
+            s = Regex.Replace(s, "\bUPDATE\s+(\w+)\s+SET\s+((?:(?!\bFROM\b).)+?)\s+FROM\s+([\w\.""]+)\s+(?:AS\s+)?\1\s+WHERE\b", AddressOf UpdateFrom, RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            ' CONVERT(type, expr[, style]) is a CAST (the style is left out); TRY_CAST(expr AS INT) is try_cast_int(expr).
+            s = Regex.Replace(s, "\bCONVERT\s*\(\s*(\w+(?:\s*\(\s*\d+\s*\))?)\s*,\s*((?:[^(),]|\([^()]*\))+?)\s*(?:,\s*\d+\s*)?\)", "CAST($2 AS $1)", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bTRY_CAST\s*\(\s*((?:[^()]|\([^()]*\))+?)\s+AS\s+INT\s*\)", "try_cast_int($1)", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bEXEC(?:UTE)?\s+([\w\.""]+)\s*([^;]*)", AddressOf Exec, RegexOptions.IgnoreCase)
             s = Top(s)
             ' The literals go back in place.
@@ -36,6 +41,13 @@ Namespace RKbaseCommon
         Private Function Exec(ByVal m As Match) As String
             Dim args = Regex.Replace(m.Groups(2).Value.Trim(), "@(\w+)\s*=(?!=)\s*", "$1 => ")
             Return "SELECT * FROM " & m.Groups(1).Value & "(" & args & ")"
+        End Function
+
+        ''' <summary>The SET columns of UPDATE alias ... FROM lose their alias (PostgreSQL names them bare).</summary>
+        Private Function UpdateFrom(ByVal m As Match) As String
+            Dim a = m.Groups(1).Value
+            Dim sets = Regex.Replace(m.Groups(2).Value, "(^|,)\s*" & a & "\.(\w+)\s*=", "$1$2=", RegexOptions.IgnoreCase)
+            Return "UPDATE " & m.Groups(3).Value & " " & a & " SET " & sets & " WHERE"
         End Function
 
         ''' <summary>SELECT [DISTINCT] TOP n ... becomes SELECT [DISTINCT] ... LIMIT n at the end of its scope.</summary>
