@@ -113,6 +113,33 @@ Public Class AlrenorTests
         Assert.Equal({"C 411 1234.5", "D 491 1111.05", "D 501 123.45"}, Ledger.Journal(db, "Payment", "6"))
     End Sub
 
+    <Fact>
+    Public Sub APackingNoteClosesWhenShippedAndIsClonedAsANewDraft()
+        db.Sql.ExecuteNonQuery("DELETE FROM GroupPacking; DELETE FROM PackingNoteDetail; DELETE FROM PackingNoteHeader; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader")
+        db.Sql.ExecuteNonQuery("INSERT INTO PackingNoteHeader (ID, Status, Date, CustomerPONo) VALUES (5, 'APPR', CURRENT_DATE, 'PO1')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PackingNoteDetail (ID, PackingNoteHeaderID, SalesOrderReleaseID, Qty) VALUES (51, 5, 'R1', 10), (52, 5, 'R2', 5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO GroupPacking (PackingNoteDetailID, EntityID, QtyPerComponent) VALUES (52, 'BOX', 0.5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Status) VALUES (1, 'DONE'), (2, 'NEW')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestHeaderID, SalesOrderReleaseID, Qty) VALUES (1, 'R1', 12), (2, 'R2', 5)")
+        Dim status = Function() CStr(db.Sql.ExecuteScalar("SELECT Status FROM PackingNoteHeader WHERE ID=5"))
+        AlrenorCommon.UpdatePackingNoteStatus("R1", 0)
+        Assert.Equal("APPR", status())
+        db.Sql.ExecuteNonQuery("UPDATE WarehouseRequestHeader SET Status='DONE'")
+        AlrenorCommon.UpdatePackingNoteStatus("", 5)
+        Assert.Equal("CLOSE", status())
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestHeaderID, SalesOrderReleaseID, Qty) VALUES (1, 'R2', -1)")
+        AlrenorCommon.UpdatePackingNoteStatus("", 5)
+        Assert.Equal("OPEN", status())
+
+        Dim copy = AlrenorCommon.ClonePackingNote(5)
+        Assert.NotEqual(5, copy)
+        Dim head = db.Sql.LoadDataTable("SELECT * FROM PackingNoteHeader WHERE ID=@PARAM0", False, copy).Rows(0)
+        Assert.Equal("NEW", head("Status"))
+        Assert.True(head.IsNull("Date") AndAlso head.IsNull("CustomerPONo"))
+        Assert.Equal({"10::", "5::BOX"}, db.Sql.LoadDataTable("SELECT d.Qty, d.SalesOrderReleaseID, g.EntityID FROM PackingNoteDetail d LEFT JOIN GroupPacking g ON g.PackingNoteDetailID=d.ID WHERE d.PackingNoteHeaderID=@PARAM0 ORDER BY d.ID", False, copy).Rows.Cast(Of DataRow).Select(Function(r) $"{CDbl(r(0))}:{r(1)}:{r(2)}"))
+        Assert.Equal(2, CInt(db.Sql.ExecuteScalar("SELECT COUNT(*) FROM PackingNoteDetail WHERE PackingNoteHeaderID=5")))
+    End Sub
+
 End Class
 
 ''' <summary>Answers the windows a job opens, as the user would.</summary>

@@ -94,4 +94,63 @@ Public Class DravovexTests
         db.Sql.ExecuteNonQuery("INSERT INTO appmgr.tblUserRoles (EmployeeID, RoleName) VALUES (1, 'SHIP_SCHEDULE_OPER')")
         Assert.Null(DravovexCommon.DefaultScheduleType())
     End Sub
+    <Fact>
+    Public Sub InvoiceCountingPostsInTheCurrencyWithPartnerAndWarehouseDimensions()
+        Ledger.Prepare(db, "411", "702", "4532")
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, CompanyID, PartnersID, WarehouseMasterID, InvoiceDate, InvoiceType, CountingType, VATAmt, VATPct, CurrencyRate) VALUES (1, 1, 8, 3, CURRENT_DATE, 'I', 'VOD', 100, 20, 1.95583)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceID, EntityID, ProdAccKey, AmountBGN, Qty) VALUES (1, 'P1', '702', 978, 2)")
+        Dim ds = Ledger.Load("OrderProcessing", "Invoice", 1, "Reference", "R", "ClientAccKey", "411", "ClientAmtDt", 1173.58, "ClientQtyDt", 600, "ClientAdvAmtCt", 0)
+        Assert.True(DravovexCommon.InvoiceCounting(ds))
+        Assert.Equal({"D 411 1173.58", "C 702 978 P1", "C 4532 195.58"}, Ledger.Journal(db, "Invoice"))
+        Dim dims = db.Sql.LoadDataTable("SELECT a.AttrID || '=' || a.Value FROM GLJournalDetailAttr a JOIN GLJournalDetail d ON d.ID=a.GLJournalDetailID WHERE d.AccountKey='702' ORDER BY 1", False).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0)))
+        Assert.Equal({"AD_PARTNER=8", "AD_WRH=3"}, dims)
+        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM InvoiceMaster WHERE InvoiceID=1"))
+    End Sub
+
+    <Fact>
+    Public Sub ANonCashPaymentIsRefusedOnlyForCashTerms()
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceMaster; DELETE FROM TermsOfPayCustomer")
+        db.Sql.ExecuteNonQuery("INSERT INTO TermsOfPayCustomer (TermsCode, PaymentType) VALUES ('C0', 'Cash'), ('B30', 'bank')")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, TermsCode) VALUES (1, 'C0'), (2, 'B30')")
+        Assert.False(DravovexCommon.CheckPaymentType("bank", 1))
+        Assert.True(DravovexCommon.CheckPaymentType("CASH", 1))
+        Assert.True(DravovexCommon.CheckPaymentType("bank", 2))
+    End Sub
+
+    <Fact>
+    Public Sub CashSalesOfAMonthArePostedPerWarehouseAndPartner()
+        Ledger.Prepare(db, "411", "412", "702")
+        db.Sql.ExecuteNonQuery("DELETE FROM CashSalesDetail; DELETE FROM CashSales; DELETE FROM Partners; DELETE FROM Component; DELETE FROM ComponentFolderAccKeys")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, ClientAccKey) VALUES (8, '411'), (9, '412')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, FolderID) VALUES ('P1', 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolderAccKeys (ComponentFolderID, CompanyID, IncomeAccKey) VALUES (1, 1, '702')")
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSales (ID, Type, WarehouseMasterID, PartnersID, CompanyID, FinishedOn, InvoiceID, Status) VALUES " &
+            "(1, 'SALE', 3, 8, 1, CURRENT_DATE, NULL, 'CLOSE'), (2, 'REVERSE', 3, 8, 1, CURRENT_DATE, NULL, 'REVERSED'), (3, 'SALE', 3, 9, 1, CURRENT_DATE, NULL, 'CLOSE'), (4, 'SALE', 3, 9, 1, CURRENT_DATE, 77, 'CLOSE')")
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSalesDetail (CashSalesID, EntityType, EntityID, Amount) VALUES (1, 'Comp', 'P1', 100.004), (2, 'Comp', 'P1', 30), (3, 'Comp', 'P1', 5), (4, 'Comp', 'P1', 1000)")
+        Dim day = Date.Today
+        DravovexCommon.CountingCashSalesForPeriod(day, day, 1)
+        Assert.Equal({"C 702 70 P1", "D 411 70", "C 702 5 P1", "D 412 5"}, Ledger.Journal(db, "MECSL"))
+        Assert.Equal(2, CInt(db.Sql.ExecuteScalar("SELECT COUNT(*) FROM GLJournalHeader WHERE Reference=@PARAM0", day.ToString("MM-yy"))))
+        DravovexCommon.CountingCashSalesForPeriod(day, day, 1)
+        Assert.Equal(2, CInt(db.Sql.ExecuteScalar("SELECT COUNT(*) FROM GLJournalHeader")))
+    End Sub
+
+    <Fact>
+    Public Sub SalesOrderAllocationsHoldTheOpenReleasesBalance()
+        db.Sql.ExecuteNonQuery("DELETE FROM ProductAllocations; DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID) VALUES (7)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, ComponentID, EntityType, Status) VALUES ('7-001', 7, 'P1', NULL, 'OPEN'), ('7-002', 7, 'M1', 'Matl', 'CLOSE')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty) VALUES ('7-001-01', '7-001', 100), ('7-002-01', '7-002', 5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductAllocations (SalesOrderReleaseID, Qty) VALUES ('7-002-01', 5), ('7-009-01', 1), ('8-001-01', 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Status) VALUES (1, 'DONE')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestHeaderID, SalesOrderReleaseID, Qty) VALUES (1, '7-001-01', 40)")
+        Dim m As New RKbaseDSManager()
+        m.Init("OrderProcessing", "SalesOrder", New CommonCalcs)
+        m.LoadRecord(7, True)
+        DravovexCommon.MakeSOAllocations(m.DS)
+        Dim res = db.Sql.LoadDataTable("SELECT SalesOrderReleaseID, Qty, EntityType, EntityID FROM ProductAllocations ORDER BY 1", False).Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}:{CDbl(r(1))}:{r(2)}:{r(3)}")
+        Assert.Equal({"7-001-01:60:Comp:P1", "8-001-01:1::"}, res)
+    End Sub
+
 End Class

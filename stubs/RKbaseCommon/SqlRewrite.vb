@@ -26,6 +26,8 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "\bCROSS\s+APPLY\b", "CROSS JOIN LATERAL", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bNOT\s+LIKE\b", "!~~~", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bLIKE\b", "~~~", RegexOptions.IgnoreCase)
+            ' DELETE table WHERE (no FROM) is SQL Server's short form.
+            s = Regex.Replace(s, "\bDELETE\s+(?!FROM\b)([\w\.""]+)\s+WHERE\b", "DELETE FROM $1 WHERE", RegexOptions.IgnoreCase)
             ' UPDATE alias SET ... FROM Table alias WHERE (the one table) becomes UPDATE Table alias SET ... WHERE.
             s = Regex.Replace(s, "\bUPDATE\s+(\w+)\s+SET\s+((?:(?!\bFROM\b).)+?)\s+FROM\s+([\w\.""]+)\s+(?:AS\s+)?\1\s+WHERE\b", AddressOf UpdateFrom, RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             ' CONVERT(type, expr[, style]) is a CAST (the style is left out); TRY_CAST(expr AS INT) is try_cast_int(expr).
