@@ -261,11 +261,11 @@ Namespace RKbaseCommon
             Return dt.TableName
         End Function
 
-        ''' <summary>The columns of a table (on the search path unless named with its schema), each with whether the database gives its value (identity).</summary>
+        ''' <summary>The columns of a table, each with whether the database gives its value (identity).</summary>
         Private Function TableColumns(ByVal table As String) As Dictionary(Of String, Boolean)
             Dim parts = table.Split("."c)
             Dim dt = LoadDataTable("SELECT column_name, is_identity='YES' OR coalesce(column_default,'') LIKE 'nextval%' FROM information_schema.columns " &
-                                   "WHERE table_name=lower(@PARAM0) AND (@PARAM1='' AND table_schema=ANY(current_schemas(false)) OR table_schema=lower(@PARAM1))",
+                                   "WHERE table_name=lower(@PARAM0) AND (@PARAM1='' OR table_schema=lower(@PARAM1))",
                                    False, parts.Last(), If(parts.Length > 1, parts(0), ""))
             Dim res As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
             For Each r As DataRow In dt.Rows
