@@ -136,7 +136,7 @@ ALTER TABLE MfgOrder2MfgLot
 CREATE TABLE IF NOT EXISTS MfgOrder2Release ();
 ALTER TABLE MfgOrder2Release
   ADD COLUMN IF NOT EXISTS MfgOrderID integer,
-  ADD COLUMN IF NOT EXISTS SalesOrderReleaseID integer;
+  ADD COLUMN IF NOT EXISTS SalesOrderReleaseID citext;
 
 CREATE TABLE IF NOT EXISTS MfgOrderRelations ();
 ALTER TABLE MfgOrderRelations
