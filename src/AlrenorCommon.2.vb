@@ -75,8 +75,8 @@ Partial Public Class AlrenorCommon
                End If
 
             Else
-               If CommonRes.GetStr(dr("SalesOrderReleaseID")) = "" Then
-                  Dim rels = m.DS.Tables("SalesOrderRelease").Select(String.Format("SalesOrderRelease='{0}'", dr("SalesOrderReleaseID")))
+               If CommonRes.GetStr(dr("SalesOrderReleaseID", DataRowVersion.Original)) <> "" Then
+                  Dim rels = m.DS.Tables("SalesOrderRelease").Select(String.Format("SalesOrderReleaseID='{0}'", dr("SalesOrderReleaseID", DataRowVersion.Original)))
                   If rels.Length = 1 Then
                      Dim rel As DataRow = rels(0)
                      rel.Delete()
