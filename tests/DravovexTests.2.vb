@@ -14,7 +14,7 @@ Public Class DravovexTests2
         Return db.Sql.LoadDataTable(sql, False, args).Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray.Select(Function(v) If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString())))).ToArray()
     End Function
 
-    ''' <summary>What a window says (to show in a failure).</summary>
+    ''' <summary>What a window says: its message, its title and its controls' texts.</summary>
     Friend Shared Function Texts(c As Control) As String
         Dim msg = c.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Return If(msg Is Nothing, "", CStr(msg.GetValue(c))) & c.Text & " " & String.Join(" ", c.Controls.Cast(Of Control).Select(Function(x) Texts(x)))
@@ -30,10 +30,10 @@ Public Class DravovexTests2
         db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityID, ProdAccKey, AmountBGN, Qty, CorrQty) VALUES (1, 1, 'P1', '702', 60, 2, 0), (2, 2, 'P1', '702', 10, 0, 1), (3, 3, 'P1', '702', 5, 1, 0), (4, 4, 'P1', '702', 7, 1, 0)")
         Dim shown As New List(Of String)
         UserAnswers.Answering(Sub() DravovexCommon.CountingInvoicesForPeriod(Date.Today, Date.Today, 1), Sub(f)
-                                                                                                          shown.Add(Texts(f)) : IO.File.AppendAllText("/tmp/ad2/msg.txt", Texts(f) & vbLf)
+                                                                                                          shown.Add(Texts(f))
                                                                                                           f.DialogResult = DialogResult.No
                                                                                                       End Sub)
-        Assert.Equal("", String.Join("|", shown))
+        Assert.Empty(shown)
         Assert.Equal({"D 411 72", "C 702 60 P1", "C 4532 12"}, Ledger.Journal(db, "Invoice"))
         Assert.Equal({"D 411 -12", "C 702 -10 P1", "C 4532 -2"}, Ledger.Journal(db, "DCMemo"))
         Assert.Equal({"1:Close", "2:Close", "3:", "4:"}, Rows("SELECT InvoiceID, AccStatus FROM InvoiceMaster ORDER BY 1"))
@@ -101,5 +101,50 @@ Public Class DravovexTests2
         Dim footer = DravovexCommon.ReportFooter_CashSales(dt, "")
         Assert.Equal({"Алуминий: 3.50 кг / 15.00 лв.", "ПВЦ: 0.25 кг / 3.00 лв.", "Желязо: 0.00 кг / 0.00 лв.", "Аксесоари: 2.00 лв.", "Други: 1.00 лв.", "Общо: 21.00 лв."},
                      footer.Select(Function(f) f.Caption & ": " & f.Text.Trim()).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ATransferReceiptMakesOneLotPerEntityQualityAndVendorLot()
+        db.Sql.ExecuteNonQuery("DELETE FROM ReceiptToRelease; DELETE FROM Receipt; DELETE FROM WarehouseOperations; DELETE FROM LotMaster")
+        db.Sql.ExecuteNonQuery("INSERT INTO Receipt (ReceiptID, ReceiptType, WarehouseMasterID, Date) VALUES (20, 'T', 3, '2024-05-06')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ReceiptToRelease (ReceiptToReleaseID, ReceiptID, EntityType, EntityID, Qty, VendorLotNo, LotNo, Quality, Rejected) VALUES " &
+            "(201, 20, 'Comp', 'P1', 5, 'L1', 'L1', NULL, 0), (202, 20, 'Comp', 'P1', 2, 'L1', 'L1', NULL, 0), (203, 20, 'Comp', 'P1', 1, 'L1', 'L1', 2, 0), (204, 20, 'Comp', 'P3', 9, 'L3', 'L3', NULL, 1)")
+        Dim deleted As New DataTable()
+        For Each c In {"POReleaseID", "LotMasterID", "ReceiptToReleaseID", "Qty", "MfgLotID", "OperationDetailID", "SupplierInvoiceDetailID"}
+            deleted.Columns.Add(c)
+        Next
+        UserAnswers.Answering(Sub() Call New DravovexCommon().ReceiptPosting(Ledger.Load("Warehouse", "Receipt", 20), deleted), UserAnswers.Reply(DialogResult.OK))
+        Assert.Equal({"201:L1:3:P1::WHRecv:5", "202:L1:3:P1::WHRecv:2", "203:L1:3:P1:2:WHRecv:1", "204::::::"},
+                     Rows("SELECT r.ReceiptToReleaseID, l.LotNo, l.WarehouseMasterID, l.EntityID, l.Quality, o.OperationCode, o.Qty FROM ReceiptToRelease r LEFT JOIN LotMaster l ON l.LotMasterID=r.LotMasterID LEFT JOIN WarehouseOperations o ON o.SourceID=r.ReceiptToReleaseID ORDER BY 1"))
+        Assert.Equal(2, CInt(db.Sql.ExecuteScalar("SELECT COUNT(DISTINCT LotMasterID) FROM ReceiptToRelease")))
+    End Sub
+
+    <Fact>
+    Public Sub SelectedSupplierBalancesAreImportedAsInvoicesOfTheSupplierFoundByEIK()
+        db.Sql.ExecuteNonQuery("DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster; DELETE FROM Partners")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName, EIK, Status) VALUES (8, 'Acme Ltd', '123', 'A')")
+        Dim dt As New DataTable()
+        For Each c In {"Customer", "EIK", "CurrencyID", "InvoiceNo", "Description", "DetailDescription"}
+            dt.Columns.Add(c)
+        Next
+        dt.Columns.Add("IsRecordSelected", GetType(Boolean))
+        dt.Columns.Add("Balance", GetType(Double))
+        dt.Columns.Add("CurrencyRate", GetType(Double))
+        dt.Columns.Add("InvoiceDate", GetType(Date))
+        dt.Columns.Add("DueDate", GetType(Date))
+        dt.Columns.Add("InvoiceID", GetType(Long))
+        dt.Rows.Add("Acme Ltd", "123", "BGN", "42", "opening", "balance", True, 120, 1, #1/10/2024#, #2/9/2024#)
+        dt.Rows.Add("Acme Ltd", "123", "BGN", "43", "credit", "balance", True, -60, 1, #1/11/2024#, #2/9/2024#)
+        dt.Rows.Add("Nobody", "777", "BGN", "44", "", "", True, 5, 1, #1/10/2024#, #2/9/2024#)
+        dt.Rows.Add("Acme Ltd", "123", "BGN", "45", "", "", False, 5, 1, #1/10/2024#, #2/9/2024#)
+        Dim shown As New List(Of String)
+        UserAnswers.Answering(Sub() DravovexCommon.ImportSupplierInvoices(New ActionData(dt.DefaultView)), Sub(f)
+                                                                                                             shown.Add(Texts(f))
+                                                                                                             f.DialogResult = DialogResult.OK
+                                                                                                         End Sub)
+        Assert.Equal({"42:8:I:100:20:2024-01-10:30:opening:balance:100", "43:8:K:50:10:2024-01-11:29:credit:balance:50"},
+                     Rows("SELECT m.SupplierInvoiceNo, m.SupplierID, m.InvoiceType, m.InvoiceAmt, m.VATAmt, to_char(m.InvoiceDate, 'YYYY-MM-DD'), m.TermsCode, m.Notes, d.GoodName, d.UnitPrice FROM SupplierInvoiceMaster m JOIN SupplierInvoiceDetail d ON d.SupplierInvoiceID=m.SupplierInvoiceID ORDER BY 1"))
+        Assert.Equal(CLng(db.Sql.ExecuteScalar("SELECT SupplierInvoiceID FROM SupplierInvoiceMaster WHERE SupplierInvoiceNo='42'")), dt.Rows(0)("InvoiceID"))
+        Assert.Contains("Nobody (777)", String.Join("", shown))
     End Sub
 End Class

@@ -49,6 +49,8 @@ Namespace RKbaseCommon
         Public Function SafeSet(ByVal value As Object, ByVal column As String, ByVal row As DataRow) As Boolean
             If row Is Nothing OrElse Not row.Table.Columns.Contains(column) Then Return False
             If value Is Nothing OrElse (TypeOf value Is Date AndAlso CDate(value) = Date.MinValue) Then value = DBNull.Value
+            ' An empty text set into a column of another type (a lot's empty container number) is no value.
+            If TypeOf value Is String AndAlso CStr(value) = "" AndAlso row.Table.Columns(column).DataType IsNot GetType(String) Then value = DBNull.Value
             row(column) = value
             Return True
         End Function
