@@ -11,8 +11,23 @@ End Enum
 Public Class DocumentGraph
     Public Property RootDocument As Document
 
+    ''' <summary>
+    ''' Walks the graph from the root, each document once: relations run both ways (a cash sale lists
+    ''' its invoice), so following Documents alone would go round in circles.
+    ''' </summary>
     Public Function FindDocument(id As String, type As DocumentType) As Document
         If RootDocument Is Nothing Then Return Nothing
-        Return RootDocument.FindDocument(id, type)
+        Dim seen As New HashSet(Of Document)
+        Dim todo As New Queue(Of Document)
+        todo.Enqueue(RootDocument)
+        While todo.Count > 0
+            Dim doc = todo.Dequeue()
+            If Not seen.Add(doc) Then Continue While
+            If doc.DocumentType = type AndAlso doc.ID = id Then Return doc
+            For Each d In doc.Documents
+                todo.Enqueue(d)
+            Next
+        End While
+        Return Nothing
     End Function
 End Class

@@ -125,9 +125,9 @@ Namespace RKbaseCommon
         End Function
 
         Public Function ExecuteScalar(ByVal sql As String, ByVal ParamArray p() As Object) As Object
+            ' Nothing when no row comes back, as SqlCommand.ExecuteScalar gives it.
             Using cmd = NewCommand(sql, p)
-                Dim res = cmd.ExecuteScalar()
-                Return If(res Is Nothing, DBNull.Value, res)
+                Return cmd.ExecuteScalar()
             End Using
         End Function
 

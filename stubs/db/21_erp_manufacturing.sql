@@ -136,7 +136,7 @@ ALTER TABLE MfgOrder2MfgLot
 CREATE TABLE IF NOT EXISTS MfgOrder2Release ();
 ALTER TABLE MfgOrder2Release
   ADD COLUMN IF NOT EXISTS MfgOrderID integer,
-  ADD COLUMN IF NOT EXISTS SalesOrderReleaseID integer;
+  ADD COLUMN IF NOT EXISTS SalesOrderReleaseID citext;
 
 CREATE TABLE IF NOT EXISTS MfgOrderRelations ();
 ALTER TABLE MfgOrderRelations
@@ -341,7 +341,7 @@ ALTER TABLE RouteDefToOperDef
   ADD COLUMN IF NOT EXISTS OperDefID integer,
   ADD COLUMN IF NOT EXISTS RouteDefID integer,
   ADD COLUMN IF NOT EXISTS IsOptional integer,
-  ADD COLUMN IF NOT EXISTS Type citext,
+  ADD COLUMN IF NOT EXISTS Type integer,
   ADD COLUMN IF NOT EXISTS Rank integer;
 
 CREATE TABLE IF NOT EXISTS SamplingPlan ();

@@ -166,13 +166,13 @@ ALTER TABLE SalesLog
   ADD COLUMN IF NOT EXISTS OrderNum integer,
   ADD COLUMN IF NOT EXISTS PrtSerialNum integer;
 
-CREATE TABLE IF NOT EXISTS SalesOrderDetail (SalesOrderDetailID integer PRIMARY KEY);
+CREATE TABLE IF NOT EXISTS SalesOrderDetail (SalesOrderDetailID citext PRIMARY KEY);
 ALTER TABLE SalesOrderDetail
   ADD COLUMN IF NOT EXISTS SalesOrderHeaderID integer,
   ADD COLUMN IF NOT EXISTS ComponentID citext,
   ADD COLUMN IF NOT EXISTS EntityType citext,
   ADD COLUMN IF NOT EXISTS IsSet integer,
-  ADD COLUMN IF NOT EXISTS SetID integer,
+  ADD COLUMN IF NOT EXISTS SetID citext,
   ADD COLUMN IF NOT EXISTS Status citext,
   ADD COLUMN IF NOT EXISTS CompName citext,
   ADD COLUMN IF NOT EXISTS CompDesc citext,
@@ -194,9 +194,9 @@ ALTER TABLE SalesOrderHeader
   ADD COLUMN IF NOT EXISTS ProductionEmployeeID integer,
   ADD COLUMN IF NOT EXISTS CurrencyID citext;
 
-CREATE TABLE IF NOT EXISTS SalesOrderRelease (SalesOrderReleaseID integer PRIMARY KEY);
+CREATE TABLE IF NOT EXISTS SalesOrderRelease (SalesOrderReleaseID citext PRIMARY KEY);
 ALTER TABLE SalesOrderRelease
-  ADD COLUMN IF NOT EXISTS SalesOrderDetailID integer,
+  ADD COLUMN IF NOT EXISTS SalesOrderDetailID citext,
   ADD COLUMN IF NOT EXISTS ReleaseQty numeric,
   ADD COLUMN IF NOT EXISTS ManufactStatus citext,
   ADD COLUMN IF NOT EXISTS AllocEntityID integer,

@@ -76,7 +76,7 @@ CREATE TABLE IF NOT EXISTS exact.ComponentAttr (
   Value citext,
   AttrValueSetID integer
 );
-CREATE OR REPLACE VIEW ComponentAttr AS SELECT * FROM exact.ComponentAttr;
+ALTER TABLE exact.ComponentAttr ADD COLUMN IF NOT EXISTS AttrValueSetID integer;
 CREATE TABLE IF NOT EXISTS exact.AttrValueSetValues (
   AttrValueSetID integer,
   Value citext,
