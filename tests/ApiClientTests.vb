@@ -11,9 +11,11 @@ Public Class ApiClientTests
     Implements IClassFixture(Of DraroVoApiServer)
 
     Private ReadOnly db As Database
+    Private ReadOnly server As DraroVoApiServer
 
     Public Sub New(db As Database, server As DraroVoApiServer)
         Me.db = db
+        Me.server = server
     End Sub
 
     Private Function Execute(ByVal methodName As String, ByVal ParamArray parameters As OperationParameter()) As OperationResult
@@ -43,6 +45,20 @@ Public Class ApiClientTests
         r = Execute("CustCommon.CompanyAccInfo.CompanyName", New OperationParameter With {.Type = "Guid", .Value = Guid.Empty.ToString()})
         Assert.Equal(OperationResultCode.UnsuporedPrameterType, r.Code)
     End Sub
+
+    <Fact>
+    Public Sub UpdateTestRunsOnTheServerThroughApiClient()
+        db.Sql.ExecuteNonQuery("DELETE FROM ApiTest")
+        db.Sql.ExecuteNonQuery("INSERT INTO ApiTest (ID, StrValue) VALUES (5, 'stored')")
+
+        ' TryServerCalls (App.config) sends the call to the server, which runs it on the database it is given.
+        Dim id = DravovexCommon.UpdateTest(5, #3/1/2024 10:30:00 AM#, 2.5, 7L, True, "given", Nothing)
+
+        Assert.Contains(server.Calls, Function(l) l.Contains("CustCommon.DravovexCommon.UpdateTest -> Success " & id))
+        Dim row = db.Sql.LoadDataTable("SELECT * FROM ApiTest WHERE ID=@PARAM0", False, id).Rows(0)
+        Assert.Equal({"5", "2.5", "1", "7", "stored"}, {"IntValue", "DblValue", "BoolValue", "LongValue", "StrValue"}.Select(Function(c) CStr(row(c))))
+        Assert.Equal(#3/1/2024 10:30:00 AM#, row("DateTimeValue"))
+    End Sub
 End Class
 
 ''' <summary>The application server stand-in, started for the tests of a class and stopped after them.</summary>
@@ -50,6 +66,8 @@ Public Class DraroVoApiServer
     Implements IDisposable
 
     Private ReadOnly server As Process
+    ''' <summary>The server's log: one line per call, "time member -> code value".</summary>
+    Public ReadOnly Calls As New Concurrent.ConcurrentQueue(Of String)
 
     Public Sub New()
         Dim dir = AppDomain.CurrentDomain.BaseDirectory
@@ -64,8 +82,14 @@ Public Class DraroVoApiServer
             Dispose()
             Throw New InvalidOperationException("DraroVoApiServer did not start.")
         End If
-        ' Its log of calls is read on, so that the pipe never fills.
-        server.StandardOutput.ReadToEndAsync()
+        ' Its log of calls is read on (so that the pipe never fills) and kept.
+        Threading.Tasks.Task.Run(Sub()
+                                     Dim line = server.StandardOutput.ReadLine()
+                                     While line IsNot Nothing
+                                         Calls.Enqueue(line)
+                                         line = server.StandardOutput.ReadLine()
+                                     End While
+                                 End Sub)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

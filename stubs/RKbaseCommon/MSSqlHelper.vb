@@ -120,6 +120,8 @@ Namespace RKbaseCommon
             If TypeOf v Is StringAsVarChar Then Return If(DirectCast(v, StringAsVarChar).Value, CObj(DBNull.Value))
             If TypeOf v Is [Enum] Then Return Convert.ToInt32(v)
             If TypeOf v Is Char Then Return v.ToString()
+            ' SQL Server's bit: a Boolean goes as 1/0, as bit columns are integer here.
+            If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is UInteger OrElse TypeOf v Is UShort Then Return Convert.ToInt64(v)
             Return v
         End Function

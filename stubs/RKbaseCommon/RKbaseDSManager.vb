@@ -102,6 +102,13 @@ Namespace RKbaseCommon
                 mHelper.Update(dt)
             Next
             If headKey <> "" Then RecordID = DS.Tables(0).Rows(0)(headKey)
+            ' A look-up still empty (no KeyField, such as the partner of a new document) is read for the saved document.
+            For Each t As DataRow In mTables.Rows
+                Dim dt = DS.Tables(CStr(t("TableName")))
+                If IsView(t) OrElse dt Is DS.Tables(0) OrElse CommonRes.GetStr(t("KeyField")) <> "" OrElse dt.Rows.Count > 0 OrElse RecordID Is Nothing Then Continue For
+                mHelper.FillDataTable(dt, CStr(t("SelectSql")), True, RecordID)
+                dt.AcceptChanges()
+            Next
             Return True
         End Function
 
