@@ -122,6 +122,8 @@ Namespace RKbaseCommon
             ' SQL Server takes a Boolean as a bit, and bit columns are integer here.
             If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is Char Then Return v.ToString()
+            ' SQL Server's bit: a Boolean goes as 1/0, as bit columns are integer here.
+            If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is UInteger OrElse TypeOf v Is UShort Then Return Convert.ToInt64(v)
             Return v
         End Function
