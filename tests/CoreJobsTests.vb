@@ -96,12 +96,10 @@ Public Class CoreJobsTests
     ' J7
     <Fact>
     Public Sub EmployeesInARoleComeOnceAndDepartmentsFromThePosition()
-        Exec("DELETE FROM appmgr.tblUserRoles; DELETE FROM EmployeeRoleToEmployee; DELETE FROM EmployeeRole; DELETE FROM EmployeeMaster; DELETE FROM PositionToDepartments")
+        Exec("DELETE FROM appmgr.tblUserRoles; DELETE FROM EmployeeMaster; DELETE FROM PositionToDepartments")
         Exec("INSERT INTO EmployeeMaster (EmployeeNo, EmployeeName, PositionID) VALUES (1, 'A', 10), (2, 'B', 11), (3, 'C', 10)")
         Exec("INSERT INTO PositionToDepartments (PositionID, DepartmentID) VALUES (10, 300), (11, 301)")
-        Exec("INSERT INTO appmgr.tblUserRoles (EmployeeID, RoleName) VALUES (1, 'QC'), (3, 'SALES')")
-        Exec("INSERT INTO EmployeeRole (ID, Code) VALUES (5, 'QC')")
-        Exec("INSERT INTO EmployeeRoleToEmployee (EmployeeNo, EmployeeRoleID) VALUES (1, 5), (2, 5)")
+        Exec("INSERT INTO appmgr.tblUserRoles (EmployeeID, RoleName) VALUES (1, 'QC'), (2, 'QC'), (3, 'SALES')")
         Assert.Equal({1, 2}, CommonDAL.GetEmployeesInRole("qc").OrderBy(Function(i) i))
         Assert.Equal(301, CommonDAL.GetUserDepartment(2))
     End Sub

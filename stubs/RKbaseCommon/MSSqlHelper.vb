@@ -119,14 +119,18 @@ Namespace RKbaseCommon
             If v Is Nothing Then Return DBNull.Value
             If TypeOf v Is StringAsVarChar Then Return If(DirectCast(v, StringAsVarChar).Value, CObj(DBNull.Value))
             If TypeOf v Is [Enum] Then Return Convert.ToInt32(v)
+            ' SQL Server takes a Boolean as a bit, and bit columns are integer here.
+            If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is Char Then Return v.ToString()
+            ' SQL Server's bit: a Boolean goes as 1/0, as bit columns are integer here.
+            If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is UInteger OrElse TypeOf v Is UShort Then Return Convert.ToInt64(v)
             Return v
         End Function
 
         Public Function ExecuteScalar(ByVal sql As String, ByVal ParamArray p() As Object) As Object
-            ' Nothing when no row comes back, as SqlCommand.ExecuteScalar gives it.
             Using cmd = NewCommand(sql, p)
+                ' As SqlCommand: Nothing when no row comes back, DBNull for a NULL value.
                 Return cmd.ExecuteScalar()
             End Using
         End Function
@@ -194,6 +198,11 @@ Namespace RKbaseCommon
         ''' column of the table read) gets that spelling back, as SQL Server would return it.
         ''' </summary>
         Private Sub NameColumnsAsWritten(ByVal dt As DataTable, ByVal sql As String)
+            ' New rows number their identity columns below zero, so the keys the database gives back on
+            ' Update never meet a key another new row holds.
+            For Each c As DataColumn In dt.Columns
+                If c.AutoIncrement Then c.AutoIncrementSeed = -1 : c.AutoIncrementStep = -1
+            Next
             Dim spelled As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             For Each m As Match In Regex.Matches(sql, "[A-Za-z_][A-Za-z0-9_]*")
                 If Not spelled.ContainsKey(m.Value) AndAlso m.Value <> m.Value.ToLowerInvariant() Then spelled(m.Value) = m.Value
@@ -274,8 +283,10 @@ Namespace RKbaseCommon
             Return res
         End Function
 
+        ''' <summary>The primary key's columns; without one, the identity columns.</summary>
         Private Function KeyColumns(ByVal table As String) As List(Of String)
             Dim dt = LoadDataTable("SELECT a.attname FROM pg_index i JOIN pg_attribute a ON a.attrelid=i.indrelid AND a.attnum=ANY(i.indkey) WHERE i.indisprimary AND i.indrelid=lower(@PARAM0)::regclass", False, table)
+            If dt.Rows.Count = 0 Then dt = LoadDataTable("SELECT attname FROM pg_attribute WHERE attrelid=lower(@PARAM0)::regclass AND attidentity<>''", False, table)
             Return dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToList()
         End Function
 

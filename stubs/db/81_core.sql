@@ -15,13 +15,6 @@ CREATE OR REPLACE FUNCTION exact.fGetCurencyRateBuy(p_curr text, p_date timestam
 CREATE OR REPLACE FUNCTION exact.fGetCurencyRateSell(p_curr text, p_date timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT coalesce(RateSell, Rate) FROM CurrencyRates WHERE CurrencyID = p_curr AND Date <= p_date ORDER BY Date DESC LIMIT 1 $$;
 
--- exact.IsInRole(employee, role code, allow admin): 1 when the employee holds the role, as a user role of the
--- host (appmgr.tblUserRoles) or as an employee role (EmployeeRoleToEmployee of the EmployeeRole of that code).
-CREATE OR REPLACE FUNCTION exact.IsInRole(p_emp integer, p_role text, p_admin integer) RETURNS integer LANGUAGE sql STABLE AS $$
-  SELECT CASE WHEN EXISTS (SELECT 1 FROM appmgr.tblUserRoles WHERE EmployeeID = p_emp AND RoleName = p_role)
-                OR EXISTS (SELECT 1 FROM EmployeeRoleToEmployee e JOIN EmployeeRole r ON r.ID = e.EmployeeRoleID
-                           WHERE e.EmployeeNo = p_emp AND r.Code = p_role) THEN 1 ELSE 0 END $$;
-
 -- exact.fGetSIBalQty(supplier invoice line): its quantity not yet received (receipt lines booked against it).
 CREATE OR REPLACE FUNCTION exact.fGetSIBalQty(p_detail integer) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT coalesce(d.Qty, 0) - coalesce((SELECT sum(r.Qty) FROM ReceiptToRelease r
@@ -37,17 +30,6 @@ RETURNS TABLE (ComponentID citext, Qty numeric, Level integer) LANGUAGE sql STAB
     UNION ALL
     SELECT s.ChildID, t.Qty * coalesce(s.Quantity, 1), t.Level + 1 FROM t JOIN ComponentStructure s ON s.ParentID = t.ComponentID)
   SELECT ComponentID, sum(Qty), min(Level) FROM t GROUP BY ComponentID $$;
-
--- SQL Server compares an int column with a varchar value by converting the value to int (CommonDAL's
--- work-centre look-ups pass group IDs as text): the same for integer = text and integer <> text.
-CREATE OR REPLACE FUNCTION int_eq_text(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = $2::integer';
-CREATE OR REPLACE FUNCTION int_ne_text(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> $2::integer';
-DO $$ BEGIN
-  IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '=' AND oprleft = 'integer'::regtype AND oprright = 'text'::regtype) THEN
-    CREATE OPERATOR = (LEFTARG = integer, RIGHTARG = text, FUNCTION = int_eq_text, NEGATOR = <>);
-    CREATE OPERATOR <> (LEFTARG = integer, RIGHTARG = text, FUNCTION = int_ne_text, NEGATOR = =);
-  END IF;
-END $$;
 
 -- exact.fGetProductCategoryCode(component): the Code of the product category set on the component's folder or
 -- the nearest folder above it.
@@ -101,23 +83,9 @@ CREATE OR REPLACE FUNCTION exact.GetEntityOTKControl(p_type text, p_id text) RET
       WHERE f.Depth < 50)
   SELECT CASE WHEN EXISTS (SELECT 1 FROM f WHERE coalesce(Controllable, 0) <> 0) THEN 1 ELSE 0 END $$;
 
--- A lot's quantity: its operations' signed quantities (the Qty as written when no SignQty is set, as
--- fFormLotMasterQty counts it), with the entity's unit; recreated so that every LotMaster column is in it.
-ALTER TABLE LotMaster ADD COLUMN IF NOT EXISTS ClosedOn timestamp;
-DROP VIEW IF EXISTS vLotMasterQty;
-CREATE VIEW vLotMasterQty AS
-  SELECT l.*, coalesce((SELECT sum(coalesce(o.SignQty, o.Qty)) FROM WarehouseOperations o WHERE o.LotMasterID = l.LotMasterID), 0) AS Qty,
-         exact.GetEntityUnitCode(l.EntityType, l.EntityID) AS UnitCode
-  FROM LotMaster l;
-
--- exact.fGetLotQty(lot), exact.fGetLotWeight(lot), exact.fGetLotLastOperDate(lot): what the lot holds, its net
--- weight and the date of its last operation.
-CREATE OR REPLACE FUNCTION exact.fGetLotQty(p_lot integer) RETURNS numeric LANGUAGE sql STABLE AS $$
-  SELECT coalesce(sum(coalesce(SignQty, Qty)), 0) FROM WarehouseOperations WHERE LotMasterID = p_lot $$;
+-- exact.fGetLotWeight(lot): the lot's net weight (its operations' signed net weights).
 CREATE OR REPLACE FUNCTION exact.fGetLotWeight(p_lot integer) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT coalesce(sum(NetWeightSignQty), 0) FROM WarehouseOperations WHERE LotMasterID = p_lot $$;
-CREATE OR REPLACE FUNCTION exact.fGetLotLastOperDate(p_lot integer) RETURNS timestamp LANGUAGE sql STABLE AS $$
-  SELECT max(Date) FROM WarehouseOperations WHERE LotMasterID = p_lot $$;
 
 -- exact.fGetInvOperAvailableQty2(department receipt, current operation): what is left of the receipt after
 -- the operations drawn from it (SourceOperID), the current one left out.
@@ -126,20 +94,37 @@ CREATE OR REPLACE FUNCTION exact.fGetInvOperAvailableQty2(p_id integer, p_curr i
                                                  WHERE u.SourceOperID = r.ID AND u.ID <> coalesce(p_curr, 0)), 0)
   FROM InventoryOperations r WHERE r.ID = p_id $$;
 
--- WHOperation reads a warehouse operation's container count with its sign.
-ALTER TABLE WarehouseOperations ADD COLUMN IF NOT EXISTS ContainerSignQty integer;
-
--- SQL Server stores a text value into a number column by converting it (Lot.UpdateStatus sets LotMaster.Closed
--- from CASE … THEN '1' ELSE '0' END): the same on assignment here, text to integer.
-DO $$ BEGIN
-  IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = 'text'::regtype AND casttarget = 'integer'::regtype) THEN
-    CREATE CAST (text AS integer) WITH INOUT AS ASSIGNMENT;
-  END IF;
-END $$;
-
 -- EXEC ComponentAttributes @component: the component's own attribute rows.
 CREATE OR REPLACE FUNCTION ComponentAttributes(p_comp text) RETURNS SETOF exact.ComponentAttr LANGUAGE sql STABLE AS $$
   SELECT * FROM exact.ComponentAttr WHERE ComponentID = p_comp ORDER BY ID $$;
 
 -- BaseFormulaCalc reads a formula constant's kind: 0 a number, 1 a text.
 ALTER TABLE exact.FormulaConst ADD COLUMN IF NOT EXISTS Type integer;
+
+
+-- A warehouse operation's SignQty (what the lot's quantity sums) follows from its Qty and its direction, as the
+-- ERP computes it: the code writes Qty alone (LotHelper.CreateWHOperation; WHSent with a positive Qty, a Balance
+-- with the signed rest). Outgoing codes count negative; a SignQty given on insert is kept.
+CREATE OR REPLACE FUNCTION exact.fWHOperSign(p_code text) RETURNS integer LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE WHEN lower(p_code) IN ('whsent', 'inprocsent', 'manufacused', 'sales', 'salesreq', 'ship', 'whrequest', 'scrap', 'claim')
+              THEN -1 ELSE 1 END $$;
+CREATE OR REPLACE FUNCTION exact.tWHOperSignQty() RETURNS trigger LANGUAGE plpgsql AS $$
+BEGIN
+  IF NEW.SignQty IS NULL AND NEW.Qty IS NOT NULL THEN NEW.SignQty := NEW.Qty * exact.fWHOperSign(NEW.OperationCode); END IF;
+  RETURN NEW;
+END $$;
+DROP TRIGGER IF EXISTS WarehouseOperationsSignQty ON WarehouseOperations;
+CREATE TRIGGER WarehouseOperationsSignQty BEFORE INSERT ON WarehouseOperations FOR EACH ROW EXECUTE FUNCTION exact.tWHOperSignQty();
+
+-- SQL Server compares an int column with a varchar value by converting the value (CommonDAL's work-centre
+-- look-ups pass group IDs as text, GetSubWorkcenters compares with <>): integer = text and integer <> text.
+CREATE OR REPLACE FUNCTION int_eq_text(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = $2::integer';
+CREATE OR REPLACE FUNCTION int_ne_text(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> $2::integer';
+DO $$ BEGIN
+  IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '=' AND oprleft = 'integer'::regtype AND oprright = 'text'::regtype) THEN
+    CREATE OPERATOR = (LEFTARG = integer, RIGHTARG = text, FUNCTION = int_eq_text);
+  END IF;
+  IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '<>' AND oprleft = 'integer'::regtype AND oprright = 'text'::regtype) THEN
+    CREATE OPERATOR <> (LEFTARG = integer, RIGHTARG = text, FUNCTION = int_ne_text);
+  END IF;
+END $$;
