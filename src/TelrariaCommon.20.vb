@@ -243,7 +243,7 @@ Partial Public Class TelrariaCommon
         Next
     End Sub
 
-    Public Shared Sub GetAccountValues(ByVal AccKey As String, ByVal ValueType As String, ByVal startDate As Date, ByVal endDate As Date, ByRef amt As Double, ByVal qty As Double, ByVal companyID As Integer)
+    Public Shared Sub GetAccountValues(ByVal AccKey As String, ByVal ValueType As String, ByVal startDate As Date, ByVal endDate As Date, ByRef amt As Double, ByRef qty As Double, ByVal companyID As Integer)
         ' B, BD and BC use only endDate. S, SD and SC use the whole date range. Any other code
         ' leaves amt as it was.
         Select Case ValueType

@@ -158,7 +158,7 @@ Partial Public Class TelrariaCommon
                         If Math.Abs(amount) < 0.01 Then Continue For
                         ' Entries are dated on the last day of the month: month 2 of a leap year
                         ' gives day 29.
-                        ImportTeresCounting(jsmetka, pjsmetka, rsmetka, persmetka, amount, subcodes, New Date(jper.Year, jper.Month, Date.DaysInMonth(jper.Year, jper.Month)), errsuf, "TR")
+                        ImportTeresCounting(jsmetka, pjsmetka, rsmetka, persmetka, amount, subcodes, New Date(jper.Year, jper.Month, Date.DaysInMonth(jper.Year, jper.Month)), errsuf, prodcode)
                     Next
                 Next
 

@@ -85,7 +85,7 @@ WHERE EntityGroupID=@PARAM0", groupID)) = 0 Then
 
         If String.IsNullOrWhiteSpace(componentQuery) Then Return result
 
-        Return result & " WHERE " & componentQuery
+        Return result & " WHERE (" & componentQuery & ")"
     End Function
 
     ''' <summary>

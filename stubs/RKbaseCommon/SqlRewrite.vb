@@ -34,7 +34,16 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "\bCONVERT\s*\(\s*(\w+(?:\s*\(\s*\d+\s*\))?)\s*,\s*((?:[^(),]|\([^()]*\))+?)\s*(?:,\s*\d+\s*)?\)", "CAST($2 AS $1)", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bTRY_CAST\s*\(\s*((?:[^()]|\([^()]*\))+?)\s+AS\s+INT\s*\)", "try_cast_int($1)", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bEXEC(?:UTE)?\s+([\w\.""]+)\s*([^;]*)", AddressOf Exec, RegexOptions.IgnoreCase)
+            ' A table variable (DECLARE @x TABLE (...)) is a temporary table of the session.
+            For Each tv As Match In Regex.Matches(s, "\bDECLARE\s+@(\w+)\s+TABLE\b", RegexOptions.IgnoreCase)
+                Dim name = "tv_" & tv.Groups(1).Value
+                s = Regex.Replace(s, "\bDECLARE\s+@" & tv.Groups(1).Value & "\s+TABLE\b", "DROP TABLE IF EXISTS pg_temp." & name & "; CREATE TEMP TABLE " & name, RegexOptions.IgnoreCase)
+                s = Regex.Replace(s, "@" & tv.Groups(1).Value & "\b", name, RegexOptions.IgnoreCase)
+            Next
+            ' ISNULL(x, n) compared with '': SQL Server reads the empty text as the number 0.
+            s = Regex.Replace(s, "(\bISNULL\s*\([^()]*,\s*\d+\s*\)\s*[<>=]+\s*)\u0001(\d+)\u0002", Function(m) m.Groups(1).Value & If(literals(CInt(m.Groups(2).Value)) = "''", "0", m.Value.Substring(m.Groups(1).Length)), RegexOptions.IgnoreCase)
             s = Top(s)
+            s = Batch(s)
             ' The literals go back in place.
             Return Regex.Replace(s, "\u0001(\d+)\u0002", Function(m) literals(CInt(m.Groups(1).Value)))
         End Function
@@ -67,6 +76,35 @@ Namespace RKbaseCommon
                 m = re.Match(s)
             End While
             Return s
+        End Function
+
+        ''' <summary>
+        ''' A T-SQL batch needs no ';' between its statements: a line that starts an INSERT, UPDATE, DELETE or
+        ''' DECLARE after a statement that has a verb of its own (outside parentheses and comments) gets one.
+        ''' </summary>
+        Private Function Batch(ByVal s As String) As String
+            Dim verb As New Regex("^\s*(SELECT|INSERT|UPDATE|DELETE|DECLARE|CREATE)\b", RegexOptions.IgnoreCase)
+            Dim word As New Regex("\G(SELECT|INSERT|UPDATE|DELETE|DECLARE|CREATE)\b", RegexOptions.IgnoreCase)
+            Dim sb As New StringBuilder()
+            Dim depth = 0, hasVerb = False
+            For Each line In s.Split(ChrW(10))
+                If sb.Length > 0 Then sb.Append(ChrW(10))
+                If depth = 0 AndAlso hasVerb AndAlso verb.IsMatch(line) AndAlso Not line.TrimStart().StartsWith("SELECT", StringComparison.OrdinalIgnoreCase) Then
+                    sb.Append(";") : hasVerb = False
+                End If
+                Dim code = If(line.Contains("--"), line.Substring(0, line.IndexOf("--")), line)
+                For i = 0 To code.Length - 1
+                    Select Case code(i)
+                        Case "("c : depth += 1
+                        Case ")"c : depth -= 1
+                        Case ";"c : If depth = 0 Then hasVerb = False
+                        Case Else
+                            If depth = 0 AndAlso (i = 0 OrElse Not Char.IsLetterOrDigit(code(i - 1))) AndAlso word.Match(code, i).Success Then hasVerb = True
+                    End Select
+                Next
+                sb.Append(line)
+            Next
+            Return sb.ToString()
         End Function
 
         ''' <summary>Where the statement that starts at pos ends: its closing parenthesis, a ';' or the end.</summary>
