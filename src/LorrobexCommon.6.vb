@@ -220,6 +220,7 @@ Partial Public Class LorrobexCommon
         newData("Date") = DateTime.Now
         newData("OperationCode") = "DeptRecv"
         newData("Qty") = qty
+        newData("SourceID") = sourceID
         dsm.DS.Tables("WarehouseOperations").Rows.Add(newData)
 
         dsm.Save()

@@ -436,11 +436,11 @@ Public Class VeltatroComponent
 
                 If ConcreteQty <= 0.00001 Then Continue For
 
-                idDT = GlobalMSSqlHelper.LoadDataTable("SELECT * FROM Component WHERE ID=@PARAM0", ID)
+                idDT = GlobalMSSqlHelper.LoadDataTable("SELECT * FROM Component WHERE ID=@PARAM0", False, ID)
                 If idDT.Rows.Count = 0 Then
                     idDT = GlobalMSSqlHelper.LoadDataTable("SELECT c.* FROM Component c
 JOIN EntityToSupplier e ON e.EntityID=c.ID 
-where e.VendorCode=@PARAM0 AND e.SupplierID=6007", ID)
+where e.VendorCode=@PARAM0 AND e.SupplierID=6007", False, ID)
                     If idDT.Rows.Count = 0 Then Throw New Exception(String.Format("Component {0} does not exist!", ID))
                     If idDT.Rows.Count > 1 Then Throw New Exception(String.Format("Multiple mappings for component {0}!", ID))
                     ID = idDT.Rows(0)("ID")

@@ -76,8 +76,8 @@ ALTER TABLE Component
   ADD COLUMN IF NOT EXISTS PermitChangesTo citext,
   ADD COLUMN IF NOT EXISTS Name_Pref citext,
   ADD COLUMN IF NOT EXISTS PLCCategoryEndDate timestamp,
-  ADD COLUMN IF NOT EXISTS ClassCounter citext,
-  ADD COLUMN IF NOT EXISTS CompHash citext,
+  ADD COLUMN IF NOT EXISTS ClassCounter integer,
+  ADD COLUMN IF NOT EXISTS CompHash bytea,
   ADD COLUMN IF NOT EXISTS EntityAccKey citext;
 
 CREATE TABLE IF NOT EXISTS ComponentAlternatives ();

@@ -1,0 +1,111 @@
+Imports System.Windows.Forms
+Imports CustCommon
+Imports RKbaseCommon
+
+
+<Collection("db")>
+Public Class LorrobexTests2
+    Private ReadOnly db As Database
+
+    Public Sub New(db As Database)
+        Me.db = db
+    End Sub
+
+    Private Function Rows(sql As String) As String()
+        Return db.Sql.LoadDataTable(sql, False).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(v) If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString())))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ReturnMaterialBooksItOnAnOpenLotOnceOrOnANewDepartmentLot()
+        db.Sql.ExecuteNonQuery("DELETE FROM LotMaster; DELETE FROM WarehouseOperations")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityID, Location, Closed) VALUES (901, 'M1', 'A', 0), (902, 'M1', 'B', 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty) VALUES (901, 'Recv', 10, 10), (902, 'Recv', 10, 10)")
+        LorrobexCommon.ReturnMaterial("M1", 3, "A", 55)
+        LorrobexCommon.ReturnMaterial("M1", 4, "A", 55)
+        Assert.Equal({"901 4 55"}, Rows("SELECT LotMasterID, Qty, SourceID FROM WarehouseOperations WHERE OperationCode='DeptRecv'"))
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations WHERE OperationCode='DeptRecv'")
+        LorrobexCommon.ReturnMaterial("M2", 5, "C", 56)
+        Assert.Equal({$"2 C M2 {Date.Today:yy}/00001 5 56"}, Rows("SELECT l.WarehouseMasterID, l.Location, l.EntityID, l.LotNo, o.Qty, o.SourceID FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID=l.LotMasterID WHERE o.OperationCode='DeptRecv'"))
+    End Sub
+
+    <Fact>
+    Public Sub MaterialDescriptionsAndCodesSpellTheDimensionsShapeGradeOptionsAndSpecification()
+        db.Sql.ExecuteNonQuery("DELETE FROM StandartMaterialMaster; DELETE FROM StandartMaterialOptions; DELETE FROM StandartMaterialTypeOptions; DELETE FROM StandartMaterialType; DELETE FROM StandartMaterialSubType; DELETE FROM StandartMaterialAssortment; DELETE FROM StandartMaterialSpecification; DELETE FROM Materials")
+        db.Sql.ExecuteNonQuery("INSERT INTO StandartMaterialType VALUES (1, 'Steel'); INSERT INTO StandartMaterialSubType (SubTypeID, Name) VALUES (4, 'A36'); INSERT INTO StandartMaterialAssortment VALUES (2, 'Flat'); INSERT INTO StandartMaterialSpecification VALUES (3, 'ASTM A6')")
+        db.Sql.ExecuteNonQuery("INSERT INTO StandartMaterialMaster (ID, MaterialID, TypeID, SubTypeID, AssortmentID, SpecificationID, DimA, DimB, DimC, Tolerance) VALUES (1, 'ST-1', 1, 4, 2, 3, 1.5, 0.25, 0, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO StandartMaterialTypeOptions (OptionKey, OptionID, Name, IncudeInCode) VALUES (7, 'GALV', 'Galvanized', 1), (8, 'OIL', 'Oiled', 0); INSERT INTO StandartMaterialOptions VALUES (7, 1), (8, 1); INSERT INTO Materials (MaterialCode) VALUES ('ST-1')")
+        LorrobexCommon.UpdateMaterialsDescription()
+        Dim text = "1 1/2"" x 1/4"" Flat A36 Steel, Galvanized, Oiled, ASTM A6"
+        Assert.Equal({text}, Rows("SELECT Description FROM Materials"))
+        Assert.Equal({text}, Rows("SELECT MaterialDescription FROM StandartMaterialMaster"))
+        Dim options = db.Sql.LoadDataTable("SELECT * FROM StandartMaterialTypeOptions ORDER BY OptionKey", False)
+        Assert.Equal("ST-1.5000±0.0050-Wl0.2500-Tb-A36-ASTM-A-53-GALV", LorrobexCommon.GenerateMaterialCode("ST", "A36", "Tb", "ASTM A/53", 1.5D, 0.25D, 0D, 0.005D, options))
+        Assert.Equal("ST-1.0000-0.2500x0.5000-Fl-A36", LorrobexCommon.GenerateMaterialCode("ST", "A36", "Fl", "", 1D, 0.5D, 0D, 0.25D, options.Clone()))
+    End Sub
+
+    <Fact>
+    Public Sub BarsCountFromPoundsFeetOrPiecesInQuarters()
+        db.Sql.ExecuteNonQuery("DELETE FROM Materials; INSERT INTO Materials (MaterialCode, UnitCode, UnitWeight) VALUES ('LB', 'Lbs', 12), ('FT', 'Ft', 0), ('PC', 'Pcs', 0), ('KG', 'Kg', 1)")
+        Assert.Equal({"2 1/2", "2 3/4", "6", "0", "0"}, {LorrobexCommon.ToBars(30, "LB"), LorrobexCommon.ToBars(33, "FT"), LorrobexCommon.ToBars(5.9, "PC"), LorrobexCommon.ToBars(5, "KG"), LorrobexCommon.ToBars(5, "NONE")})
+        Assert.Equal({2.5, 2.75, 0.0}, {LorrobexCommon.ToBarsF(30, "LB"), LorrobexCommon.ToBarsF(33, "FT"), LorrobexCommon.ToBarsF(5.9, "PC")})
+        Assert.Equal({"5", "5 1/4"}, {LorrobexCommon.ToBars(5.1, 1, "Pcs"), LorrobexCommon.ToBars(5.25, 1, "Pcs")})
+    End Sub
+
+    <Fact>
+    Public Sub TimeCardQuantitiesComeFromItsInspectionRunsAndAnOpenCardIsClosed()
+        db.Sql.ExecuteNonQuery("DELETE FROM TimeCard; DELETE FROM FinalInspectionRun")
+        db.Sql.ExecuteNonQuery("INSERT INTO TimeCard (ID, StartTime) VALUES (5, '2024-03-01 08:00'), (6, '2024-03-01 08:00')")
+        db.Sql.ExecuteNonQuery("INSERT INTO FinalInspectionRun (ID, TimeCardID, RunQty, GoodQty, RejectQty, ScrapQty, DateCreated) VALUES (1, 5, 50, 40, 5, 1, '2024-03-01 10:00'), (2, 5, 30, 20, 0, 2, '2024-03-01 12:30'), (3, 6, 9, 9, 0, 0, '2024-03-02')")
+        LorrobexCommon.UpdateTimeCardQty(5)
+        Assert.Equal({"5 60 3 15 2024-03-01 12:30", "6    "}, Rows("SELECT ID, GoodQty, ScrapQty, OTKQty, to_char(EndTime, 'YYYY-MM-DD HH24:MI') FROM TimeCard ORDER BY ID"))
+    End Sub
+
+    Private Const Statement As String = "Bank: Example Bank,,,,,,
+Period: 10/02/23 thru 10/02/23,,,,,,
+As of date,Account,Balance type,Amount
+10/02/2023,123,Opening ledger,""1,000.00""
+As of date,Account,Summary total,Amount,Item count
+10/02/2023,123,Total Checks Paid,350.50,2
+10/02/2023,123,Total Credits,100.00,1
+As of date,Account,Text,Amount,Customer ref
+10/02/2023,123,DEPOSIT,100.00,
+As of date,Account,Text,Amount,Customer ref
+10/02/2023,123,CHECK PAID,200.00,1001
+10/02/2023,123,CHECK PAID,150.50,1002
+10/02/2023,123,CHECK PAID,10.00,1009
+Bank: Money market,,,,,,
+As of date,Account,Balance type,Amount
+10/02/2023,456,Opening ledger,50.00
+As of date,Account,Summary total,Amount,Item count
+10/02/2023,456,Total Checks Paid,999.00,9
+"
+
+    <Fact>
+    Public Sub BankStatementMarksThePaidChecksAndCloseChecksClosesThemWhenTheTotalsAgree()
+        db.Sql.ExecuteNonQuery("DELETE FROM SupplierPay; DELETE FROM Company; INSERT INTO Company (CompanyID, ClosedPeriod) VALUES (1, '2023-01-31')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierPay (SupplierPayID, PaymentDate, PaymentType, Status) VALUES (1, '2023-09-28', 'check', 'Open'), (2, '2023-09-28', 'check', 'Open'), (3, '2023-09-29', 'check', 'Open')")
+        Dim grid = LorrobexTests.Table(Nothing, "SupplierPay", "SupplierPayID,CheckNo,TotalPayment,IsRecordSelected,ClosedOn", {1, "1001", 200D, False, Date.MinValue})
+        grid.Rows(0)("ClosedOn") = DBNull.Value
+        grid.Rows.Add(2, "1002", 150.5D, False)
+        grid.Rows.Add(3, "1003", 75D, False)
+        Dim params = {New Parameter("ChecksPaidAmount", PromptType.Number), New Parameter("ChecksPaidCount", PromptType.Number)}.ToList()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "lorrobex-statement.csv")
+        IO.File.WriteAllText(file, Statement.Replace(vbCrLf, vbLf).Replace(vbLf, Environment.NewLine))
+        Dim all As New ActionData(grid.DefaultView) With {.Parameters = params}
+        Dialogs.ChoosingFile(file, DialogResult.OK, Sub() LorrobexCommon.LoadBankStatement(all))
+        ' the checking account's paid checks only; 1009 is not in the grid
+        Assert.Equal({350.5, 2.0}, params.Select(Function(p) CDbl(p.GetValue())))
+        Assert.Equal({"1001 True 2023-10-02", "1002 True 2023-10-02", "1003 False "},
+                     grid.Rows.Cast(Of DataRow).Select(Function(r) $"{r("CheckNo")} {r("IsRecordSelected")} {If(IsDBNull(r("ClosedOn")), "", CDate(r("ClosedOn")).ToString("yyyy-MM-dd"))}"))
+        ' a selection that differs from the statement is refused
+        Dim result As Boolean = True
+        Dialogs.Answering(DialogResult.OK, Sub() result = LorrobexCommon.CloseChecks(all))
+        Assert.False(result)
+        grid.DefaultView.RowFilter = "IsRecordSelected"
+        Dim marked As New ActionData(grid.DefaultView) With {.Parameters = params}
+        Dialogs.Answering(DialogResult.Yes, Sub() result = LorrobexCommon.CloseChecks(marked))
+        Assert.True(result)
+        Assert.Equal({"1 Closed 2023-10-02", "2 Closed 2023-10-02", "3 Open "},
+                     db.Sql.LoadDataTable("SELECT SupplierPayID, Status, ClosedOn FROM SupplierPay ORDER BY 1", False).Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)} {r(1)} {If(IsDBNull(r(2)), "", CDate(r(2)).ToString("yyyy-MM-dd"))}"))
+    End Sub
+End Class
