@@ -172,7 +172,7 @@ ALTER TABLE SalesOrderDetail
   ADD COLUMN IF NOT EXISTS ComponentID citext,
   ADD COLUMN IF NOT EXISTS EntityType citext,
   ADD COLUMN IF NOT EXISTS IsSet integer,
-  ADD COLUMN IF NOT EXISTS SetID integer,
+  ADD COLUMN IF NOT EXISTS SetID citext,
   ADD COLUMN IF NOT EXISTS Status citext,
   ADD COLUMN IF NOT EXISTS CompName citext,
   ADD COLUMN IF NOT EXISTS CompDesc citext,
