@@ -17,10 +17,6 @@ Public Class AlrenorTests2
         Next
     End Sub
 
-    Private Function Rows(sql As String, ParamArray args() As Object) As String()
-        Return db.Sql.LoadDataTable(sql, False, args).Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray.Select(Function(v) If(TypeOf v Is Decimal, CDbl(v).ToString(), If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), v.ToString()))))).ToArray()
-    End Function
-
     <Fact>
     Public Sub TheLoadingDateChangesAfterThePromptAndTheConfirmationAndTheWarehouseIsWarned()
         db.Sql.ExecuteNonQuery("DELETE FROM PackingNoteDetail; DELETE FROM PackingNoteHeader; DELETE FROM Warnings; DELETE FROM DepartmentMOL; DELETE FROM EmployeeMaster; DELETE FROM appmgr.tblUserRoles")
@@ -31,16 +27,16 @@ Public Class AlrenorTests2
         Dim change = Sub(status As String, answer As DialogResult) UserAnswers.Answering(Sub() ok = AlrenorCommon.ChangePNHDate(5, #3/1/2024#, status), UserAnswers.Fill(#3/9/2024#), UserAnswers.Reply(answer))
         change("NEW", DialogResult.Yes)
         Assert.True(ok)
-        Assert.Equal({"2024-03-01"}, Rows("SELECT Date FROM PackingNoteHeader"))
+        Assert.Equal({"2024-03-01"}, Look.Rows(db, "SELECT Date FROM PackingNoteHeader"))
         db.Sql.ExecuteNonQuery("INSERT INTO appmgr.tblUserRoles (EmployeeID, RoleName) VALUES (1, 'CHANGE_PN_DATE')")
         change("NEW", DialogResult.No)
         Assert.False(ok)
         change("CLOSE", DialogResult.Yes)
-        Assert.Equal({"2024-03-01"}, Rows("SELECT Date FROM PackingNoteHeader"))
+        Assert.Equal({"2024-03-01"}, Look.Rows(db, "SELECT Date FROM PackingNoteHeader"))
         change("APPR", DialogResult.Yes)
         Assert.True(ok)
-        Assert.Equal({"2024-03-09"}, Rows("SELECT Date FROM PackingNoteHeader"))
-        Assert.Equal({"31:PackingNote:5"}, Rows("SELECT EmplID, ViewName, Params FROM Warnings"))
+        Assert.Equal({"2024-03-09"}, Look.Rows(db, "SELECT Date FROM PackingNoteHeader"))
+        Assert.Equal({"31:PackingNote:5"}, Look.Rows(db, "SELECT EmplID, ViewName, Params FROM Warnings"))
     End Sub
 
     <Fact>
@@ -69,11 +65,11 @@ Public Class AlrenorTests2
         Dim receipt = Ledger.Load("Warehouse", "Receipt", 9)
         receipt.Tables("ReceiptToRelease").Select("ReceiptToReleaseID=92")(0).Delete()
         Dim id = AlrenorCommon.CreateSupplInvFromReceipt(receipt)
-        Assert.Equal({"3:C:CLOSE:2024-04-02:30:1"}, Rows("SELECT SupplierInvoiceNo, InvoiceType, ReceivedStatus, InvoiceDate, TermsCode, CompanyID FROM SupplierInvoiceMaster WHERE SupplierInvoiceID=@PARAM0", id))
-        Assert.Equal({"91:E1:10:1.5", "93:E3:2:2.5"}, Rows("SELECT r.ReceiptToReleaseID, d.EntityID, d.Qty, d.UnitPrice FROM ReceiptToRelease r JOIN SupplierInvoiceDetail d ON d.SupplierInvoiceDetailID=r.SupplierInvoiceDetailID WHERE d.SupplierInvoiceID=@PARAM0 ORDER BY 1", id))
-        Assert.Equal({"9:True:I", "10::"}, Rows("SELECT ReceiptID, SupplierInvoiceID=@PARAM0, ReceiptType FROM Receipt ORDER BY ReceiptID", id))
+        Assert.Equal({"3:C:CLOSE:2024-04-02:30:1"}, Look.Rows(db, "SELECT SupplierInvoiceNo, InvoiceType, ReceivedStatus, InvoiceDate, TermsCode, CompanyID FROM SupplierInvoiceMaster WHERE SupplierInvoiceID=@PARAM0", id))
+        Assert.Equal({"91:E1:10:1.5", "93:E3:2:2.5"}, Look.Rows(db, "SELECT r.ReceiptToReleaseID, d.EntityID, d.Qty, d.UnitPrice FROM ReceiptToRelease r JOIN SupplierInvoiceDetail d ON d.SupplierInvoiceDetailID=r.SupplierInvoiceDetailID WHERE d.SupplierInvoiceID=@PARAM0 ORDER BY 1", id))
+        Assert.Equal({"9:True:I", "10::"}, Look.Rows(db, "SELECT ReceiptID, SupplierInvoiceID=@PARAM0, ReceiptType FROM Receipt ORDER BY ReceiptID", id))
         id = AlrenorCommon.CreateSupplInvFromReceipt(Ledger.Load("Warehouse", "Receipt", 10))
-        Assert.Equal({"42:"}, Rows("SELECT d.SupplierInvoiceNo, s.UnitPrice FROM SupplierInvoiceMaster d JOIN SupplierInvoiceDetail s ON s.SupplierInvoiceID=d.SupplierInvoiceID WHERE d.SupplierInvoiceID=@PARAM0", id))
+        Assert.Equal({"42:"}, Look.Rows(db, "SELECT d.SupplierInvoiceNo, s.UnitPrice FROM SupplierInvoiceMaster d JOIN SupplierInvoiceDetail s ON s.SupplierInvoiceID=d.SupplierInvoiceID WHERE d.SupplierInvoiceID=@PARAM0", id))
     End Sub
 
     <Fact>
@@ -89,10 +85,10 @@ Public Class AlrenorTests2
         Dim ds = Ledger.Load("OrderProcessing", "PackingNote", 6)
         ds.Tables("PackingNoteDetail").Select("ID=63")(0).Delete()
         Assert.True(New AlrenorCommon().PackingNotePosting(ds, New List(Of String) From {"7-1-X"}))
-        Assert.Equal({"7-1-B:105:1::", "7-2-1:6:0:P2:"}, Rows("SELECT SalesOrderReleaseID, ReleaseQty, IsBlanket, EntityID, UnitPrice FROM SalesOrderRelease ORDER BY 1"))
-        Assert.Equal({"7-2-1"}, Rows("SELECT SalesOrderReleaseID FROM GroupPacking"))
-        Assert.Equal({"1"}, Rows("SELECT ApprovedBy FROM PackingNoteHeader"))
-        Assert.Equal({"31:PackingNote:6"}, Rows("SELECT EmplID, ViewName, Params FROM Warnings"))
+        Assert.Equal({"7-1-B:105:1::", "7-2-1:6:0:P2:"}, Look.Rows(db, "SELECT SalesOrderReleaseID, ReleaseQty, IsBlanket, EntityID, UnitPrice FROM SalesOrderRelease ORDER BY 1"))
+        Assert.Equal({"7-2-1"}, Look.Rows(db, "SELECT SalesOrderReleaseID FROM GroupPacking"))
+        Assert.Equal({"1"}, Look.Rows(db, "SELECT ApprovedBy FROM PackingNoteHeader"))
+        Assert.Equal({"31:PackingNote:6"}, Look.Rows(db, "SELECT EmplID, ViewName, Params FROM Warnings"))
     End Sub
 
     <Fact>
@@ -105,7 +101,7 @@ Public Class AlrenorTests2
         Assert.Equal({"D 4531 20", "C 4539 20"}, Ledger.Journal(db, "Protocol", "1"))
         Assert.True(AlrenorCommon.ProtocolCounting(Ledger.Load("Accounting", "Protocol", 2, "TotalAmt", 120, "RCtVOPAccKey", "401", "RDtVOPAccKey", "602", "RDtVOPQty", 100)))
         Assert.Equal({"D 401 120", "C 602 100", "C 4532 20", "C 401 120", "D 602 100", "D 4531 20"}, Ledger.Journal(db, "Protocol", "2"))
-        Assert.Equal({"Close", "Close"}, Rows("SELECT AccStatus FROM AccProtocol"))
+        Assert.Equal({"Close", "Close"}, Look.Rows(db, "SELECT AccStatus FROM AccProtocol"))
     End Sub
 
     <Fact>
@@ -116,7 +112,7 @@ Public Class AlrenorTests2
         db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceID, EntityID, ProdAccKey, AmountBGN, Qty) VALUES (3, 'EL', '602', 100, 250)")
         Assert.True(AlrenorCommon.SupplInvoiceCounting(Ledger.Load("Purchasing", "SupplierInvoice", 3, "SupplAccKey", "401", "SupplAmtCt", 100, "SupplQtyCt", 100, "VATAmtDCBG", 20)))
         Assert.Equal({"C 401 100", "D 602 100 EL", "C 4590-000001/01 10", "D 6090-000027/01 10"}, Ledger.Journal(db, "SupplInv"))
-        Assert.Equal({"Close"}, Rows("SELECT AccStatus FROM SupplierInvoiceMaster"))
+        Assert.Equal({"Close"}, Look.Rows(db, "SELECT AccStatus FROM SupplierInvoiceMaster"))
     End Sub
 
     <Fact>
@@ -138,12 +134,12 @@ Public Class AlrenorTests2
         db.Sql.ExecuteNonQuery("DELETE FROM GroupPacking; DELETE FROM MfgOrder2Release; DELETE FROM MfgOrder2MfgLot; DELETE FROM OperationDetail; DELETE FROM InventoryOperations; DELETE FROM Materials")
         Attrs("TAG", "TECH_TAG", "01")
         db.Sql.ExecuteNonQuery("INSERT INTO Materials (MaterialCode, UnitCode) VALUES ('BOX', 'бр'), ('FOIL', 'кг'), ('TAG', 'бр')")
-        db.Sql.ExecuteNonQuery("INSERT INTO GroupPacking (SalesOrderReleaseID, EntityType, EntityID, QtyPerComponent) VALUES ('7-1-1', 'Matl', 'BOX', 0.25), ('7-1-1', 'Matl', 'TAG', 1), ('7-1-1', 'Matl', 'FOIL', 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO GroupPacking (SalesOrderReleaseID, EntityType, EntityID, QtyPerComponent) VALUES ('7-1-1', 'Mats', 'BOX', 0.25), ('7-1-1', 'Mats', 'TAG', 1), ('7-1-1', 'Mats', 'FOIL', 1)")
         db.Sql.ExecuteNonQuery("INSERT INTO MfgOrder2Release (MfgOrderID, SalesOrderReleaseID) VALUES (4, '7-1-1'); INSERT INTO MfgOrder2MfgLot (MfgOrderID, MfgLotID) VALUES (4, 9); INSERT INTO OperationDetail (ID, MfgLotID) VALUES (50, 9)")
         db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (ID, EntityID, DepartmentID, Status, SignQty, Date) VALUES (901, 'BOX', 5, '1', 2, '2024-01-01'), (902, 'BOX', 5, '1', 5, '2024-01-02'), (903, 'BOX', 6, '1', 9, '2024-01-01'), (904, 'FOIL', 5, '1', 4, '2024-01-01'), (905, 'TAG', 5, '1', 99, '2024-01-01')")
         Dim insufficient As String = Nothing
         Assert.False(AlrenorCommon.GetGroupPacks(50, 3, 10, 5, 0, insufficient, False, #2/1/2024#))
         Assert.Equal("FOIL", insufficient)
-        Assert.Equal({"901:BOX:-2:50:3:1", "902:BOX:-1:50:3:0", "904:FOIL:-4:50:3:1"}, Rows("SELECT SourceOperID, EntityID, SignQty, OperationDetailID, ContainerID, s.Closed FROM InventoryOperations o JOIN (SELECT ID AS SID, Closed FROM InventoryOperations) s ON s.SID=o.SourceOperID WHERE OperationCode='ManufacUsed' ORDER BY 1"))
+        Assert.Equal({"901:BOX:-2:50:3:1", "902:BOX:-1:50:3:0", "904:FOIL:-4:50:3:1"}, Look.Rows(db, "SELECT SourceOperID, EntityID, SignQty, OperationDetailID, ContainerID, s.Closed FROM InventoryOperations o JOIN (SELECT ID AS SID, Closed FROM InventoryOperations) s ON s.SID=o.SourceOperID WHERE OperationCode='ManufacUsed' ORDER BY 1"))
     End Sub
 End Class

@@ -69,18 +69,10 @@ RETURNS TABLE (SupplierID integer, SupplierInvoiceID integer, SupplierInvoiceNo 
   ORDER BY s.SupplierID, s.InvoiceDate, s.SupplierInvoiceID $$;
 
 
--- Group packing used on a production booking (AlrenorCommon.GetGroupPacks): an entity's unit (materials from
--- Materials, the rest from Component); what is left of a department's stock receipt: its quantity less what the
--- operations taken from it (SourceOperID) used, leaving out one operation (fGetInvOperAvailableQty2 also leaves
--- out operations not yet confirmed).
-CREATE OR REPLACE FUNCTION exact.GetEntityUnitCode(p_type text, p_id text) RETURNS citext LANGUAGE sql STABLE AS $$
-  SELECT CASE WHEN p_type IN ('Matl', 'Mats') THEN (SELECT UnitCode FROM Materials WHERE MaterialCode = p_id)
-              ELSE (SELECT UnitCode FROM Component WHERE ID = p_id) END $$;
-CREATE OR REPLACE FUNCTION exact.fGetInvOperAvailableQty(p_id bigint, p_excl bigint) RETURNS numeric LANGUAGE sql STABLE AS $$
-  SELECT (SELECT coalesce(SignQty, 0) FROM InventoryOperations WHERE ID = p_id)
-       + coalesce((SELECT sum(SignQty) FROM InventoryOperations WHERE SourceOperID = p_id AND ID <> coalesce(p_excl, 0)), 0) $$;
-CREATE OR REPLACE FUNCTION exact.fGetInvOperAvailableQty2(p_id bigint, p_excl bigint) RETURNS numeric LANGUAGE sql STABLE AS $$
-  SELECT exact.fGetInvOperAvailableQty(p_id, p_excl) $$;
+-- Group packing used on a production booking (AlrenorCommon.GetGroupPacks): what is left of a department's stock
+-- receipt, one operation left out (as fGetInvOperAvailableQty2).
+CREATE OR REPLACE FUNCTION exact.fGetInvOperAvailableQty(p_id integer, p_excl integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT exact.fGetInvOperAvailableQty2(p_id, p_excl) $$;
 
 -- A receipt's lines as its posting groups them into lots (DravovexCommon.ReceiptPosting): quality, the vendor's
 -- and the new lot's number, the lot made, where it lies, its containers, the purchase release received.
@@ -89,11 +81,3 @@ ALTER TABLE ReceiptToRelease ADD COLUMN IF NOT EXISTS Quality integer, ADD COLUM
   ADD COLUMN IF NOT EXISTS MfgLotID integer, ADD COLUMN IF NOT EXISTS ContainerID integer, ADD COLUMN IF NOT EXISTS QtyPerContainer numeric,
   ADD COLUMN IF NOT EXISTS POReleaseID integer, ADD COLUMN IF NOT EXISTS EntityToSupplierID integer, ADD COLUMN IF NOT EXISTS VendorCode citext,
   ADD COLUMN IF NOT EXISTS VendorDesc citext, ADD COLUMN IF NOT EXISTS EntityDesc citext;
--- Whether an entity's stock goes through quality control (1) or not (0): its own flag, materials in Materials,
--- the rest in Component; virtual warehouses.
-ALTER TABLE Component ADD COLUMN IF NOT EXISTS OTKControl integer;
-ALTER TABLE Materials ADD COLUMN IF NOT EXISTS OTKControl integer;
-ALTER TABLE WarehouseMaster ADD COLUMN IF NOT EXISTS IsVirtual integer;
-CREATE OR REPLACE FUNCTION exact.GetEntityOTKControl(p_type text, p_id text) RETURNS integer LANGUAGE sql STABLE AS $$
-  SELECT coalesce(CASE WHEN p_type IN ('Matl', 'Mats') THEN (SELECT OTKControl FROM Materials WHERE MaterialCode = p_id)
-                       ELSE (SELECT OTKControl FROM Component WHERE ID = p_id) END, 0) $$;
