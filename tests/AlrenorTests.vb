@@ -142,43 +142,6 @@ Public Class AlrenorTests
 
 End Class
 
-''' <summary>Answers the windows a job opens, as the user would.</summary>
-Friend Module UserAnswers
-    ''' <summary>Runs the job; each modal window it opens gets the next answer (the last one repeats).</summary>
-    Sub Answering(job As Action, ParamArray answers() As Action(Of Form))
-        Dim answered As New HashSet(Of Form)
-        Dim n = 0
-        Using t As New Timer With {.Interval = 50}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso Not answered.Contains(x)).ToList()
-                                       answered.Add(f)
-                                       answers(Math.Min(n, answers.Length - 1))(f)
-                                       n += 1
-                                   Next
-                               End Sub
-            t.Start()
-            job()
-        End Using
-    End Sub
-
-    Function Reply(answer As DialogResult) As Action(Of Form)
-        Return Sub(f) f.DialogResult = answer
-    End Function
-
-    ''' <summary>Fills the prompt's first editor with the value, then OK.</summary>
-    Function Fill(value As Object) As Action(Of Form)
-        Return Sub(f)
-                   Dim editor = Editors(f).First()
-                   If TypeOf editor Is DateTimePicker Then DirectCast(editor, DateTimePicker).Value = CDate(value) Else editor.Text = CStr(value)
-                   f.DialogResult = DialogResult.OK
-               End Sub
-    End Function
-
-    Private Function Editors(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) If(TypeOf x Is TextBox OrElse TypeOf x Is DateTimePicker, {x}, Editors(x)))
-    End Function
-End Module
-
 ''' <summary>The general ledger the postings write: the chart of accounts, documents as the ERP hands them, journals.</summary>
 Friend Module Ledger
     ''' <summary>No journals; company 1 with an open period and a sales VAT account; the given accounts for this year.</summary>
