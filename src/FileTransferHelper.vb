@@ -125,7 +125,7 @@ Public Class FileTransferHelper
 
 
         Finally
-            If Not br Is Nothing Then ftpStream.Close()
+            If Not br Is Nothing Then br.Close()
             If Not bw Is Nothing Then bw.Close()
 
             If Not ftpStream Is Nothing Then ftpStream.Close()

@@ -65,6 +65,10 @@ Public Class TransferIntegrationTests
         Assert.Equal(Texts.GetString("strDirNotExistUnavailable"), Assert.ThrowsAny(Of Exception)(Sub() FileTransferHelper.DeleteDir("none")).Message)
         CommonRes.GlobalSettings("arch_psw") = "wrong"
         Assert.Equal(Texts.GetString("strWrongUsePass"), Assert.ThrowsAny(Of Exception)(Function() FileTransferHelper.FileExists("none.pdf")).Message)
+        ' A refused upload tells the wrong login too (the upload stream was never opened).
+        Dim local = Path.Combine(dir, "up.pdf")
+        File.WriteAllBytes(local, {1, 2, 3})
+        Assert.Equal(Texts.GetString("strWrongUsePass"), Assert.ThrowsAny(Of Exception)(Sub() FileTransferHelper.SaveFile("up.pdf", local)).Message)
     End Sub
 
     <Fact>
