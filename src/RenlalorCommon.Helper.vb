@@ -161,6 +161,7 @@ Partial Public Class RenlalorCommon
 
         If InList(ds.SafeGet("Receipt", "ReceiptType", 0), "I", "C", "T", "D", "M") AndAlso ds.SafeGet("Receipt", "WarehouseMasterID", 0) <> 0 Then
             For Each currProdLotKey As Tuple(Of String, Integer, Object) In dictProdLotsForPosting.Keys 'holds key of tuple - current entity, current entity quality and currentInspectedLot (if IsInspection)
+                LotMasterID = 0
                 ' An 'M' receipt reuses an existing lot with the same LotNo, warehouse and entity,
                 ' so repeated receipts add to one lot.
                 If ds.SafeGet("Receipt", "ReceiptType", 0) = "M" Then
