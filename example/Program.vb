@@ -2,7 +2,8 @@
 ' named on the command line.
 '   call Namespace.Class.Member [arg...]                      a Shared member, or one of a new instance
 '   action Class.Member "<SELECT giving the grid rows>" [parameter...]   a grid action, every row selected
-'   form FormClass [Property=Value...]                        a form, shown
+'   form FormClass [Member=Value...]                          a form, its properties or fields set, shown as a dialog
+'   hook Class.Member FormName DocumentID [arg...]            a document hook, given the document the ERP has open
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports RKbaseCommon
@@ -27,10 +28,26 @@ Module Program
             Case "form"
                 Dim frm = CType(Activator.CreateInstance(FindType(args(1))), Form)
                 For Each p In args.Skip(2)
-                    Dim prop = frm.GetType().GetProperty(p.Split("="c)(0))
-                    prop.SetValue(frm, Convert.ChangeType(p.Substring(p.IndexOf("="c) + 1), prop.PropertyType))
+                    Dim name = p.Split("="c)(0), value = p.Substring(p.IndexOf("="c) + 1)
+                    Dim prop = frm.GetType().GetProperty(name)
+                    If prop IsNot Nothing Then
+                        prop.SetValue(frm, Arg(value, prop.PropertyType))
+                    Else
+                        Dim field = frm.GetType().GetField(name)
+                        field.SetValue(frm, Arg(value, field.FieldType))
+                    End If
                 Next
-                Application.Run(frm)
+                Console.WriteLine(frm.ShowDialog())
+            Case "hook"
+                ' The ERP opens the document as its form does (the tables FormTables lists), runs the hook on it,
+                ' and saves the document when the hook returns True.
+                Dim dot = args(1).LastIndexOf("."c)
+                Dim dsm As New RKbaseDSManager()
+                dsm.Init(CStr(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT Module FROM FormTables WHERE Form=@PARAM0", args(2))), args(2), New CustCommon.CommonCalcs())
+                dsm.LoadRecord(args(3), True)
+                Dim result = Invoke(FindType(args(1).Substring(0, dot)), args(1).Substring(dot + 1), args.Skip(4).ToArray(), dsm.DS)
+                Show(result)
+                If TypeOf result Is Boolean AndAlso CBool(result) Then dsm.Save()
         End Select
         Return 0
     End Function
@@ -39,12 +56,32 @@ Module Program
         Return If(Library.GetType(name), Library.GetType("CustCommon." & name))
     End Function
 
-    ''' <summary>Calls the member whose parameters take the arguments; an instance gets the global helper's connection.</summary>
-    Private Function Invoke(t As Type, name As String, args As Object()) As Object
+    ''' <summary>
+    ''' Calls the member whose parameters take the arguments (an MSSqlHelper parameter gets the global helper, a
+    ''' hook's RKbaseDataSet parameter the document, neither taking an argument); an instance gets the global
+    ''' helper's connection. ByRef values are printed after.
+    ''' </summary>
+    Private Function Invoke(t As Type, name As String, args As Object(), Optional ds As RKbaseDataSet = Nothing) As Object
+        Dim given = Function(p As ParameterInfo) As Object
+                        If p.ParameterType Is GetType(MSSqlHelper) Then Return MSSqlHelper.GlobalMSSqlHelper
+                        Return If(ds IsNot Nothing AndAlso p.ParameterType.IsInstanceOfType(ds), ds, Nothing)
+                    End Function
         For Each m In t.GetMethods().Where(Function(x) x.Name = name)
-            Dim ps = m.GetParameters()
-            If ps.Count(Function(p) Not p.IsOptional) > args.Length OrElse ps.Length < args.Length Then Continue For
-            Dim values = ps.Select(Function(p, i) If(i < args.Length, Arg(args(i), p.ParameterType), Type.Missing)).ToArray()
+            Dim ps = m.GetParameters().Where(Function(p) given(p) Is Nothing).ToArray()
+            Dim rest = ps.LastOrDefault(Function(p) p.IsDefined(GetType(ParamArrayAttribute), False))
+            If ps.Count(Function(p) Not p.IsOptional AndAlso p IsNot rest) > args.Length OrElse (rest Is Nothing AndAlso ps.Length < args.Length) Then Continue For
+            Dim values = m.GetParameters().Select(Function(p) As Object
+                                                      Dim i = Array.IndexOf(ps, p)
+                                                      If given(p) IsNot Nothing Then Return given(p)
+                                                      If p Is rest Then
+                                                          Dim items = Array.CreateInstance(p.ParameterType.GetElementType(), Math.Max(0, args.Length - i))
+                                                          For j = 0 To items.Length - 1
+                                                              items.SetValue(Arg(args(i + j), p.ParameterType.GetElementType()), j)
+                                                          Next
+                                                          Return items
+                                                      End If
+                                                      Return If(i < args.Length, Arg(args(i), p.ParameterType), Type.Missing)
+                                                  End Function).ToArray()
             Dim target = If(m.IsStatic, Nothing, Activator.CreateInstance(t))
             If target IsNot Nothing Then
                 For Each prop In {"Connection", "Transaction"}
@@ -52,13 +89,16 @@ Module Program
                     If pi IsNot Nothing AndAlso pi.CanWrite Then pi.SetValue(target, CallByName(MSSqlHelper.GlobalMSSqlHelper, prop, CallType.Get))
                 Next
             End If
-            Return m.Invoke(target, values)
+            Dim result = m.Invoke(target, values)
+            For Each p In m.GetParameters().Where(Function(x) x.ParameterType.IsByRef)
+                Console.WriteLine("{0} = {1}", p.Name, values(p.Position))
+            Next
+            Return result
         Next
         Throw New MissingMethodException(t.FullName, name)
     End Function
 
     Private Function Arg(value As Object, type As Type) As Object
-        If type Is GetType(MSSqlHelper) Then Return MSSqlHelper.GlobalMSSqlHelper
         If type.IsByRef Then type = type.GetElementType()
         If type.IsEnum Then Return [Enum].Parse(type, CStr(value), True)
         If type Is GetType(Object) OrElse type.IsInstanceOfType(value) Then Return value

@@ -122,8 +122,6 @@ Namespace RKbaseCommon
             ' SQL Server takes a Boolean as a bit, and bit columns are integer here.
             If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is Char Then Return v.ToString()
-            ' SQL Server's bit: a Boolean goes as 1/0, as bit columns are integer here.
-            If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is UInteger OrElse TypeOf v Is UShort Then Return Convert.ToInt64(v)
             Return v
         End Function
@@ -141,8 +139,22 @@ Namespace RKbaseCommon
             End Using
         End Function
 
-        ''' <summary>Runs an SqlCommand built by the caller: its text and its named parameters.</summary>
+        ''' <summary>
+        ''' Runs an SqlCommand built by the caller: its text and its named parameters. A stored procedure is a
+        ''' function of that name here, given the input parameters by name; its OUTPUT parameters get the values
+        ''' of the same-named columns of the row it returns.
+        ''' </summary>
         Public Function ExecuteNonQuery(ByVal sqlCmd As SqlCommand) As Integer
+            If sqlCmd.CommandType = CommandType.StoredProcedure Then
+                Dim prms = sqlCmd.Parameters.Cast(Of SqlParameter).ToList()
+                Dim inputs = prms.Where(Function(p) p.Direction = ParameterDirection.Input OrElse p.Direction = ParameterDirection.InputOutput).ToList()
+                Dim row = LoadDataTable("SELECT * FROM " & sqlCmd.CommandText & "(" & String.Join(", ", inputs.Select(Function(p, i) p.ParameterName.TrimStart("@"c) & " => @PARAM" & i)) & ")",
+                                        False, inputs.Select(Function(p) p.Value).ToArray()).Rows.Cast(Of DataRow).FirstOrDefault()
+                For Each p In prms.Where(Function(x) x.Direction <> ParameterDirection.Input)
+                    If row IsNot Nothing AndAlso row.Table.Columns.Contains(p.ParameterName.TrimStart("@"c)) Then p.Value = row(p.ParameterName.TrimStart("@"c))
+                Next
+                Return -1
+            End If
             Using cmd As New NpgsqlCommand(SqlRewrite.ToPostgres(sqlCmd.CommandText), Conn(), mTrans)
                 For Each prm As SqlParameter In sqlCmd.Parameters
                     cmd.Parameters.AddWithValue(prm.ParameterName.TrimStart("@"c), ToDbValue(prm.Value))

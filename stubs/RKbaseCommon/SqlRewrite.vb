@@ -18,16 +18,28 @@ Namespace RKbaseCommon
                                              literals.Add(If(m.Value.StartsWith("N"), m.Value.Substring(1), m.Value))
                                              Return ChrW(1) & (literals.Count - 1) & ChrW(2)
                                          End Function)
+            ' SQL Server's bracketed type names in a CREATE TABLE.
+            s = Regex.Replace(s, "\[(varchar|nvarchar|int|bit|float|datetime)\](?=\s*[(,)]|\s+(NOT\s+)?NULL\b)", Function(m) TypeNames(m.Groups(1).Value.ToLowerInvariant()), RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\[([^\]\u0001]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "@@IDENTITY|SCOPE_IDENTITY\s*\(\s*\)", "lastval()", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bWITH\s*\(\s*NOLOCK\s*\)", "", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bn?varchar\s*\(\s*(max|\d+)\s*\)", "text", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bCROSS\s+APPLY\b", "CROSS JOIN LATERAL", RegexOptions.IgnoreCase)
+            s = OuterApply(s)
+            ' Query hints (OPTION (RECOMPILE), ...) have no PostgreSQL form: they go.
+            s = Regex.Replace(s, "\bOPTION\s*\(\s*(RECOMPILE|MAXDOP|OPTIMIZE|FORCE|HASH|LOOP|MERGE|FAST|KEEP|MAXRECURSION)\b[^()]*\)", "", RegexOptions.IgnoreCase)
+            ' A number run into the next keyword (...=0UNION) is two tokens on SQL Server.
+            s = Regex.Replace(s, "(?<=[^\w.]\d+)(UNION|AND|OR|ORDER|GROUP|FROM|WHERE|THEN|ELSE|END|WHEN)\b", " $1", RegexOptions.IgnoreCase)
+            ' IF OBJECT_ID('t', 'U') IS NOT NULL DROP TABLE t
+            s = Regex.Replace(s, "\bIF\s+OBJECT_ID\s*\([^()]*\)\s+IS\s+NOT\s+NULL\s+DROP\s+TABLE\b", "DROP TABLE IF EXISTS", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bNOT\s+LIKE\b", "!~~~", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bLIKE\b", "~~~", RegexOptions.IgnoreCase)
             ' DELETE table WHERE (no FROM) is SQL Server's short form.
-            s = Regex.Replace(s, "\bDELETE\s+(?!FROM\b)([\w\.""]+)\s+WHERE\b", "DELETE FROM $1 WHERE", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bDELETE\s+(?!FROM\b)([\w\.""]+)(?=\s+WHERE\b|\s*$|\s*;)", "DELETE FROM $1", RegexOptions.IgnoreCase)
+            ' INSERT ... OUTPUT inserted.X VALUES/SELECT ... returns X with RETURNING at the statement's end.
+            s = Regex.Replace(s, "\bOUTPUT\s+(inserted\.\w+(?:\s*,\s*inserted\.\w+)*)\s+((?:VALUES|SELECT)\b(?:[^()';]|\([^()]*(?:\([^()]*\)[^()]*)*\))*)",
+                              Function(m) m.Groups(2).Value.TrimEnd() & " RETURNING " & Regex.Replace(m.Groups(1).Value, "inserted\.", "", RegexOptions.IgnoreCase) & " ", RegexOptions.IgnoreCase)
             ' UPDATE alias SET ... FROM Table alias WHERE (the one table) becomes UPDATE Table alias SET ... WHERE.
             s = Regex.Replace(s, "\bUPDATE\s+(\w+)\s+SET\s+((?:(?!\bFROM\b).)+?)\s+FROM\s+([\w\.""]+)\s+(?:AS\s+)?\1\s+WHERE\b", AddressOf UpdateFrom, RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             ' UPDATE alias SET ... FROM Table alias JOIN Other o ON cond WHERE becomes UPDATE Table alias SET ... FROM Other o WHERE (cond) AND.
@@ -47,8 +59,49 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "(\bISNULL\s*\([^()]*,\s*\d+\s*\)\s*[<>=]+\s*)\u0001(\d+)\u0002", Function(m) m.Groups(1).Value & If(literals(CInt(m.Groups(2).Value)) = "''", "0", m.Value.Substring(m.Groups(1).Length)), RegexOptions.IgnoreCase)
             s = Top(s)
             s = Batch(s)
+            s = Regex.Replace(s, "\bDELETE\s+(\w+)\s+FROM\s+((?:[^;(]|\([^()]*\))+)", AddressOf DeleteFrom, RegexOptions.IgnoreCase)
             ' The literals go back in place.
             Return Regex.Replace(s, "\u0001(\d+)\u0002", Function(m) literals(CInt(m.Groups(1).Value)))
+        End Function
+
+        Private ReadOnly TypeNames As New Dictionary(Of String, String) From {
+            {"varchar", "character varying"}, {"nvarchar", "character varying"}, {"int", "integer"}, {"bit", "integer"}, {"float", "float8"}, {"datetime", "timestamp"}}
+
+        ''' <summary>OUTER APPLY x alias becomes LEFT JOIN LATERAL x alias ON TRUE (x a subquery or a function call).</summary>
+        Private Function OuterApply(ByVal s As String) As String
+            Dim re As New Regex("\bOUTER\s+APPLY\s+", RegexOptions.IgnoreCase)
+            Dim m = re.Match(s)
+            While m.Success
+                Dim start = m.Index + m.Length
+                Dim close = ScopeEnd(s, s.IndexOf("("c, start) + 1)
+                Dim aliasName = Regex.Match(s.Substring(close + 1), "^\s*(?:AS\s+)?\w+", RegexOptions.IgnoreCase)
+                Dim after = close + 1 + aliasName.Length
+                s = s.Substring(0, m.Index) & "LEFT JOIN LATERAL " & s.Substring(start, after - start) & " ON TRUE" & s.Substring(after)
+                m = re.Match(s, m.Index)
+            End While
+            Return s
+        End Function
+
+        '''
+        ''' DELETE alias FROM Table alias [JOIN Other o ON cond ...] [WHERE ...] becomes DELETE FROM Table alias
+        ''' USING Other o WHERE cond AND (...).
+        '''
+        Private Function DeleteFrom(ByVal m As Match) As String
+            Dim target = m.Groups(1).Value
+            Dim parts = Regex.Split(m.Groups(2).Value, "\bWHERE\b", RegexOptions.IgnoreCase)
+            Dim where = If(parts.Length > 1, String.Join("WHERE", parts.Skip(1)).Trim(), "")
+            Dim tables As New List(Of String), conds As New List(Of String)
+            For Each t In Regex.Split(parts(0), "\b(?:INNER\s+)?JOIN\b", RegexOptions.IgnoreCase)
+                Dim onAt = Regex.Match(t, "\bON\b", RegexOptions.IgnoreCase)
+                If onAt.Success Then conds.Add("(" & t.Substring(onAt.Index + 2).Trim() & ")") : t = t.Substring(0, onAt.Index)
+                tables.Add(t.Trim())
+            Next
+            Dim main = tables.FirstOrDefault(Function(t) t.Split({" "c, ControlChars.Tab, ChrW(10), ChrW(13)}, StringSplitOptions.RemoveEmptyEntries).Last().Equals(target, StringComparison.OrdinalIgnoreCase))
+            If main Is Nothing Then Return m.Value
+            tables.Remove(main)
+            If where <> "" Then conds.Add("(" & where & ")")
+            Return "DELETE FROM " & main & If(tables.Count > 0, " USING " & String.Join(", ", tables), "") &
+                   If(conds.Count > 0, " WHERE " & String.Join(" AND ", conds), "") & " "
         End Function
 
         ''' <summary>EXEC proc args becomes SELECT * FROM proc(args): the procedures are functions; @name= is named notation.</summary>
@@ -82,12 +135,12 @@ Namespace RKbaseCommon
         End Function
 
         ''' <summary>
-        ''' A T-SQL batch needs no ';' between its statements: a line that starts an INSERT, UPDATE, DELETE or
-        ''' DECLARE after a statement that has a verb of its own (outside parentheses and comments) gets one.
+        ''' A T-SQL batch needs no ';' between its statements: a line that starts an INSERT, UPDATE, DELETE,
+        ''' DECLARE or DROP after a statement that has a verb of its own (outside parentheses and comments) gets one.
         ''' </summary>
         Private Function Batch(ByVal s As String) As String
-            Dim verb As New Regex("^\s*(SELECT|INSERT|UPDATE|DELETE|DECLARE|CREATE)\b", RegexOptions.IgnoreCase)
-            Dim word As New Regex("\G(SELECT|INSERT|UPDATE|DELETE|DECLARE|CREATE)\b", RegexOptions.IgnoreCase)
+            Dim verb As New Regex("^\s*(SELECT|INSERT|UPDATE|DELETE|DECLARE|CREATE|DROP)\b", RegexOptions.IgnoreCase)
+            Dim word As New Regex("\G(SELECT|INSERT|UPDATE|DELETE|DECLARE|CREATE|DROP)\b", RegexOptions.IgnoreCase)
             Dim sb As New StringBuilder()
             Dim depth = 0, hasVerb = False
             For Each line In s.Split(ChrW(10))

@@ -1,7 +1,8 @@
 ' Stand-in for the ERP's parameter prompt (RKbaseControlLib.ParamPrompt): a WinForms dialog with one editor
 ' per RKbaseCommon.Parameter in Parameters (its Prompt, else its Name, as the label; a date picker for a Date
-' value, a check box for a Boolean, else a text box). OK writes the entered values back into the
-' parameters (SetValue); a mandatory parameter left empty keeps the dialog open.
+' value, a check box for a Boolean, a look-up of its RowMember's rows for a look-up parameter, else a text
+' box). OK writes the entered values back into the parameters (SetValue), in the parameter's type (empty is
+' Nothing); a mandatory parameter left empty keeps the dialog open.
 Imports System.Windows.Forms
 Imports System.Drawing
 
@@ -66,7 +67,7 @@ Namespace RKbaseControlLib
         Private Function MakeEditor(ByVal p As RKbaseCommon.Parameter) As Control
             Dim value = p.GetValue()
             Dim editor As Control
-            Dim isDate = TypeOf value Is Date OrElse {RKbaseCommon.PromptType.Date, RKbaseCommon.PromptType.DateOnly, RKbaseCommon.PromptType.DateCalendar, RKbaseCommon.PromptType.KDatePeriod}.Contains(p.PromptType)
+            Dim isDate = TypeOf value Is Date OrElse {RKbaseCommon.PromptType.Date, RKbaseCommon.PromptType.Date1, RKbaseCommon.PromptType.DateOnly, RKbaseCommon.PromptType.DateCalendar, RKbaseCommon.PromptType.KDatePeriod}.Contains(p.PromptType)
             If p.DropDownItems.Count > 0 Then
                 Dim box As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 260}
                 box.Items.AddRange(p.DropDownItems.ToArray())
@@ -89,6 +90,10 @@ Namespace RKbaseControlLib
                     pair.Controls.Add(last)
                     Return pair
                 End If
+            ElseIf Not String.IsNullOrEmpty(p.RowMember) Then
+                Dim lookup As New RKbaseLookup With {.Width = 260, .RowMember = p.RowMember, .Filter = p.Filter, .Text = RKbaseCommon.CommonRes.GetStr(value)}
+                AddHandler lookup.ValueChanged, Sub() Changed(p, EditorValue(lookup))
+                editor = lookup
             ElseIf TypeOf value Is Boolean OrElse p.PromptType = RKbaseCommon.PromptType.Checkbox Then
                 Dim box As New CheckBox With {.Checked = RKbaseCommon.CommonRes.GetBool(value), .AutoSize = True}
                 AddHandler box.CheckedChanged, Sub() Changed(p, box.Checked)
@@ -109,8 +114,18 @@ Namespace RKbaseControlLib
             If TypeOf editor Is FlowLayoutPanel Then editor = editor.Controls(0)
             If TypeOf editor Is DateTimePicker Then Return DirectCast(editor, DateTimePicker).Value.Date
             If TypeOf editor Is CheckBox Then Return DirectCast(editor, CheckBox).Checked
+            If TypeOf editor Is RKbaseLookup Then Return If(DirectCast(editor, RKbaseLookup).SelectedValue, editor.Text)
             If TypeOf editor Is ComboBox Then Return If(TryCast(DirectCast(editor, ComboBox).SelectedItem, RKbaseCommon.DropDownItem)?.Value, "")
             Return editor.Text
+        End Function
+
+        ''' <summary>The value in the type of a Parameter(Of T): empty text is Nothing.</summary>
+        Private Shared Function InType(ByVal p As RKbaseCommon.Parameter, ByVal v As Object) As Object
+            If Not p.GetType().IsGenericType OrElse v Is Nothing Then Return v
+            Dim t = p.GetType().GetGenericArguments()(0)
+            t = If(Nullable.GetUnderlyingType(t), t)
+            If TypeOf v Is String AndAlso t IsNot GetType(String) AndAlso CStr(v).Trim() = "" Then Return Nothing
+            Return If(TypeOf v Is IConvertible AndAlso t IsNot GetType(Object), Convert.ChangeType(v, t), v)
         End Function
 
         Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
@@ -126,7 +141,7 @@ Namespace RKbaseControlLib
                 Next
                 If Not e.Cancel Then
                     For Each p In Parameters
-                        p.SetValue(EditorValue(mEditors(p)))
+                        p.SetValue(InType(p, EditorValue(mEditors(p))))
                         If mEnds.ContainsKey(p) Then p.SetValue2(mEnds(p).Value.Date)
                     Next
                 End If

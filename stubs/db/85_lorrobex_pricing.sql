@@ -1,12 +1,25 @@
 -- The ERP's objects that the Lorrobex, Renlalor and pricing jobs read and write and the other files lack (only
 -- the columns used).
 
--- SQL Server's catalogue as LorrobexCommon.UpdateComponentID/MergeComponents read it: the ERP's own tables (the
+-- SQL Server's catalogue as LorrobexCommon.UpdateComponentID/MergeComponents/ImportTable read it: the ERP's own tables (the
 -- users' default schema, exact) and their columns.
 CREATE SCHEMA IF NOT EXISTS sys;
 CREATE OR REPLACE VIEW sys.tables AS
-  SELECT c.relname::citext AS name, c.oid::bigint AS object_id, c.relnamespace::bigint AS schema_id
+  SELECT c.relname::citext AS name, c.oid::bigint AS object_id, c.relnamespace::bigint AS schema_id, 0 AS temporal_type
   FROM pg_class c JOIN pg_namespace n ON n.oid = c.relnamespace WHERE c.relkind = 'r' AND n.nspname = 'exact';
+-- The indexes and their columns (LorrobexCommon.GetPK reads the primary key's), with COL_NAME and OBJECT_NAME.
+CREATE OR REPLACE VIEW sys.indexes AS
+  SELECT i.indrelid::bigint AS object_id, i.indexrelid::bigint AS index_id, i.indisprimary::integer AS is_primary_key FROM pg_index i;
+CREATE OR REPLACE VIEW sys.index_columns AS
+  SELECT i.indrelid::bigint AS object_id, i.indexrelid::bigint AS index_id, k.attnum::integer AS column_id
+  FROM pg_index i CROSS JOIN LATERAL unnest(i.indkey) AS k(attnum);
+CREATE OR REPLACE FUNCTION public.col_name(bigint, integer) RETURNS citext LANGUAGE sql STABLE AS
+  $$SELECT attname::citext FROM pg_attribute WHERE attrelid = $1::oid AND attnum = $2$$;
+CREATE OR REPLACE FUNCTION public.object_name(bigint) RETURNS citext LANGUAGE sql STABLE AS
+  $$SELECT relname::citext FROM pg_class WHERE oid = $1::oid$$;
+-- OBJECT_ID('name'[, type]): the table's id, NULL when there is none.
+CREATE OR REPLACE FUNCTION public.object_id(text, text DEFAULT NULL) RETURNS bigint LANGUAGE sql STABLE AS
+  $$SELECT to_regclass($1)::oid::bigint$$;
 CREATE OR REPLACE VIEW sys.columns AS
   SELECT a.attname::citext AS name, a.attrelid::bigint AS object_id
   FROM pg_attribute a WHERE a.attnum > 0 AND NOT a.attisdropped;

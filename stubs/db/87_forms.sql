@@ -31,3 +31,7 @@ CREATE OR REPLACE FUNCTION text_int_eq(text, integer) RETURNS boolean LANGUAGE s
 CREATE OR REPLACE FUNCTION exact.fPriceListCurrencyRate(p_id integer) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT CASE WHEN upper(Currency) = 'BGN' THEN 1 ELSE BGNRate END FROM PriceListHeader WHERE ID = p_id $$;
 
+
+-- The host's named look-ups (a RowMember '!Name' reads the object Name): customers and price lists, key first.
+CREATE OR REPLACE VIEW Customers AS SELECT PartnersID, PartnerName FROM Partners;
+CREATE OR REPLACE VIEW PriceList AS SELECT ID, Name, Currency FROM PriceListHeader;
