@@ -81,3 +81,109 @@ END $$;
 -- The full name of a formula folder.
 CREATE OR REPLACE FUNCTION exact.FormulaFolderFullName(p_id integer) RETURNS varchar LANGUAGE sql STABLE AS $$
   SELECT exact.GetFolderFullName(p_id, 'FormulaDefFolder', 'ID', 'ParentID', 'Name') $$;
+
+-- Versions of a component: a new version names the component it replaces (PrevVersionID); the current version
+-- is the one no later version replaces (exact.fCheckComponentVersion: 1 or 0).
+ALTER TABLE Component ADD COLUMN IF NOT EXISTS PrevVersionID citext;
+CREATE OR REPLACE FUNCTION exact.fCheckComponentVersion(p_comp text) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN EXISTS (SELECT 1 FROM Component n WHERE n.PrevVersionID = p_comp AND n.ID <> p_comp) THEN 0 ELSE 1 END $$;
+
+-- Where a folder lies below a top folder (the component browser's recursive listing, one row per component):
+-- its level below the top (0: the top itself; NULL: not below it) and the names of the folders on the way down,
+-- Level1 the one right under the top.
+CREATE OR REPLACE FUNCTION exact.fFolderLevels(p_top integer, p_folder integer)
+RETURNS TABLE (FolderLevel integer, Level1 citext, Level2 citext, Level3 citext, Level4 citext, Level5 citext)
+LANGUAGE sql STABLE AS $$
+  WITH RECURSIVE up(ID, ParentID, Name, Depth) AS (
+    SELECT ID, ParentID, Name, 0 FROM ComponentFolder WHERE ID = p_folder
+    UNION ALL
+    SELECT f.ID, f.ParentID, f.Name, up.Depth + 1 FROM ComponentFolder f JOIN up ON f.ID = up.ParentID
+    WHERE up.ID <> p_top AND up.Depth < 100),
+  top AS (SELECT Depth FROM up WHERE ID = p_top),
+  path AS (SELECT array_agg(up.Name ORDER BY up.Depth DESC) AS Names FROM up, top WHERE up.Depth < top.Depth)
+  SELECT top.Depth, path.Names[1], path.Names[2], path.Names[3], path.Names[4], path.Names[5]
+  FROM (SELECT 1) one LEFT JOIN top ON true LEFT JOIN path ON true $$;
+
+-- The components of one type in the structure tree under a component (itself left out).
+CREATE OR REPLACE FUNCTION exact.fGetCompTreeWithType(p_comp text, p_type integer)
+RETURNS TABLE (ComponentID citext, Depth integer) LANGUAGE sql STABLE AS $$
+  WITH RECURSIVE t(ComponentID, Depth) AS (
+    SELECT s.ChildID, 1 FROM ComponentStructure s WHERE s.ParentID = p_comp
+    UNION
+    SELECT s.ChildID, t.Depth + 1 FROM t JOIN ComponentStructure s ON s.ParentID = t.ComponentID WHERE t.Depth < 50)
+  SELECT t.ComponentID, min(t.Depth) FROM t JOIN Component c ON c.ID = t.ComponentID
+  WHERE c.Type = p_type GROUP BY t.ComponentID $$;
+
+-- Barcode folders: a folder of a partner's barcodes, or of no partner's (its folders below take the partner it
+-- is set on). exact.fComponentBarcodeFolderPartnersID: the partner set on the folder or the nearest folder above.
+ALTER TABLE ComponentBarcodeFolders ADD COLUMN IF NOT EXISTS ParentID integer, ADD COLUMN IF NOT EXISTS Name citext;
+CREATE OR REPLACE FUNCTION exact.fComponentBarcodeFolderPartnersID(p_folder integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  WITH RECURSIVE up(ID, ParentID, PartnersID, Depth) AS (
+    SELECT ID, ParentID, PartnersID, 0 FROM ComponentBarcodeFolders WHERE ID = p_folder
+    UNION ALL
+    SELECT f.ID, f.ParentID, f.PartnersID, up.Depth + 1 FROM ComponentBarcodeFolders f JOIN up ON f.ID = up.ParentID
+    WHERE up.PartnersID IS NULL AND up.Depth < 100)
+  SELECT PartnersID FROM up WHERE PartnersID IS NOT NULL ORDER BY Depth LIMIT 1 $$;
+
+-- Purchase orders: what a release orders (ReleaseQty); exact.fPODetailBalQty(PO line): the quantity its releases
+-- order less what the receipts booked against them brought in (rejected receipt lines left out).
+ALTER TABLE PORelease ADD COLUMN IF NOT EXISTS ReleaseQty numeric;
+CREATE OR REPLACE FUNCTION exact.fPODetailBalQty(p_detail text) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce((SELECT sum(r.ReleaseQty) FROM PORelease r WHERE r.PODetailID = p_detail::integer), 0)
+       - coalesce((SELECT sum(t.Qty) FROM ReceiptToRelease t JOIN PORelease r ON r.POReleaseID = t.POReleaseID
+                   WHERE r.PODetailID = p_detail::integer AND coalesce(t.Rejected, 0) = 0), 0) $$;
+
+-- Interest documents (InvInterest, dated) charge interest on invoices (InvInterestDetl.Amount);
+-- exact.fGetInvInterest(invoice, date): the interest charged on the invoice up to the date by interest
+-- documents not yet paid (PaymentStatus other than CLOSE/CLOSEUSR).
+ALTER TABLE InvInterest ADD COLUMN IF NOT EXISTS Date timestamp;
+ALTER TABLE InvInterestDetl ADD COLUMN IF NOT EXISTS Amount numeric;
+CREATE OR REPLACE FUNCTION exact.fGetInvInterest(p_invoice integer, p_date timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(d.Amount), 0) FROM InvInterestDetl d JOIN InvInterest i ON i.InvInterestID = d.InvInterestID
+  WHERE d.InvoiceID = p_invoice AND (i.Date IS NULL OR i.Date <= p_date)
+    AND coalesce(i.PaymentStatus, 'OPEN') NOT IN ('CLOSE', 'CLOSEUSR') $$;
+
+-- exact.fPricesToDate(date): the price-list lines in effect on the date, one per price list, component, entity
+-- type and quantity break (the latest started; lines ended before the date or deleted left out), with the date
+-- each holds to (ValidTo: its EndDate).
+CREATE OR REPLACE FUNCTION exact.fPricesToDate(p_date timestamp)
+RETURNS TABLE (ID integer, PriceListID integer, ComponentID citext, EntityType citext, Price numeric, MinQty numeric,
+               PriceQty numeric, StartDate timestamp, EndDate timestamp, ValidTo timestamp, PartnerComponentCode citext,
+               PartnerComponentDescription citext, "Percent" numeric, Control_FormulaID integer, Price_FormulaID integer,
+               Control_Value1 citext, Control_Value2 citext, Control_Value3 citext, Control_Value4 citext,
+               Control_Value5 citext, FolderID integer) LANGUAGE sql STABLE AS $$
+  SELECT DISTINCT ON (p.PriceListID, p.ComponentID, p.EntityType, coalesce(p.MinQty, 0))
+    p.ID, p.PriceListID, p.ComponentID, p.EntityType, p.Price, p.MinQty, p.PriceQty, p.StartDate, p.EndDate, p.EndDate,
+    p.PartnerComponentCode, p.PartnerComponentDescription, p."percent", p.Control_FormulaID, p.Price_FormulaID,
+    p.Control_Value1, p.Control_Value2, p.Control_Value3, p.Control_Value4, p.Control_Value5, p.FolderID
+  FROM PriceList2Component p
+  WHERE coalesce(p.IsDeleted, 0) = 0 AND coalesce(p.StartDate, '-infinity') <= p_date
+    AND (p.EndDate IS NULL OR p.EndDate >= p_date)
+  ORDER BY p.PriceListID, p.ComponentID, p.EntityType, coalesce(p.MinQty, 0), p.StartDate DESC NULLS LAST, p.ID DESC $$;
+
+-- exact.fBaseComponentID(component): the component it is made as a variant of (its class); NULL when it has none.
+CREATE OR REPLACE FUNCTION exact.fBaseComponentID(p_comp text) RETURNS citext LANGUAGE sql STABLE AS $$
+  SELECT ClassID FROM Component WHERE ID = p_comp AND ClassID <> ID $$;
+
+-- EXEC procCoopOpers2 @from, @to, @supplier, @attribute (Postings.CoopOpersByAttributeShortToExcell): the
+-- co-operation operations (OperationDef.IsCoop) done by a supplier (OperationDetail.EstSupplierID; empty: any) in
+-- the period, per supplier, operation and finished component: the good quantity of the time cards that ended in
+-- it, the operation's unit price and currency (OperationDetail.CurrencyID), the total; FolderName is the
+-- component's value of the attribute given, else the name of its folder.
+ALTER TABLE OperationDetail ADD COLUMN IF NOT EXISTS CurrencyID citext;
+CREATE OR REPLACE FUNCTION procCoopOpers2(p_from timestamp, p_to timestamp, p_supplier text, p_attr text)
+RETURNS TABLE (PartnerName citext, FolderName citext, OperName citext, EntityID citext, CompName citext, CompDesc citext,
+               Qty numeric, UnitPrice numeric, Total numeric, CurrencyID citext) LANGUAGE sql STABLE AS $$
+  SELECT p.PartnerName,
+         coalesce((SELECT a.Value FROM ComponentAttr a WHERE a.ComponentID = c.ID AND a.AttrID = nullif(p_attr, '') LIMIT 1), f.Name),
+         d.Name, l.ComponentFinish, c.Name, c.Description, sum(t.GoodQty), o.UnitPrice, sum(t.GoodQty) * o.UnitPrice, o.CurrencyID
+  FROM TimeCard t
+  JOIN OperationDetail o ON o.ID = t.OperationDetailID
+  JOIN OperationDef d ON d.OperationID = o.OperationID
+  JOIN MfgLot l ON l.MfgLotID = o.MfgLotID
+  LEFT JOIN Component c ON c.ID = l.ComponentFinish
+  LEFT JOIN ComponentFolder f ON f.ID = c.FolderID
+  LEFT JOIN Partners p ON p.PartnersID = o.EstSupplierID
+  WHERE coalesce(d.IsCoop, 0) = 1 AND t.EndTime >= p_from AND t.EndTime < p_to::date + 1
+    AND (coalesce(p_supplier, '') = '' OR o.EstSupplierID = p_supplier::integer)
+  GROUP BY p.PartnerName, c.ID, f.Name, d.Name, l.ComponentFinish, c.Name, c.Description, o.UnitPrice, o.CurrencyID $$;
