@@ -68,7 +68,7 @@ Partial Public Class CommonDAL
         Dim headerID As Integer = GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(qs, operationDetailID))
         If headerID = 0 Then headerID = CreateFinalInspectionHeader(operationDetailID)
         qs = "INSERT INTO FinalInspectionRun(ID, FinalInspectionHeaderID, Status, RunNo, WarehouseRequestID,DateCreated) VALUES(@PARAM5, @PARAM0, @PARAM1, @PARAM2, @PARAM3, @PARAM4)"
-        Dim runNo As Integer = GetMaxFinalInspectionRunNo(operationDetailID)
+        Dim runNo As Integer = GetMaxFinalInspectionRunNo(operationDetailID) + 1
         Dim runID As Integer = GetTableCounter("FinalInspectionRun", MSSqlHelper.GlobalMSSqlHelper.Connection, MSSqlHelper.GlobalMSSqlHelper.Transaction)
         MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(qs, headerID, "NEW", runNo, warehouseRquestDetailID, Date.Now, runID)
         Return runID
@@ -92,7 +92,7 @@ Partial Public Class CommonDAL
         Dim headerID As Integer = GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(qs, operationDetailID))
         If headerID = 0 Then headerID = CreateFinalInspectionHeader(operationDetailID)
         qs = "INSERT INTO FinalInspectionRun(ID, FinalInspectionHeaderID, Status, RunNo, ReceiptToReleaseID,DateCreated,RunQty) VALUES(@PARAM6, @PARAM0, @PARAM1, @PARAM2, @PARAM3, @PARAM4, @PARAM5)"
-        Dim runNo As Integer = GetMaxFinalInspectionRunNo(operationDetailID)
+        Dim runNo As Integer = GetMaxFinalInspectionRunNo(operationDetailID) + 1
         Dim runID As Integer = GetTableCounter("FinalInspectionRun", MSSqlHelper.GlobalMSSqlHelper.Connection, MSSqlHelper.GlobalMSSqlHelper.Transaction)
         MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(qs, headerID, "NEW", runNo, receiptToReleaseID, Date.Now, qty, runID)
         LorrobexCommon.FinalInspectionRunPosting(New FinalInspectionRun(runID))
@@ -219,6 +219,7 @@ Partial Public Class CommonDAL
         qs = "INSERT INTO FirstPieceInspectionHeader(ID,OperationDetailID,Status,TimeCardID,InProcessQCHeaderID) VALUES(@PARAM0,@PARAM1,'N',@PARAM2, @PARAM3)"
         MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(qs, ID, operationDetailID, timeCardID, QCID)
         CreateFirstPieceInspectionDetails(ID, operationID, componentID)
+        Return ID
     End Function
 
     Public Shared Sub CreateInProcessQCHeader(componentID As String)

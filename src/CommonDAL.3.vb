@@ -242,8 +242,8 @@ Partial Public Class CommonDAL
                 JOIN WarehouseMaster w on f.WarehouseMasterID=w.WarehouseMasterID
                 JOIN WHEmplInCharge e on e.WHMasterID=w.WarehouseMasterID
                 WHERE isnull(w.Inactive, 0)=0 AND e.EmployeeID=@PARAM0
-                UNION SELECT DISTINCT FROM InvoiceFrame if JOIN Company c2 ON c2.CompanyID=f.CompanyID
-                WHERE if.Frame=NULL AND if.EmployeeID=@PARAM0"
+                UNION SELECT DISTINCT f2.CompanyID, c2.CompanyName FROM InvoiceFrame f2 JOIN Company c2 ON c2.CompanyID=f2.CompanyID
+                WHERE f2.Frame IS NULL AND f2.EmployeeID=@PARAM0"
         End If
         Return GlobalMSSqlHelper.LoadDataTable(query, False, CommonRes.CurrentUser.EmployeeID)
     End Function
