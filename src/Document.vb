@@ -21,6 +21,7 @@ Public Class Document
         ' Set before LoadReleations because the loaders call Graph.FindDocument while this
         ' constructor runs.
         graph.RootDocument = Me
+        graph.Made.Add(Me)
         Documents = New List(Of Document)
         LoadReleations()
     End Sub
@@ -29,8 +30,9 @@ Public Class Document
         Me.DocumentType = type
         Me.ParentDocument = parent
         ' parent must not be Nothing. The caller adds this document to its Documents only after
-        ' the constructor returns, so lookups made while it loads cannot find it.
+        ' the constructor returns; lookups made while it loads find it among the graph's Made.
         Me.Graph = parent.Graph
+        Graph.Made.Add(Me)
         Documents = New List(Of Document)
         LoadReleations()
     End Sub
@@ -94,10 +96,37 @@ Public Class Document
         Next
     End Sub
     Private Sub LoadWarehouseRequestRelations()
-
+        Dim select_query As String = "SELECT CashSalesID FROM WarehouseRequestHeader WHERE WarehouseRequestHeaderID=@PARAM0 AND CashSalesID IS NOT NULL"
+        Dim dt As DataTable = RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(select_query, False, {Me.ID})
+        Dim doc As Document
+        For Each dr As DataRow In dt.Rows
+            doc = Graph.FindDocument(CStr(dr("CashSalesID")), CustCommon.DocumentType.CashSale)
+            If doc IsNot Nothing Then
+                If Not Documents.Contains(doc) Then
+                    Documents.Add(doc)
+                End If
+            Else
+                Documents.Add(New Document(CStr(dr("CashSalesID")), CustCommon.DocumentType.CashSale, Me))
+            End If
+        Next
     End Sub
     Private Sub LoadPaymentRelations()
-
+        ' The invoices and the cash sales the payment's lines pay.
+        Dim select_query As String = "SELECT InvoiceID AS ID, 0 AS Type FROM CustomerPayDetl WHERE CustomerPayID=@PARAM0 AND InvoiceID IS NOT NULL" &
+            " UNION SELECT CashSalesID, 1 FROM CustomerPayDetl WHERE CustomerPayID=@PARAM0 AND CashSalesID IS NOT NULL"
+        Dim dt As DataTable = RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(select_query, False, {Me.ID})
+        Dim doc As Document
+        For Each dr As DataRow In dt.Rows
+            Dim type As DocumentType = If(CInt(dr("Type")) = 0, CustCommon.DocumentType.Invoice, CustCommon.DocumentType.CashSale)
+            doc = Graph.FindDocument(CStr(dr("ID")), type)
+            If doc IsNot Nothing Then
+                If Not Documents.Contains(doc) Then
+                    Documents.Add(doc)
+                End If
+            Else
+                Documents.Add(New Document(CStr(dr("ID")), type, Me))
+            End If
+        Next
     End Sub
     Public Function FindDocument(id As String, type As DocumentType) As Document
         ' Option Compare Text makes these ID comparisons case-insensitive.

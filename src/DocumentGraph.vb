@@ -10,6 +10,8 @@ End Enum
 ''' <summary>The documents related to a root document, found through it.</summary>
 Public Class DocumentGraph
     Public Property RootDocument As Document
+    ''' <summary>Every document made in the graph, those still loading their relations too.</summary>
+    Friend ReadOnly Property Made As New List(Of Document)
 
     ''' <summary>
     ''' Walks the graph from the root, each document once: relations run both ways (a cash sale lists
@@ -28,6 +30,7 @@ Public Class DocumentGraph
                 todo.Enqueue(d)
             Next
         End While
-        Return Nothing
+        ' A document still loading its relations is in no list yet: relations that lead back to it find it here.
+        Return Made.FirstOrDefault(Function(d) d.DocumentType = type AndAlso d.ID = id)
     End Function
 End Class
