@@ -359,6 +359,7 @@ WHERE plf.PriceListID=@PARAM1"
                     itm.Description2 = formulaCalc.EvaluateString(pItem("Description2Formula").ToString())
                 End If
                 result.Add(itm)
+                Continue For
             End If
 
             ' Reset for each row so a control formula only sees the five control values of the row

@@ -77,6 +77,9 @@ Public Class CoreJobsTests2
         Dim found = CommonDAL.FindComponentBarcode("P1", 5)
         Assert.Equal({"111 L12 p5 CL"}, found.Select(Function(b) b.Barcode & " " & b.Description & " " & b.LabelProperty5 & " " & b.ClassID))
         Assert.Equal(2, CommonDAL.FindComponentBarcode("P1", 0).Count)
+        ' the component's own entry comes once, whatever its control formula
+        Exec("INSERT INTO ComponentBarcode2Component (ComponentBarcodeHeaderID, ComponentID, FolderID, Barcode) VALUES (1, 'P1', 2, '444')")
+        Assert.Equal({"444 P1"}, CommonDAL.FindComponentBarcode("P1", 5).Select(Function(b) b.Barcode & " " & b.ClassID))
     End Sub
 
     ' J9
