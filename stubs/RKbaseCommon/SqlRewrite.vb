@@ -136,28 +136,36 @@ Namespace RKbaseCommon
 
         ''' <summary>
         ''' A T-SQL batch needs no ';' between its statements: a line that starts an INSERT, UPDATE, DELETE,
-        ''' DECLARE or DROP after a statement that has a verb of its own (outside parentheses and comments) gets one.
+        ''' DECLARE or DROP after a statement that has a verb of its own (outside parentheses and comments) gets one;
+        ''' so does a line that starts a SELECT after a statement that has its SELECT already, unless a UNION (or
+        ''' the like) joins the two.
         ''' </summary>
         Private Function Batch(ByVal s As String) As String
             Dim verb As New Regex("^\s*(SELECT|INSERT|UPDATE|DELETE|DECLARE|CREATE|DROP)\b", RegexOptions.IgnoreCase)
             Dim word As New Regex("\G(SELECT|INSERT|UPDATE|DELETE|DECLARE|CREATE|DROP)\b", RegexOptions.IgnoreCase)
+            Dim joined As New Regex("(\b(UNION|ALL|EXCEPT|INTERSECT)|[(,])\s*$", RegexOptions.IgnoreCase)
             Dim sb As New StringBuilder()
-            Dim depth = 0, hasVerb = False
+            Dim depth = 0, hasVerb = False, hasSelect = False, last = ""
             For Each line In s.Split(ChrW(10))
                 If sb.Length > 0 Then sb.Append(ChrW(10))
-                If depth = 0 AndAlso hasVerb AndAlso verb.IsMatch(line) AndAlso Not line.TrimStart().StartsWith("SELECT", StringComparison.OrdinalIgnoreCase) Then
-                    sb.Append(";") : hasVerb = False
+                Dim isSelect = line.TrimStart().StartsWith("SELECT", StringComparison.OrdinalIgnoreCase)
+                If depth = 0 AndAlso hasVerb AndAlso verb.IsMatch(line) AndAlso (Not isSelect OrElse (hasSelect AndAlso Not joined.IsMatch(last))) Then
+                    sb.Append(";") : hasVerb = False : hasSelect = False
                 End If
                 Dim code = If(line.Contains("--"), line.Substring(0, line.IndexOf("--")), line)
                 For i = 0 To code.Length - 1
                     Select Case code(i)
                         Case "("c : depth += 1
                         Case ")"c : depth -= 1
-                        Case ";"c : If depth = 0 Then hasVerb = False
+                        Case ";"c : If depth = 0 Then hasVerb = False : hasSelect = False
                         Case Else
-                            If depth = 0 AndAlso (i = 0 OrElse Not Char.IsLetterOrDigit(code(i - 1))) AndAlso word.Match(code, i).Success Then hasVerb = True
+                            If depth = 0 AndAlso (i = 0 OrElse Not Char.IsLetterOrDigit(code(i - 1))) AndAlso word.Match(code, i).Success Then
+                                hasVerb = True
+                                If word.Match(code, i).Value.Equals("SELECT", StringComparison.OrdinalIgnoreCase) Then hasSelect = True
+                            End If
                     End Select
                 Next
+                If code.Trim() <> "" Then last = code
                 sb.Append(line)
             Next
             Return sb.ToString()
