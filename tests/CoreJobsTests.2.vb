@@ -1,0 +1,123 @@
+Imports CustCommon
+Imports RKbaseCommon
+
+''' <summary>The shared core's manufacturing jobs (survey G3 §1, J11-J17): reservations, order, lot and operation
+''' posting, department stock, lot planning and material requirements.</summary>
+<Collection("db")>
+Public Class CoreJobsMfgTests
+    Private ReadOnly db As Database
+
+    Public Sub New(db As Database)
+        Me.db = db
+        Exec("DELETE FROM ProductAllocations; DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; " &
+             "DELETE FROM TimeCard; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot; " &
+             "DELETE FROM MfgOrder2Release; DELETE FROM MfgOrderRelations; DELETE FROM MfgLot; DELETE FROM MfgOrder; " &
+             "DELETE FROM OperationDef; DELETE FROM WorkUnitGroups; DELETE FROM RouteDef; DELETE FROM Component; DELETE FROM Materials; " &
+             "DELETE FROM ComponentStructure; DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader; DELETE FROM Partners")
+    End Sub
+
+    Private Sub Exec(sql As String, ParamArray p() As Object)
+        db.Sql.ExecuteNonQuery(sql, p)
+    End Sub
+
+    Private Function Rows(sql As String, ParamArray p() As Object) As String()
+        Return db.Sql.LoadDataTable(sql, False, p).Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray.Select(Function(v) If(TypeOf v Is Decimal, CDbl(v).ToString(), CommonRes.GetStr(v))))).ToArray()
+    End Function
+
+    ''' <summary>Lot 1 of order 100 (for customer 1, who needs quality 3) makes PART from BAR in department 5: operations 11 and 12.</summary>
+    Private Sub OneLot(orderStatus As String, Optional lotStatus As String = Nothing)
+        Exec("INSERT INTO Partners (PartnersID, NeededQuality) VALUES (1, 3)")
+        Exec("INSERT INTO SalesOrderHeader (SalesOrderHeaderID, PartnersID) VALUES (10, 1)")
+        Exec("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID) VALUES ('10-1', 10)")
+        Exec("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID) VALUES ('10-1-1', '10-1')")
+        Exec("INSERT INTO MfgOrder (MfgOrderID, MfgType, OrderStatus, Priority) VALUES (100, 'M', @PARAM0, 2)", orderStatus)
+        Exec("INSERT INTO MfgOrder2Release (MfgOrderID, SalesOrderReleaseID) VALUES (100, '10-1-1')")
+        Exec("INSERT INTO Component (ID, UnitCode) VALUES ('BAR', 'pc'), ('PART', 'pc')")
+        Exec("INSERT INTO Materials (MaterialCode, UnitCode) VALUES ('OIL', 'l')")
+        Exec("INSERT INTO MfgLot (MfgLotID, LotNo, LotQty, LotStatus, ComponentBegin, ComponentFinish) VALUES (1, '1', 10, @PARAM0, 'BAR', 'PART')", lotStatus)
+        Exec("INSERT INTO MfgOrder2MfgLot (MfgOrderID, MfgLotID, RunNo) VALUES (100, 1, 1)")
+        Exec("INSERT INTO WorkUnitGroups (ID, DepartmentID) VALUES (50, 5)")
+        Exec("INSERT INTO OperationDef (OperationID, MachineGroupID, IsCoop, IsQC) VALUES (1, 50, 0, 0)")
+        Exec("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, OperationID, RequiredQty, ProcessQty, MultValue, RouteType, Status, IsOptional) VALUES " &
+             "(11, 1, 1, 1, 10, 10, 2, 'M', NULL, 0), (12, 1, 2, 1, 10, 10, 1, 'M', NULL, 0)")
+        Exec("INSERT INTO OperationDetailToMatl (OperationDetailID, MaterialCode, ExpenseRate, IsBasic) VALUES (11, 'OIL', 0.5, 0)")
+    End Sub
+
+    ' J11
+    <Fact>
+    Public Sub AnOrdersLotReservesItsStartComponentWithTheCustomersQualityAndItsOperationsMaterials()
+        OneLot("InProc")
+        CommonDAL.MakeMfgOrderAllocation(100, "M", "PART")
+        Assert.Equal({"1::BAR:5:3", "1:11:OIL:5:"}, Rows("SELECT MfgLotID, OperationDetailID, EntityID, Qty, Quality FROM ProductAllocations ORDER BY ID"))
+    End Sub
+
+    ' J12
+    <Fact>
+    Public Sub AnOrderInProcessStartsItsLotsAndAClosedLotGetsItsDateAndClosesTheOrder()
+        OneLot("InProc")
+        Exec("INSERT INTO MfgOrder (MfgOrderID, Priority) VALUES (200, 9)")
+        Exec("INSERT INTO MfgOrderRelations (ParentID, ChildID) VALUES (100, 200)")
+        CommonDAL.MfgOrderPosting(Ledger.Load("Manufacturing", "MfgOrder", 100))
+        Assert.Equal({"InProc"}, Rows("SELECT LotStatus FROM MfgLot"))
+        Assert.Equal({"2"}, Rows("SELECT Priority FROM MfgOrder WHERE MfgOrderID = 200"))
+        Assert.Equal({"BAR:5"}, Rows("SELECT EntityID, Qty FROM ProductAllocations WHERE OperationDetailID IS NULL"))
+
+        Exec("INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, EndTime) VALUES (1, 11, 10, '2026-03-02 10:00'), (2, 12, 10, '2026-03-04 15:30')")
+        Exec("UPDATE MfgLot SET LotStatus = 'Close'")
+        CommonDAL.MfgLotPosting(Ledger.Load("Manufacturing", "MfgLot", 1))
+        Assert.Equal({"2026-03-04 15:30"}, db.Sql.LoadDataTable("SELECT MfgDate FROM MfgLot", False).Rows.Cast(Of DataRow).Select(Function(r) CDate(r(0)).ToString("yyyy-MM-dd HH:mm")))
+        Assert.Equal({"Close"}, Rows("SELECT OrderStatus FROM MfgOrder WHERE MfgOrderID = 100"))
+        Assert.Empty(Rows("SELECT ID FROM ProductAllocations"))
+    End Sub
+
+    ' J13
+    <Fact>
+    Public Sub AReadyOperationWithItsTimeCardsDrawsTheStartComponentClosesAndReadiesTheNext()
+        OneLot("InProc", "InProc")
+        Exec("UPDATE OperationDetail SET Status = 'Ready' WHERE ID = 11")
+        Exec("INSERT INTO InventoryOperations (ID, EntityType, EntityID, UnitCode, Status, Date, DepartmentID, OperationCode, Qty, SignQty, Quality) VALUES " &
+             "(901, 'Comp', 'BAR', 'pc', '1', '2026-01-05', 5, 'DeptRecv', 3, 3, 4), (902, 'Comp', 'BAR', 'pc', '1', '2026-01-05', 5, 'DeptRecv', 20, 20, NULL)")
+        Exec("INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, EndTime) VALUES (1, 11, 10, '2026-03-02 10:00')")
+        Assert.True(CommonDAL.OperDetailPosting(Ledger.Load("Manufacturing", "OperDetail", 11)))
+        Assert.Equal({"11:Close", "12:Ready"}, Rows("SELECT ID, Status FROM OperationDetail ORDER BY ID"))
+        ' 10 pieces, 2 of each bar: 5 bars, not from the receipt of quality 4 (the customer needs 3 at most); oil
+        ' 0.5 a piece, none in stock, booked all the same.
+        Assert.Equal({"BAR:5:902", "OIL:5:"}, Rows("SELECT EntityID, Qty, SourceOperID FROM InventoryOperations WHERE OperationCode = 'ManufacUsed' AND OperationDetailID = 11 ORDER BY EntityID"))
+    End Sub
+
+    ' J14
+    <Fact>
+    Public Sub AContainerDrawsItsStartComponentsFirstFromTheLotItFollowsAndBooksItsMaterials()
+        OneLot("InProc", "InProc")
+        Exec("INSERT INTO MfgLot (MfgLotID, LotNo) VALUES (2, '2'); UPDATE MfgLot SET PrevMfgLotID = 2 WHERE MfgLotID = 1")
+        Exec("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, OperationID) VALUES (21, 2, 1, 1)")
+        Exec("INSERT INTO InventoryOperations (ID, EntityType, EntityID, UnitCode, Status, Date, DepartmentID, OperationCode, Qty, SignQty, OperationDetailID) VALUES " &
+             "(901, 'Comp', 'BAR', 'pc', '1', '2026-01-05', 5, 'DeptRecv', 20, 20, NULL), (902, 'Comp', 'BAR', 'pc', '1', '2026-01-06', 5, 'Manufac', 3, 3, 21)")
+        ' Posted again, the container's draws are replaced.
+        For i = 1 To 2
+            Assert.True(CommonDAL.ContainerPosting(Ledger.Load("Manufacturing", "OperDetail", 11), 3, 6, 1, "Started", Nothing, 0, 0.0))
+        Next
+        ' 7 pieces, 2 of each bar: 4 bars, 3 made by lot 2 before 1 of the older receipt; oil 0.5 a piece, none in stock.
+        Assert.Equal({"BAR:3:902:3", "BAR:1:901:3", "OIL:3.5::3"}, Rows("SELECT EntityID, Qty, SourceOperID, ContainerID FROM InventoryOperations WHERE OperationCode = 'ManufacUsed' ORDER BY EntityID, Qty DESC"))
+    End Sub
+
+    ' J15
+    <Fact>
+    Public Sub StockSentFromADepartmentToAWarehouseBecomesALotOfTheManufacturingLotThatMadeIt()
+        OneLot("InProc", "InProc")
+        Exec("INSERT INTO InventoryOperations (ID, EntityType, EntityID, UnitCode, Status, Date, DepartmentID, OperationCode, Qty, SignQty, OperationDetailID) VALUES " &
+             "(901, 'Comp', 'PART', 'pc', '1', '2026-01-05', 5, 'Manufac', 10, 10, 12)")
+        Assert.True(CommonDAL.GetInventoryFromDepartment(5, "PART", "Comp", 8, "WHSent", Nothing, WarehouseMasterID:=2))
+        Assert.Equal({"PART:-8:901"}, Rows("SELECT EntityID, SignQty, SourceOperID FROM InventoryOperations WHERE OperationCode = 'WHSent'"))
+        Assert.Equal({"PART:2:1:DeptRecv:8"}, Rows("SELECT l.EntityID, l.WarehouseMasterID, l.MfgLotID, o.OperationCode, o.Qty FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID = l.LotMasterID"))
+    End Sub
+
+    ' J17
+    <Fact>
+    Public Sub RawMaterialsOfAComponentListItAndItsBoughtPartsForEveryPlaceInItsTree()
+        Exec("INSERT INTO Component (ID, Description, UnitCode, SupplierID) VALUES ('A', 'a', 'pc', NULL), ('B', 'b', 'pc', NULL), ('S', 's', 'kg', 7)")
+        Exec("INSERT INTO ComponentStructure (ID, ParentID, ChildID, Quantity) VALUES (1, 'A', 'B', 2), (2, 'A', 'S', 0.5), (3, 'B', 'S', 3)")
+        Dim ds = CommonDAL.GetCompRawMatl("A", 4, True, False)
+        Assert.Equal({"A:4:True", "S:2:False", "S:24:False"}, ds.Tables("RawMaterial").Rows.Cast(Of DataRow).OrderBy(Function(r) $"{r("EntityID")}{CDbl(r("Qty")):000}").Select(Function(r) $"{r("EntityID")}:{r("Qty")}:{CommonRes.GetBool(r("IsMaster"))}"))
+    End Sub
+End Class
