@@ -80,7 +80,7 @@ Public Class CoreJobsMfgTests
         Exec("INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, EndTime) VALUES (1, 11, 10, '2026-03-02 10:00')")
         Assert.True(CommonDAL.OperDetailPosting(Ledger.Load("Manufacturing", "OperDetail", 11)))
         Assert.Equal({"11:Close", "12:Ready"}, Rows("SELECT ID, Status FROM OperationDetail ORDER BY ID"))
-        ' 10 pieces, 2 of each bar: 5 bars, not from the receipt of quality 4 (the customer needs 3 at most); oil
+        ' 10 pieces, 2 of each bar: 5 bars, not from the receipt of quality 4 (the customer needs 3 or better); oil
         ' 0.5 a piece, none in stock, booked all the same.
         Assert.Equal({"BAR:5:902", "OIL:5:"}, Rows("SELECT EntityID, Qty, SourceOperID FROM InventoryOperations WHERE OperationCode = 'ManufacUsed' AND OperationDetailID = 11 ORDER BY EntityID"))
     End Sub

@@ -2,16 +2,16 @@
 -- J11-J17 call (reservations, order, lot and operation posting, container posting, department stock, lot
 -- planning, material requirements), computed from the stand-in tables.
 
--- exact.fMfgLotNeededQuality(lot): the quality the lot's input stock must not exceed (stock of a higher
--- Quality is kept for those who need it): the highest of the lot's own Quality, the NeededQuality of the
--- customers whose sales order releases its orders make, and the quality needed by the lots taking its output
--- (PrevMfgLotID). 0 when nothing asks for a quality.
+-- exact.fMfgLotNeededQuality(lot): the quality the lot's input stock must have at least (a lower number is a
+-- better quality: stock of Quality up to it is drawn; 100 asks for none, as 0 does on a customer): the best
+-- of the lot's own Quality, the NeededQuality of the customers whose sales order releases its orders make,
+-- and the quality needed by the lots taking its output (PrevMfgLotID). 100 when nothing asks for a quality.
 CREATE OR REPLACE FUNCTION exact.fMfgLotNeededQuality(p_lot bigint) RETURNS integer LANGUAGE sql STABLE AS $$
   WITH RECURSIVE lots(MfgLotID, Depth) AS (
     SELECT p_lot, 0
     UNION
     SELECT n.MfgLotID, l.Depth + 1 FROM lots l JOIN MfgLot n ON n.PrevMfgLotID = l.MfgLotID WHERE l.Depth < 50)
-  SELECT coalesce(max(q), 0)::integer FROM (
+  SELECT coalesce(min(nullif(q, 0)), 100)::integer FROM (
     SELECT m.Quality AS q FROM MfgLot m JOIN lots l ON l.MfgLotID = m.MfgLotID
     UNION ALL
     SELECT p.NeededQuality FROM lots l
