@@ -77,9 +77,9 @@ CREATE OR REPLACE FUNCTION exact.fGetMfgLotMfgType(p_lot bigint) RETURNS citext 
 
 -- exact.fGetMfgLotStartCompQty(lot): how many pieces of its starting component (ComponentBegin) the lot takes:
 -- its first operation's ProcessQty over that operation's MultValue (pieces made of one; none or 0 counts 1),
--- as the operation draws it.
+-- rounded up to whole pieces.
 CREATE OR REPLACE FUNCTION exact.fGetMfgLotStartCompQty(p_lot bigint) RETURNS numeric LANGUAGE sql STABLE AS $$
-  SELECT round(coalesce(d.ProcessQty, 0) / coalesce(nullif(d.MultValue, 0), 1), 5)
+  SELECT ceil(coalesce(d.ProcessQty, 0) / coalesce(nullif(d.MultValue, 0), 1))
   FROM OperationDetail d WHERE d.MfgLotID = p_lot ORDER BY d.OrderNum, d.ID LIMIT 1 $$;
 
 -- exact.fActEndTime(operation): when the work booked on the operation ended: the latest end (else start) of its
