@@ -36,7 +36,7 @@ Partial Public Class CommonDAL
                 s = "delete from InventoryOperations from InventoryOperations i,OperationDetail o where i.OperationDetailID=o.ID and o.MfgLotID=@PARAM0 and i.OperationCode=@PARAM1"
                 GlobalMSSqlHelper.ExecuteNonQuery(s, MfgLotID, "Manufac")
                 Dim LotMasterID As Integer
-                s = "select o.LotMasterID from WarehouseOperations o,LotMaster l where o.SourceID=@PARAM0 and l.MfgLotID=@PARAM1"
+                s = "select o.LotMasterID from WarehouseOperations o,LotMaster l where o.SourceID=@PARAM0 and l.MfgLotID=@PARAM1 and o.LotMasterID=l.LotMasterID"
                 LotMasterID = CInt(GlobalMSSqlHelper.ExecuteScalar(s, OperationDetailID, MfgLotID))
                 ' Warehouse operations are deleted before the LotMaster row they point to by
                 ' LotMasterID.

@@ -49,7 +49,7 @@ Partial Public Class CommonDAL
             ' for the same container replaces its result instead of adding to it.
             MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(sqlstr, MfgLotID, "Manufac", ContainerID)
             'del all WH oper by existing InvOper anmd lotmasterID
-            sqlstr = "select o.LotMasterID from WarehouseOperations o,LotMaster l where o.SourceID=@PARAM0 and l.MfgLotID=@PARAM1 and o.ContainerID=@PARAM2"
+            sqlstr = "select o.LotMasterID from WarehouseOperations o,LotMaster l where o.SourceID=@PARAM0 and l.MfgLotID=@PARAM1 and o.ContainerID=@PARAM2 and o.LotMasterID=l.LotMasterID"
             ' This gathers the lot IDs of warehouse operations sourced from this operation detail
             ' and container. Every warehouse operation for those lots and this container is then
             ' deleted, whatever its source.
