@@ -322,7 +322,7 @@ WHERE t.name<>'Component' and  t.temporal_type=0 and (c.name LIKE '%ComponentID%
     Public Shared Function CalculateSupplierInvoiceDetailUnitCost(ByVal supplierInvoiceDetailID As Integer, ByVal includeVAT As Boolean, ByVal alwaysIncludeSameInvoiceServices As Boolean, ByVal showExplanation As Boolean, ByVal currencyRateDate As Date?) As Object
 
         ' Item1 holds the unit cost and Item2 the explanation text.
-        Dim TupleUnitCost As Tuple(Of Double, String) = PriceHelper.CalculateSupplierInvoiceDetailUnitCost(MSSqlHelper.GlobalMSSqlHelper, supplierInvoiceDetailID, includeVAT, False, currencyRateDate)
+        Dim TupleUnitCost As Tuple(Of Double, String) = PriceHelper.CalculateSupplierInvoiceDetailUnitCost(MSSqlHelper.GlobalMSSqlHelper, supplierInvoiceDetailID, includeVAT, alwaysIncludeSameInvoiceServices, currencyRateDate)
 
         If showExplanation Then
             ' The message box blocks until the user closes it, so this path needs an interactive
