@@ -195,17 +195,17 @@ Partial Public Class TelrariaCommon
                         Dim pcnt As Double 'сумата по счетоводна сметка за периода от датата за подновяване до момента
                         If drP("DbCr") = AccountHelper.DebitStr Then
                             sql = "select sum(DebitAmount) as Amt from GLJournalDetail d,GLJournalHeader h
-                            where d.GLJournalHeaderID=h.ID and h.Date>=@PARAM0 and JournalCode='MEFIN' and Reference=@PARAM1
+                            where d.GLJournalHeaderID=h.ID and h.Date>=@PARAM0 and JournalCode='MEFIN' and Reference like @PARAM1
                             and d.AccountKey=@PARAM2 and isnull(h.Rejected,0)=0"
                         Else
                             sql = "select sum(CreditAmount) as Amt from GLJournalDetail d,GLJournalHeader h
-                            where d.GLJournalHeaderID=h.ID and h.Date>=@PARAM0 and JournalCode='MEFIN' and Reference=@PARAM1
+                            where d.GLJournalHeaderID=h.ID and h.Date>=@PARAM0 and JournalCode='MEFIN' and Reference like @PARAM1
                             And d.AccountKey=@PARAM2 and isnull(h.Rejected,0)=0"
                         End If
-                        ' The amount already posted counts from RecurreFrom on. It includes
-                        ' entries saved earlier in this same loop, because each save runs before
-                        ' the next row's query.
-                        pcnt = CommonRes.GetDbl(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(sql, drP("RecurreFrom"), Reference, drP("AccountKey")))
+                        ' The amount already posted counts from RecurreFrom on, over every month's
+                        ' entry of the pattern ("MM-yy-pattern"). It includes entries saved earlier
+                        ' in this same loop, because each save runs before the next row's query.
+                        pcnt = CommonRes.GetDbl(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(sql, drP("RecurreFrom"), "%-" & pattern.ToString, drP("AccountKey")))
                         Dim rest As Double = 0 'остатъкът
                         ' If what would remain after this installment is 0.99 or less, the whole
                         ' remainder is posted instead. For example, with sum 1000, posted 900 and
