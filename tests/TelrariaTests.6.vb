@@ -28,4 +28,18 @@ Partial Public Class TelrariaTests
         TelrariaCommon.MonthClose(Day.Year, Day.Month, New List(Of Integer) From {8}, 1)
         Assert.Equal("601 0 100, 9 100 0", Rows("SELECT d.AccountKey, coalesce(d.DebitAmount, 0), coalesce(d.CreditAmount, 0) FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID WHERE h.Reference = @PARAM0 ORDER BY d.AccountKey", Day.ToString("MM-yy") & "-8"))
     End Sub
+
+    <Fact>
+    Public Sub AmortCountingPostsTheMonthsDepreciationOnTheAssetsOrItsFoldersAccounts()
+        db.Sql.ExecuteNonQuery("DELETE FROM DMAFolder; DELETE FROM DMA; DELETE FROM DMAAmort; DELETE FROM DMAExpAccKeys")
+        db.Sql.ExecuteNonQuery("INSERT INTO AccountMaster (AccountKey, Year, CompanyCode) SELECT k, @PARAM0, 1 FROM unnest('{241,603,6031,790}'::text[]) k", Day.Year)
+        db.Sql.ExecuteNonQuery("INSERT INTO DMAFolder (ID, AmortAccKey, ExpAccKey, EndAccKey) VALUES (1, '241', '603', '790'), (2, NULL, NULL, NULL);
+            UPDATE DMAFolder SET ParentID = 1 WHERE ID = 2; INSERT INTO DMA (ID, Number, FolderID, ExpAccKey) VALUES (5, 'A-5', 2, NULL), (6, 'A-6', 1, '6031')")
+        db.Sql.ExecuteNonQuery("INSERT INTO DMAAmort (DMAID, Date, Type, Amount) VALUES (5, @PARAM0, 'A', 120), (6, @PARAM0, 'A', 30), (6, @PARAM0, 'S', 99)", Day)
+        TelrariaCommon.AmortCounting(Day)
+        Assert.Equal("241 0 150, 603 120 120, 6031 30 30, 790 150 0", Rows("SELECT d.AccountKey, sum(coalesce(d.DebitAmount, 0)), sum(coalesce(d.CreditAmount, 0)) FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID WHERE h.JournalCode = 'MEAMO' AND h.Reference = @PARAM0 GROUP BY d.AccountKey ORDER BY 1", Day.ToString("MM-yy")))
+        ' an asset without all its accounts stops the posting
+        db.Sql.ExecuteNonQuery("UPDATE DMAFolder SET EndAccKey = NULL")
+        Assert.Contains("A-5,A-6", Assert.Throws(Of Exception)(Sub() TelrariaCommon.AmortCounting(Day)).Message)
+    End Sub
 End Class
