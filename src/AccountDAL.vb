@@ -413,8 +413,10 @@ Public Class AccountDAL
         End If
         Dim openAmt As Double = 0, openQty As Double = 0
         Dim balanceDate As Date? = Nothing
+        ' Dimensional balances dated on the last day counted are the ones being made of it
+        ' (GenerateDimensionsBegSld writes them as it goes): the opening is the date before.
         Dim o As Object = helper.ExecuteScalar("SELECT MAX(y.[Date]) FROM GLYearEntity y WHERE y.[Date]<@PARAM0 AND ISNULL(y.CompanyID,1)=@PARAM1 AND y.AttrKey IS " &
-                                               If(useDims, "NOT NULL", "NULL"), cut, co)
+                                               If(useDims, "NOT NULL", "NULL"), If(useDims, cut.AddDays(-1), cut), co)
         If o IsNot Nothing AndAlso Not IsDBNull(o) Then balanceDate = CommonRes.GetDate(o)
         If balanceDate.HasValue Then
             If useDims Then

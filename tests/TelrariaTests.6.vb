@@ -42,4 +42,18 @@ Partial Public Class TelrariaTests
         db.Sql.ExecuteNonQuery("UPDATE DMAFolder SET EndAccKey = NULL")
         Assert.Contains("A-5,A-6", Assert.Throws(Of Exception)(Sub() TelrariaCommon.AmortCounting(Day)).Message)
     End Sub
+
+    <Fact>
+    Public Sub GenerateDimensionsBegSldStoresTheBalanceOfEverySetOfALinesDimensions()
+        db.Sql.ExecuteNonQuery("DELETE FROM GLYearEntity; UPDATE Company SET ClosedPeriodDim = @PARAM0", Day.AddDays(-1))
+        db.Sql.ExecuteNonQuery("INSERT INTO AccountMaster (AccountKey, Year, CompanyCode) VALUES ('501', @PARAM0, 1)", Day.Year)
+        Dim j As New JournalHeader("X", Nothing, Day, "", "X", "1")
+        j.AddDetail("D", "501", 100, 0, "", 0, Nothing, JournalDetailAttributeCollection.FromAttrKey("AD_UNIT,MAN|AD_DEPT,7"))
+        j.AddDetail("D", "501", 40, 0, "", 0, Nothing, JournalDetailAttributeCollection.FromAttrKey("AD_UNIT,COM"))
+        j.AddDetail("C", "411", 140, 0)
+        j.Save()
+        TelrariaCommon.GenerateDimensionsBegSld(Day.AddDays(5), Nothing)
+        Assert.Equal("AD_DEPT,7 100, AD_DEPT,7|AD_UNIT,MAN 100, AD_UNIT,COM 40, AD_UNIT,MAN 100",
+                     Rows("SELECT AttrKey, AmountBal FROM GLYearEntity WHERE AccountKey = '501' AND Date = @PARAM0 ORDER BY 1", Day.AddDays(5)))
+    End Sub
 End Class

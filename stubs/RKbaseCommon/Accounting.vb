@@ -128,8 +128,8 @@ Namespace RKbaseCommon
         ''' <summary>The set a key of DimensionHelper.GetDimensionsAttrKey stands for.</summary>
         Public Shared Function FromAttrKey(ByVal attrKey As String) As JournalDetailAttributeCollection
             Dim res As New JournalDetailAttributeCollection()
-            For Each part In CommonRes.GetStr(attrKey).Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
-                Dim kv = part.Split({"="c}, 2)
+            For Each part In CommonRes.GetStr(attrKey).Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
+                Dim kv = part.Split({","c}, 2)
                 res.AddNew(kv(0), Nothing, If(kv.Length > 1, kv(1), ""), "", "", False, 1)
             Next
             Return res
@@ -149,9 +149,9 @@ Namespace RKbaseCommon
             Return JournalDetailAttributeCollection.FromAttrKey(attrKey).ToDictionary()
         End Function
 
-        ''' <summary>A key for a set of dimensions: AttrID=Value pairs sorted by AttrID, joined by ';'.</summary>
+        ''' <summary>A key for a set of dimensions: AttrID,Value pairs sorted by AttrID, joined by '|' ("AD_ENTITY,X|AD_UNIT,MAN").</summary>
         Public Shared Function GetDimensionsAttrKey(ByVal dims As Dictionary(Of String, String)) As String
-            Return String.Join(";", dims.OrderBy(Function(kv) kv.Key, StringComparer.OrdinalIgnoreCase).Select(Function(kv) kv.Key & "=" & kv.Value))
+            Return String.Join("|", dims.OrderBy(Function(kv) kv.Key, StringComparer.OrdinalIgnoreCase).Select(Function(kv) kv.Key & "," & kv.Value))
         End Function
 
         ''' <summary>The dimensions of a journal line (GLJournalDetailAttr).</summary>

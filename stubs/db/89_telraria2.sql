@@ -65,3 +65,10 @@ CREATE OR REPLACE FUNCTION exact.fGetDMADimGroupID(p_folder integer) RETURNS int
 CREATE OR REPLACE FUNCTION exact.fGetDMAExpAccKeys(p_dma integer) RETURNS TABLE (AccKey citext, AccKey2 citext, Weight numeric)
 LANGUAGE sql STABLE AS $$
   SELECT AccKey, coalesce(AccKey2, exact.fGetDMAAccKey(p_dma, 'End')), Weight FROM DMAExpAccKeys WHERE DMAID = p_dma ORDER BY ID $$;
+
+-- exact.fDimensionAttrKey(journal line): the line's dimensions as one key, "AttrID,Value" pairs sorted by
+-- AttrID and joined by '|' ("AD_ENTITY,X|AD_UNIT,MAN", the form GLYearEntity.AttrKey and
+-- DimensionHelper.GetDimensionsAttrKey use); NULL for a line without dimensions.
+CREATE OR REPLACE FUNCTION exact.fDimensionAttrKey(p_detail integer) RETURNS citext LANGUAGE sql STABLE AS $$
+  SELECT string_agg(AttrID || ',' || coalesce(Value, ''), '|' ORDER BY upper(AttrID), Value)::citext
+  FROM GLJournalDetailAttr WHERE GLJournalDetailID = p_detail $$;
