@@ -56,4 +56,22 @@ Partial Public Class TelrariaTests
         Assert.Equal("AD_DEPT,7 100, AD_DEPT,7|AD_UNIT,MAN 100, AD_UNIT,COM 40, AD_UNIT,MAN 100",
                      Rows("SELECT AttrKey, AmountBal FROM GLYearEntity WHERE AccountKey = '501' AND Date = @PARAM0 ORDER BY 1", Day.AddDays(5)))
     End Sub
+
+    <Fact>
+    Public Sub WrhInventCompareValuesTheStockInWarehousesDepartmentsAndProductionAtTheAccountsAverage()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ComponentFolderAccKeys; DELETE FROM LotMaster; DELETE FROM WarehouseOperations; DELETE FROM InventoryOperations; DELETE FROM MfgLot")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, Name) VALUES (1, 'Goods'); INSERT INTO ComponentFolderAccKeys (ComponentFolderID, CompanyID, MaterialsAccKey) VALUES (1, 1, '302');
+            INSERT INTO Component (ID, Description, FolderID) VALUES ('P1', 'Steel', 1), ('P2', 'Idle', 1); INSERT INTO LotMaster (LotMasterID, EntityID, EntityType) VALUES (1, 'P1', 'Comp');
+            INSERT INTO MfgLot (MfgLotID, LotStatus) VALUES (1, 'InProc')")
+        ' 10 in the warehouse; 5 received in a department, of which 2 went into a lot still in process; 4 more next day.
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, Date, SignQty) VALUES (1, @PARAM0, 10), (1, @PARAM1, 4);
+            INSERT INTO InventoryOperations (EntityType, EntityID, OperationCode, Date, SignQty, MfgLotID) VALUES ('Comp', 'P1', 'InProcRecv', @PARAM0, 5, NULL), ('Comp', 'P1', 'ManufacUsed', @PARAM0, -2, 1)", Day, Day.AddDays(1))
+        Dim j As New JournalHeader("X", Nothing, Day, "", "X", "1")
+        j.AddDetail("D", "302", 150, 15, "", 0, "P1")
+        j.AddDetail("C", "401", 150, 0)
+        j.Save()
+        Dim dt = TelrariaCommon.WrhInventCompare(Day, "Comp", 1, False, Nothing)
+        Assert.Equal("P1 10 3 2 302 150 15 150", String.Join(", ", dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ",
+            {r("EntityID"), CDbl(r("EndQty")), CDbl(r("EndQtyDept")), CDbl(r("QtyInProc")), r("AccID"), r("AccAmount"), r("AccSaldo"), r("AccAmount2")}))))
+    End Sub
 End Class

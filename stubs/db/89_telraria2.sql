@@ -72,3 +72,37 @@ LANGUAGE sql STABLE AS $$
 CREATE OR REPLACE FUNCTION exact.fDimensionAttrKey(p_detail integer) RETURNS citext LANGUAGE sql STABLE AS $$
   SELECT string_agg(AttrID || ',' || coalesce(Value, ''), '|' ORDER BY upper(AttrID), Value)::citext
   FROM GLJournalDetailAttr WHERE GLJournalDetailID = p_detail $$;
+
+-- EXEC exact.procInventoryRepByDateSum2 date, folder, entity type: the stock of each entity of the type in
+-- the folder or below it (folder 0 or NULL: all) at the end of the date, in the warehouses (its lots'
+-- operations, EndQty) and in the departments (its inventory operations, EndQtyDept); entities holding none
+-- are left out.
+CREATE OR REPLACE FUNCTION exact.procInventoryRepByDateSum2(p_date timestamp, p_folder integer, p_type text)
+RETURNS TABLE (EntityID citext, EntityType citext, Description citext, UnitCode citext, EndQty numeric, EndQtyDept numeric)
+LANGUAGE sql STABLE AS $$
+  WITH RECURSIVE f(id) AS (
+    SELECT p_folder UNION SELECT c.ID FROM ComponentFolder c JOIN f ON c.ParentID = f.id),
+  e AS (
+    SELECT v.ID, v.EntityType, v.Description, v.UnitCode FROM vEntities v
+    WHERE v.EntityType = p_type
+      AND (coalesce(p_folder, 0) = 0 OR (CASE v.EntityType WHEN 'Mats' THEN (SELECT m.FolderID FROM Materials m WHERE m.MaterialCode = v.ID)
+                                                          WHEN 'Comp' THEN (SELECT c.FolderID FROM Component c WHERE c.ID = v.ID) END) IN (SELECT id FROM f))),
+  q AS (
+    SELECT e.*,
+           coalesce((SELECT sum(coalesce(o.SignQty, o.Qty)) FROM WarehouseOperations o JOIN LotMaster l ON l.LotMasterID = o.LotMasterID
+                     WHERE l.EntityID = e.ID AND coalesce(l.EntityType, 'Comp') = e.EntityType AND o.Date < p_date::date + 1), 0) AS EndQty,
+           coalesce((SELECT sum(i.SignQty) FROM InventoryOperations i
+                     WHERE i.EntityID = e.ID AND coalesce(i.EntityType, 'Comp') = e.EntityType AND i.Date < p_date::date + 1), 0) AS EndQtyDept
+    FROM e)
+  SELECT * FROM q WHERE q.EndQty <> 0 OR q.EndQtyDept <> 0 ORDER BY q.ID $$;
+
+-- exact.fGetUsedQtyInProcTodate(entity, type, date): what of the entity production has drawn (ManufacUsed)
+-- by the end of the date into lots still in process then (not closed, or closed after the date).
+CREATE OR REPLACE FUNCTION exact.fGetUsedQtyInProcTodate(p_id text, p_type text, p_date timestamp) RETURNS numeric
+LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(-i.SignQty), 0) FROM InventoryOperations i
+  LEFT JOIN OperationDetail od ON od.ID = i.OperationDetailID
+  JOIN MfgLot l ON l.MfgLotID = coalesce(i.MfgLotID, od.MfgLotID)
+  WHERE i.EntityID = p_id AND coalesce(i.EntityType, 'Comp') = p_type AND i.OperationCode = 'ManufacUsed'
+    AND i.Date < p_date::date + 1
+    AND (coalesce(l.LotStatus, '') NOT IN ('Close', 'CloseUsr', 'InCompGo', 'InCompStop') OR l.MfgDate >= p_date::date + 1) $$;
