@@ -106,3 +106,64 @@ LANGUAGE sql STABLE AS $$
   WHERE i.EntityID = p_id AND coalesce(i.EntityType, 'Comp') = p_type AND i.OperationCode = 'ManufacUsed'
     AND i.Date < p_date::date + 1
     AND (coalesce(l.LotStatus, '') NOT IN ('Close', 'CloseUsr', 'InCompGo', 'InCompStop') OR l.MfgDate >= p_date::date + 1) $$;
+
+-- exact.fGetEntityAccKeyByDate(entity, date): the stock account (class 3) the entity was last booked on by
+-- the date, else its stock account now (vEntities.EntityAccKey).
+CREATE OR REPLACE FUNCTION exact.fGetEntityAccKeyByDate(p_id text, p_date timestamp) RETURNS citext LANGUAGE sql STABLE AS $$
+  SELECT coalesce(
+    (SELECT d.AccountKey FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID
+     WHERE d.EntityID = p_id AND d.AccountKey LIKE '3%' AND h.Date < p_date::date + 1 AND coalesce(h.Rejected, 0) = 0
+     ORDER BY h.Date DESC, d.ID DESC LIMIT 1),
+    (SELECT EntityAccKey FROM vEntities WHERE ID = p_id LIMIT 1)) $$;
+
+-- Month-end production costing (MonthEndCost, MonthEndCost3). A lot counts as finished when its status is
+-- Close, CloseUsr or InCompGo, on its MfgDate.
+-- exact.fGetMfgLotCoopCost(lot): what its cooperation (subcontracted) operations cost: the pieces made on
+-- each (its time cards' good quantity) at the operation's unit price.
+CREATE OR REPLACE FUNCTION exact.fGetMfgLotCoopCost(p_lot bigint) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(coalesce((SELECT sum(t.GoodQty) FROM TimeCard t WHERE t.OperationDetailID = o.ID), 0) * coalesce(o.UnitPrice, 0)), 0)
+  FROM OperationDetail o JOIN OperationDef d ON d.OperationID = o.OperationID
+  WHERE o.MfgLotID = p_lot AND coalesce(d.IsCoop, 0) = 1 $$;
+
+-- exact.fGetMfgLotLabourCost(lot): the labour its own (not cooperation) operations took: the payable time
+-- per piece times the pieces worked (good and scrap), the measure the month's wages are shared out by.
+CREATE OR REPLACE FUNCTION exact.fGetMfgLotLabourCost(p_lot bigint) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(coalesce((SELECT sum(coalesce(t.GoodQty, 0) + coalesce(t.ScrapQty, 0)) FROM TimeCard t WHERE t.OperationDetailID = o.ID), 0)
+                      * coalesce(o.TimeToPayPc, 0)), 0)
+  FROM OperationDetail o LEFT JOIN OperationDef d ON d.OperationID = o.OperationID
+  WHERE o.MfgLotID = p_lot AND coalesce(d.IsCoop, 0) = 0 $$;
+
+-- exact.fGetCostPct(lot): the share (%) of a lot's cost its main product takes, what its additional
+-- components (MfgLotAddComp.CostPct) leave.
+CREATE OR REPLACE FUNCTION exact.fGetCostPct(p_lot bigint) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT 100 - coalesce((SELECT sum(CostPct) FROM MfgLotAddComp WHERE MfgLotID = p_lot), 0) $$;
+
+-- exact.fGetMonthInventory2(month, year): what production drew (ManufacUsed, less what went back) into each
+-- lot in the month, per entity.
+CREATE OR REPLACE FUNCTION exact.fGetMonthInventory2(p_month integer, p_year integer)
+RETURNS TABLE (MfgLotID bigint, EntityID citext, EntityType citext, UnitCode citext, SumQty numeric) LANGUAGE sql STABLE AS $$
+  SELECT coalesce(i.MfgLotID, o.MfgLotID)::bigint, i.EntityID, coalesce(i.EntityType, 'Comp')::citext,
+         coalesce(max(i.UnitCode), exact.GetEntityUnitCode(coalesce(i.EntityType, 'Comp'), i.EntityID)), sum(-i.SignQty)
+  FROM InventoryOperations i LEFT JOIN OperationDetail o ON o.ID = i.OperationDetailID
+  WHERE i.OperationCode = 'ManufacUsed' AND extract(month FROM i.Date) = p_month AND extract(year FROM i.Date) = p_year
+  GROUP BY coalesce(i.MfgLotID, o.MfgLotID), i.EntityID, coalesce(i.EntityType, 'Comp') $$;
+
+-- exact.fGetFinGoodsMfgLots(month, year): the lots finished in the month whose output no later lot takes
+-- on (PrevMfgLotID): the lots that make finished goods.
+CREATE OR REPLACE FUNCTION exact.fGetFinGoodsMfgLots(p_month integer, p_year integer) RETURNS TABLE (MfgLotID bigint)
+LANGUAGE sql STABLE AS $$
+  SELECT l.MfgLotID FROM MfgLot l
+  WHERE l.LotStatus IN ('Close', 'CloseUsr', 'InCompGo') AND extract(month FROM l.MfgDate) = p_month AND extract(year FROM l.MfgDate) = p_year
+    AND NOT EXISTS (SELECT 1 FROM MfgLot n WHERE n.PrevMfgLotID = l.MfgLotID) $$;
+
+-- exact.fInvDetlCDMemoCorrQty(invoice line): the quantity a credit (C) or debit (D) memo line corrects, with
+-- the memo's sign (a credit memo takes goods back).
+CREATE OR REPLACE FUNCTION exact.fInvDetlCDMemoCorrQty(p_detail integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN m.InvoiceType = 'C' THEN -1 ELSE 1 END * coalesce(d.CorrQty, 0)
+  FROM InvoiceDetail d JOIN InvoiceMaster m ON m.InvoiceID = d.InvoiceID WHERE d.InvoiceDetailID = p_detail $$;
+
+-- exact.fGetQtyOnHandByDate(date, entity, type): what the entity's lots held in the warehouses at the end of
+-- the date.
+CREATE OR REPLACE FUNCTION exact.fGetQtyOnHandByDate(p_date timestamp, p_id text, p_type text) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(coalesce(o.SignQty, o.Qty)), 0) FROM WarehouseOperations o JOIN LotMaster l ON l.LotMasterID = o.LotMasterID
+  WHERE l.EntityID = p_id AND coalesce(l.EntityType, 'Comp') = p_type AND o.Date < p_date::date + 1 $$;
