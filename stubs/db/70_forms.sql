@@ -182,7 +182,8 @@ ALTER TABLE WarehouseRequestDetail ADD COLUMN IF NOT EXISTS WarehouseRequestHead
   ADD COLUMN IF NOT EXISTS Qty numeric, ADD COLUMN IF NOT EXISTS SalesOrderReleaseID citext, ADD COLUMN IF NOT EXISTS LotMasterID integer,
   ADD COLUMN IF NOT EXISTS Location citext, ADD COLUMN IF NOT EXISTS Quality integer, ADD COLUMN IF NOT EXISTS TechOrderID integer,
   ADD COLUMN IF NOT EXISTS ContainerQty numeric, ADD COLUMN IF NOT EXISTS NetWeight numeric, ADD COLUMN IF NOT EXISTS Notes citext,
-  ADD COLUMN IF NOT EXISTS UnitPrice numeric, ADD COLUMN IF NOT EXISTS GroupedComponentQtyID integer;
+  ADD COLUMN IF NOT EXISTS UnitPrice numeric, ADD COLUMN IF NOT EXISTS GroupedComponentQtyID integer,
+  ADD COLUMN IF NOT EXISTS MachineMasterID integer;
 -- Grouped component quantities; the request form shows its own copies (SourceType WarehouseRequestHeader). The
 -- code inserts a copy itself before it adds the row to the form (TelrariaCommon.4), so the view's insert keeps a
 -- row that is there already.
@@ -403,11 +404,14 @@ INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, Count
 -- One warehouse operation.
 ('Warehouse', 'WarehouseOperations', 1, 'WarehouseOperations', 'SELECT * FROM WarehouseOperations WHERE WarehouseOperationID = CAST(@PARAM0 AS integer)', 'WarehouseOperationID', NULL),
 -- A warehouse request (shipping list): its lines, the lot operations made from its lines (LorrobexCommon.3 adds
--- them), its copies of grouped component quantities.
+-- them), its copies of grouped component quantities, its department (HasInventoryControl) and the warehouse its
+-- goods await acceptance in (the target of a transfer, else its own).
 ('Warehouse', 'WarehouseRequest', 1, 'WarehouseRequestHeader', 'SELECT * FROM WarehouseRequestHeader WHERE WarehouseRequestHeaderID = CAST(@PARAM0 AS integer)', 'WarehouseRequestHeaderID', NULL),
 ('Warehouse', 'WarehouseRequest', 2, 'WarehouseRequestDetail', 'SELECT * FROM WarehouseRequestDetail WHERE WarehouseRequestHeaderID = CAST(@PARAM0 AS integer) ORDER BY WarehouseRequestDetailID', 'WarehouseRequestHeaderID', NULL),
 ('Warehouse', 'WarehouseRequest', 3, 'WarehouseOperations', 'SELECT * FROM WarehouseOperations WHERE SourceID IN (SELECT WarehouseRequestDetailID FROM WarehouseRequestDetail WHERE WarehouseRequestHeaderID = CAST(@PARAM0 AS integer)) ORDER BY WarehouseOperationID', NULL, NULL),
 ('Warehouse', 'WarehouseRequest', 4, 'vGroupComponentToWarehouseRequest', 'SELECT * FROM vGroupComponentToWarehouseRequest WHERE WarehouseRequestHeaderID = CAST(@PARAM0 AS integer) ORDER BY ID', 'WarehouseRequestHeaderID', NULL),
+('Warehouse', 'WarehouseRequest', 6, 'Departments', 'SELECT * FROM Departments WHERE DepartmentID IN (SELECT DepartmentID FROM WarehouseRequestHeader WHERE WarehouseRequestHeaderID = CAST(@PARAM0 AS integer))', NULL, NULL),
+('Warehouse', 'WarehouseRequest', 7, 'WarehouseMaster', 'SELECT * FROM WarehouseMaster WHERE WarehouseMasterID IN (SELECT coalesce(NewWarehouseMasterID, WarehouseMasterID) FROM WarehouseRequestHeader WHERE WarehouseRequestHeaderID = CAST(@PARAM0 AS integer))', NULL, NULL),
 -- A receipt: its lines and its department (HasInventoryControl).
 ('Warehouse', 'Receipt', 1, 'Receipt', 'SELECT * FROM Receipt WHERE ReceiptID = CAST(@PARAM0 AS integer)', 'ReceiptID', NULL),
 ('Warehouse', 'Receipt', 2, 'ReceiptToRelease', 'SELECT * FROM ReceiptToRelease WHERE ReceiptID = CAST(@PARAM0 AS integer) ORDER BY ReceiptToReleaseID', 'ReceiptID', NULL),
