@@ -419,7 +419,7 @@ Partial Public Class AlrenorCommon
     ''' <param name="lc_product">продукт</param>
     ''' <param name="lc_pack">опаковка</param>
     Public Shared Sub ShowContractsReport(partnersID As Integer, endDate As Object, lc_product As Object, lc_pack As Object)
-        ShowContractsReport(partnersID, CDate(Nothing), CommonRes.GetStr(lc_product), CommonRes.GetStr(lc_pack))
+        ShowContractsReport(partnersID, CommonRes.GetDate(endDate), CommonRes.GetStr(lc_product), CommonRes.GetStr(lc_pack))
     End Sub
 
 End Class

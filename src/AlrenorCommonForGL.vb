@@ -59,6 +59,7 @@ Partial Public Class AlrenorCommon
                 bfInvCurs = IIf(afRound(sI, 8) = 0, 0, sCurs / sI)
                 jHeader.AddDetail(CreditStr, ds.SafeGet("ProdAccKey", row), ds.SafeGet("Qty", row) * bfInvCurs, ds.SafeGet("Qty", row), Nothing, 0, ds.SafeGet("EntityID", row), Nothing)
             Next
+            jHeader.Save()
         ElseIf ds.SafeGet("AccProtocol", "Type", 0) = "SCS" Then
             jHeader = New JournalHeader("Protocol", ds.SafeGet("AccProtocol", "ID", 0), ds.SafeGet("AccProtocol", "Date", 0), Nothing, ds.SafeGet("AccProtocol", "Notes", 0), "1")
             jHeader.AddDetail(DebitStr, "6090-060006/02", ds.SafeGet("AccProtocol", "Amount", 0), ds.SafeGet("AccProtocol", "Amount", 0), "", 0, "", Nothing)

@@ -63,7 +63,7 @@ Partial Public Class DravovexCommon : Inherits AlrenorCommon
                     End If
                 End If
             Next
-
+            jh1.Save()
         Else
             ' This returns True after the earlier journals are already deleted, and the protocol
             ' is not marked posted.
