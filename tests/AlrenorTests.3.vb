@@ -45,4 +45,17 @@ Public Class AlrenorTests3
         Next
     End Sub
 
+    <Fact>
+    Public Sub ARepairRequestIsReceivedIntoTheDepartmentAndUsedOnTheMachine()
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM Departments; DELETE FROM DepartmentMOL; DELETE FROM Warnings")
+        db.Sql.ExecuteNonQuery("INSERT INTO Departments (DepartmentID, HasInventoryControl) VALUES (77, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID) VALUES (501, 'Mats', 'M1', 5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty) VALUES (501, 'Recv', 10, 10)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, DepartmentID, WarehouseMasterID, GivenBy) VALUES (9, 'R', '2024-05-02', 77, 5, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty, LotMasterID, MachineMasterID) VALUES (91, 9, 'Mats', 'M1', 4, 501, 3)")
+        Assert.True(New AlrenorCommon().WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 9)))
+        Assert.Equal({"WHRequest:-4:91"}, Look.Rows(db, "SELECT OperationCode, SignQty, SourceID FROM WarehouseOperations WHERE SourceID IS NOT NULL"))
+        Assert.Equal({"WHRecv:77:M1:4:1:1:", "RepairUsed:77:M1:4:1::True"}, Look.Rows(db, "SELECT i.OperationCode, i.DepartmentID, i.EntityID, i.Qty, i.Status, i.Closed, i.SourceOperID=(SELECT min(ID) FROM InventoryOperations) FROM InventoryOperations i ORDER BY i.ID"))
+    End Sub
+
 End Class
