@@ -271,3 +271,80 @@ BEGIN
   Currency := p_currency; PriceSource := v_name; BaseUnitCode := p_unit; PriceProfileID := p_profile;
   RETURN NEXT;
 END $$;
+
+-- AddPrice(list, component, price, percent, start, keep future prices, employee[, price qty]) (PriceHelper.AddPrice,
+-- SavePriceEdits): the component's price on the list from the start date (today without one): a line starting
+-- that day takes the new price, else a new line starts then and the line in force before ends the day before;
+-- later lines are dropped, or kept with the new line ending the day before the next. Result 'Success' or
+-- 'Error' with the reason in Message.
+CREATE OR REPLACE FUNCTION exact.AddPrice(p_list integer, p_comp text, p_price double precision, p_percent double precision,
+  p_start timestamp, p_keep_future integer, p_employee integer, p_price_qty integer DEFAULT NULL)
+RETURNS TABLE (Result citext, Message citext, PriceID integer) LANGUAGE plpgsql AS $$
+DECLARE v_start timestamp := date_trunc('day', coalesce(p_start, LOCALTIMESTAMP)); v_next timestamp; v_id integer;
+BEGIN
+  IF NOT EXISTS (SELECT 1 FROM PriceListHeader h WHERE h.ID = p_list) THEN
+    RETURN QUERY SELECT 'Error'::citext, format('Ценова листа %s не съществува', p_list)::citext, NULL::integer; RETURN;
+  END IF;
+  IF NOT EXISTS (SELECT 1 FROM vEntities e WHERE e.ID = p_comp) THEN
+    RETURN QUERY SELECT 'Error'::citext, format('Продукт %s не съществува', p_comp)::citext, NULL::integer; RETURN;
+  END IF;
+  IF p_price IS NULL OR p_price < 0 THEN
+    RETURN QUERY SELECT 'Error'::citext, format('Невалидна цена %s за %s', p_price, p_comp)::citext, NULL::integer; RETURN;
+  END IF;
+  IF coalesce(p_keep_future, 0) = 0 THEN
+    UPDATE PriceList2Component p SET IsDeleted = 1, LastEditBy = p_employee, LastEditOn = LOCALTIMESTAMP
+    WHERE p.PriceListID = p_list AND p.ComponentID = p_comp AND coalesce(p.IsDeleted, 0) = 0 AND p.StartDate > v_start;
+  END IF;
+  SELECT min(p.StartDate) INTO v_next FROM PriceList2Component p
+  WHERE p.PriceListID = p_list AND p.ComponentID = p_comp AND coalesce(p.IsDeleted, 0) = 0 AND p.StartDate > v_start;
+  UPDATE PriceList2Component p SET EndDate = v_start - interval '1 day', LastEditBy = p_employee, LastEditOn = LOCALTIMESTAMP
+  WHERE p.PriceListID = p_list AND p.ComponentID = p_comp AND coalesce(p.IsDeleted, 0) = 0
+    AND coalesce(p.StartDate, '-infinity') < v_start AND coalesce(p.EndDate, 'infinity') >= v_start;
+  UPDATE PriceList2Component p SET Price = p_price, "percent" = p_percent, PriceQty = coalesce(p_price_qty, p.PriceQty),
+    EndDate = v_next - interval '1 day', LastEditBy = p_employee, LastEditOn = LOCALTIMESTAMP
+  WHERE p.PriceListID = p_list AND p.ComponentID = p_comp AND coalesce(p.IsDeleted, 0) = 0 AND p.StartDate = v_start
+  RETURNING p.ID INTO v_id;
+  IF v_id IS NULL THEN
+    INSERT INTO PriceList2Component (PriceListID, ComponentID, EntityType, Price, "percent", PriceQty, StartDate, EndDate, CreatedBy, CreatedOn)
+    VALUES (p_list, p_comp, (SELECT e.EntityType FROM vEntities e WHERE e.ID = p_comp LIMIT 1), p_price, p_percent, p_price_qty,
+            v_start, v_next - interval '1 day', p_employee, LOCALTIMESTAMP)
+    RETURNING ID INTO v_id;
+  END IF;
+  RETURN QUERY SELECT 'Success'::citext, NULL::citext, v_id;
+END $$;
+
+-- RemoveComponentFromPriceList(list, component, date, keep future prices, employee): the component leaves the
+-- list from the date: the line in force ends the day before, the lines from the date on are dropped (unless
+-- kept).
+CREATE OR REPLACE FUNCTION exact.RemoveComponentFromPriceList(p_list integer, p_comp text, p_date timestamp, p_keep_future integer,
+  p_employee integer) RETURNS TABLE (Result citext, Message citext) LANGUAGE plpgsql AS $$
+DECLARE v_date timestamp := date_trunc('day', coalesce(p_date, LOCALTIMESTAMP));
+BEGIN
+  UPDATE PriceList2Component p SET IsDeleted = 1, LastEditBy = p_employee, LastEditOn = LOCALTIMESTAMP
+  WHERE p.PriceListID = p_list AND p.ComponentID = p_comp AND coalesce(p.IsDeleted, 0) = 0 AND p.StartDate >= v_date
+    AND coalesce(p_keep_future, 0) = 0;
+  UPDATE PriceList2Component p SET EndDate = v_date - interval '1 day', LastEditBy = p_employee, LastEditOn = LOCALTIMESTAMP
+  WHERE p.PriceListID = p_list AND p.ComponentID = p_comp AND coalesce(p.IsDeleted, 0) = 0
+    AND coalesce(p.StartDate, '-infinity') < v_date AND coalesce(p.EndDate, 'infinity') >= v_date;
+  RETURN QUERY SELECT 'Success'::citext, format('%s премахнат от %s', p_comp, to_char(v_date, 'DD.MM.YYYY'))::citext;
+END $$;
+
+-- RemovePrice(line, list, component, employee) (SavePriceEdits): drops the price line (or, without one, every
+-- line of the component on the list); the line before it then holds until the dropped one would have ended.
+CREATE OR REPLACE FUNCTION exact.RemovePrice(p_id integer, p_list integer, p_comp text, p_employee integer)
+RETURNS TABLE (Result citext, Message citext) LANGUAGE plpgsql AS $$
+DECLARE v record; n integer := 0;
+BEGIN
+  FOR v IN SELECT p.* FROM PriceList2Component p
+           WHERE coalesce(p.IsDeleted, 0) = 0 AND (p.ID = p_id OR (p_id IS NULL AND p.PriceListID = p_list AND p.ComponentID = p_comp)) LOOP
+    UPDATE PriceList2Component p SET IsDeleted = 1, LastEditBy = p_employee, LastEditOn = LOCALTIMESTAMP WHERE p.ID = v.ID;
+    UPDATE PriceList2Component p SET EndDate = v.EndDate, LastEditBy = p_employee, LastEditOn = LOCALTIMESTAMP
+    WHERE p.ID = (SELECT q.ID FROM PriceList2Component q WHERE q.PriceListID = v.PriceListID AND q.ComponentID = v.ComponentID
+                  AND coalesce(q.IsDeleted, 0) = 0 AND q.StartDate < v.StartDate ORDER BY q.StartDate DESC LIMIT 1);
+    n := n + 1;
+  END LOOP;
+  IF n = 0 THEN
+    RETURN QUERY SELECT 'Error'::citext, 'Цената не е намерена'::citext; RETURN;
+  END IF;
+  RETURN QUERY SELECT 'Success'::citext, format('Премахнати цени: %s', n)::citext;
+END $$;

@@ -1,0 +1,50 @@
+Imports CustCommon
+Imports RKbaseCommon
+
+<Collection("db")>
+Public Class PricingTests3
+    Private ReadOnly db As Database
+
+    Public Sub New(db As Database)
+        Me.db = db
+    End Sub
+
+    Private Function Rows(sql As String) As String()
+        Return db.Sql.LoadDataTable(sql, False).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(v) If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString()))))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub DatabaseListPriceIsTheGroupsPerUnitUnderTheListsFormulaPlusThePricedParts()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentStructure; DELETE FROM ComponentEntityGroups; DELETE FROM EntityGroup; DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM FormulaDef; DELETE FROM appmgr.tblPreferences WHERE Name='PriceListGlobalFormulaOperation'")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Type, ClassID) VALUES ('P1', 0, 'P1'), ('G', 2, 'G'), ('K', 2, 'K'); INSERT INTO EntityGroup (ID, ComponentID) VALUES (4, 'G'); INSERT INTO ComponentEntityGroups (ComponentID, EntityGroupType, EntityGroupID, IsProposed) VALUES ('P1', 'PriceGroup', 4, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentStructure (ParentID, ChildID, Quantity, AddPrice) VALUES ('K', 'P1', 3, 1); INSERT INTO FormulaDef (ID, Text) VALUES (9, '2'); INSERT INTO PriceListHeader (ID, GlobalFormulaID) VALUES (1, 9)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, PriceQty, StartDate) VALUES (1, 'G', 150, 100, '2024-01-01'), (1, 'K', 1, 1, '2024-01-01')")
+        ' the group's 1.50 a piece doubled; the kit's own 2 and three parts; a direct look-up skips the group
+        Assert.Equal({3.0, 11.0, 0.0}, {PriceHelper.FindComponentUnitPrice(db.Sql, 1, "P1", #2024-03-01#, False, False, False),
+                     PriceHelper.FindComponentUnitPrice(db.Sql, 1, "K", #2024-03-01#, False, True, False),
+                     PriceHelper.FindComponentUnitPrice(db.Sql, 1, "P1", #2024-03-01#, True, False, False)})
+    End Sub
+
+    <Fact>
+    Public Sub SavePriceEditsAddsRemovesAndDropsListPrices()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM EntityToSupplier")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID) VALUES ('P1'), ('P2'), ('P3'); INSERT INTO PriceListHeader (ID) VALUES (1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceList2Component (ID, PriceListID, ComponentID, Price, StartDate) VALUES (11, 1, 'P1', 10, '2024-01-01'), (12, 1, 'P1', 14, '2024-09-01'), (13, 1, 'P2', 5, '2024-01-01'), (14, 1, 'P3', 7, '2024-01-01'), (15, 1, 'P3', 8, '2024-05-01')")
+        Dim grid As New DataTable()
+        For Each c In {"ID:Int32", "PriceListID:Int32", "ComponentID:String", "Price:Double", "Percent:Double", "StartDate:DateTime", "KeepFuturePrices:Boolean", "RowState:String", "PartnersID:Int32"}
+            grid.Columns.Add(c.Split(":"c)(0), Type.GetType("System." & c.Split(":"c)(1)))
+        Next
+        grid.Rows.Add(11, 1, "P1", 12, 0, "2024-06-01", True, "Modified", DBNull.Value)
+        grid.Rows.Add(13, 1, "P2", 5, 0, "2024-04-01", False, "Remove", DBNull.Value)
+        grid.Rows.Add(15, 1, "P3", 8, 0, "2024-05-01", False, "DeletePrice", 0)
+        Assert.True(PriceHelper.SavePriceEdits(New ActionData(grid.DefaultView)))
+        ' P1 12 from June to the kept September price; P2 off the list from April; P3's old price holds again
+        Assert.Equal({"P1 10 2024-01-01 2024-05-31", "P1 12 2024-06-01 2024-08-31", "P1 14 2024-09-01 ", "P2 5 2024-01-01 2024-03-31", "P3 7 2024-01-01 "},
+                     Rows("SELECT ComponentID, Price, StartDate, EndDate FROM PriceList2Component WHERE coalesce(IsDeleted, 0)=0 ORDER BY 1, 3"))
+        ' a price for a product that does not exist stops the save
+        grid.Rows.Clear()
+        grid.Rows.Add(DBNull.Value, 1, "P9", 3, 0, "2024-06-01", False, "Modified", DBNull.Value)
+        Dialogs.Answering(Windows.Forms.DialogResult.OK, Sub() Assert.False(PriceHelper.SavePriceEdits(New ActionData(grid.DefaultView))))
+        Assert.Equal(0, CInt(db.Sql.ExecuteScalar("SELECT count(*) FROM PriceList2Component WHERE ComponentID='P9'")))
+    End Sub
+End Class
