@@ -29,6 +29,33 @@ Public Class LorrobexTests2
     End Sub
 
     <Fact>
+    Public Sub ARunFromAReceiptMovesThePartsFromTheOperationsDepartmentToQualityControl()
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader; DELETE FROM OperationDetail; DELETE FROM MfgLot; DELETE FROM WorkUnits; DELETE FROM MfgOrder2MfgLot")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, ComponentFinish) VALUES (70, 'F1'); INSERT INTO WorkUnits (WorkUnitsID, DepartmentID) VALUES (5, 30)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, EstWorkUnitsID) VALUES (701, 70, 1, NULL), (702, 70, 2, 5), (703, 70, 3, NULL)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (DepartmentID, EntityType, EntityID, Qty, SignQty) VALUES (30, 'Comp', 'F1', 10, 10)")
+        CommonRes.GlobalSettings("QUALITY_DEPT") = 99
+        Dim runID As Integer
+        Try
+            runID = CommonDAL.CreateFinalInspectionRun_FromReceipt(88, 702, 4)
+        Finally
+            CommonRes.GlobalSettings.Remove("QUALITY_DEPT")
+        End Try
+        ' out of department 30 after operation 701, into QC bound for operation 703
+        Assert.Equal({$"30 ManufacUsed -4 70 701 702 {runID}", $"99 Manufac 4 70 702 703 {runID}"},
+                     Rows("SELECT DepartmentID, OperationCode, SignQty, MfgLotID, SourceOperID, OperationDetailID, SourceID FROM InventoryOperations WHERE SourceID IS NOT NULL ORDER BY 1"))
+    End Sub
+
+    <Fact>
+    Public Sub ReturningAMaterialAgainBooksItOnTheLotTheFirstReturnMade()
+        db.Sql.ExecuteNonQuery("DELETE FROM LotMaster; DELETE FROM WarehouseOperations")
+        LorrobexCommon.ReturnMaterial("M3", 3, "D", 57)
+        LorrobexCommon.ReturnMaterial("M3", 3, "D", 57)
+        ' the new lot is open, so the second return replaces the first on it
+        Assert.Equal({"0 3"}, Rows("SELECT l.Closed, o.Qty FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID=l.LotMasterID"))
+    End Sub
+
+    <Fact>
     Public Sub MaterialDescriptionsAndCodesSpellTheDimensionsShapeGradeOptionsAndSpecification()
         db.Sql.ExecuteNonQuery("DELETE FROM StandartMaterialMaster; DELETE FROM StandartMaterialOptions; DELETE FROM StandartMaterialTypeOptions; DELETE FROM StandartMaterialType; DELETE FROM StandartMaterialSubType; DELETE FROM StandartMaterialAssortment; DELETE FROM StandartMaterialSpecification; DELETE FROM Materials")
         db.Sql.ExecuteNonQuery("INSERT INTO StandartMaterialType VALUES (1, 'Steel'); INSERT INTO StandartMaterialSubType (SubTypeID, Name) VALUES (4, 'A36'); INSERT INTO StandartMaterialAssortment VALUES (2, 'Flat'); INSERT INTO StandartMaterialSpecification VALUES (3, 'ASTM A6')")

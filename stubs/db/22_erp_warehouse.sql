@@ -63,7 +63,7 @@ ALTER TABLE LotMaster
   ADD COLUMN IF NOT EXISTS EntityID citext,
   ADD COLUMN IF NOT EXISTS Location citext,
   ADD COLUMN IF NOT EXISTS Quality integer,
-  ADD COLUMN IF NOT EXISTS Closed integer,
+  ADD COLUMN IF NOT EXISTS Closed integer DEFAULT 0,
   ADD COLUMN IF NOT EXISTS EntityType citext,
   ADD COLUMN IF NOT EXISTS OTKStatus citext;
 

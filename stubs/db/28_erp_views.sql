@@ -89,9 +89,22 @@ CREATE OR REPLACE VIEW vOperDetlByDateDist AS
   JOIN MfgLot l ON l.MfgLotID = o.MfgLotID
   LEFT JOIN WorkUnits w ON w.WorkUnitsID = t.WorkUnitsID;
 
--- An inspection run with the operation it inspects.
+-- An inspection run with the operation it inspects, the department that made it (the time card's work unit's,
+-- else the operation's), its lot, component and that one's type, who made it, and the lot's operations
+-- before and after.
 CREATE OR REPLACE VIEW vFinalInspectionRun_Inventory AS
-  SELECT r.*, h.OperationDetailID FROM FinalInspectionRun r JOIN FinalInspectionHeader h ON h.ID = r.FinalInspectionHeaderID;
+  SELECT r.*, h.OperationDetailID, coalesce(tw.DepartmentID, ow.DepartmentID) AS DepartmentID, l.ComponentFinish,
+         o.MfgLotID, t.EmployeeID,
+         (SELECT n.ID FROM OperationDetail n WHERE n.MfgLotID = o.MfgLotID AND n.OrderNum > o.OrderNum ORDER BY n.OrderNum LIMIT 1) AS Next_OperationDetailID,
+         (SELECT p.ID FROM OperationDetail p WHERE p.MfgLotID = o.MfgLotID AND p.OrderNum < o.OrderNum ORDER BY p.OrderNum DESC LIMIT 1) AS Prev_OperationDetailID,
+         c.Type::citext AS ComponentType
+  FROM FinalInspectionRun r JOIN FinalInspectionHeader h ON h.ID = r.FinalInspectionHeaderID
+  LEFT JOIN OperationDetail o ON o.ID = h.OperationDetailID
+  LEFT JOIN MfgLot l ON l.MfgLotID = o.MfgLotID
+  LEFT JOIN Component c ON c.ID = l.ComponentFinish
+  LEFT JOIN TimeCard t ON t.ID = r.TimeCardID
+  LEFT JOIN WorkUnits tw ON tw.WorkUnitsID = t.WorkUnitsID
+  LEFT JOIN WorkUnits ow ON ow.WorkUnitsID = o.EstWorkUnitsID;
 
 -- A sales order release with its line (component, price, discount) and order.
 CREATE OR REPLACE VIEW vSalesOrderRelease AS
