@@ -401,7 +401,8 @@ WHERE   i.is_primary_key = 1 AND OBJECT_NAME(ic.OBJECT_ID)=@PARAM0"
     Public Shared Function LoadCashStatement(actionData As RKbaseCommon.ActionData) As Boolean
         Dim fD As New OpenFileDialog()
         fD.Filter = "CSV|*.csv;"
-        Dim bankStatement As BankStatement = GetBankStatement("\\fileserver.example\Users\jdoe\Desktop\Oct 2023 Bank Statement.csv")
+        If fD.ShowDialog() <> DialogResult.OK Then Return False
+        Dim bankStatement As BankStatement = GetBankStatement(fD.FileName)
         Return False
     End Function
 

@@ -108,6 +108,21 @@ As of date,Account,Summary total,Amount,Item count
 "
 
     <Fact>
+    Public Sub CashStatementReadsTheChosenFileAndNothingOnCancel()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "lorrobex-cash.csv")
+        IO.File.WriteAllText(file, Statement.Replace(vbCrLf, vbLf).Replace(vbLf, Environment.NewLine))
+        Dim result As Boolean = True
+        Dialogs.Answering(DialogResult.Cancel, Sub() result = LorrobexCommon.LoadCashStatement(Nothing))
+        Assert.False(result)
+        result = True
+        Dialogs.ChoosingFile(file, DialogResult.OK, Sub() result = LorrobexCommon.LoadCashStatement(Nothing))
+        Assert.False(result)
+        ' a chosen file that is no statement fails in the reading
+        IO.File.WriteAllText(file, "no statement")
+        Assert.ThrowsAny(Of Exception)(Sub() Dialogs.ChoosingFile(file, DialogResult.OK, Sub() LorrobexCommon.LoadCashStatement(Nothing)))
+    End Sub
+
+    <Fact>
     Public Sub BankStatementMarksThePaidChecksAndCloseChecksClosesThemWhenTheTotalsAgree()
         db.Sql.ExecuteNonQuery("DELETE FROM SupplierPay; DELETE FROM Company; INSERT INTO Company (CompanyID, ClosedPeriod) VALUES (1, '2023-01-31')")
         db.Sql.ExecuteNonQuery("INSERT INTO SupplierPay (SupplierPayID, PaymentDate, PaymentType, Status) VALUES (1, '2023-09-28', 'check', 'Open'), (2, '2023-09-28', 'check', 'Open'), (3, '2023-09-29', 'check', 'Open')")
