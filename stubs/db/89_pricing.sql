@@ -348,3 +348,18 @@ BEGIN
   END IF;
   RETURN QUERY SELECT 'Success'::citext, format('Премахнати цени: %s', n)::citext;
 END $$;
+
+-- exact.fComponentScrapWeight(component): the scrap a piece leaves (ProductCostInfo's scrap-return share): the
+-- net weight of what goes into it (its structure lines' quantity times their NET_WEIGHT) less its own
+-- NET_WEIGHT, never below 0.
+CREATE OR REPLACE FUNCTION exact.fComponentScrapWeight(p_comp text) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT greatest(coalesce((SELECT sum(coalesce(cs.Quantity, 0) * coalesce(exact.ParseFloat(a.Value), 0))
+                            FROM ComponentStructure cs JOIN ComponentAttr a ON a.ComponentID = cs.ChildID AND a.AttrID = 'NET_WEIGHT'
+                            WHERE cs.ParentID = p_comp), 0)
+                  - coalesce((SELECT exact.ParseFloat(a.Value) FROM ComponentAttr a WHERE a.ComponentID = p_comp AND a.AttrID = 'NET_WEIGHT' LIMIT 1), 0), 0)::numeric $$;
+
+-- exact.fMatchExpCenter(expense center, IsLion): 1 when the entity belongs to the expense center the report
+-- asks for: 'm…' the main production (IsLion unset or 0), 'l…' Lion (IsLion 1), anything else all.
+CREATE OR REPLACE FUNCTION exact.fMatchExpCenter(p_center text, p_islion integer) RETURNS integer LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE lower(left(coalesce(p_center, ''), 1)) WHEN 'm' THEN CASE WHEN coalesce(p_islion, 0) = 0 THEN 1 ELSE 0 END
+                                                     WHEN 'l' THEN CASE WHEN p_islion = 1 THEN 1 ELSE 0 END ELSE 1 END $$;
