@@ -363,3 +363,12 @@ CREATE OR REPLACE FUNCTION exact.fComponentScrapWeight(p_comp text) RETURNS nume
 CREATE OR REPLACE FUNCTION exact.fMatchExpCenter(p_center text, p_islion integer) RETURNS integer LANGUAGE sql IMMUTABLE AS $$
   SELECT CASE lower(left(coalesce(p_center, ''), 1)) WHEN 'm' THEN CASE WHEN coalesce(p_islion, 0) = 0 THEN 1 ELSE 0 END
                                                      WHEN 'l' THEN CASE WHEN p_islion = 1 THEN 1 ELSE 0 END ELSE 1 END $$;
+
+-- exact.fCheckAdUnit(unit, invoice, customer type, entity, entity account): 1 when the sold entity belongs to
+-- the unit (AD_UNIT) asked for, by its stock account as TelrariaCommon splits the balances: 3020-12, 3020-13,
+-- 3020-15 and 304 but 3041 are the commercial unit 'COM', every other account manufacturing 'MAN'.
+CREATE OR REPLACE FUNCTION exact.fCheckAdUnit(p_unit text, p_invoice integer, p_customer_type text, p_entity text, p_acckey text)
+RETURNS integer LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE WHEN upper(p_unit) = CASE WHEN p_acckey LIKE '3020-12%' OR p_acckey LIKE '3020-13%' OR p_acckey LIKE '3020-15%'
+                                             OR (p_acckey LIKE '304%' AND p_acckey NOT LIKE '3041%') THEN 'COM' ELSE 'MAN' END
+              THEN 1 ELSE 0 END $$;
