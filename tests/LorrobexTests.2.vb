@@ -47,6 +47,24 @@ Public Class LorrobexTests2
     End Sub
 
     <Fact>
+    Public Sub ImportTableCopiesAnM2MTableAndThenOnlyItsNewRows()
+        db.Sql.ExecuteNonQuery("DELETE FROM Settings; DELETE FROM inonhd; DROP TABLE IF EXISTS exact.m2m_inonhd")
+        db.Sql.ExecuteNonQuery("INSERT INTO Settings (Name, Value) VALUES ('M2M', @PARAM0)", CommonRes.ConfigStr("Conn.ConnectionString"))
+        db.Sql.ExecuteNonQuery("INSERT INTO inonhd VALUES ('A', 'B1', 'RM', 10), ('B', 'B2', 'RM', 5)")
+        CommonRes.GlobalSettings = Nothing
+        Try
+            Assert.Equal(2, LorrobexCommon.ImportTable("inonhd", True, "", 0))
+            db.Sql.ExecuteNonQuery("INSERT INTO inonhd VALUES ('C', 'B1', 'RM', 1)")
+            ' without drop: the rows past the largest part number
+            Assert.Equal(1, LorrobexCommon.ImportTable("inonhd", False, "fpartno", 0))
+            Assert.Equal({"A B1 10", "B B2 5", "C B1 1"}, Rows("SELECT fpartno, fbinno, fonhand FROM exact.m2m_inonhd ORDER BY 1"))
+        Finally
+            db.Sql.ExecuteNonQuery("DELETE FROM Settings; DROP TABLE IF EXISTS exact.m2m_inonhd")
+            CommonRes.GlobalSettings = Nothing
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReturningAMaterialAgainBooksItOnTheLotTheFirstReturnMade()
         db.Sql.ExecuteNonQuery("DELETE FROM LotMaster; DELETE FROM WarehouseOperations")
         LorrobexCommon.ReturnMaterial("M3", 3, "D", 57)
