@@ -372,3 +372,7 @@ RETURNS integer LANGUAGE sql IMMUTABLE AS $$
   SELECT CASE WHEN upper(p_unit) = CASE WHEN p_acckey LIKE '3020-12%' OR p_acckey LIKE '3020-13%' OR p_acckey LIKE '3020-15%'
                                              OR (p_acckey LIKE '304%' AND p_acckey NOT LIKE '3041%') THEN 'COM' ELSE 'MAN' END
               THEN 1 ELSE 0 END $$;
+
+-- The sales-against-price-list comparison (TelrariaReports.SalesComparePriceListPrice) lists an invoice line's
+-- description.
+ALTER TABLE InvoiceDetail ADD COLUMN IF NOT EXISTS EntityDesc citext;
