@@ -47,4 +47,19 @@ Public Class PricingTests3
         Dialogs.Answering(Windows.Forms.DialogResult.OK, Sub() Assert.False(PriceHelper.SavePriceEdits(New ActionData(grid.DefaultView))))
         Assert.Equal(0, CInt(db.Sql.ExecuteScalar("SELECT count(*) FROM PriceList2Component WHERE ComponentID='P9'")))
     End Sub
+    <Fact>
+    Public Sub SalePriceIsTheProfilesListPriceWithItsFolderMarkupAndThePartnersDiscount()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentAttr; DELETE FROM ComponentEntityGroups; DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfile; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM Partners; DELETE FROM CurrencyRates; DELETE FROM ComponentFolder WHERE ID IN (9004, 9005); DELETE FROM Currency WHERE ID='EUR'; INSERT INTO Currency (ID) VALUES ('EUR')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, ParentID) VALUES (9004, NULL), (9005, 9004); INSERT INTO Component (ID, UnitCode, FolderID) VALUES ('A1', 'бр', 9005)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency, BGNRate) VALUES (1, 'Base', 'S', 1, 'EUR', 2), (2, 'Old', 'S', 0, 'BGN', NULL)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, PriceQty, StartDate) VALUES (1, 'A1', 100, 10, '2024-01-01'), (2, 'A1', 1, 1, '2024-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (7, 'Retail'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (7, 2, 1), (7, 1, 2)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfileDetail (PriceProfileID, ComponentFolderID, CorrectionPercent) VALUES (7, 9004, 10); INSERT INTO PriceProfileDetail (PartnersID, CorrectionPercent) VALUES (33, -50); INSERT INTO Partners (PartnersID, PriceProfileID) VALUES (33, 7)")
+        ' 10 EUR a piece at 2 BGN, 10% on the folder, half of it for the partner
+        Assert.Equal({20.0, 22.0, 11.0}, {PriceHelper.FindSalePriceValue(db.Sql, 7, Nothing, Nothing, "A1", "BGN", #2024-03-01#, 1, Nothing, 1),
+                     PriceHelper.TryFindSalePriceValue(db.Sql, 7, Nothing, Nothing, "A1", "BGN", #2024-03-01#, 1, Nothing, 1),
+                     PriceHelper.TryFindSalePriceValue(db.Sql, Nothing, 33, Nothing, "A1", "BGN", #2024-03-01#, 1, Nothing, 1)})
+        ' the database's look-up gives the same prices
+        Assert.Equal({"22 Base", "11 Base"}, Rows("SELECT round(Price, 2), PriceSource FROM dbo.FindSalePrice(7, NULL, NULL, 'A1', 'BGN', '2024-03-01', 1, NULL, 1) UNION ALL SELECT round(Price, 2), PriceSource FROM dbo.FindSalePrice(NULL, 33, NULL, 'A1', 'BGN', '2024-03-01', 1, NULL, 1)"))
+    End Sub
 End Class
