@@ -38,6 +38,7 @@ Partial Public Class frmFolderProperties
                 End If
 
             Case FolderMode.Materials
+                txtMaterialMask.DataBindings.Add("Text", mMaterial, "Mask")
                 lkMatlAcc2.DataBindings.Add("BindingText", mMaterial, "MaterialsAccKey")
                 lkIncomeAcc2.DataBindings.Add("BindingText", mMaterial, "IncomeAccKey")
                 lkExpMainAcc2.DataBindings.Add("BindingText", mMaterial, "ExpMainAccKey")

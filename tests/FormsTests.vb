@@ -4,7 +4,7 @@ Imports CustCommon
 
 ''' <summary>Every screen of the library can be created and shown, with its look-ups read from the database.</summary>
 <Collection("db")>
-Public Class FormsTests
+Partial Public Class FormsTests
     Private ReadOnly db As Database
 
     Public Sub New(db As Database)
