@@ -169,6 +169,25 @@ Namespace RKbaseCommon
         Public Sub FillDataTable(ByVal dt As DataTable, ByVal sql As String, ByVal fillSchema As Boolean, ByVal ParamArray p() As Object)
             Using cmd = NewCommand(sql, p), da As New NpgsqlDataAdapter(cmd)
                 If fillSchema Then da.MissingSchemaAction = MissingSchemaAction.AddWithKey
+                ' SQL Server reports the columns of an outer-joined table as nullable, so neither their NOT NULL
+                ' nor a key holding one of them binds the rows (PostgreSQL gives the base table's).
+                Dim outerJoin = Regex.Matches(sql, "\b(LEFT|RIGHT|FULL)\s+(?:OUTER\s+)?JOIN\s+(?:\w+\.)?\[?(\w+)", RegexOptions.IgnoreCase).Cast(Of Match)().ToList()
+                If fillSchema AndAlso outerJoin.Count > 0 Then
+                    Dim all = outerJoin.Any(Function(m) Not m.Groups(1).Value.Equals("LEFT", StringComparison.OrdinalIgnoreCase))
+                    da.FillSchema(dt, SchemaType.Source)
+                    Using r = cmd.ExecuteReader(CommandBehavior.SchemaOnly Or CommandBehavior.KeyInfo)
+                        For Each s As DataRow In r.GetSchemaTable().Rows
+                            Dim c = dt.Columns(CStr(s("ColumnName")))
+                            If c Is Nothing OrElse Not (all OrElse outerJoin.Any(Function(m) m.Groups(2).Value.Equals(CStr(If(TypeOf s("BaseTableName") Is String, s("BaseTableName"), "")), StringComparison.OrdinalIgnoreCase))) Then Continue For
+                            If dt.PrimaryKey.Contains(c) Then dt.PrimaryKey = Nothing
+                            For Each u In dt.Constraints.OfType(Of UniqueConstraint)().Where(Function(x) x.Columns.Contains(c)).ToList()
+                                dt.Constraints.Remove(u)
+                            Next
+                            c.AllowDBNull = True
+                        Next
+                    End Using
+                    da.MissingSchemaAction = MissingSchemaAction.Add
+                End If
                 da.Fill(dt)
             End Using
             dt.ExtendedProperties("SelectSql") = sql

@@ -57,10 +57,10 @@ ALTER TABLE EmployeeMaster
 
 CREATE TABLE IF NOT EXISTS EmployeeRights (EmployeeID integer PRIMARY KEY);
 ALTER TABLE EmployeeRights
-  ADD COLUMN IF NOT EXISTS Operations citext,
-  ADD COLUMN IF NOT EXISTS Formulas citext,
-  ADD COLUMN IF NOT EXISTS Routes citext,
-  ADD COLUMN IF NOT EXISTS Components citext;
+  ADD COLUMN IF NOT EXISTS Operations boolean,
+  ADD COLUMN IF NOT EXISTS Formulas boolean,
+  ADD COLUMN IF NOT EXISTS Routes boolean,
+  ADD COLUMN IF NOT EXISTS Components boolean;
 
 CREATE TABLE IF NOT EXISTS EmployeeRole (ID integer PRIMARY KEY);
 ALTER TABLE EmployeeRole
