@@ -45,4 +45,14 @@ Partial Public Class FormsTests
         Assert.Equal({"1:False,True,False,False", "2:False,False,True,False"},
                      saved.Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & String.Join(",", {1, 2, 3, 4}.Select(Function(i) RKbaseCommon.CommonRes.GetBool(r(i))))))
     End Sub
+
+    <Fact>
+    Public Sub GetPeriodKeepsTheDatesTheCallerSet()
+        Using f As New frmGetPeriod With {.DateFrom = #2/1/2024#, .DateTo = #2/29/2024#}
+            Dim answer = DialogResult.None
+            UserAnswers.Answering(Sub() answer = f.ShowDialog(), Sub(d) Find(Of Button)(d, "btnOK").PerformClick())
+            Assert.Equal(DialogResult.OK, answer)
+            Assert.Equal({#2/1/2024#, #2/29/2024#}, {f.DateFrom, f.DateTo})
+        End Using
+    End Sub
 End Class

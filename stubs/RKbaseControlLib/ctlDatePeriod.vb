@@ -1,7 +1,7 @@
 ' Stand-in for the ERP's period control (RKbaseControlLib.ctlDatePeriod): a WinForms UserControl with a
 ' "from" and a "to" date picker (only "from" in the single-date mode). Init sets a named period: "td" today,
 ' "yd" yesterday, "tw" this week, "tm" this month, "lm" last month, "tq" this quarter, "ty" this year,
-' "ly" last year.
+' "ly" last year, on the dates the caller has not given.
 Imports System.Windows.Forms
 Imports System.Drawing
 
@@ -20,6 +20,7 @@ Namespace RKbaseControlLib
         Private ReadOnly dtFrom As New DateTimePicker With {.Format = DateTimePickerFormat.Short}
         Private ReadOnly dtTo As New DateTimePicker With {.Format = DateTimePickerFormat.Short}
         Private mDisplayMode As DisplayModeEnum = DisplayModeEnum.DateRange
+        Private mFromGiven, mToGiven As Boolean
 
         Public Property WaitForDateToChange As Boolean
 
@@ -60,6 +61,7 @@ Namespace RKbaseControlLib
             End Get
             Set(ByVal value As Date)
                 dtFrom.Value = value
+                mFromGiven = True
             End Set
         End Property
 
@@ -70,6 +72,7 @@ Namespace RKbaseControlLib
             End Get
             Set(ByVal value As Date)
                 dtTo.Value = value
+                mToGiven = True
             End Set
         End Property
 
@@ -92,8 +95,8 @@ Namespace RKbaseControlLib
                 Case "ly"
                     first = New Date(today.Year - 1, 1, 1) : last = New Date(today.Year - 1, 12, 31)
             End Select
-            DateFrom = first
-            DateTo = last
+            If Not mFromGiven Then dtFrom.Value = first
+            If Not mToGiven Then dtTo.Value = last
         End Sub
 
     End Class
