@@ -137,10 +137,18 @@ Public Class CoreJobsMfgTests
 
     ' J17
     <Fact>
-    Public Sub RawMaterialsOfAComponentListItAndItsBoughtPartsForEveryPlaceInItsTree()
-        Exec("INSERT INTO Component (ID, Description, UnitCode, SupplierID) VALUES ('A', 'a', 'pc', NULL), ('B', 'b', 'pc', NULL), ('S', 's', 'kg', 7)")
-        Exec("INSERT INTO ComponentStructure (ID, ParentID, ChildID, Quantity) VALUES (1, 'A', 'B', 2), (2, 'A', 'S', 0.5), (3, 'B', 'S', 3)")
-        Dim ds = CommonDAL.GetCompRawMatl("A", 4, True, False)
-        Assert.Equal({"A:4:True", "S:2:False", "S:24:False"}, ds.Tables("RawMaterial").Rows.Cast(Of DataRow).OrderBy(Function(r) $"{r("EntityID")}{CDbl(r("Qty")):000}").Select(Function(r) $"{r("EntityID")}:{r("Qty")}:{CommonRes.GetBool(r("IsMaster"))}"))
+    Public Sub ASalesOrdersMaterialsListBoughtComponentsWithTheirStockAndComponentsWithoutRoute()
+        Exec("INSERT INTO Component (ID, Name, UnitCode, SupplierID) VALUES ('A', 'a', 'pc', NULL), ('B', 'b', 'pc', 7), ('C', 'c', 'pc', NULL)")
+        Exec("INSERT INTO ComponentStructure (ID, ParentID, ChildID, Quantity) VALUES (1, 'A', 'B', 2), (2, 'A', 'C', 3)")
+        Exec("INSERT INTO SalesOrderHeader (SalesOrderHeaderID) VALUES (10)")
+        Exec("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, ComponentID, EntityType) VALUES ('10-1', 10, 'A', 'Comp')")
+        Exec("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty) VALUES ('10-1-1', '10-1', 4), ('10-1-2', '10-1', 1)")
+        Exec("INSERT INTO LotMaster (LotMasterID, EntityID, EntityType) VALUES (1, 'B', 'Comp')")
+        Exec("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty) VALUES (1, 'WHRecv', 12)")
+        Exec("INSERT INTO ProductAllocations (EntityType, EntityID, Qty) VALUES ('Comp', 'B', 5)")
+        Dim ds = CommonDAL.CalcSOMaterials(10)
+        ' 5 pieces of A: 10 of B (12 in stock, 5 of them reserved); A and C have no route.
+        Assert.Equal({"B:10:12:7"}, ds.Tables("Matl").Rows.Cast(Of DataRow).Select(Function(r) $"{r("EntityID")}:{r("Qty")}:{r("QtyOnHand")}:{r("AvailableQty")}"))
+        Assert.Equal({"A:5", "C:15"}, ds.Tables("MissTech").Rows.Cast(Of DataRow).Select(Function(r) $"{r("ComponentID")}:{CDbl(r("Qty"))}"))
     End Sub
 End Class
