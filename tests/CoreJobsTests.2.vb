@@ -119,18 +119,18 @@ Public Class CoreJobsMfgTests
         Exec("INSERT INTO Component (ID, UnitCode) VALUES ('BAR', 'pc'), ('PART', 'pc')")
         Exec("INSERT INTO WorkUnitGroups (ID, DepartmentID) VALUES (50, 5)")
         Exec("INSERT INTO OperationDef (OperationID, Name, MachineGroupID, IsCoop, IsQC, SetupCount, TechnologicalScrap, Multiplication) VALUES (1, 'cut', 50, 0, 0, 0, 0, 1), (2, 'bend', 50, 0, 0, 0, 0, 1)")
-        Exec("INSERT INTO RouteDef (RouteID, Name, RouteType, Rank) VALUES (1, 'part', 'A', 1)")
-        Exec("INSERT INTO RouteDef2OutComponent (ID, RouteDefID, ComponentID) VALUES (1, 1, 'PART')")
+        Exec("INSERT INTO RouteDef (RouteID, Name, RouteType, Rank) VALUES (1, 'part', 'M', 1)")
+        Exec("INSERT INTO RouteDef2OutComponent (ID, RouteDefID, ComponentID) VALUES (1, 1, 'PART'); INSERT INTO RouteDef2InComponent (ID, RouteDefID, ComponentID) VALUES (1, 1, 'BAR')")
         Exec("INSERT INTO RouteDefToOperDef (ID, RouteDefID, OperDefID, Type) VALUES (10, 1, NULL, -1), (11, 1, 1, 0), (12, 1, 2, 0), (13, 1, NULL, 1)")
         Exec("INSERT INTO RouteDefStructure (ID, RouteID, RouteDefOper1ID, RouteDefOper2ID) VALUES (11, 1, 10, 11), (12, 1, 11, 12), (13, 1, 12, 13)")
-        Exec("INSERT INTO MfgOrder (MfgOrderID, MfgType, EntityID, OrderStatus) VALUES (100, 'A', 'PART', NULL)")
+        Exec("INSERT INTO MfgOrder (MfgOrderID, MfgType, EntityID, OrderStatus) VALUES (100, 'M', 'PART', NULL)")
         Dim map As New RouteMap("PART", 12)
         Dim runs As New RKbaseCommon.CommonRes.RKbaseDictionary
         map.GetRunsComponents(map.BaseRoutes(0), runs)
         Dim routes As New RKbaseCommon.CommonRes.RKbaseDictionary
         routes.Add(runs, 100)
         CommonDAL.CreateMfgLots2(New ArrayList From {Ledger.Load("Manufacturing", "MfgOrder", 100, "DueDate", Date.Today)}, routes)
-        Assert.Equal({":PART:12"}, Rows("SELECT ComponentBegin, ComponentFinish, LotQty FROM MfgLot"))
+        Assert.Equal({"BAR:PART:12"}, Rows("SELECT ComponentBegin, ComponentFinish, LotQty FROM MfgLot"))
         Assert.Equal({"100:1"}, Rows("SELECT m.MfgOrderID, m.RunNo FROM MfgOrder2MfgLot m JOIN MfgLot l ON l.MfgLotID = m.MfgLotID"))
         Assert.Equal({"1:1:12:Active", "2:2:12:"}, Rows("SELECT OrderNum, OperationID, ProcessQty, Status FROM OperationDetail ORDER BY OrderNum"))
     End Sub
