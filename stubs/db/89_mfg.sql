@@ -83,9 +83,15 @@ CREATE OR REPLACE FUNCTION exact.fGetMfgLotStartCompQty(p_lot bigint) RETURNS nu
   FROM OperationDetail d WHERE d.MfgLotID = p_lot ORDER BY d.OrderNum, d.ID LIMIT 1 $$;
 
 -- exact.fActEndTime(operation): when the work booked on the operation ended: the latest end (else start) of its
--- time cards.
+-- time cards; for an operation nobody books work on (a waiting step), that of the operations before it in
+-- its lot.
 CREATE OR REPLACE FUNCTION exact.fActEndTime(p_oper bigint) RETURNS timestamp LANGUAGE sql STABLE AS $$
-  SELECT max(coalesce(t.EndTime, t.StartTime)) FROM TimeCard t WHERE t.OperationDetailID = p_oper $$;
+  SELECT coalesce(
+    (SELECT max(coalesce(t.EndTime, t.StartTime)) FROM TimeCard t WHERE t.OperationDetailID = p_oper),
+    (SELECT max(coalesce(t.EndTime, t.StartTime)) FROM OperationDetail d
+       JOIN OperationDetail o ON o.MfgLotID = d.MfgLotID AND o.OrderNum < d.OrderNum
+       JOIN TimeCard t ON t.OperationDetailID = o.ID
+     WHERE d.ID = p_oper)) $$;
 
 -- exact.fMfgLotMfgDate(lot): the lot's manufacturing date: when the last work booked on its operations ended;
 -- without any, the date it already has.
