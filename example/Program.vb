@@ -101,6 +101,7 @@ Module Program
     Private Function Arg(value As Object, type As Type) As Object
         If type.IsByRef Then type = type.GetElementType()
         If type.IsEnum Then Return [Enum].Parse(type, CStr(value), True)
+        If Nullable.GetUnderlyingType(type) IsNot Nothing AndAlso Equals(value, "") Then Return Nothing
         If type Is GetType(Object) OrElse type.IsInstanceOfType(value) Then Return value
         Return Convert.ChangeType(value, If(Nullable.GetUnderlyingType(type), type), Globalization.CultureInfo.InvariantCulture)
     End Function

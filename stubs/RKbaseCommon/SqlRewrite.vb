@@ -59,7 +59,8 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "(\bISNULL\s*\([^()]*,\s*\d+\s*\)\s*[<>=]+\s*)\u0001(\d+)\u0002", Function(m) m.Groups(1).Value & If(literals(CInt(m.Groups(2).Value)) = "''", "0", m.Value.Substring(m.Groups(1).Length)), RegexOptions.IgnoreCase)
             s = Top(s)
             s = Batch(s)
-            s = Regex.Replace(s, "\bDELETE\s+(\w+)\s+FROM\s+((?:[^;(]|\([^()]*\))+)", AddressOf DeleteFrom, RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bDELETE\s+(?:FROM\s+)?([\w.]+)\s+FROM\s+((?:[^;(]|\([^()]*\))+)", AddressOf DeleteFrom, RegexOptions.IgnoreCase)
+            s = UnionOrder(s)
             ' The literals go back in place.
             Return Regex.Replace(s, "\u0001(\d+)\u0002", Function(m) literals(CInt(m.Groups(1).Value)))
         End Function
@@ -83,8 +84,8 @@ Namespace RKbaseCommon
         End Function
 
         '''
-        ''' DELETE alias FROM Table alias [JOIN Other o ON cond ...] [WHERE ...] becomes DELETE FROM Table alias
-        ''' USING Other o WHERE cond AND (...).
+        ''' DELETE alias FROM Table alias [JOIN Other o ON cond ...] [WHERE ...] (or DELETE [FROM] Table FROM Table
+        ''' alias, Other o WHERE ...) becomes DELETE FROM Table alias USING Other o WHERE cond AND (...).
         '''
         Private Function DeleteFrom(ByVal m As Match) As String
             Dim target = m.Groups(1).Value
@@ -94,14 +95,41 @@ Namespace RKbaseCommon
             For Each t In Regex.Split(parts(0), "\b(?:INNER\s+)?JOIN\b", RegexOptions.IgnoreCase)
                 Dim onAt = Regex.Match(t, "\bON\b", RegexOptions.IgnoreCase)
                 If onAt.Success Then conds.Add("(" & t.Substring(onAt.Index + 2).Trim() & ")") : t = t.Substring(0, onAt.Index)
-                tables.Add(t.Trim())
+                tables.AddRange(t.Split(","c).Select(Function(x) x.Trim()))
             Next
-            Dim main = tables.FirstOrDefault(Function(t) t.Split({" "c, ControlChars.Tab, ChrW(10), ChrW(13)}, StringSplitOptions.RemoveEmptyEntries).Last().Equals(target, StringComparison.OrdinalIgnoreCase))
+            Dim words = Function(t As String) t.Split({" "c, ControlChars.Tab, ChrW(10), ChrW(13)}, StringSplitOptions.RemoveEmptyEntries)
+            Dim main = If(tables.FirstOrDefault(Function(t) words(t).Last().Equals(target, StringComparison.OrdinalIgnoreCase)),
+                          tables.FirstOrDefault(Function(t) words(t).First().Equals(target, StringComparison.OrdinalIgnoreCase)))
             If main Is Nothing Then Return m.Value
             tables.Remove(main)
             If where <> "" Then conds.Add("(" & where & ")")
             Return "DELETE FROM " & main & If(tables.Count > 0, " USING " & String.Join(", ", tables), "") &
                    If(conds.Count > 0, " WHERE " & String.Join(" AND ", conds), "") & " "
+        End Function
+
+        ''' <summary>The ORDER BY of a UNION names the result's columns: their table aliases go.</summary>
+        Private Function UnionOrder(ByVal s As String) As String
+            Dim depth = 0, union = False
+            Dim i = 0
+            While i < s.Length
+                Select Case s(i)
+                    Case "("c : depth += 1
+                    Case ")"c : depth -= 1
+                    Case ";"c : If depth = 0 Then union = False
+                    Case Else
+                        If depth = 0 AndAlso (i = 0 OrElse Not Char.IsLetterOrDigit(s(i - 1))) Then
+                            If Regex.IsMatch(s.Substring(i), "^UNION\b", RegexOptions.IgnoreCase) Then union = True
+                            Dim order = Regex.Match(s.Substring(i), "^ORDER\s+BY\b[^;()]*", RegexOptions.IgnoreCase)
+                            If union AndAlso order.Success Then
+                                Dim plain = Regex.Replace(order.Value, "\b\w+\.(?=\w)", "")
+                                s = s.Substring(0, i) & plain & s.Substring(i + order.Length)
+                                i += plain.Length - 1
+                            End If
+                        End If
+                End Select
+                i += 1
+            End While
+            Return s
         End Function
 
         ''' <summary>EXEC proc args becomes SELECT * FROM proc(args): the procedures are functions; @name= is named notation.</summary>
