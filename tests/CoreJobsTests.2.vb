@@ -151,4 +151,20 @@ Public Class CoreJobsMfgTests
         Assert.Equal({"B:10:12:7"}, ds.Tables("Matl").Rows.Cast(Of DataRow).Select(Function(r) $"{r("EntityID")}:{r("Qty")}:{r("QtyOnHand")}:{r("AvailableQty")}"))
         Assert.Equal({"A:5", "C:15"}, ds.Tables("MissTech").Rows.Cast(Of DataRow).Select(Function(r) $"{r("ComponentID")}:{CDbl(r("Qty"))}"))
     End Sub
+
+    ' J13: the output of a lot's last operation, posted again, replaces the lot it made before and no other.
+    <Fact>
+    Public Sub TheLastOperationsOutputReplacesOnlyTheLotItMadeBefore()
+        OneLot("InProc", "InProc")
+        Exec("INSERT INTO RouteDef (RouteID, MoveToWrhID, StoreAlways) VALUES (1, 3, 1)")
+        Exec("UPDATE OperationDetail SET RouteDefID = 1, Status = CASE ID WHEN 11 THEN 'Close' ELSE 'Started' END")
+        Exec("INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, EndTime) VALUES (1, 11, 10, '2026-03-02 10:00'), (2, 12, 10, '2026-03-04 15:30')")
+        ' Lot 77 came into warehouse 2 by a document numbered as operation 12; lot 78 is what operation 12 made before.
+        Exec("INSERT INTO LotMaster (LotMasterID, LotNo, EntityID, WarehouseMasterID, MfgLotID) VALUES (77, 'X', 'OIL', 2, NULL), (78, 'Y', 'PART', 3, 1)")
+        Exec("INSERT INTO WarehouseOperations (LotMasterID, SourceID, OperationCode, Qty) VALUES (77, 12, 'DeptRecv', 40), (78, 12, 'Manufac', 6)")
+        Assert.True(CommonDAL.OperDetailPosting(Ledger.Load("Manufacturing", "OperDetail", 12)))
+        Assert.Equal({"Close"}, Rows("SELECT Status FROM OperationDetail WHERE ID = 12"))
+        Assert.Equal({"77:OIL:2:DeptRecv:40", "PART:3:Manufac:10"}, Rows("SELECT CASE WHEN l.LotMasterID = 77 THEN '77:' ELSE '' END || l.EntityID, l.WarehouseMasterID, o.OperationCode, o.Qty FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID = l.LotMasterID ORDER BY 1"))
+    End Sub
+
 End Class
