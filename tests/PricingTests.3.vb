@@ -62,4 +62,14 @@ Public Class PricingTests3
         ' the database's look-up gives the same prices
         Assert.Equal({"22 Base", "11 Base"}, Rows("SELECT round(Price, 2), PriceSource FROM dbo.FindSalePrice(7, NULL, NULL, 'A1', 'BGN', '2024-03-01', 1, NULL, 1) UNION ALL SELECT round(Price, 2), PriceSource FROM dbo.FindSalePrice(NULL, 33, NULL, 'A1', 'BGN', '2024-03-01', 1, NULL, 1)"))
     End Sub
+    <Fact>
+    Public Sub SalesComparedWithThePartnersListPriceOfTheMainProduction()
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners; DELETE FROM Component; DELETE FROM PriceList2Component; DELETE FROM PriceListHeader")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName) VALUES (5, 'Cust'); INSERT INTO Component (ID, IsLion) VALUES ('P1', 0), ('L1', 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, PartnersID, Type) VALUES (3, 'Cust list', 5, 'S'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (3, 'P1', 10, '2024-01-01'), (3, 'L1', 10, '2024-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceNo, InvoiceDate, PartnersID, InvoiceType) VALUES (1, 'F1', '2024-03-05', 5, 'I'); INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityID, UnitPrice, Qty) VALUES (1, 1, 'P1', 12, 2), (2, 1, 'L1', 12, 1)")
+        Dim dt = TelrariaReports.SalesComparePriceListPrice(#2024-03-01#, #2024-03-31#, "m")
+        ' only the main production's line: 24 sold against 20 by the list
+        Assert.Equal({"P1 Cust list 10 20 4 0.2 1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r("EntityID")} {r("PriceListName")} {r("PriceListUnitPrice")} {r("PriceListAmount")} {r("AmountDiff")} {Math.Round(CDbl(r("PctDiff")), 6)} {r("HasDiff")}"))
+    End Sub
 End Class
