@@ -78,7 +78,7 @@ WHERE t.name<>'Component' and t.name<>'_nkpd2016' and t.name<>'JobPositions' and
         For Each drTables As DataRow In tbTables.Rows
           MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(drTables("query"), drComponent("ID").ToString(), newID & suffix)
         Next
-        MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("EXECUTE [exact].[UpdateOneCompCodeAndDescr] @PARAM0, @PARAM1, @PARAM2, @PARAM3, @PARAM4, @PARAM5, @PARAM6", newID, newID, drComponent("Description_Pref"), drComponent("DescriptionEng_Pref"), drComponent("Type"), "-", ", ")
+        MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("EXECUTE [exact].[UpdateOneCompCodeAndDescr] @PARAM0, @PARAM1, @PARAM2, @PARAM3, @PARAM4, @PARAM5, @PARAM6", newID & suffix, newID, drComponent("Description_Pref"), drComponent("DescriptionEng_Pref"), drComponent("Type"), "-", ", ")
       Next
 
       For Each drTables2 As DataRow In tbTables2.Rows

@@ -65,6 +65,18 @@ Public Class LorrobexTests2
     End Sub
 
     <Fact>
+    Public Sub RenamingAClassRenamesItsPartsTheirReferencesCodesAndFolder()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentAttr; DELETE FROM MfgLot; DELETE FROM LotMaster; DELETE FROM ComponentFolder WHERE ID=9200")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, ClassID, Type, Description_Pref) VALUES ('AB12', 'AB12', 2, 'Shaft'), ('AB12-03', 'AB12', 0, 'Shaft'); INSERT INTO ComponentFolder (ID, Name) VALUES (9200, 'AB12')")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, ComponentFinish) VALUES (1, 'AB12-03'), (2, 'X'); INSERT INTO LotMaster (LotMasterID, EntityID) VALUES (1, 'AB12')")
+        LorrobexCommon.UpdateComponentID("AB12", "CD34", True)
+        ' each part's code and description composed again, with its own prefixes and type
+        Assert.Equal({"CD34 CD34 CD34 Shaft 2", "CD34-03 CD34 CD34 Shaft 0"}, Rows("SELECT ID, ClassID, Name, Description, Type FROM Component ORDER BY 1"))
+        Assert.Equal({"1 CD34-03", "2 X"}, Rows("SELECT MfgLotID, ComponentFinish FROM MfgLot ORDER BY 1"))
+        Assert.Equal({"CD34 CD34"}, Rows("SELECT l.EntityID, f.Name FROM LotMaster l, ComponentFolder f WHERE f.ID=9200"))
+    End Sub
+
+    <Fact>
     Public Sub ReturningAMaterialAgainBooksItOnTheLotTheFirstReturnMade()
         db.Sql.ExecuteNonQuery("DELETE FROM LotMaster; DELETE FROM WarehouseOperations")
         LorrobexCommon.ReturnMaterial("M3", 3, "D", 57)
