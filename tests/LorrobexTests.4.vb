@@ -1,0 +1,41 @@
+Imports CustCommon
+Imports RKbaseCommon
+
+<Collection("db")>
+Public Class LorrobexTests4
+    Private ReadOnly db As Database
+
+    Public Sub New(db As Database)
+        Me.db = db
+    End Sub
+
+    Private Function Rows(sql As String) As String()
+        Return db.Sql.LoadDataTable(sql, False).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(v) If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString())))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub AMoveTicketGathersTheApprovedLotsPostsTheirContainerAndSendsThePartsToTheNextDepartment()
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader; DELETE FROM TimeCard; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgLot; DELETE FROM MfgOrder; DELETE FROM OperationDef; DELETE FROM WorkUnitGroups; DELETE FROM WorkUnits; DELETE FROM Component; DELETE FROM ComponentStructure")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, UnitCode) VALUES ('BAR', 'pc'), ('PART', 'pc'); INSERT INTO MfgOrder (MfgOrderID, MfgType) VALUES (100, 'M')")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, LotNo, LotQty, ComponentBegin, ComponentFinish) VALUES (1, '1', 10, 'BAR', 'PART'); INSERT INTO MfgOrder2MfgLot (MfgOrderID, MfgLotID, RunNo) VALUES (100, 1, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WorkUnitGroups (ID, DepartmentID) VALUES (50, 5); INSERT INTO WorkUnits (WorkUnitsID, DepartmentID) VALUES (6, 7); INSERT INTO OperationDef (OperationID, MachineGroupID, IsCoop, IsQC) VALUES (1, 50, 0, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, OperationID, RequiredQty, ProcessQty, MultValue, RouteType, IsOptional, EstWorkUnitsID) VALUES (11, 1, 1, 1, 10, 10, 1, 'M', 0, NULL), (12, 1, 2, 1, 10, 10, 1, 'M', 0, 6)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (EntityType, EntityID, UnitCode, Status, Date, DepartmentID, OperationCode, Qty, SignQty) VALUES ('Comp', 'BAR', 'pc', '1', '2024-01-05', 5, 'DeptRecv', 20, 20), ('Comp', 'PART', 'pc', '1', '2024-01-06', 99, 'Manufac', 5, 5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO FinalInspectionHeader (ID, OperationDetailID) VALUES (1, 11); INSERT INTO FinalInspectionRun (ID, FinalInspectionHeaderID, Status, GoodQty, RejectQty, ScrapQty, ParentID) VALUES (31, 1, 'APR', 4, 1, 0, 0), (32, 1, 'NEW', 3, 0, 0, 0)")
+        Dim header = db.Sql.LoadDataTable("SELECT ID, OperationDetailID FROM FinalInspectionHeader", False)
+        Dim runs = db.Sql.LoadDataTable("SELECT ID, Status, GoodQty, RejectQty, ScrapQty, ParentID FROM FinalInspectionRun", False)
+        CommonRes.GlobalSettings("QUALITY_DEPT") = 99
+        Try
+            db.Sql.BeginTransaction()
+            Assert.True(LorrobexCommon.Move(header, runs, 8))
+        Finally
+            CommonRes.GlobalSettings.Remove("QUALITY_DEPT")
+        End Try
+        Dim ticket = CInt(db.Sql.ExecuteScalar("SELECT ID FROM FinalInspectionRun WHERE Status='MVD'"))
+        ' the approved lot under the ticket; its 4 good and 1 rejected
+        Assert.Equal({$"31 {ticket}", "32 0"}, Rows("SELECT ID, ParentID FROM FinalInspectionRun WHERE ID IN (31, 32) ORDER BY 1"))
+        Assert.Equal({"5 4 1 8"}, Rows("SELECT RunQty, GoodQty, RejectQty, InspectedBy FROM FinalInspectionRun WHERE Status='MVD'"))
+        ' 4 bars drawn for the container; the 4 good parts out of QC into the next operation's department
+        Assert.Equal({"5 BAR -4", "7 PART 4", "99 PART -4"}, Rows($"SELECT DepartmentID, EntityID, sum(SignQty) FROM InventoryOperations WHERE ContainerID={ticket} OR SourceID={ticket} GROUP BY 1, 2 ORDER BY 1"))
+    End Sub
+End Class
