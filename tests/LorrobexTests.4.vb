@@ -38,4 +38,20 @@ Public Class LorrobexTests4
         ' 4 bars drawn for the container; the 4 good parts out of QC into the next operation's department
         Assert.Equal({"5 BAR -4", "7 PART 4", "99 PART -4"}, Rows($"SELECT DepartmentID, EntityID, sum(SignQty) FROM InventoryOperations WHERE ContainerID={ticket} OR SourceID={ticket} GROUP BY 1, 2 ORDER BY 1"))
     End Sub
+    <Fact>
+    Public Sub AnOperationsMaterialsAreRebuiltFromItsRoutesDefaults()
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgLot; DELETE FROM MfgOrder; DELETE FROM OperationDef; DELETE FROM WorkUnitGroups; DELETE FROM Component; DELETE FROM Materials; DELETE FROM OperationDefToRawMaterial")
+        db.Sql.ExecuteNonQuery("DELETE FROM RouteDef; DELETE FROM RouteDefToOperDef; DELETE FROM RouteDefStructure; DELETE FROM RouteDef2InComponent; DELETE FROM RouteDef2OutComponent")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, UnitCode) VALUES ('PART', 'pc'); INSERT INTO Materials (MaterialCode, UnitCode) VALUES ('OIL', 'l'), ('OLD', 'l')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WorkUnitGroups (ID, DepartmentID) VALUES (50, 5); INSERT INTO OperationDef (OperationID, Name, MachineGroupID, IsCoop, IsQC, SetupCount, TechnologicalScrap, Multiplication) VALUES (1, 'cut', 50, 0, 0, 0, 0, 1), (2, 'bend', 50, 0, 0, 0, 0, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDef (RouteID, Name, RouteType, Rank) VALUES (1, 'part', 'A', 1); INSERT INTO RouteDef2OutComponent (ID, RouteDefID, ComponentID) VALUES (1, 1, 'PART')")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDefToOperDef (ID, RouteDefID, OperDefID, Type) VALUES (10, 1, NULL, -1), (11, 1, 1, 0), (12, 1, 2, 0), (13, 1, NULL, 1); INSERT INTO RouteDefStructure (ID, RouteID, RouteDefOper1ID, RouteDefOper2ID) VALUES (11, 1, 10, 11), (12, 1, 11, 12), (13, 1, 12, 13)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDefToRawMaterial (ID, OperationDefID, MaterialCode, ExpenseRate) VALUES (1, 1, 'OIL', 0.5), (2, 2, 'OLD', 3)")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgOrder (MfgOrderID, MfgType) VALUES (100, 'M'); INSERT INTO MfgLot (MfgLotID, LotNo, LotQty, ComponentFinish) VALUES (1, '1', 10, 'PART'); INSERT INTO MfgOrder2MfgLot (MfgOrderID, MfgLotID, RunNo) VALUES (100, 1, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, OperationID, RequiredQty, ProcessQty, MultValue, RouteType, IsOptional) VALUES (11, 1, 1, 1, 10, 10, 1, 'M', 0), (12, 1, 2, 2, 10, 10, 1, 'M', 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetailToMatl (OperationDetailID, MaterialCode, ExpenseRate) VALUES (11, 'OLD', 1), (12, 'OLD', 2)")
+        LorrobexCommon.UpdateOperationDetailRawMaterials(11)
+        ' the first operation's default material in place of its own; the next operation keeps its own
+        Assert.Equal({"11 OIL 0.5", "12 OLD 2"}, Rows("SELECT OperationDetailID, MaterialCode, ExpenseRate FROM OperationDetailToMatl ORDER BY 1"))
+    End Sub
 End Class
