@@ -149,8 +149,9 @@ END $$;
 -- price from the details' source profile, else from the details' price list, the purchase lists (details
 -- with UsePurchasePrice) or the profile's sources in turn (price lists, delivery lists with their margin,
 -- the priced parts), else from the parent profile; then the details' corrections (percent and amount, not on
--- a price of the details' own list) and those of the warehouse's or partner's details. Price is in the
--- currency asked, for the unit asked (the component's without one); no price: no row.
+-- a price of the details' own list) and those of the warehouse's or partner's details (the sources valued
+-- from the books or from entity groups are left to PriceHelper). Price is in the currency asked, BaseUnitCode
+-- the unit asked (the component's without one); no price: no row.
 CREATE OR REPLACE FUNCTION dbo.FindSalePrice(p_profile integer, p_partner integer, p_wh integer, p_comp text, p_currency text,
   p_date timestamp, p_qty double precision, p_unit text, p_company integer)
 RETURNS TABLE (Price numeric, BasePrice numeric, CorrectionPercent numeric, CorrectionAmount numeric, Currency citext,
