@@ -29,6 +29,63 @@ Public Class LorrobexTests2
     End Sub
 
     <Fact>
+    Public Sub ARunFromAReceiptMovesThePartsFromTheOperationsDepartmentToQualityControl()
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader; DELETE FROM OperationDetail; DELETE FROM MfgLot; DELETE FROM WorkUnits; DELETE FROM MfgOrder2MfgLot")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, ComponentFinish) VALUES (70, 'F1'); INSERT INTO WorkUnits (WorkUnitsID, DepartmentID) VALUES (5, 30)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, EstWorkUnitsID) VALUES (701, 70, 1, NULL), (702, 70, 2, 5), (703, 70, 3, NULL)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (DepartmentID, EntityType, EntityID, Qty, SignQty) VALUES (30, 'Comp', 'F1', 10, 10)")
+        CommonRes.GlobalSettings("QUALITY_DEPT") = 99
+        Dim runID As Integer
+        Try
+            runID = CommonDAL.CreateFinalInspectionRun_FromReceipt(88, 702, 4)
+        Finally
+            CommonRes.GlobalSettings.Remove("QUALITY_DEPT")
+        End Try
+        ' out of department 30 after operation 701, into QC bound for operation 703
+        Assert.Equal({$"30 ManufacUsed -4 70 701 702 {runID}", $"99 Manufac 4 70 702 703 {runID}"},
+                     Rows("SELECT DepartmentID, OperationCode, SignQty, MfgLotID, SourceOperID, OperationDetailID, SourceID FROM InventoryOperations WHERE SourceID IS NOT NULL ORDER BY 1"))
+    End Sub
+
+    <Fact>
+    Public Sub ImportTableCopiesAnM2MTableAndThenOnlyItsNewRows()
+        db.Sql.ExecuteNonQuery("DELETE FROM Settings; DELETE FROM inonhd; DROP TABLE IF EXISTS exact.m2m_inonhd")
+        db.Sql.ExecuteNonQuery("INSERT INTO Settings (Name, Value) VALUES ('M2M', @PARAM0)", CommonRes.ConfigStr("Conn.ConnectionString"))
+        db.Sql.ExecuteNonQuery("INSERT INTO inonhd VALUES ('A', 'B1', 'RM', 10), ('B', 'B2', 'RM', 5)")
+        CommonRes.GlobalSettings = Nothing
+        Try
+            Assert.Equal(2, LorrobexCommon.ImportTable("inonhd", True, "", 0))
+            db.Sql.ExecuteNonQuery("INSERT INTO inonhd VALUES ('C', 'B1', 'RM', 1)")
+            ' without drop: the rows past the largest part number
+            Assert.Equal(1, LorrobexCommon.ImportTable("inonhd", False, "fpartno", 0))
+            Assert.Equal({"A B1 10", "B B2 5", "C B1 1"}, Rows("SELECT fpartno, fbinno, fonhand FROM exact.m2m_inonhd ORDER BY 1"))
+        Finally
+            db.Sql.ExecuteNonQuery("DELETE FROM Settings; DROP TABLE IF EXISTS exact.m2m_inonhd")
+            CommonRes.GlobalSettings = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RenamingAClassRenamesItsPartsTheirReferencesCodesAndFolder()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentAttr; DELETE FROM MfgLot; DELETE FROM LotMaster; DELETE FROM ComponentFolder WHERE ID=9200")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, ClassID, Type, Description_Pref) VALUES ('AB12', 'AB12', 2, 'Shaft'), ('AB12-03', 'AB12', 0, 'Shaft'); INSERT INTO ComponentFolder (ID, Name) VALUES (9200, 'AB12')")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, ComponentFinish) VALUES (1, 'AB12-03'), (2, 'X'); INSERT INTO LotMaster (LotMasterID, EntityID) VALUES (1, 'AB12')")
+        LorrobexCommon.UpdateComponentID("AB12", "CD34", True)
+        ' each part's code and description composed again, with its own prefixes and type
+        Assert.Equal({"CD34 CD34 CD34 Shaft 2", "CD34-03 CD34 CD34 Shaft 0"}, Rows("SELECT ID, ClassID, Name, Description, Type FROM Component ORDER BY 1"))
+        Assert.Equal({"1 CD34-03", "2 X"}, Rows("SELECT MfgLotID, ComponentFinish FROM MfgLot ORDER BY 1"))
+        Assert.Equal({"CD34 CD34"}, Rows("SELECT l.EntityID, f.Name FROM LotMaster l, ComponentFolder f WHERE f.ID=9200"))
+    End Sub
+
+    <Fact>
+    Public Sub ReturningAMaterialAgainBooksItOnTheLotTheFirstReturnMade()
+        db.Sql.ExecuteNonQuery("DELETE FROM LotMaster; DELETE FROM WarehouseOperations")
+        LorrobexCommon.ReturnMaterial("M3", 3, "D", 57)
+        LorrobexCommon.ReturnMaterial("M3", 3, "D", 57)
+        ' the new lot is open, so the second return replaces the first on it
+        Assert.Equal({"0 3"}, Rows("SELECT l.Closed, o.Qty FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID=l.LotMasterID"))
+    End Sub
+
+    <Fact>
     Public Sub MaterialDescriptionsAndCodesSpellTheDimensionsShapeGradeOptionsAndSpecification()
         db.Sql.ExecuteNonQuery("DELETE FROM StandartMaterialMaster; DELETE FROM StandartMaterialOptions; DELETE FROM StandartMaterialTypeOptions; DELETE FROM StandartMaterialType; DELETE FROM StandartMaterialSubType; DELETE FROM StandartMaterialAssortment; DELETE FROM StandartMaterialSpecification; DELETE FROM Materials")
         db.Sql.ExecuteNonQuery("INSERT INTO StandartMaterialType VALUES (1, 'Steel'); INSERT INTO StandartMaterialSubType (SubTypeID, Name) VALUES (4, 'A36'); INSERT INTO StandartMaterialAssortment VALUES (2, 'Flat'); INSERT INTO StandartMaterialSpecification VALUES (3, 'ASTM A6')")
@@ -79,6 +136,21 @@ As of date,Account,Balance type,Amount
 As of date,Account,Summary total,Amount,Item count
 10/02/2023,456,Total Checks Paid,999.00,9
 "
+
+    <Fact>
+    Public Sub CashStatementReadsTheChosenFileAndNothingOnCancel()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "lorrobex-cash.csv")
+        IO.File.WriteAllText(file, Statement.Replace(vbCrLf, vbLf).Replace(vbLf, Environment.NewLine))
+        Dim result As Boolean = True
+        Dialogs.Answering(DialogResult.Cancel, Sub() result = LorrobexCommon.LoadCashStatement(Nothing))
+        Assert.False(result)
+        result = True
+        Dialogs.ChoosingFile(file, DialogResult.OK, Sub() result = LorrobexCommon.LoadCashStatement(Nothing))
+        Assert.False(result)
+        ' a chosen file that is no statement fails in the reading
+        IO.File.WriteAllText(file, "no statement")
+        Assert.ThrowsAny(Of Exception)(Sub() Dialogs.ChoosingFile(file, DialogResult.OK, Sub() LorrobexCommon.LoadCashStatement(Nothing)))
+    End Sub
 
     <Fact>
     Public Sub BankStatementMarksThePaidChecksAndCloseChecksClosesThemWhenTheTotalsAgree()
