@@ -116,6 +116,57 @@ Public Class TransferIntegrationTests
         Assert.Equal(1L, db.Sql.ExecuteScalar("SELECT count(*) FROM SalesOrderHeader"))
     End Sub
 
+    ''' <summary>Runs ExcelOrder.Import as the user does: customer 601, the price list, PO-5; the sheet picked; the sheet's errors (then Cancel).</summary>
+    Private Function ImportSheet(sheet As String, priceList As String) As List(Of String)
+        Dim file = Path.Combine(dir, "order.csv")
+        IO.File.WriteAllText(file, sheet)
+        Dim errors As New List(Of String)
+        Dim picked As Boolean
+        Using answers As New DialogAnswers(file), t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub()
+                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible).ToList()
+                                       Dim all = AllControls(f).ToList()
+                                       If TypeOf f Is RKbaseControlLib.ParamPrompt Then
+                                           Dim lookups = all.OfType(Of RKbaseControlLib.RKbaseLookup)().ToList()
+                                           lookups(0).Text = "601"
+                                           lookups(1).Text = priceList
+                                           all.OfType(Of TextBox)().First().Text = "PO-5"
+                                           all.OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+                                       ElseIf TypeOf f Is RKbaseControlLib.frmImportExcel AndAlso Not picked Then
+                                           picked = True
+                                           all.OfType(Of Button)().First(Function(b) b.Text = "File...").PerformClick()
+                                           errors.AddRange(CType(f, RKbaseControlLib.frmImportExcel).Errors)
+                                           all.OfType(Of Button)().First(Function(b) b.Text = If(errors.Count = 0, "OK", "Cancel")).PerformClick()
+                                       ElseIf TypeOf f Is RKbaseControlLib.frmRep Then
+                                           f.Close()
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            Call New ExcelOrder().Import()
+        End Using
+        Return errors
+    End Function
+
+    Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x)))
+    End Function
+
+    <Fact>
+    Public Sub ImportTakesTheComponentsOfTheChosenPriceList()
+        AddCustomer()
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, PartnersID) VALUES (41, 'Own', 601), (42, 'Other', NULL)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceList2Component (PriceListID, ComponentID) VALUES (41, 'XO-1'), (42, 'XO-2')")
+        Dim sheet = "ComponentID;Qty" & vbLf & "XO-1;4" & vbLf & "XO-2;2" & vbLf
+
+        ' Only the components of the chosen price list pass; nothing is imported.
+        Assert.Equal({"Row 2, Продуктов код: 'XO-1' is not valid (PriceListPartnerComponentID;42)."}, ImportSheet(sheet, "42"))
+        Assert.Equal(0L, db.Sql.ExecuteScalar("SELECT count(*) FROM SalesOrderHeader"))
+        Assert.Empty(ImportSheet("ComponentID;Qty" & vbLf & "XO-1;4" & vbLf, "41"))
+        Assert.Equal({"XO-1:4:PO-5:31"}, Look.Rows(db, "SELECT d.ComponentID, r.ReleaseQty, h.CustomerPONo, h.DeliveryAddressID FROM SalesOrderHeader h JOIN SalesOrderDetail d ON d.SalesOrderHeaderID=h.SalesOrderHeaderID JOIN SalesOrderRelease r ON r.SalesOrderDetailID=d.SalesOrderDetailID"))
+    End Sub
+
     <Fact>
     Public Sub TheBriteTecMessagesReadThePartnersPriceListAndOrderUpdateAndWriteThePurchaseOrder()
         Dim pl = CType(New XmlSerializer(GetType(BriteTec.PLI.BriteTec_PriceList)).Deserialize(New StringReader(
