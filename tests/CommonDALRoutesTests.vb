@@ -71,6 +71,36 @@ Public Class CommonDALRoutesTests
         Assert.Equal(100, CommonDAL.GetProcessQtyByDefaultTechnology("RT-N", 99.5))
     End Sub
 
+    <Fact>
+    Public Sub RoutesDispatcherAddsARoutesHoursToTheLoadOfItsOwnCentresAndTellsTheStoppedShare()
+        db.Sql.ExecuteNonQuery("DELETE FROM WorkUnit2Group; DELETE FROM WorkUnits; DELETE FROM WorkUnitGroups; DELETE FROM OperationDefToSupplier; DELETE FROM OperationDetail; DELETE FROM MfgLot; DELETE FROM Departments WHERE DepartmentID=95")
+        db.Sql.ExecuteNonQuery("INSERT INTO Departments (DepartmentID, DepartmentName, Shifts) VALUES (95, 'Press shop', 2)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WorkUnitGroups (ID, DepartmentID, IsVendor) VALUES (60, 95, 0), (61, 95, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WorkUnits (WorkUnitsID, TempStopped, Status) VALUES (601, 1, 'A'), (602, 0, 'A'), (611, 0, 'A')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WorkUnit2Group (GroupID, WorkUnitsID, Preference) VALUES (60, 601, 1), (60, 602, 2), (61, 611, 1)")
+        ' Press (group 60): 30 s a piece, 45 min set-up; painting is done by the vendor centre 61.
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDef (OperationID, MachineGroupID, TimeToProcess, TimeToSetup, SetupCount, TechnologicalScrap, Multiplication) VALUES (9110, 60, 30, 45, 0, 0, 1), (9111, 61, 60, 10, 0, 0, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID) VALUES ('RT-W')")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDef (RouteID, Name, RouteType, Rank) VALUES (9010, 'W', 'M', 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDef2OutComponent (ID, RouteDefID, ComponentID) VALUES (9010, 9010, 'RT-W')")
+        AddGraph(9010, 9110, 9111)
+        ' 10 hours still to do on the presses in a lot in process.
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, LotStatus) VALUES (1, 'InProc'), (2, 'Closed')")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OperationID, Status, EstProdHrs) VALUES (1, 1, 9110, 'Ready', 10), (2, 2, 9110, NULL, 50)")
+
+        Dim route = New RouteMap("RT-W", 120).BaseRoutes(0)
+        Dim dispatcher As New RoutesDispatcher()
+        dispatcher.LoadWorkcenters()
+        dispatcher.LoadCurrentWorkLoad()
+        Assert.True(dispatcher.WorkCenters("61").IsVendor)
+        Assert.Equal(5.0, dispatcher.WorkCenters("60").WorkLoad)
+        Dim stopped As Double
+        ' 120 pieces × 30 s over 2 presses and 45 min set-up: 0.5 + 0.75 hours; 1 press of 2 stopped.
+        Assert.Equal(1.25, dispatcher.CalcRouteWorkload(route, stopped))
+        Assert.Equal(0.5, stopped)
+        Assert.Equal(5.0 / 2 + 1.25, dispatcher.CalcRouteSummaryWorkload(route, New List(Of Route), New List(Of Route), stopped))
+    End Sub
+
     Private Shared Function NewRun(runNo As Integer, begin As String, finish As String, qty As Double) As MfgRun
         Dim run As New MfgRun With {.RunNo = runNo, .ComponentBegin = begin, .ComponentFinish = finish}
         run.Orders.Add(New ArrayList From {7, runNo, qty, Date.Today}, 7)
