@@ -53,13 +53,16 @@ CREATE OR REPLACE VIEW vLotMasterQty AS
   SELECT l.*, coalesce((SELECT sum(o.SignQty) FROM WarehouseOperations o WHERE o.LotMasterID = l.LotMasterID), 0) AS Qty
   FROM LotMaster l;
 
--- A lot with its quantity, the date it came in (its first operation) and the state of its manufacturing lot.
+-- A lot with its quantity, the date it came in (its first operation), the state of its manufacturing lot and the
+-- sales order release that lot was made for (through its manufacturing order).
 CREATE OR REPLACE VIEW vLotMasterByDate AS
   SELECT l.LotMasterID, l.LotNo, l.EntityType, l.EntityID, l.WarehouseMasterID, l.MfgLotID, l.Closed, l.Quality, l.OTKStatus, l.Location,
          coalesce((SELECT sum(o.SignQty) FROM WarehouseOperations o WHERE o.LotMasterID = l.LotMasterID), 0) AS Qty,
          (SELECT min(o.Date) FROM WarehouseOperations o WHERE o.LotMasterID = l.LotMasterID) AS LotDate,
          m.LotStatus,
-         CASE WHEN m.LotStatus = 'InProc' THEN 1 ELSE 0 END AS IsInProc
+         CASE WHEN m.LotStatus = 'InProc' THEN 1 ELSE 0 END AS IsInProc,
+         (SELECT min(r.SalesOrderReleaseID) FROM MfgOrder2MfgLot ml JOIN MfgOrder2Release r ON r.MfgOrderID = ml.MfgOrderID
+          WHERE ml.MfgLotID = l.MfgLotID) AS SOReleaseID
   FROM LotMaster l LEFT JOIN MfgLot m ON m.MfgLotID = l.MfgLotID;
 
 -- An operation with the manufacturing order of its lot.
