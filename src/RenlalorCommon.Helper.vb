@@ -451,6 +451,7 @@ Partial Public Class RenlalorCommon
                     If QtyToWrite <= LotQty Then WriteQty = QtyToWrite Else WriteQty = LotQty
                     WHOper = New WHOperation()
                     WHOper.LotMasterID = CommonRes.GetInt(drLotMaster("LotMasterID"))
+                    WHOper.Qty = WriteQty
                     If ManufacDate <> Nothing Then WHOper.OperDate = ManufacDate Else WHOper.OperDate = GetServerDatePart()
                     WHOper.OperCode = "ManufacUsed"
                     WHOper.SourceID = OperationDetailID
@@ -490,6 +491,7 @@ Partial Public Class RenlalorCommon
                             If QtyToWrite <= LotQty Then WriteQty = QtyToWrite Else WriteQty = LotQty
                             WHOper = New WHOperation()
                             WHOper.LotMasterID = CommonRes.GetInt(drLotMaster("LotMasterID"))
+                            WHOper.Qty = WriteQty
                             If ManufacDate <> Nothing Then WHOper.OperDate = ManufacDate Else WHOper.OperDate = GetServerDatePart()
                             WHOper.OperCode = "ManufacUsed"
                             WHOper.SourceID = OperationDetailID
@@ -525,6 +527,7 @@ Partial Public Class RenlalorCommon
                         If QtyToWrite <= LotQty Then WriteQty = QtyToWrite Else WriteQty = LotQty
                         WHOper = New WHOperation()
                         WHOper.LotMasterID = CommonRes.GetInt(drLotMaster("LotMasterID"))
+                        WHOper.Qty = WriteQty
                         If ManufacDate <> Nothing Then WHOper.OperDate = ManufacDate Else WHOper.OperDate = GetServerDatePart()
                         WHOper.OperCode = "ManufacUsed"
                         WHOper.SourceID = OperationDetailID

@@ -77,4 +77,22 @@ Public Class RenlalorTests
         Assert.Equal({"211:L-A:S1:WHRecv:5", "212:L-B:S2:WHRecv:2", "213:L-A:S1:WHRecv:1"},
                      Look.Rows(db, "SELECT r.ReceiptToReleaseID, l.LotNo, l.EntityID, o.OperationCode, o.Qty FROM ReceiptToRelease r JOIN LotMaster l ON l.LotMasterID=r.LotMasterID JOIN WarehouseOperations o ON o.SourceID=r.ReceiptToReleaseID AND o.LotMasterID=l.LotMasterID ORDER BY 1"))
     End Sub
+    <Fact>
+    Public Sub ContainerPostingDrawsTheMaterialFromWhatTheLotsHeldThatDayAndStoresTheGoodParts()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgLotAddComp; DELETE FROM MfgLot; DELETE FROM RouteDef WHERE RouteID=5")
+        db.Sql.ExecuteNonQuery("DELETE FROM Component WHERE ID='RC-P'; DELETE FROM Materials WHERE MaterialCode='RC-M'")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, UnitCode) VALUES ('RC-P', 'pc'); INSERT INTO Materials (MaterialCode, UnitCode) VALUES ('RC-M', 'kg')")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDef (RouteID, MoveToWrhID, StoreAlways) VALUES (5, 4, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, LotNo, LotStatus, ComponentFinish) VALUES (1, '7', 'InProc', 'RC-P')")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, RouteDefID, RouteType, Status) VALUES (11, 1, 1, 5, 'M', 'Ready')")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetailToMatl (OperationDetailID, MaterialCode, ExpenseRate, IsBasic) VALUES (11, 'RC-M', 0.5, 1)")
+        ' Lot 32 held 40 on the day; what it gave out later doesn't count.
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, LotNo, EntityType, EntityID, WarehouseMasterID, Closed) VALUES (31, 'A', 'Mats', 'RC-M', 3, 0), (32, 'B', 'Mats', 'RC-M', 3, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Date, Qty, SignQty, Status) VALUES (31, 'Receipt', '2026-01-05', 20, 20, '1'), (32, 'Receipt', '2026-01-05', 40, 40, '1'), (32, 'Ship', '2026-01-09', 15, -15, '1')")
+
+        ' 90 good and 10 scrap pieces at 0.5 kg: 50 kg.
+        Assert.True(RenlalorCommon.ContainerPosting(Ledger.Load("Manufacturing", "OperDetail", 11), 7, 90, 10, 3, 0, #2026-01-06#, 0, False, "", 0))
+        Assert.Equal({"31:ManufacUsed:20:7", "32:ManufacUsed:30:7"}, Look.Rows(db, "SELECT LotMasterID, OperationCode, Qty, ContainerID FROM WarehouseOperations WHERE OperationCode='ManufacUsed' ORDER BY 1"))
+        Assert.Equal({"RC-P:4:1:Manufac:90:2026-01-06"}, Look.Rows(db, "SELECT l.EntityID, l.WarehouseMasterID, l.MfgLotID, o.OperationCode, o.Qty, o.Date FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID=l.LotMasterID WHERE l.LotMasterID NOT IN (31, 32)"))
+    End Sub
 End Class
