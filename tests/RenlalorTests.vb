@@ -95,4 +95,19 @@ Public Class RenlalorTests
         Assert.Equal({"31:ManufacUsed:20:7", "32:ManufacUsed:30:7"}, Look.Rows(db, "SELECT LotMasterID, OperationCode, Qty, ContainerID FROM WarehouseOperations WHERE OperationCode='ManufacUsed' ORDER BY 1"))
         Assert.Equal({"RC-P:4:1:Manufac:90:2026-01-06"}, Look.Rows(db, "SELECT l.EntityID, l.WarehouseMasterID, l.MfgLotID, o.OperationCode, o.Qty, o.Date FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID=l.LotMasterID WHERE l.LotMasterID NOT IN (31, 32)"))
     End Sub
+    <Fact>
+    Public Sub WHRequestPostShipsFirstFromTheLotMadeForTheReleaseThenFromTheOldest()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgOrder2Release")
+        db.Sql.ExecuteNonQuery("DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID) VALUES (8); INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID) VALUES ('8-1', 8)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty) VALUES ('8-1-1', '8-1', 12)")
+        ' Lot 42 was made by manufacturing lot 2 of the order for the release; lot 41 is older.
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgOrder2Release (MfgOrderID, SalesOrderReleaseID) VALUES (300, '8-1-1'); INSERT INTO MfgOrder2MfgLot (MfgOrderID, MfgLotID) VALUES (300, 2)")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID, Closed, OTKStatus, MfgLotID) VALUES (41, 'Comp', 'S1', 5, 0, 'APPROVED', NULL), (42, 'Comp', 'S1', 5, 0, 'APPROVED', 2)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Date, Qty, SignQty) VALUES (41, 'Receipt', '2024-01-02', 10, 10), (42, 'Manufac', '2024-03-02', 10, 10)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, ShippingListType, Date, WarehouseMasterID, GivenBy) VALUES (9, 'S', 'S', '2024-05-02', 5, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty, SalesOrderReleaseID) VALUES (91, 9, 'Comp', 'S1', 12, '8-1-1')")
+        Assert.True(New RenlalorCommon().WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 9)))
+        Assert.Equal({"42:SalesReq:-10:91", "41:SalesReq:-2:91"}, Look.Rows(db, "SELECT LotMasterID, OperationCode, SignQty, SourceID FROM WarehouseOperations WHERE SourceID IS NOT NULL ORDER BY WarehouseOperationID"))
+    End Sub
 End Class
