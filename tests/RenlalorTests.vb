@@ -110,4 +110,16 @@ Public Class RenlalorTests
         Assert.True(New RenlalorCommon().WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 9)))
         Assert.Equal({"42:SalesReq:-10:91", "41:SalesReq:-2:91"}, Look.Rows(db, "SELECT LotMasterID, OperationCode, SignQty, SourceID FROM WarehouseOperations WHERE SourceID IS NOT NULL ORDER BY WarehouseOperationID"))
     End Sub
+    <Fact>
+    Public Sub ReportPrices2GivesTheFoldersComponentsWithEachProfilesPriceAndTheCustomers()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentAttr; DELETE FROM ComponentEntityGroups; DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfile; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM Partners; DELETE FROM ComponentFolder WHERE ID IN (9103, 9104, 9105)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, ParentID) VALUES (9103, NULL), (9104, 9103), (9105, NULL)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode, FolderID) VALUES ('R2-A', 'Frame', 'pc', 9104), ('R2-C', 'Cover', 'pc', 9103), ('R2-B', 'Bolt', 'pc', 9105), ('X-A', 'Other', 'pc', 9104)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (1, 'Base', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, PriceQty, StartDate) VALUES (1, 'R2-A', 10, 1, '2024-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (8, 'Retail'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (8, 1, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PriceProfileID) VALUES (34, 8); INSERT INTO PriceProfileDetail (PartnersID, CorrectionPercent) VALUES (34, -50)")
+        Dim t = RenlalorCommon.Report_Prices2("R2-", 9103, Nothing, 34, Nothing, 1, #2024-03-01#, Nothing, Nothing, Nothing)
+        Assert.Equal("Retail", t.Columns("Price_8").Caption)
+        Assert.Equal({"R2-A:Frame:pc:5:10:BGN", "R2-C:Cover:pc:::BGN"}, t.Select("", "ID").Select(Function(r) String.Join(":", {"ID", "Description", "UnitCode", "CustomerPrice", "Price_8", "CurrencyID"}.Select(Function(c) r(c).ToString()))))
+    End Sub
 End Class
