@@ -63,6 +63,7 @@ Public Class RenlalorTests
         Assert.True(result)
         Assert.Equal("1 APPR 1,2 APPR 1", String.Join(",", db.Sql.LoadDataTable("SELECT SupplierInvoiceID || ' ' || SecurityStatus || ' ' || AcctApprovedBy FROM SupplierInvoiceMaster WHERE AcctApprovedOn IS NOT NULL ORDER BY 1", False).Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub
+
     <Fact>
     Public Sub ReceiptPostingPutsEachEntityAndVendorLotInItsOwnLot()
         db.Sql.ExecuteNonQuery("DELETE FROM ReceiptToRelease; DELETE FROM Receipt; DELETE FROM WarehouseOperations; DELETE FROM LotMaster")
@@ -77,6 +78,7 @@ Public Class RenlalorTests
         Assert.Equal({"211:L-A:S1:WHRecv:5", "212:L-B:S2:WHRecv:2", "213:L-A:S1:WHRecv:1"},
                      Look.Rows(db, "SELECT r.ReceiptToReleaseID, l.LotNo, l.EntityID, o.OperationCode, o.Qty FROM ReceiptToRelease r JOIN LotMaster l ON l.LotMasterID=r.LotMasterID JOIN WarehouseOperations o ON o.SourceID=r.ReceiptToReleaseID AND o.LotMasterID=l.LotMasterID ORDER BY 1"))
     End Sub
+
     <Fact>
     Public Sub ContainerPostingDrawsTheMaterialFromWhatTheLotsHeldThatDayAndStoresTheGoodParts()
         db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgLotAddComp; DELETE FROM MfgLot; DELETE FROM RouteDef WHERE RouteID=5")
@@ -95,6 +97,7 @@ Public Class RenlalorTests
         Assert.Equal({"31:ManufacUsed:20:7", "32:ManufacUsed:30:7"}, Look.Rows(db, "SELECT LotMasterID, OperationCode, Qty, ContainerID FROM WarehouseOperations WHERE OperationCode='ManufacUsed' ORDER BY 1"))
         Assert.Equal({"RC-P:4:1:Manufac:90:2026-01-06"}, Look.Rows(db, "SELECT l.EntityID, l.WarehouseMasterID, l.MfgLotID, o.OperationCode, o.Qty, o.Date FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID=l.LotMasterID WHERE l.LotMasterID NOT IN (31, 32)"))
     End Sub
+
     <Fact>
     Public Sub WHRequestPostShipsFirstFromTheLotMadeForTheReleaseThenFromTheOldest()
         db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgOrder2Release")
@@ -110,6 +113,7 @@ Public Class RenlalorTests
         Assert.True(New RenlalorCommon().WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 9)))
         Assert.Equal({"42:SalesReq:-10:91", "41:SalesReq:-2:91"}, Look.Rows(db, "SELECT LotMasterID, OperationCode, SignQty, SourceID FROM WarehouseOperations WHERE SourceID IS NOT NULL ORDER BY WarehouseOperationID"))
     End Sub
+
     <Fact>
     Public Sub ReportPrices2GivesTheFoldersComponentsWithEachProfilesPriceAndTheCustomers()
         db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentAttr; DELETE FROM ComponentEntityGroups; DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfile; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM Partners; DELETE FROM ComponentFolder WHERE ID IN (9103, 9104, 9105)")
