@@ -100,11 +100,11 @@ Namespace RKbaseCommon
 
         ''' <summary>
         ''' One set from several, each standing for its Amount: every dimension value gets as Weight its
-        ''' share of the amount of all the sets that have that dimension.
+        ''' share (its set's amount times its own weight in the set) of the amount of all the sets that have that dimension.
         ''' </summary>
         Public Shared Function SummarizeDimensions(ByVal sets As IEnumerable(Of JournalDetailAttributeCollection)) As JournalDetailAttributeCollection
             Dim res As New JournalDetailAttributeCollection With {.Amount = sets.Sum(Function(x) x.Amount)}
-            Dim pairs = sets.SelectMany(Function(x) x.Select(Function(a) New With {a, x.Amount}))
+            Dim pairs = sets.SelectMany(Function(x) x.Select(Function(a) New With {a, .Amount = x.Amount * a.Weight}))
             For Each g In pairs.GroupBy(Function(p) p.a.AttrID.ToUpperInvariant())
                 Dim total = g.Sum(Function(p) p.Amount)
                 For Each v In g.GroupBy(Function(p) p.a.Value)
