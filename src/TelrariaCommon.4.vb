@@ -238,6 +238,7 @@ Partial Public Class TelrariaCommon
 				If GetDbl(row("WrhBalDue")) > 0.01 AndAlso GetStr(row("EntityType")) <> "Mats" Then 'ne i vidovete s naturalni losove
 					Dim r As DataRow = Whds.DS.Tables("WarehouseRequestDetail").NewRow
 					r("EntityID") = row("EntityID")
+					r("EntityType") = row("EntityType")
 					r("Qty") = row("WrhBalDue")
 					' Grouped-component linking needs the column in both the cash-sale and request
 					' detail tables.
