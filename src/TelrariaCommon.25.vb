@@ -65,6 +65,7 @@ Partial Public Class TelrariaCommon
                             ' If the current user is one of them, status is "1". Otherwise it is
                             ' "0" and every keeper is warned.
                             chief = True
+                            dtEmplWH.Rows.Clear()
                             MSSqlHelper.GlobalMSSqlHelper.FillDataTable(dtEmplWH, "SELECT EmployeeID FROM WHEmplInCharge WHERE WHMasterID=@PARAM0", False, CommonRes.GetInt(row("WarehouseMasterID")))
                             For Each emplRow As DataRow In dtEmplWH.Rows
                                 If CommonRes.GetInt(emplRow("EmployeeID")) = CommonRes.CurrentUser.EmployeeID Then chief = False
@@ -73,7 +74,7 @@ Partial Public Class TelrariaCommon
                             LotHelper.CreateWHOperation(st)
                             If chief Then
                                 Dim warn As String
-                                warn = "Чака одобрение операция по изписване от склад '" & CommonRes.GetInt(row("WarehouseMasterID")) & "' за партида No " & CommonRes.GetInt(row("LotNo"))
+                                warn = "Чака одобрение операция по изписване от склад '" & CommonRes.GetInt(row("WarehouseMasterID")) & "' за партида No " & CommonRes.GetStr(row("LotNo"))
                                 For Each emplRow As DataRow In dtEmplWH.Rows
                                     WarningHelper.SendWarning(CommonDAL.WarningType.View, "LotMaster", "Warehouse", "LotMaster.LotMasterID", CommonRes.GetInt(emplRow("EmployeeID")), 0, True, 0, warn, CommonRes.GetInt(row("LotMasterID")))
                                 Next
