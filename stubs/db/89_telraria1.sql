@@ -1,0 +1,54 @@
+-- Stand-in for the ERP database objects of issue 11 (TelrariaCommon jobs J1-J21, survey G4): the per-component
+-- rebuild of the entity groups' components, the supplier invoice line's accounting amount.
+
+-- dbo.RebuildComponentEntityGroups(component, proposed): what EntityGroupHelper.RebuildEntityGroups runs after a
+-- component is saved (TelrariaCommon.38.vb). It rebuilds exact.ComponentEntityGroups of the component (every
+-- component when NULL) from the active groups of the active types: a group holds the component when the group's
+-- stored query (Query for accepted links, ProposedQuery for proposed ones; both when proposed is NULL) returns
+-- it. Groups filtering on other groups come after them. An accepted link of a unique type stays only when the
+-- component is in exactly one group of that type. Gives the number of links the component(s) now have.
+CREATE OR REPLACE FUNCTION dbo.RebuildComponentEntityGroups(p_component text, p_proposed integer)
+RETURNS integer LANGUAGE plpgsql AS $$
+DECLARE
+  flag integer;
+  g record;
+  q text;
+BEGIN
+  FOREACH flag IN ARRAY CASE WHEN p_proposed IS NULL THEN ARRAY[0, 1] ELSE ARRAY[p_proposed] END LOOP
+    DELETE FROM exact.ComponentEntityGroups ceg
+      WHERE (p_component IS NULL OR ceg.ComponentID = p_component) AND coalesce(ceg.IsProposed, 0) = flag
+        AND ceg.EntityGroupType IN (SELECT t.ID::text FROM exact.EntityGroupType t WHERE t.Status = 1)
+        AND ceg.EntityGroupID NOT IN (SELECT eg.ID FROM exact.EntityGroup eg WHERE eg.Status = 'ACTIVE');
+    FOR g IN
+      WITH RECURSIVE dep (ID, Lvl) AS (
+        SELECT eg.ID, 0 FROM exact.EntityGroup eg
+        UNION ALL
+        SELECT d.EntityGroupID, dep.Lvl + 1 FROM dep JOIN exact.EntityGroupDetail d ON d.FilterEntityGroupID = dep.ID WHERE dep.Lvl < 20)
+      SELECT eg.ID, eg.Type::text AS Type, CASE WHEN flag = 1 THEN eg.ProposedQuery ELSE eg.Query END AS Qry
+        FROM exact.EntityGroup eg JOIN exact.EntityGroupType t ON t.ID::text = eg.Type::text
+        WHERE eg.Status = 'ACTIVE' AND t.Status = 1
+        ORDER BY (SELECT max(Lvl) FROM dep WHERE dep.ID = eg.ID), eg.ID
+    LOOP
+      DELETE FROM exact.ComponentEntityGroups ceg
+        WHERE (p_component IS NULL OR ceg.ComponentID = p_component) AND coalesce(ceg.IsProposed, 0) = flag AND ceg.EntityGroupID = g.ID;
+      CONTINUE WHEN coalesce(g.Qry, '') = '';
+      -- The stored query is the one RebuildEntityGroupProposedQuery built: a folder scope opens it with ";WITH".
+      q := regexp_replace(g.Qry, '^((\s*--[^\n]*\n)*)\s*;\s*WITH\M', '\1WITH RECURSIVE', 'i');
+      EXECUTE format(E'INSERT INTO exact.ComponentEntityGroups (ComponentID, EntityGroupType, EntityGroupID, IsProposed)\n'
+                     'SELECT DISTINCT q.ID, $2, $3, $4 FROM (%s\n) q WHERE $1 IS NULL OR q.ID = $1', q)
+        USING p_component::citext, g.Type, g.ID, flag;
+    END LOOP;
+    IF flag = 0 THEN
+      DELETE FROM exact.ComponentEntityGroups ceg
+        WHERE (p_component IS NULL OR ceg.ComponentID = p_component) AND coalesce(ceg.IsProposed, 0) = 0
+          AND ceg.EntityGroupType IN (SELECT t.ID::text FROM exact.EntityGroupType t WHERE t.Status = 1 AND coalesce(t.IsUnique, 0) = 1)
+          AND (SELECT count(*) FROM exact.ComponentEntityGroups o WHERE o.ComponentID = ceg.ComponentID
+                 AND o.EntityGroupType = ceg.EntityGroupType AND coalesce(o.IsProposed, 0) = 0) > 1;
+    END IF;
+  END LOOP;
+  RETURN (SELECT count(*) FROM exact.ComponentEntityGroups ceg WHERE p_component IS NULL OR ceg.ComponentID = p_component);
+END $$;
+
+-- The supplier invoice line's amount as booked (in the company's currency), which CustomsEntryCounting spreads
+-- over the customs entry's quantity (TelrariaCommon.10.vb).
+ALTER TABLE SupplierInvoiceDetail ADD COLUMN IF NOT EXISTS AccAmount numeric;
