@@ -122,8 +122,6 @@ Namespace RKbaseCommon
             ' SQL Server takes a Boolean as a bit, and bit columns are integer here.
             If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is Char Then Return v.ToString()
-            ' SQL Server's bit: a Boolean goes as 1/0, as bit columns are integer here.
-            If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is UInteger OrElse TypeOf v Is UShort Then Return Convert.ToInt64(v)
             Return v
         End Function
@@ -141,8 +139,22 @@ Namespace RKbaseCommon
             End Using
         End Function
 
-        ''' <summary>Runs an SqlCommand built by the caller: its text and its named parameters.</summary>
+        ''' <summary>
+        ''' Runs an SqlCommand built by the caller: its text and its named parameters. A stored procedure is a
+        ''' function of that name here, given the input parameters by name; its OUTPUT parameters get the values
+        ''' of the same-named columns of the row it returns.
+        ''' </summary>
         Public Function ExecuteNonQuery(ByVal sqlCmd As SqlCommand) As Integer
+            If sqlCmd.CommandType = CommandType.StoredProcedure Then
+                Dim prms = sqlCmd.Parameters.Cast(Of SqlParameter).ToList()
+                Dim inputs = prms.Where(Function(p) p.Direction = ParameterDirection.Input OrElse p.Direction = ParameterDirection.InputOutput).ToList()
+                Dim row = LoadDataTable("SELECT * FROM " & sqlCmd.CommandText & "(" & String.Join(", ", inputs.Select(Function(p, i) p.ParameterName.TrimStart("@"c) & " => @PARAM" & i)) & ")",
+                                        False, inputs.Select(Function(p) p.Value).ToArray()).Rows.Cast(Of DataRow).FirstOrDefault()
+                For Each p In prms.Where(Function(x) x.Direction <> ParameterDirection.Input)
+                    If row IsNot Nothing AndAlso row.Table.Columns.Contains(p.ParameterName.TrimStart("@"c)) Then p.Value = row(p.ParameterName.TrimStart("@"c))
+                Next
+                Return -1
+            End If
             Using cmd As New NpgsqlCommand(SqlRewrite.ToPostgres(sqlCmd.CommandText), Conn(), mTrans)
                 For Each prm As SqlParameter In sqlCmd.Parameters
                     cmd.Parameters.AddWithValue(prm.ParameterName.TrimStart("@"c), ToDbValue(prm.Value))
@@ -169,6 +181,25 @@ Namespace RKbaseCommon
         Public Sub FillDataTable(ByVal dt As DataTable, ByVal sql As String, ByVal fillSchema As Boolean, ByVal ParamArray p() As Object)
             Using cmd = NewCommand(sql, p), da As New NpgsqlDataAdapter(cmd)
                 If fillSchema Then da.MissingSchemaAction = MissingSchemaAction.AddWithKey
+                ' SQL Server reports the columns of an outer-joined table as nullable, so neither their NOT NULL
+                ' nor a key holding one of them binds the rows (PostgreSQL gives the base table's).
+                Dim outerJoin = Regex.Matches(sql, "\b(LEFT|RIGHT|FULL)\s+(?:OUTER\s+)?JOIN\s+(?:\w+\.)?\[?(\w+)", RegexOptions.IgnoreCase).Cast(Of Match)().ToList()
+                If fillSchema AndAlso outerJoin.Count > 0 Then
+                    Dim all = outerJoin.Any(Function(m) Not m.Groups(1).Value.Equals("LEFT", StringComparison.OrdinalIgnoreCase))
+                    da.FillSchema(dt, SchemaType.Source)
+                    Using r = cmd.ExecuteReader(CommandBehavior.SchemaOnly Or CommandBehavior.KeyInfo)
+                        For Each s As DataRow In r.GetSchemaTable().Rows
+                            Dim c = dt.Columns(CStr(s("ColumnName")))
+                            If c Is Nothing OrElse Not (all OrElse outerJoin.Any(Function(m) m.Groups(2).Value.Equals(CStr(If(TypeOf s("BaseTableName") Is String, s("BaseTableName"), "")), StringComparison.OrdinalIgnoreCase))) Then Continue For
+                            If dt.PrimaryKey.Contains(c) Then dt.PrimaryKey = Nothing
+                            For Each u In dt.Constraints.OfType(Of UniqueConstraint)().Where(Function(x) x.Columns.Contains(c)).ToList()
+                                dt.Constraints.Remove(u)
+                            Next
+                            c.AllowDBNull = True
+                        Next
+                    End Using
+                    da.MissingSchemaAction = MissingSchemaAction.Add
+                End If
                 da.Fill(dt)
             End Using
             dt.ExtendedProperties("SelectSql") = sql
