@@ -78,6 +78,12 @@ Namespace RKbaseCommon
             If key <> "" AndAlso head.Table.Columns.Contains(key) AndAlso Not head.Table.Columns(key).AutoIncrement Then
                 head(key) = CommonRes.GetTableCounter(head.Table.TableName, mHelper.Connection, Nothing)
             End If
+            ' The form's defaults: the header table's column defaults (an invoice is of type 'I' until told otherwise).
+            If withDefaults Then
+                For Each c As DataRow In mHelper.LoadDataTable("SELECT column_name, column_default FROM information_schema.columns WHERE table_name = lower(@PARAM0) AND table_schema = ANY (current_schemas(false)) AND column_default IS NOT NULL AND column_default NOT LIKE 'nextval(%'", False, head.Table.TableName).Rows
+                    If head.Table.Columns.Contains(CStr(c(0))) AndAlso head.IsNull(CStr(c(0))) Then head(CStr(c(0))) = mHelper.ExecuteScalar("SELECT " & CStr(c(1)))
+                Next
+            End If
             DS.Tables(0).Rows.Add(head)
             Return True
         End Function

@@ -52,3 +52,45 @@ END $$;
 -- The supplier invoice line's amount as booked (in the company's currency), which CustomsEntryCounting spreads
 -- over the customs entry's quantity (TelrariaCommon.10.vb).
 ALTER TABLE SupplierInvoiceDetail ADD COLUMN IF NOT EXISTS AccAmount numeric;
+
+-- The cash-sale document the ERP hands to the cash-sale jobs (CreateInvoiceFromCashSales,
+-- CreateCreditMemoFromCashSalesReturn, CreateWHRequest; TelrariaCommon.4/.5): the sale, its lines, the sale a
+-- return refers to (RefCashSales) and the form's tax base (VIEW.DCBase, the form's own field).
+ALTER TABLE CashSales ADD COLUMN IF NOT EXISTS UNP citext, ADD COLUMN IF NOT EXISTS Notes citext,
+  ADD COLUMN IF NOT EXISTS VATPct numeric, ADD COLUMN IF NOT EXISTS VATAmount numeric, ADD COLUMN IF NOT EXISTS PaymentType citext,
+  ADD COLUMN IF NOT EXISTS TermsOfPayment citext, ADD COLUMN IF NOT EXISTS IsInstrument integer, ADD COLUMN IF NOT EXISTS RefCashSalesID integer;
+ALTER TABLE CashSalesDetail ADD COLUMN IF NOT EXISTS Qty numeric, ADD COLUMN IF NOT EXISTS UnitPriceNoVAT numeric,
+  ADD COLUMN IF NOT EXISTS DiscountPct numeric, ADD COLUMN IF NOT EXISTS DiscountAmt numeric, ADD COLUMN IF NOT EXISTS AmountNoVAT numeric,
+  ADD COLUMN IF NOT EXISTS WrhBalDue numeric, ADD COLUMN IF NOT EXISTS GroupedComponentQtyID integer;
+DELETE FROM FormTables WHERE Module = 'OrderProcessing' AND Form = 'CashSales';
+INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, CounterField) VALUES
+('OrderProcessing', 'CashSales', 1, 'CashSales', 'SELECT * FROM CashSales WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('OrderProcessing', 'CashSales', 2, 'CashSalesDetail', 'SELECT * FROM CashSalesDetail WHERE CashSalesID = CAST(@PARAM0 AS integer)', 'CashSalesID', NULL),
+('OrderProcessing', 'CashSales', 3, 'RefCashSales', 'SELECT * FROM CashSales WHERE ID = (SELECT RefCashSalesID FROM CashSales WHERE ID = CAST(@PARAM0 AS integer))', NULL, NULL),
+('OrderProcessing', 'CashSales', 4, 'VIEW', 'SELECT CAST(NULL AS numeric) AS DCBase', NULL, NULL);
+
+-- exact.fGetCashSalesWrhStatus(cash sale): how many of the sale's goods (lines other than Mats, by entity) its
+-- warehouse requests have not issued in full yet; 0 when all is issued (SetCashSalesWarehouseStatus, TC.31.vb).
+CREATE OR REPLACE FUNCTION exact.fGetCashSalesWrhStatus(p_id integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT count(*)::integer FROM (
+    SELECT d.EntityID, sum(d.Qty) AS Qty FROM CashSalesDetail d
+    WHERE d.CashSalesID = p_id AND coalesce(d.EntityType, '') <> 'Mats' GROUP BY d.EntityID) s
+  WHERE s.Qty - coalesce((SELECT sum(r.Qty) FROM WarehouseRequestDetail r
+                          JOIN WarehouseRequestHeader h ON h.WarehouseRequestHeaderID = r.WarehouseRequestHeaderID
+                          WHERE h.CashSalesID = p_id AND r.EntityID = s.EntityID), 0) > 0.0001 $$;
+
+-- The customs entry (import declaration) the ERP hands to CustomsEntryCounting (TelrariaCommon.10.vb): the
+-- header, its lines (each on a supplier invoice line) and the form's own fields (VIEW).
+ALTER TABLE CustomsEntryHeader ADD COLUMN IF NOT EXISTS Date timestamp, ADD COLUMN IF NOT EXISTS Type citext,
+  ADD COLUMN IF NOT EXISTS TransportDocID integer, ADD COLUMN IF NOT EXISTS DimGroupID integer, ADD COLUMN IF NOT EXISTS MainDimension citext,
+  ADD COLUMN IF NOT EXISTS TotalCustom numeric, ADD COLUMN IF NOT EXISTS TotalAmount numeric, ADD COLUMN IF NOT EXISTS VATAmount numeric;
+ALTER TABLE CustomsEntryDetail ADD COLUMN IF NOT EXISTS CustomsEntryHeaderID integer, ADD COLUMN IF NOT EXISTS ProdAccKey citext,
+  ADD COLUMN IF NOT EXISTS AddAmount numeric, ADD COLUMN IF NOT EXISTS Dimensions citext, ADD COLUMN IF NOT EXISTS EntityID citext;
+DELETE FROM FormTables WHERE Module = 'Purchasing' AND Form = 'CustomsEntry';
+INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, CounterField) VALUES
+('Purchasing', 'CustomsEntry', 1, 'CustomsEntryHeader', 'SELECT * FROM CustomsEntryHeader WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('Purchasing', 'CustomsEntry', 2, 'CustomsEntryDetail', 'SELECT * FROM CustomsEntryDetail WHERE CustomsEntryHeaderID = CAST(@PARAM0 AS integer) ORDER BY ID', 'CustomsEntryHeaderID', NULL),
+('Purchasing', 'CustomsEntry', 3, 'VIEW', 'SELECT CAST(NULL AS citext) AS Reference, CAST(NULL AS citext) AS ForwDeliveryAccKey', NULL, NULL);
+
+-- A new invoice is a plain invoice ('I') until its form or job says otherwise (CreateInvoiceFromCashSales).
+ALTER TABLE InvoiceMaster ALTER COLUMN InvoiceType SET DEFAULT 'I';
