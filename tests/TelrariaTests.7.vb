@@ -1,0 +1,122 @@
+Imports CustCommon
+Imports RKbaseCommon
+
+Partial Public Class TelrariaTests
+
+    ' ---- Issue 11: entity groups, cash sales, warehouse and postings (survey G4 J1-J21)
+
+    <Fact>
+    Public Sub RebuildEntityGroupsPutsASavedComponentInTheGroupsWhoseQueriesFindIt()
+        db.Sql.ExecuteNonQuery("DELETE FROM exact.ComponentEntityGroups; DELETE FROM exact.EntityGroup; DELETE FROM exact.EntityGroupType; DELETE FROM Component")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, ClassID) VALUES ('P1', 'BIKE'), ('P2', 'PART')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroupType (ID, Status, IsUnique) VALUES (1, 1, 1), (2, 1, 0)")
+        Dim bikes = "SELECT c.ID, 0 AS EntityGroupID FROM exact.Component c WHERE (UPPER(ISNULL(c.ClassID,''))=UPPER('BIKE'))"
+        Dim all = "SELECT c.ID, 0 AS EntityGroupID FROM exact.Component c WHERE (1=1)"
+        ' Type 1 is unique: P1 is in both its groups, so it keeps no accepted link there, only the proposed ones.
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroup (ID, Type, Status, Query, ProposedQuery) VALUES (20, 1, 'ACTIVE', @PARAM0, @PARAM0), (21, 1, 'ACTIVE', @PARAM1, @PARAM1), (22, 2, 'ACTIVE', @PARAM0, NULL)", bikes, all)
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentEntityGroups (ComponentID, EntityGroupType, EntityGroupID, IsProposed) VALUES ('P1', '2', 99, 0), ('P2', '1', 21, 0)")
+        Dim expected = "20 P1 1, 21 P1 1, 21 P2 0, 22 P1 0"
+        Dim sql = "SELECT EntityGroupID, ComponentID, IsProposed FROM exact.ComponentEntityGroups ORDER BY 1, 2, 3"
+        Call New EntityGroupHelper().RebuildEntityGroups("P1")
+        Dim until = Now.AddSeconds(20)
+        While Rows(sql) <> expected AndAlso Now < until
+            Threading.Thread.Sleep(100)
+        End While
+        Assert.Equal(expected, Rows(sql))
+    End Sub
+
+    <Fact>
+    Public Sub ReportDuplicateEntityGroupsListsTheComponentsInSeveralGroupsOfTheType()
+        db.Sql.ExecuteNonQuery("DELETE FROM exact.ComponentEntityGroups; DELETE FROM exact.EntityGroup; DELETE FROM exact.EntityGroupType; DELETE FROM exact.EntityGroupDetail; DELETE FROM exact.ComponentAttr; DELETE FROM Component")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Name, Description) VALUES ('P1', 'P1', 'Bike one'), ('P2', 'P2', 'Part two')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('P1', 'COLOR', 'Red')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroupType (ID, Status, IsUnique) VALUES (1, 1, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroup (ID, Type, Name, Status) VALUES (30, 1, 'Bikes', 'ACTIVE'), (31, 1, 'Red', 'ACTIVE'), (32, 1, 'Parts', 'ACTIVE')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroupDetail (EntityGroupID, ComponentID, AttrID, AttrValue, Condition) VALUES (30, 'P1', NULL, NULL, 'Y'), (31, NULL, 'COLOR', 'Red', 'Y'), (32, 'P2', NULL, NULL, 'Y')")
+        Dim dt As DataTable = TelrariaCommon.Report_DuplicateEntityGroups("1")
+        Assert.Equal("P1 Bike one 30 Bikes, P1 Bike one 31 Red", String.Join(", ", dt.Rows.Cast(Of DataRow).OrderBy(Function(r) CInt(r("EntityGroupID"))).Select(Function(r) $"{r("ID")} {r("Description")} {r("EntityGroupID")} {r("EntityGroupName")}")))
+    End Sub
+
+    <Fact>
+    Public Sub CreateInvoiceFromCashSalesInvoicesTheSaleLessItsAdvanceWithTheVatOfTheRest()
+        db.Sql.ExecuteNonQuery("DELETE FROM CashSales; DELETE FROM CashSalesDetail; DELETE FROM InvoiceToAdvance; DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM CustomerPayDetl")
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSales (ID, Type, CompanyID, WarehouseMasterID, PartnersID, VATPct, VATAmount, PaymentType) VALUES (301, 'SALE', 1, 5, 7, 20, 22, 'cash')")
+        ' The discount of the sale (12.00) holds VAT: 10.00 net.
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSalesDetail (CashSalesID, EntityType, EntityID, Qty, UnitPriceNoVAT, DiscountPct, DiscountAmt) VALUES (301, 'Comp', 'P1', 2, 50, 10, 12), (301, 'Comp', 'P2', 1, 30, 0, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceToAdvance (CashSalesID, AdvanceInvoiceID, InvoiceAmt) VALUES (301, 900, 10)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomerPayDetl (CustomerPayID, CashSalesID, Amount) VALUES (41, 301, 132)")
+        Dim ds = Doc("OrderProcessing", "CashSales", 301)
+        SetView(ds, {"DCBase", 110D})
+        Dim inv = TelrariaCommon.CreateInvoiceFromCashSales(ds, Sub(s, e) e.Handled = False)
+        Dim id = inv.SafeGet("InvoiceMaster", "InvoiceID")
+        Assert.Equal("100 20 130 КЕШ", Rows("SELECT InvoiceAmt, VATAmt, InvAmtPlusDisc, TermsCode FROM InvoiceMaster WHERE InvoiceID = @PARAM0", id))
+        Assert.Equal("P1 80, P2 30", Rows("SELECT EntityID, Amount FROM InvoiceDetail WHERE InvoiceID = @PARAM0 ORDER BY EntityID", id))
+        Assert.Equal(id & ", " & id, Rows("SELECT InvoiceID FROM InvoiceToAdvance WHERE CashSalesID = 301 UNION ALL SELECT InvoiceID FROM CustomerPayDetl WHERE CashSalesID = 301"))
+    End Sub
+
+    ''' <summary>A lot of an entity in a warehouse, with its stock received the given number of days ago.</summary>
+    Private Sub Lot(id As Integer, lotNo As String, entityID As String, warehouseID As Integer, qty As Decimal, daysAgo As Integer)
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, LotNo, EntityType, EntityID, WarehouseMasterID, OTKStatus, Closed) VALUES (@PARAM0, @PARAM1, 'Comp', @PARAM2, @PARAM3, 'APPROVED', 0)", id, lotNo, entityID, warehouseID)
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty, Date) VALUES (@PARAM0, 'Recv', @PARAM1, @PARAM1, @PARAM2)", id, qty, Day.AddDays(-daysAgo))
+    End Sub
+
+    <Fact>
+    Public Sub CreateWHRequestIssuesTheSaleFromItsLotsAndClosesItsWarehouseStatus()
+        db.Sql.ExecuteNonQuery("DELETE FROM CashSales; DELETE FROM CashSalesDetail; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM WarehouseOperations; DELETE FROM LotMaster")
+        Lot(801, "L-801", "P8", 5, 2, 9)
+        Lot(802, "L-802", "P8", 5, 5, 3)
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSales (ID, Type, WarehouseMasterID, PartnersID) VALUES (311, 'SALE', 5, 7)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSalesDetail (CashSalesID, EntityType, EntityID, Qty, WrhBalDue) VALUES (311, 'Comp', 'P8', 3, 3), (311, 'Mats', 'M1', 1, 1)")
+        Dim id = TelrariaCommon.CreateWHRequest(False, Doc("OrderProcessing", "CashSales", 311))
+        Assert.Equal("Comp P8 3", Rows("SELECT EntityType, EntityID, Qty FROM WarehouseRequestDetail WHERE WarehouseRequestHeaderID = @PARAM0", id))
+        ' The older lot first, then the rest from the next.
+        Assert.Equal("801 -2, 802 -1", Rows("SELECT LotMasterID, SignQty FROM WarehouseOperations WHERE OperationCode = 'Ship' ORDER BY LotMasterID"))
+        Assert.Equal(CStr(id) & " CLOSE", Rows("SELECT WarehouseRequestHeaderID, WarehouseStatus FROM CashSales WHERE ID = 311"))
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceCreateLotOperLetsEachLotsWarehouseKeepersApproveItsShipment()
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WHEmplInCharge; DELETE FROM Warnings")
+        Lot(811, "A-1", "Q1", 5, 4, 2)
+        Lot(812, "B-2", "Q2", 6, 4, 2)
+        ' The user (employee 1) keeps warehouse 5 only: the shipment from warehouse 6 waits for its keeper.
+        db.Sql.ExecuteNonQuery("INSERT INTO WHEmplInCharge (WHMasterID, EmployeeID) VALUES (5, 1), (6, 3)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceDate) VALUES (611, @PARAM0)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityType, EntityID, Qty) VALUES (6111, 611, 'Comp', 'Q1', 2), (6112, 611, 'Comp', 'Q2', 1)")
+        Assert.True(New TelrariaCommon().InvoiceCreateLotOper(Doc("OrderProcessing", "Invoice", 611)))
+        Assert.Equal("811 -2 1, 812 -1 0", Rows("SELECT LotMasterID, SignQty, Status FROM WarehouseOperations WHERE OperationCode = 'Ship' ORDER BY LotMasterID"))
+        Dim w = Rows("SELECT EmplID, Text FROM Warnings")
+        Assert.StartsWith("3 ", w)
+        Assert.EndsWith("партида No B-2", w)
+    End Sub
+
+    <Fact>
+    Public Sub CustomsEntryCountingBooksTheGoodsAtTheirInvoicesUnitValueAndTheDuty()
+        db.Sql.ExecuteNonQuery("DELETE FROM CustomsEntryDetail; DELETE FROM CustomsEntryHeader; DELETE FROM SupplierInvoiceDetail")
+        db.Sql.ExecuteNonQuery("UPDATE Company SET CustomAccKey = '4531', ImportVATAccKey = '401', MOSAccKey = '412'")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, Qty, AccAmount) VALUES (71, 4, 1000)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomsEntryHeader (ID, Date, Type, TotalCustom, TotalAmount, VATAmount) VALUES (51, @PARAM0, 'I', 30, 780, 156)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomsEntryDetail (ID, CustomsEntryHeaderID, InvoiceDetailID, Qty, ProdAccKey, CustomAmount, AddAmount, EntityID) VALUES (511, 51, 71, 3, '304', 30, 0, 'G1')")
+        Dim ds = Doc("Purchasing", "CustomsEntry", 51)
+        SetView(ds, {"Reference", "CE 51", "ForwDeliveryAccKey", "302"})
+        Assert.True(TelrariaCommon.CustomsEntryCounting(ds))
+        Assert.Equal("D 304 750, C 302 750, D 304 30, C 4531 30, C 401 936, D 412 780, D 4531 156, D 412 -780, C 401 -780", Journal("CustEntry", 51))
+        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM CustomsEntryHeader WHERE ID = 51"))
+    End Sub
+
+    <Fact>
+    Public Sub CustomerPayCountingWeighsThePaymentsDimensionsByTheInvoicesSplit()
+        db.Sql.ExecuteNonQuery("DELETE FROM CustomerPayDetl; DELETE FROM CustomerPay; DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, CustomerType) VALUES (7, 'I')")
+        ' An internal customer's invoice: 30 of goods (702) and 70 of other sales, MAN .70 / COM .30.
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceDate, PartnersID) VALUES (504, @PARAM0, 7)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceID, ProdAccKey, AmountBGN) VALUES (504, '702', 30), (504, '701', 70)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomerPay (CustomerPayID, PaymentDate, PaymentType, CompanyID, CustomerID) VALUES (72, @PARAM0, 'cash', 1, 7)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomerPayDetl (CustomerPayID, InvoiceID, Amount, IsReduction) VALUES (72, 504, 120, 0)")
+        Dim ds = Doc("OrderProcessing", "CustomerPay", 72)
+        SetView(ds, {"CashAccKey", "501", "ClientAccKey", "411", "ClientAmt", 120D, "ClientQty", 120D, "SupplierAmt", 0D, "SupplierQty", 0D, "BankAmt", 0D, "BankQty", 0D})
+        Assert.True(TelrariaCommon.CustomerPayCounting(ds))
+        Assert.Equal("COM 0.3, MAN 0.7", Rows("SELECT a.Value, a.Weight FROM GLJournalDetailAttr a JOIN GLJournalDetail d ON d.ID = a.GLJournalDetailID WHERE d.AccountKey = '411' ORDER BY a.Value"))
+    End Sub
+
+End Class
