@@ -119,4 +119,47 @@ Partial Public Class TelrariaTests
         Assert.Equal("COM 0.3, MAN 0.7", Rows("SELECT a.Value, a.Weight FROM GLJournalDetailAttr a JOIN GLJournalDetail d ON d.ID = a.GLJournalDetailID WHERE d.AccountKey = '411' ORDER BY a.Value"))
     End Sub
 
+    <Fact>
+    Public Sub WHRequestPostMovesAGivenLotToTheNewWarehouseAsANewLot()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM WarehouseOperations; DELETE FROM LotMaster")
+        Lot(821, "T-821", "P9", 5, 6, 4)
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, WarehouseMasterID, NewWarehouseMasterID, GivenBy) VALUES (92, 'T', @PARAM0, 5, 6, 1)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty, LotMasterID) VALUES (921, 92, 'Comp', 'P9', 4, 821)")
+        Assert.True(New TelrariaCommon().WHRequestPost(Doc("Warehouse", "WarehouseRequest", 92)))
+        Assert.Equal("5 2, 6 4", Rows("SELECT WarehouseMasterID, Qty FROM vLotMasterByDate WHERE EntityID = 'P9' ORDER BY 1"))
+    End Sub
+
+    <Fact>
+    Public Sub SupplInvoiceCountingPostsTheSupplierTheVatAndTheGoods()
+        db.Sql.ExecuteNonQuery("DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster; DELETE FROM SupplierInvoiceToProform")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, CountingType, InvoiceType, CompanyID, InvoiceDate) VALUES (81, 'BG', 'I', 1, @PARAM0)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, SupplierInvoiceID, ProdAccKey, AmountBGN, Qty, IsTransport, EntityID) VALUES (811, 81, '302', 100, 5, 0, 'M1')")
+        Dim ds = Doc("Purchasing", "SupplierInvoice", 81)
+        SetView(ds, {"Reference", "F 81", "SupplAccKey", "401", "SupplAmtCt", 120D, "SupplQtyCt", 120D, "VATAmtDCBG", 20D})
+        Assert.True(TelrariaCommon.SupplInvoiceCounting(ds))
+        Assert.Equal("C 401 120, D 4531 20, D 302 100", Journal("SupplInv", 81))
+        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = 81"))
+    End Sub
+
+    <Fact>
+    Public Sub ProtocolCountingMovesTheVatOfAProtocolToTheCashAccountingVatAccount()
+        db.Sql.ExecuteNonQuery("DELETE FROM AccProtocolDetail; DELETE FROM AccProtocol")
+        db.Sql.ExecuteNonQuery("UPDATE Company SET CAPurchaseVatAccKey = '401'")
+        db.Sql.ExecuteNonQuery("INSERT INTO AccProtocol (ID, Type, Date, VATAmount) VALUES (4, 'PCA', @PARAM0, 40)", Day)
+        Assert.True(TelrariaCommon.ProtocolCounting(Doc("Accounting", "Protocol", 4)))
+        Assert.Equal("D 4531 40, C 401 40", Journal("Protocol", 4))
+        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM AccProtocol WHERE ID = 4"))
+    End Sub
+
+    <Fact>
+    Public Sub SupplInvAmtPostInvoiceClosesAPaidSupplierInvoice()
+        db.Sql.ExecuteNonQuery("DELETE FROM SupplierPayDetl; DELETE FROM SupplierPay; DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, InvoiceType, InvoiceAmt, VATAmt, InvAmtPlusDisc, PaymentStatus) VALUES (82, 'I', 100, 20, 100, 'OPEN'), (83, 'I', 100, 20, 100, 'OPEN')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierPay (SupplierPayID, PaymentDate) VALUES (62, @PARAM0)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierPayDetl (SupplierPayID, SupplierInvoiceID, Amount) VALUES (62, 82, 120), (62, 83, 119.5)")
+        Assert.True(New TelrariaCommon().SupplInvAmtPostInvoice(Doc("Purchasing", "SupplierInvoice", 82)))
+        Assert.True(New TelrariaCommon().SupplInvAmtPostInvoice(Doc("Purchasing", "SupplierInvoice", 83)))
+        Assert.Equal("82 CLOSE, 83 OPEN", Rows("SELECT SupplierInvoiceID, PaymentStatus FROM SupplierInvoiceMaster ORDER BY 1"))
+    End Sub
+
 End Class
