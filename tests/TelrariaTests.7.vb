@@ -54,6 +54,21 @@ Partial Public Class TelrariaTests
         Assert.Equal(id & ", " & id, Rows("SELECT InvoiceID FROM InvoiceToAdvance WHERE CashSalesID = 301 UNION ALL SELECT InvoiceID FROM CustomerPayDetl WHERE CashSalesID = 301"))
     End Sub
 
+    <Fact>
+    Public Sub CreateCreditMemoFromCashSalesReturnCreditsTheReturnedLinesAgainstTheSalesInvoice()
+        db.Sql.ExecuteNonQuery("DELETE FROM CashSales; DELETE FROM CashSalesDetail; DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM CustomerPayDetl")
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSales (ID, Type, InvoiceID) VALUES (301, 'SALE', 700)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSales (ID, Type, RefCashSalesID, CompanyID, WarehouseMasterID, PartnersID, VATPct, VATAmount, PaymentType) VALUES (302, 'REVERSE', 301, 1, 5, 7, 20, 9, 'POS')")
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSalesDetail (CashSalesID, EntityType, EntityID, Qty, UnitPriceNoVAT, AmountNoVAT) VALUES (302, 'Comp', 'P1', 1, 50, 45)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomerPayDetl (CustomerPayID, CashSalesID, Amount) VALUES (42, 302, -54)")
+        Dim ds = Doc("OrderProcessing", "CashSales", 302)
+        SetView(ds, {"DCBase", 45D})
+        Dim id = TelrariaCommon.CreateCreditMemoFromCashSalesReturn(ds, Sub(s, e) e.Handled = False, 42).SafeGet("InvoiceMaster", "InvoiceID")
+        Assert.Equal("C 700 45 9 50 ПОС", Rows("SELECT InvoiceType, CDMemoInvoiceID, InvoiceAmt, VATAmt, InvAmtPlusDisc, TermsCode FROM InvoiceMaster WHERE InvoiceID = @PARAM0", id))
+        Assert.Equal("P1 45 45", Rows("SELECT EntityID, Amount, AmountBGN FROM InvoiceDetail WHERE InvoiceID = @PARAM0", id))
+        Assert.Equal(CStr(id), Rows("SELECT InvoiceID FROM CustomerPayDetl WHERE CustomerPayID = 42"))
+    End Sub
+
     ''' <summary>A lot of an entity in a warehouse, with its stock received the given number of days ago.</summary>
     Private Sub Lot(id As Integer, lotNo As String, entityID As String, warehouseID As Integer, qty As Decimal, daysAgo As Integer)
         db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, LotNo, EntityType, EntityID, WarehouseMasterID, OTKStatus, Closed) VALUES (@PARAM0, @PARAM1, 'Comp', @PARAM2, @PARAM3, 'APPROVED', 0)", id, lotNo, entityID, warehouseID)
