@@ -119,28 +119,52 @@ Public Class CoreJobsMfgTests
         Exec("INSERT INTO Component (ID, UnitCode) VALUES ('BAR', 'pc'), ('PART', 'pc')")
         Exec("INSERT INTO WorkUnitGroups (ID, DepartmentID) VALUES (50, 5)")
         Exec("INSERT INTO OperationDef (OperationID, Name, MachineGroupID, IsCoop, IsQC, SetupCount, TechnologicalScrap, Multiplication) VALUES (1, 'cut', 50, 0, 0, 0, 0, 1), (2, 'bend', 50, 0, 0, 0, 0, 1)")
-        Exec("INSERT INTO RouteDef (RouteID, Name, RouteType, Rank) VALUES (1, 'part', 'A', 1)")
-        Exec("INSERT INTO RouteDef2OutComponent (ID, RouteDefID, ComponentID) VALUES (1, 1, 'PART')")
+        Exec("INSERT INTO RouteDef (RouteID, Name, RouteType, Rank) VALUES (1, 'part', 'M', 1)")
+        Exec("INSERT INTO RouteDef2OutComponent (ID, RouteDefID, ComponentID) VALUES (1, 1, 'PART'); INSERT INTO RouteDef2InComponent (ID, RouteDefID, ComponentID) VALUES (1, 1, 'BAR')")
         Exec("INSERT INTO RouteDefToOperDef (ID, RouteDefID, OperDefID, Type) VALUES (10, 1, NULL, -1), (11, 1, 1, 0), (12, 1, 2, 0), (13, 1, NULL, 1)")
         Exec("INSERT INTO RouteDefStructure (ID, RouteID, RouteDefOper1ID, RouteDefOper2ID) VALUES (11, 1, 10, 11), (12, 1, 11, 12), (13, 1, 12, 13)")
-        Exec("INSERT INTO MfgOrder (MfgOrderID, MfgType, EntityID, OrderStatus) VALUES (100, 'A', 'PART', NULL)")
+        Exec("INSERT INTO MfgOrder (MfgOrderID, MfgType, EntityID, OrderStatus) VALUES (100, 'M', 'PART', NULL)")
         Dim map As New RouteMap("PART", 12)
         Dim runs As New RKbaseCommon.CommonRes.RKbaseDictionary
         map.GetRunsComponents(map.BaseRoutes(0), runs)
         Dim routes As New RKbaseCommon.CommonRes.RKbaseDictionary
         routes.Add(runs, 100)
         CommonDAL.CreateMfgLots2(New ArrayList From {Ledger.Load("Manufacturing", "MfgOrder", 100, "DueDate", Date.Today)}, routes)
-        Assert.Equal({":PART:12"}, Rows("SELECT ComponentBegin, ComponentFinish, LotQty FROM MfgLot"))
+        Assert.Equal({"BAR:PART:12"}, Rows("SELECT ComponentBegin, ComponentFinish, LotQty FROM MfgLot"))
         Assert.Equal({"100:1"}, Rows("SELECT m.MfgOrderID, m.RunNo FROM MfgOrder2MfgLot m JOIN MfgLot l ON l.MfgLotID = m.MfgLotID"))
         Assert.Equal({"1:1:12:Active", "2:2:12:"}, Rows("SELECT OrderNum, OperationID, ProcessQty, Status FROM OperationDetail ORDER BY OrderNum"))
     End Sub
 
     ' J17
     <Fact>
-    Public Sub RawMaterialsOfAComponentListItAndItsBoughtPartsForEveryPlaceInItsTree()
-        Exec("INSERT INTO Component (ID, Description, UnitCode, SupplierID) VALUES ('A', 'a', 'pc', NULL), ('B', 'b', 'pc', NULL), ('S', 's', 'kg', 7)")
-        Exec("INSERT INTO ComponentStructure (ID, ParentID, ChildID, Quantity) VALUES (1, 'A', 'B', 2), (2, 'A', 'S', 0.5), (3, 'B', 'S', 3)")
-        Dim ds = CommonDAL.GetCompRawMatl("A", 4, True, False)
-        Assert.Equal({"A:4:True", "S:2:False", "S:24:False"}, ds.Tables("RawMaterial").Rows.Cast(Of DataRow).OrderBy(Function(r) $"{r("EntityID")}{CDbl(r("Qty")):000}").Select(Function(r) $"{r("EntityID")}:{r("Qty")}:{CommonRes.GetBool(r("IsMaster"))}"))
+    Public Sub ASalesOrdersMaterialsListBoughtComponentsWithTheirStockAndComponentsWithoutRoute()
+        Exec("INSERT INTO Component (ID, Name, UnitCode, SupplierID) VALUES ('A', 'a', 'pc', NULL), ('B', 'b', 'pc', 7), ('C', 'c', 'pc', NULL)")
+        Exec("INSERT INTO ComponentStructure (ID, ParentID, ChildID, Quantity) VALUES (1, 'A', 'B', 2), (2, 'A', 'C', 3)")
+        Exec("INSERT INTO SalesOrderHeader (SalesOrderHeaderID) VALUES (10)")
+        Exec("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, ComponentID, EntityType) VALUES ('10-1', 10, 'A', 'Comp')")
+        Exec("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty) VALUES ('10-1-1', '10-1', 4), ('10-1-2', '10-1', 1)")
+        Exec("INSERT INTO LotMaster (LotMasterID, EntityID, EntityType) VALUES (1, 'B', 'Comp')")
+        Exec("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty) VALUES (1, 'WHRecv', 12)")
+        Exec("INSERT INTO ProductAllocations (EntityType, EntityID, Qty) VALUES ('Comp', 'B', 5)")
+        Dim ds = CommonDAL.CalcSOMaterials(10)
+        ' 5 pieces of A: 10 of B (12 in stock, 5 of them reserved); A and C have no route.
+        Assert.Equal({"B:10:12:7"}, ds.Tables("Matl").Rows.Cast(Of DataRow).Select(Function(r) $"{r("EntityID")}:{r("Qty")}:{r("QtyOnHand")}:{r("AvailableQty")}"))
+        Assert.Equal({"A:5", "C:15"}, ds.Tables("MissTech").Rows.Cast(Of DataRow).Select(Function(r) $"{r("ComponentID")}:{CDbl(r("Qty"))}"))
     End Sub
+
+    ' J13: the output of a lot's last operation, posted again, replaces the lot it made before and no other.
+    <Fact>
+    Public Sub TheLastOperationsOutputReplacesOnlyTheLotItMadeBefore()
+        OneLot("InProc", "InProc")
+        Exec("INSERT INTO RouteDef (RouteID, MoveToWrhID, StoreAlways) VALUES (1, 3, 1)")
+        Exec("UPDATE OperationDetail SET RouteDefID = 1, Status = CASE ID WHEN 11 THEN 'Close' ELSE 'Started' END")
+        Exec("INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, EndTime) VALUES (1, 11, 10, '2026-03-02 10:00'), (2, 12, 10, '2026-03-04 15:30')")
+        ' Lot 77 came into warehouse 2 by a document numbered as operation 12; lot 78 is what operation 12 made before.
+        Exec("INSERT INTO LotMaster (LotMasterID, LotNo, EntityID, WarehouseMasterID, MfgLotID) VALUES (77, 'X', 'OIL', 2, NULL), (78, 'Y', 'PART', 3, 1)")
+        Exec("INSERT INTO WarehouseOperations (LotMasterID, SourceID, OperationCode, Qty) VALUES (77, 12, 'DeptRecv', 40), (78, 12, 'Manufac', 6)")
+        Assert.True(CommonDAL.OperDetailPosting(Ledger.Load("Manufacturing", "OperDetail", 12)))
+        Assert.Equal({"Close"}, Rows("SELECT Status FROM OperationDetail WHERE ID = 12"))
+        Assert.Equal({"77:OIL:2:DeptRecv:40", "PART:3:Manufac:10"}, Rows("SELECT CASE WHEN l.LotMasterID = 77 THEN '77:' ELSE '' END || l.EntityID, l.WarehouseMasterID, o.OperationCode, o.Qty FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID = l.LotMasterID ORDER BY 1"))
+    End Sub
+
 End Class
