@@ -49,8 +49,20 @@ Module Program
                 Show(result)
                 If TypeOf result Is Boolean AndAlso CBool(result) Then dsm.Save()
         End Select
+        WaitForBackgroundWork()
         Return 0
     End Function
+
+    ''' <summary>The ERP stays open while work a job started in the background goes on: so does the example (a minute at most).</summary>
+    Private Sub WaitForBackgroundWork()
+        Dim max, free, io As Integer
+        Threading.ThreadPool.GetMaxThreads(max, io)
+        For i = 1 To 1200
+            Threading.ThreadPool.GetAvailableThreads(free, io)
+            If free = max Then Return
+            Threading.Thread.Sleep(50)
+        Next
+    End Sub
 
     Private Function FindType(name As String) As Type
         Return If(Library.GetType(name), Library.GetType("CustCommon." & name))
@@ -101,7 +113,7 @@ Module Program
     Private Function Arg(value As Object, type As Type) As Object
         If type.IsByRef Then type = type.GetElementType()
         If type.IsEnum Then Return [Enum].Parse(type, CStr(value), True)
-        If Nullable.GetUnderlyingType(type) IsNot Nothing AndAlso Equals(value, "") Then Return Nothing
+        If (Nullable.GetUnderlyingType(type) IsNot Nothing OrElse Not (type.IsValueType OrElse type Is GetType(String))) AndAlso Equals(value, "") Then Return Nothing
         If type Is GetType(Object) OrElse type.IsInstanceOfType(value) Then Return value
         Return Convert.ChangeType(value, If(Nullable.GetUnderlyingType(type), type), Globalization.CultureInfo.InvariantCulture)
     End Function
