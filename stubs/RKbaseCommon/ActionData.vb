@@ -107,13 +107,14 @@ Namespace RKbaseCommon
             MyBase.New(prompt, type)
         End Sub
 
-        Public Shadows Function GetValue() As T
-            Return If(mValue Is Nothing OrElse IsDBNull(mValue), Nothing, CType(mValue, T))
+        ''' <summary>The value; unset, T's default (Nothing for a nullable T, which callers assign as 0).</summary>
+        Public Shadows Function GetValue() As Object
+            Return If(mValue Is Nothing OrElse IsDBNull(mValue), CObj(CType(Nothing, T)), CType(mValue, T))
         End Function
 
         Public Property Value As T
             Get
-                Return GetValue()
+                Return CType(GetValue(), T)
             End Get
             Set(value As T)
                 mValue = value
