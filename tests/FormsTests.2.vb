@@ -55,4 +55,32 @@ Partial Public Class FormsTests
             Assert.Equal({#2/1/2024#, #2/29/2024#}, {f.DateFrom, f.DateTo})
         End Using
     End Sub
+
+    <Fact>
+    Public Sub FolderEditorEditsTheCategoryPropertiesFromTheTreeMenu()
+        db.Sql.ExecuteNonQuery("DELETE FROM ProductCategory")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, ParentID, Name, NameBG, Code) VALUES (1, NULL, 'Aluminium', 'Алуминий', 'AL')")
+        Using f As New frmFolderEditor With {.TreeName = "ProductCategory"}
+            f.Show()
+            Application.DoEvents()
+            Dim tree = Find(Of RKbaseControlLib.ctlFolderTree)(f, "treeFolder")
+            tree.SelectedID = 1
+            Dim properties = tree.ContextMenuStrip.Items.Cast(Of ToolStripItem).Single(Function(i) i.Text = "Properties")
+            Assert.True(properties.Available)
+            UserAnswers.Answering(AddressOf properties.PerformClick,
+                                  Sub(d)
+                                      Dim texts = TextBoxes(d).ToList()
+                                      Assert.Equal({"AL", "Алуминий", "", ""}, texts.Select(Function(b) b.Text))
+                                      texts(0).Text = "ALU" : texts(2).Text = "Profiles"
+                                      d.AcceptButton.PerformClick()
+                                  End Sub)
+            f.Close()
+        End Using
+        Dim row = db.Sql.LoadDataTable("SELECT Code, NameBG, Description, Name FROM ProductCategory WHERE ID=1").Rows(0)
+        Assert.Equal({"ALU", "Алуминий", "Profiles", "Aluminium"}, row.ItemArray.Select(Function(v) CStr(v)))
+    End Sub
+
+    Private Shared Function TextBoxes(c As Control) As IEnumerable(Of TextBox)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) If(TypeOf x Is TextBox, {CType(x, TextBox)}, TextBoxes(x)))
+    End Function
 End Class

@@ -2,7 +2,7 @@
 ' folder table (TableName; FieldID, FieldParentID, FieldName), read through
 ' RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper. Adding, renaming and deleting a folder write to that table
 ' (a new folder's ID is the table's own identity); its context menu offers those and, when
-' PropertyMenuVisible, "Properties", which raises PropertyMenuClicked.
+' PropertyMenuVisible (the default), "Properties", which raises PropertyMenuClicked.
 Imports System.Windows.Forms
 
 Namespace RKbaseControlLib
@@ -28,17 +28,17 @@ Namespace RKbaseControlLib
             mMenu.Items.Add("New folder", Nothing, Sub() AddNewFolderClick())
             mMenu.Items.Add("Rename", Nothing, Sub() RenameFolderClick())
             mMenu.Items.Add("Delete", Nothing, Sub() DeleteFolderClick())
-            mPropertyItem = New ToolStripMenuItem("Properties", Nothing, Sub() RaiseEvent PropertyMenuClicked(Me)) With {.Visible = False}
+            mPropertyItem = New ToolStripMenuItem("Properties", Nothing, Sub() RaiseEvent PropertyMenuClicked(Me))
             mMenu.Items.Add(mPropertyItem)
             ContextMenuStrip = mMenu
         End Sub
 
         Public Property PropertyMenuVisible As Boolean
             Get
-                Return mPropertyItem.Visible
+                Return mPropertyItem.Available
             End Get
             Set(ByVal value As Boolean)
-                mPropertyItem.Visible = value
+                mPropertyItem.Available = value
             End Set
         End Property
 
