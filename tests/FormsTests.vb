@@ -222,6 +222,7 @@ Partial Public Class FormsTests
             grid.DataSource = items
             f.Show()
             Application.DoEvents()
+            Assert.Equal({"Извади", "Продукт #", "Описание", "С-ка материали", "", "#"}, grid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.HeaderText))
             Dim tick = grid.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.HeaderText = "Извади")
             Assert.IsType(Of DataGridViewCheckBoxColumn)(tick)
             Assert.False(tick.ReadOnly)

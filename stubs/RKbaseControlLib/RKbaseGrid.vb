@@ -1,7 +1,8 @@
 ' Stand-in for the ERP's grids (RKbaseControlLib.RKbaseGrid and RKbaseFilterGrid): plain WinForms
 ' DataGridViews that show their DataSource through a BindingSource (BindingData), so Filter (a DataView
 ' RowFilter) and SortFields (a sort expression) apply to the rows; AllowNew, AllowDelete and
-' AllowMultiselect switch adding, deleting and multi-row selection.
+' AllowMultiselect switch adding, deleting and multi-row selection. Once the form defines columns of its own,
+' the grid shows only those (no columns made from the data source).
 Imports System.Windows.Forms
 Imports System.Drawing
 
@@ -14,6 +15,8 @@ Namespace RKbaseControlLib
         Private mDataSource As Object
         Private mFilter As String
         Private mSortFields As String
+        Private mBinding As Boolean
+        Private ReadOnly mGenerated As New HashSet(Of DataGridViewColumn)
 
         Public Property _Name As String
         Public Property AllowPasteRows As Boolean
@@ -74,6 +77,43 @@ Namespace RKbaseControlLib
             If mDataSource Is Nothing OrElse Not mBindingData.SupportsFiltering Then Return
             mBindingData.Filter = If(String.IsNullOrEmpty(mFilter), Nothing, mFilter)
             If mBindingData.SupportsSorting Then mBindingData.Sort = If(String.IsNullOrEmpty(mSortFields), Nothing, mSortFields)
+        End Sub
+
+        Protected Overrides Sub OnDataSourceChanged(ByVal e As EventArgs)
+            Binding(Sub() MyBase.OnDataSourceChanged(e))
+        End Sub
+
+        Protected Overrides Sub OnDataMemberChanged(ByVal e As EventArgs)
+            Binding(Sub() MyBase.OnDataMemberChanged(e))
+        End Sub
+
+        Protected Overrides Sub OnBindingContextChanged(ByVal e As EventArgs)
+            Binding(Sub() MyBase.OnBindingContextChanged(e))
+        End Sub
+
+        ''' <summary>Columns added while the grid binds are made from the data source.</summary>
+        Private Sub Binding(ByVal bind As Action)
+            If Columns.Cast(Of DataGridViewColumn).Any(Function(c) Not mGenerated.Contains(c)) Then AutoGenerateColumns = False
+            mBinding = True
+            Try
+                bind()
+            Finally
+                mBinding = False
+            End Try
+        End Sub
+
+        Protected Overrides Sub OnColumnAdded(ByVal e As DataGridViewColumnEventArgs)
+            If mBinding AndAlso AutoGenerateColumns Then
+                mGenerated.Add(e.Column)
+            ElseIf mGenerated.Count > 0 Then
+                ' The form's own column: the ones made from the data source go.
+                AutoGenerateColumns = False
+                For Each c In mGenerated.Where(Function(x) x.DataGridView Is Me).ToList()
+                    Columns.Remove(c)
+                Next
+                mGenerated.Clear()
+            End If
+            MyBase.OnColumnAdded(e)
         End Sub
 
         Public Property AllowNew As Boolean
