@@ -83,4 +83,24 @@ Partial Public Class FormsTests
     Private Shared Function TextBoxes(c As Control) As IEnumerable(Of TextBox)
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) If(TypeOf x Is TextBox, {CType(x, TextBox)}, TextBoxes(x)))
     End Function
+
+    <Fact>
+    Public Sub ExpTestListsTheConstantsUnderItsNamedNodes()
+        Rows()
+        db.Sql.ExecuteNonQuery("DELETE FROM FormulaConst")
+        db.Sql.ExecuteNonQuery("INSERT INTO FormulaConst (ID, FolderID, Description, Name, Value) VALUES (1, 1, 'Density', 'RO', '2.7')")
+        Using f As New frmExpTest With {.FormulaID = 7}
+            Assert.Equal("", ShownErrors(Sub()
+                                             f.Show()
+                                             Application.DoEvents()
+                                         End Sub))
+            Dim spec = Find(Of TreeView)(f, "tvSpec").Nodes(0)
+            Assert.Equal({"attr", "const", "value"}, spec.Nodes.Cast(Of TreeNode).Select(Function(n) n.Name))
+            Dim constant = spec.Nodes("const").Nodes.Cast(Of TreeNode).Single()
+            Assert.Equal({"Density [RO]=2.7", """RO"""}, {constant.Text, CStr(constant.Tag)})
+            Dim leaf = Find(Of TreeView)(f, "tvOper").Nodes(0).Nodes(0)
+            Assert.False(String.IsNullOrEmpty(CStr(leaf.Tag)))
+            Dialogs.Answering(DialogResult.No, AddressOf f.Close)
+        End Using
+    End Sub
 End Class
