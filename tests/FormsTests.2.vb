@@ -103,4 +103,20 @@ Partial Public Class FormsTests
             Dialogs.Answering(DialogResult.No, AddressOf f.Close)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ExpTestSavesANewFormulaWithTheDefaultNameAndGivesItBack()
+        Rows()
+        Dim name = New Resources.ResourceManager("CustCommon.CustCommon", GetType(CommonDAL).Assembly).GetString("strFormula")
+        ' Under Mono the close then asks again (README); the answer No leaves the saved row as it is.
+        Using f As New frmExpTest With {.FormulaID = 0, .FolderID = 1}, answers As New DialogAnswers(DialogResult.No)
+            f.Show()
+            Application.DoEvents()
+            Find(Of RichTextBox)(f, "txtExp").Text = "2+5"
+            Assert.Equal("", ShownErrors(Sub() Find(Of Button)(f, "btnOK").PerformClick()))
+            Assert.Equal({name, name, "2+5"}, {f.ExpressionName, f.ExpressionDescr, f.ExpressionText})
+            Assert.Equal(f.FormulaID, db.Sql.ExecuteScalar("SELECT ID FROM FormulaDef WHERE ID<>7"))
+        End Using
+        Assert.Equal({name, name, "2+5", "1"}, db.Sql.LoadDataTable("SELECT Name, Description, Text, FolderID FROM FormulaDef WHERE ID<>7").Rows(0).ItemArray.Select(Function(v) CStr(v)))
+    End Sub
 End Class
