@@ -1,0 +1,61 @@
+Imports System.Windows.Forms
+Imports CustCommon
+Imports RKbaseCommon
+
+<Collection("db")>
+Public Class AlrenorTests3
+    Private ReadOnly db As Database
+
+    Public Sub New(db As Database)
+        Me.db = db
+    End Sub
+
+    <Fact>
+    Public Sub AComponentsReferencesMoveToTheNewCodeWhoseCodeAndDescriptionAreComposedAgain()
+        db.Sql.ExecuteNonQuery("DELETE FROM exact.ComponentAttr WHERE ComponentID IN ('A11.OLD', 'A11.NEW'); DELETE FROM Component WHERE ID IN ('A11.OLD', 'A11.NEW'); DELETE FROM SalesOrderDetail WHERE SalesOrderDetailID='A11'")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Name, Description, Description_Pref, DescriptionEng_Pref, Type) VALUES ('A11.OLD', 'A11.OLD', 'Old', 'Box', 'BoxE', 1), ('A11.NEW', 'A11.NEW', 'New', NULL, NULL, 2)")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value, Serial, IncludeInCode) VALUES ('A11.OLD', 'COLOR', 'R', 1, 1), ('A11.NEW', 'COLOR', 'B', 1, 1), ('A11.NEW', 'SIZE', '10', 2, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderDetail (SalesOrderDetailID, ComponentID) VALUES ('A11', 'A11.OLD')")
+        AlrenorCommon.UpdateComponentID("A11.OLD", "A11.NEW")
+        Assert.Equal({"A11.NEW"}, Look.Rows(db, "SELECT ComponentID FROM SalesOrderDetail WHERE SalesOrderDetailID='A11'"))
+        Assert.Empty(Look.Rows(db, "SELECT ID FROM exact.ComponentAttr WHERE ComponentID='A11.OLD'"))
+        Assert.Equal({"A11.NEW-B:Box, B, 10:BoxE, B, 10:1"}, Look.Rows(db, "SELECT Name, Description, DescriptionEng, Type FROM Component WHERE ID='A11.NEW'"))
+    End Sub
+
+    <Fact>
+    Public Sub AWriteOffProtocolCreditsTheGoodsAtTheirMonthEndAverageCost()
+        Ledger.Prepare(db, "304", "6140-00001/01")
+        db.Sql.ExecuteNonQuery("DELETE FROM AccProtocolDetail; DELETE FROM AccProtocol; DELETE FROM GLYearEntity")
+        db.Sql.ExecuteNonQuery("INSERT INTO GLJournalHeader (ID, Date, CompanyCode, Rejected, JournalCode) VALUES (900, CURRENT_DATE, 1, 0, 'Stock')")
+        db.Sql.ExecuteNonQuery("INSERT INTO GLJournalDetail (GLJournalHeaderID, AccountKey, DebitAmount, DebitQty, CreditAmount, CreditQty) VALUES (900, '304', 100, 40, 0, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO AccProtocol (ID, Type, Date, CompanyID, Amount, VATAmount) VALUES (3, 'MOS', CURRENT_DATE, 1, 7.5, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO AccProtocolDetail (AccProtocolID, ProdAccKey, Qty, Amount, EntityID) VALUES (3, '304', 3, 7.5, 'G1')")
+        Assert.True(AlrenorCommon.ProtocolCounting(Ledger.Load("Accounting", "Protocol", 3)))
+        Assert.Equal({"D 6140-00001/01 7.5", "C 304 7.5 G1"}, Ledger.Journal(db, "Protocol", "3"))
+        Assert.Equal({"Close"}, Look.Rows(db, "SELECT AccStatus FROM AccProtocol"))
+    End Sub
+
+    <Fact>
+    Public Sub TheContractsReportGetsTheYearOfTheGivenEndDate()
+        Dim log = IO.Path.Combine(IO.Path.GetDirectoryName(IO.Path.GetFullPath(ErrHandler.LogFile)), "XmlReports.log")
+        AlrenorCommon.ShowContractsReport(5, CObj(#6/1/2024#), "P1", DBNull.Value)
+        Assert.EndsWith("Contracts.xml PartnersID=5 EndDate=2024 LC_PRODUCT=P1 Status=", IO.File.ReadAllLines(log).Last())
+        For Each f In Application.OpenForms.OfType(Of RKbaseControlLib.frmRep).ToList()
+            f.Close()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ARepairRequestIsReceivedIntoTheDepartmentAndUsedOnTheMachine()
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM Departments; DELETE FROM DepartmentMOL; DELETE FROM Warnings")
+        db.Sql.ExecuteNonQuery("INSERT INTO Departments (DepartmentID, HasInventoryControl) VALUES (77, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID) VALUES (501, 'Mats', 'M1', 5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty) VALUES (501, 'Recv', 10, 10)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, DepartmentID, WarehouseMasterID, GivenBy) VALUES (9, 'R', '2024-05-02', 77, 5, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty, LotMasterID, MachineMasterID) VALUES (91, 9, 'Mats', 'M1', 4, 501, 3)")
+        Assert.True(New AlrenorCommon().WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 9)))
+        Assert.Equal({"WHRequest:-4:91"}, Look.Rows(db, "SELECT OperationCode, SignQty, SourceID FROM WarehouseOperations WHERE SourceID IS NOT NULL"))
+        Assert.Equal({"WHRecv:77:M1:4:1:1:", "RepairUsed:77:M1:4:1::True"}, Look.Rows(db, "SELECT i.OperationCode, i.DepartmentID, i.EntityID, i.Qty, i.Status, i.Closed, i.SourceOperID=(SELECT min(ID) FROM InventoryOperations) FROM InventoryOperations i ORDER BY i.ID"))
+    End Sub
+
+End Class
