@@ -119,4 +119,30 @@ Partial Public Class FormsTests
         End Using
         Assert.Equal({name, name, "2+5", "1"}, db.Sql.LoadDataTable("SELECT Name, Description, Text, FolderID FROM FormulaDef WHERE ID<>7").Rows(0).ItemArray.Select(Function(v) CStr(v)))
     End Sub
+
+    <Fact>
+    Public Sub FormulaBrowserListsAFolderFindsByNameWithTheFolderPathAndHandsBackTheChoice()
+        Rows()
+        db.Sql.ExecuteNonQuery("INSERT INTO FormulaDefFolder (ID, ParentID, Name) VALUES (2, 1, 'Profiles')")
+        db.Sql.ExecuteNonQuery("INSERT INTO FormulaDef (ID, Name, Description, Text, FolderID) VALUES (8, 'Weight', 'kg per m', '2.7*3', 2), (9, 'Width', 'mm', '40', 2)")
+        Using host As New Form, lookup As New FormulaLookup
+            host.Controls.Add(lookup)
+            host.Show()
+            Driving(Of frmFormulaDefBrowser)(Sub(f)
+                                                 Dim grid = Find(Of DataGridView)(f, "dgData")
+                                                 Find(Of RKbaseControlLib.ctlFolderTree)(f, "folderTree").SelectedID = 2
+                                                 Assert.Equal({"Weight", "Width"}, grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name").Value)))
+                                                 Item(Of ToolStripItem)(f, "btnActivateSearch").PerformClick()
+                                                 Application.DoEvents()
+                                                 Find(Of TextBox)(f, "txtName").Text = "eig"
+                                                 Find(Of Button)(f, "btnSearch").PerformClick()
+                                                 Assert.True(grid.Columns("Folder").Visible)
+                                                 Assert.Equal({"Weight|Formulas\Profiles"}, grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("Name").Value & "|" & r.Cells("Folder").Value))
+                                                 grid.Rows(0).Selected = True
+                                                 Find(Of Button)(f, "btnSelect").PerformClick()
+                                             End Sub, Sub() Item(Of ToolStripItem)(lookup, "mnuChoseFormula").PerformClick())
+            Assert.Equal(8, lookup.SelectedValue)
+            Assert.Equal("Weight", lookup.FormulaName)
+        End Using
+    End Sub
 End Class
