@@ -145,4 +145,71 @@ Partial Public Class FormsTests
             Assert.Equal("Weight", lookup.FormulaName)
         End Using
     End Sub
+
+    ''' <summary>Two profiles of one aluminium price group (G1, 5.00 a kg on list 3), 1.5 and 2.5 kg a piece; glass in the same group.</summary>
+    Private Sub PriceGroupRows()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentAttr; DELETE FROM ComponentFolder; DELETE FROM ProductCategory; DELETE FROM EntityGroup; " &
+                               "DELETE FROM ComponentEntityGroups; DELETE FROM GroupedComponentQty; DELETE FROM WarehouseRequestDetail; DELETE FROM PriceList2Component; " &
+                               "DELETE FROM PriceListHeader; DELETE FROM CustomerDiscount")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, Code) VALUES (5, 'AL-PR'), (6, 'GL'); INSERT INTO ComponentFolder (ID, ProductCategoryID) VALUES (20, 5), (21, 6)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, FolderID) VALUES ('G1', 'Profiles group', 20), ('P1', 'Profile 1', 20), ('P2', 'Profile 2', 20), ('S1', 'Glass', 21)")
+        db.Sql.ExecuteNonQuery("INSERT INTO EntityGroup (ID, ComponentID) VALUES (7, 'G1'); INSERT INTO ComponentEntityGroups (ComponentID, EntityGroupType, EntityGroupID, IsProposed) VALUES ('P1', 'PriceGroup', 7, 0), ('P2', 'PriceGroup', 7, 0), ('S1', 'PriceGroup', 7, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentAttr (ID, ComponentID, AttrID, Value) VALUES (1, 'P1', 'NET_WEIGHT', '1.5'), (2, 'P2', 'NET_WEIGHT', '2.5'), (3, 'S1', 'NET_WEIGHT', '9')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Currency, BGNRate, PriceGroupID) VALUES (3, 'Aluminium', 'BGN', 1, 3); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (3, 'G1', 5, '2020-01-01')")
+        RKbaseCommon.CommonRes.GlobalSettings("DefaultAlumniniumPriceList") = "3"
+    End Sub
+
+    <Fact>
+    Public Sub CalcPriceGroupsTheWarehouseRequestLinesOfAnAluminiumPriceGroup()
+        PriceGroupRows()
+        Dim ds As New RKbaseCommon.RKbaseDataSet()
+        ds.Tables.Add("WarehouseRequestHeader").Columns.Add("WarehouseRequestHeaderID", GetType(Integer))
+        ds.Tables(0).Rows.Add(40)
+        With ds.Tables.Add("WarehouseRequestDetail").Columns
+            .Add("EntityID", GetType(String)) : .Add("EntityDesc", GetType(String)) : .Add("Qty", GetType(Decimal)) : .Add("GroupedComponentQtyID", GetType(Integer))
+        End With
+        For Each line In {({"P1", 3}), ({"P2", 4}), ({"S1", 1})}
+            ds.Tables(1).Rows.Add(line(0), Nothing, line(1))
+        Next
+        Using New Form() ' Mono's first window speaks on the error stream
+        End Using
+        Assert.Equal("", ShownErrors(Sub() DravovexCommon.CreatePriceGroupsForWarehouseRequest(ds)))
+        Dim group = db.Sql.LoadDataTable("SELECT ID, GroupComponentID, SourceID, SourceType FROM GroupedComponentQty").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"G1", "40", "WarehouseRequestHeader"}, {CStr(group(1)), CStr(group(2)), CStr(group(3))})
+        ' the profiles go into the group, the glass of the same price group is no aluminium
+        Assert.Equal({group(0), group(0), DBNull.Value}, ds.Tables(1).Rows.Cast(Of DataRow).Select(Function(r) r("GroupedComponentQtyID")))
+    End Sub
+
+    <Fact>
+    Public Sub CalcPriceSpreadsTheWeighedGroupPriceLessTheCustomersDiscountOverTheLinesByCatalogueWeight()
+        PriceGroupRows()
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomerDiscount (PartnersID, ComponentFolderID, DiscountPerCent, DiscountAmt) VALUES (8, 20, 3, 0.2), (9, NULL, 10, 1)")
+        Dim ds As New RKbaseCommon.RKbaseDataSet()
+        ds.Tables.Add("InvoiceMaster").Columns.Add("InvoiceID", GetType(Integer))
+        ds.Tables(0).Rows.Add(900)
+        With ds.Tables.Add("InvoiceDetail").Columns
+            .Add("EntityID", GetType(String)) : .Add("EntityDesc", GetType(String)) : .Add("Qty", GetType(Decimal)) : .Add("GroupedComponentQtyID", GetType(Integer))
+            .Add("UnitPrice", GetType(Decimal)) : .Add("DiscountPerCent", GetType(Decimal))
+        End With
+        ds.Tables(1).Rows.Add("P1", Nothing, 3) : ds.Tables(1).Rows.Add("P2", Nothing, 4)
+        ' as the invoice callers set it, for the invoice's customer 8
+        Using f As New frmCalcPrice With {.DS = ds, .MasterTableName = "InvoiceMaster", .MasterTablePK = "InvoiceID", .DetailTableName = "InvoiceDetail",
+                                          .ComponentIDField = "EntityID", .ComponentDescriptionField = "EntityDesc", .UnitPriceField = "UnitPrice", .QtyField = "Qty",
+                                          .CalculatePrices = True, .Currency = "BGN", .UnitPricePrecision = 5, .PartnersID = 8, .DiscountPctField = "DiscountPerCent", .ShowAdjustWeight = True}
+            f.PriceGroupID = 3
+            f.PriceListID = 3
+            f.Show()
+            Application.DoEvents()
+            Dim group = f.PriceGroups.Rows(0)
+            ' 3 x 1.5 kg and 4 x 2.5 kg in the catalogue; the list's 5.00 a kg, the customer's 3 % and 0.20 a kg
+            Assert.Equal({"G1", "14.5", "5", "3", "0.2"}, {CStr(group("GroupComponentID")), CDbl(group("CalculatedWeight")).ToString(), CDbl(group("PriceListPrice")).ToString(), CDbl(group("DiscountPct")).ToString(), CDbl(group("DiscountAmount")).ToString()})
+            group("WeightedQty") = 15
+            Assert.Equal(3.45, Math.Round(CDbl(group("WeightedQtyPct")), 2))
+            Assert.Equal("", ShownErrors(Sub() Find(Of Button)(f, "btnOK").PerformClick()))
+            Assert.Equal(DialogResult.OK, f.DialogResult)
+        End Using
+        ' 15 kg at 4.80 is 72.00, spread by catalogue weight (4.80 x 15 / 14.5 a catalogue kg), the larger line first, its rounding carried on
+        Assert.Equal({"P1 7.44667 3", "P2 12.415 3"}, ds.Tables(1).Rows.Cast(Of DataRow).Select(Function(r) $"{r("EntityID")} {CDbl(r("UnitPrice"))} {CDbl(r("DiscountPerCent"))}"))
+        Assert.Equal("15 5 3 0.2 900 InvoiceMaster", String.Join(" ", db.Sql.LoadDataTable("SELECT WeightedQty, PriceListPrice, DiscountPct, DiscountAmount, SourceID, SourceType FROM GroupedComponentQty").Rows(0).ItemArray.Select(Function(v) If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString()))))
+    End Sub
 End Class
