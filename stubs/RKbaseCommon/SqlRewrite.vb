@@ -57,6 +57,8 @@ Namespace RKbaseCommon
             Next
             ' ISNULL(x, n) compared with '': SQL Server reads the empty text as the number 0.
             s = Regex.Replace(s, "(\bISNULL\s*\([^()]*,\s*\d+\s*\)\s*[<>=]+\s*)\u0001(\d+)\u0002", Function(m) m.Groups(1).Value & If(literals(CInt(m.Groups(2).Value)) = "''", "0", m.Value.Substring(m.Groups(1).Length)), RegexOptions.IgnoreCase)
+            ' IN ('') for an empty list: the empty text is text, so that an integer column meets it as SQL Server's 0.
+            s = Regex.Replace(s, "(\bIN\s*\(\s*)\u0001(\d+)\u0002(\s*\))", Function(m) If(literals(CInt(m.Groups(2).Value)) = "''", m.Value.Substring(0, m.Length - m.Groups(3).Length) & "::text" & m.Groups(3).Value, m.Value), RegexOptions.IgnoreCase)
             s = Top(s)
             s = Batch(s)
             s = Regex.Replace(s, "\bDELETE\s+(?:FROM\s+)?([\w.]+)\s+FROM\s+((?:[^;(]|\([^()]*\))+)", AddressOf DeleteFrom, RegexOptions.IgnoreCase)

@@ -25,6 +25,8 @@ CREATE OR REPLACE FUNCTION int_text_eq(integer, text) RETURNS boolean LANGUAGE s
   AS 'SELECT $1 = CASE WHEN btrim($2) = '''' THEN 0 ELSE $2::integer END';
 CREATE OR REPLACE FUNCTION text_int_eq(text, integer) RETURNS boolean LANGUAGE sql IMMUTABLE
   AS 'SELECT CASE WHEN btrim($1) = '''' THEN 0 ELSE $1::integer END = $2';
+CREATE OR REPLACE FUNCTION int_eq_text(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE
+  AS 'SELECT $1 = CASE WHEN btrim($2) = '''' THEN 0 ELSE $2::integer END';
 
 -- The rate of a price list's currency in BGN (frmPriceEdit's price in BGN): 1 for a BGN list, else the
 -- list's BGNRate.
