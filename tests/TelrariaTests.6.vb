@@ -74,4 +74,20 @@ Partial Public Class TelrariaTests
         Assert.Equal("P1 10 3 2 302 150 15 150", String.Join(", ", dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ",
             {r("EntityID"), CDbl(r("EndQty")), CDbl(r("EndQtyDept")), CDbl(r("QtyInProc")), r("AccID"), r("AccAmount"), r("AccSaldo"), r("AccAmount2")}))))
     End Sub
+
+    <Fact>
+    Public Sub MergeComponentsMovesEveryReferenceToTheKeptComponent()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentStructure; DELETE FROM ComponentAttr; DELETE FROM InvoiceDetail; DELETE FROM Materials WHERE MaterialCode = 'M9'")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID) VALUES ('K1'), ('D1'); INSERT INTO ComponentStructure (ParentID, ChildID, Quantity) VALUES ('D1', 'X', 1), ('Y', 'D1', 2);
+            INSERT INTO InvoiceDetail (InvoiceDetailID, EntityID) VALUES (1, 'D1'); INSERT INTO ComponentAttr (ComponentID, AttrID, Value) VALUES ('D1', 'A', '1'), ('K1', 'A', '2');
+            INSERT INTO Materials (MaterialCode) VALUES ('M9')")
+        TelrariaCommon.MergeComponents("K1", "D1")
+        Assert.Equal("K1", Rows("SELECT ID FROM Component"))
+        Assert.Equal("K1 X, Y K1", Rows("SELECT ParentID, ChildID FROM ComponentStructure ORDER BY 1"))
+        Assert.Equal("K1", Rows("SELECT EntityID FROM InvoiceDetail"))
+        Assert.Equal("K1 2", Rows("SELECT ComponentID, Value FROM ComponentAttr"))
+        ' a code in use is named by what uses it
+        Assert.Equal({"Вече съществува изделие с този код.", "Вече съществува материал с този код.", ""},
+                     {TelrariaCommon.GetEntityNotUniqueMessage("K1"), TelrariaCommon.GetEntityNotUniqueMessage("M9"), TelrariaCommon.GetEntityNotUniqueMessage("D1")})
+    End Sub
 End Class
