@@ -90,4 +90,17 @@ Partial Public Class TelrariaTests
         Assert.Equal({"Вече съществува изделие с този код.", "Вече съществува материал с този код.", ""},
                      {TelrariaCommon.GetEntityNotUniqueMessage("K1"), TelrariaCommon.GetEntityNotUniqueMessage("M9"), TelrariaCommon.GetEntityNotUniqueMessage("D1")})
     End Sub
+
+    <Fact>
+    Public Sub SendWarningsForRecurrentAddsTheMachinesTaskAndWarnsTheEmployeeOnce()
+        db.Sql.ExecuteNonQuery("DELETE FROM MachineMaster; DELETE FROM RepairsRecurrent; DELETE FROM RepairsPlanned; DELETE FROM Projects; DELETE FROM Tasks; DELETE FROM Warnings")
+        db.Sql.ExecuteNonQuery("INSERT INTO MachineMaster (MachineID, Description) VALUES ('12', 'Press'); INSERT INTO RepairsRecurrent (ID, CreateTask) VALUES (3, 1);
+            INSERT INTO RepairsPlanned (ID, RepairsRecurrentID, PlanStart, PlanEnd, EmployeeID, Notes, MachineMasterID) VALUES (8, 3, CURRENT_DATE + 2, CURRENT_DATE + 3, 7, 'oil', '12'), (9, 3, CURRENT_DATE + 40, CURRENT_DATE + 41, 7, 'later', '12');
+            INSERT INTO Projects (ProjectID, Tag) VALUES (1, 'R'); INSERT INTO Tasks (TaskID, ProjectID, Name) VALUES (100, 1, 'root')")
+        TelrariaCommon.SendWarningsForRecurrent()
+        TelrariaCommon.SendWarningsForRecurrent()
+        ' the machine's task under the project's root, the plan's task under it; one warning
+        Assert.Equal("root 12 7, 12 8 7", Rows("SELECT coalesce(p.Tag, p.Name), t.Tag, t.ProjectLeader FROM Tasks t JOIN Tasks p ON p.TaskID = t.ParentID ORDER BY t.TaskID"))
+        Assert.Equal("7 MachineMaster", Rows("SELECT EmplID, ViewName FROM Warnings"))
+    End Sub
 End Class
