@@ -103,4 +103,26 @@ Partial Public Class TelrariaTests
         Assert.Equal("root 12 7, 12 8 7", Rows("SELECT coalesce(p.Tag, p.Name), t.Tag, t.ProjectLeader FROM Tasks t JOIN Tasks p ON p.TaskID = t.ParentID ORDER BY t.TaskID"))
         Assert.Equal("7 MachineMaster", Rows("SELECT EmplID, ViewName FROM Warnings"))
     End Sub
+
+    <Fact>
+    Public Sub GrivenProdSordReportSumsTheDepartmentsProductionPerSortAndInternalCircGoodsReportItsMargin()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ComponentFolderAccKeys; DELETE FROM LotMaster; DELETE FROM WarehouseOperations; DELETE FROM TimeCard; DELETE FROM WorkUnits;
+            DELETE FROM Partners; DELETE FROM InvoiceMaster; DELETE FROM InvoiceDetail; DELETE FROM PriceList2Component; DELETE FROM ComponentAttr")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, Name) VALUES (1, 'Goods'); INSERT INTO ComponentFolderAccKeys (ComponentFolderID, CompanyID, MaterialsAccKey) VALUES (1, 1, '303');
+            INSERT INTO Component (ID, Description, FolderID) VALUES ('P1', 'Chair', 1); INSERT INTO WorkUnits (WorkUnitsID, DepartmentID) VALUES (1, 7), (2, 8);
+            INSERT INTO TimeCard (ID, OperationDetailID, WorkUnitsID, EmployeeID) VALUES (1, 51, 1, 4), (2, 52, 2, 4);
+            INSERT INTO LotMaster (LotMasterID, EntityID, EntityType, Quality) VALUES (1, 'P1', 'Comp', 1), (2, 'P1', 'Comp', 2)")
+        ' sort 1: 5 + 2 made in department 7; sort 2: 3 in department 8; one out of the period
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, SourceID, Date, SignQty) VALUES (1, 'Manufac', 51, @PARAM0, 5), (1, 'Manufac', 51, @PARAM0, 2),
+            (2, 'Manufac', 52, @PARAM0, 3), (1, 'Manufac', 51, @PARAM1, 9), (1, 'Ship', NULL, @PARAM0, -1)", Day, Day.AddMonths(1))
+        Dim rows = Function(dt As DataTable, cols As String()) String.Join(", ", dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", cols.Select(Function(c) CDec(r(c)).ToString("0.##")))))
+        Assert.Equal("1 7, 2 3", rows(TelrariaCommon.GrivenProdSordReport(Day, Day.AddDays(27), 0, 0, 4), {"Quality", "Qty"}))
+        Assert.Equal("1 7", rows(TelrariaCommon.GrivenProdSordReport(Day, Day.AddDays(27), 0, 7, 0), {"Quality", "Qty"}))
+
+        ' 4 chairs sold for 100 less 10 discount at rate 1; the production price 20 (DM 10, DL 5, VPC 2)
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName) VALUES (1, 'Acme'); INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceDate, PartnersID, CurrencyRate) VALUES (1, 'I', @PARAM0, 1, 1);
+            INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityID, EntityType, Qty, UnitPrice, Amount, DiscountAmt) VALUES (1, 1, 'P1', 'Comp', 4, 25, 100, 10);
+            INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, DM, DL, VPC) VALUES (83, 'P1', 20, 10, 5, 2)", Day)
+        Assert.Equal("90 80 3 10 0.13", rows(TelrariaCommon.InternalCircGoodsReport(Day, Day.AddDays(27), 83, 0), {"AmountBGN", "ManAmount", "Markup", "ComMarkup", "ComMargin"}))
+    End Sub
 End Class
