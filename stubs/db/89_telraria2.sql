@@ -9,17 +9,21 @@ LANGUAGE sql STABLE AS $$
        / nullif(CASE WHEN upper(p_to) = 'BGN' THEN 1 ELSE exact.fGetCurencyRate(p_to, p_date) END, 0) $$;
 
 -- vEntities with each entity's stock account (EntityAccKey: a component's own key, else its folder's
--- Materials, Production or Stock key, as GetEntityMaterialKey2 looks them up) and IsLion (components only).
+-- Materials, Production or Stock key, as GetEntityMaterialKey2 looks them up), IsLion, and for the stock
+-- reports the class, English description, status and whether it is obsolete (a stopped component, Status 2;
+-- a material marked Obsolete).
+ALTER TABLE Materials ADD COLUMN IF NOT EXISTS Obsolete integer;
 CREATE OR REPLACE VIEW vEntities AS
   SELECT v.ID, v.EntityType, v.Description, v.UnitCode,
          coalesce(v.OwnKey, exact.fGetEntityAccKey(v.EntityType, v.ID, 'Materials', NULL),
                   exact.fGetEntityAccKey(v.EntityType, v.ID, 'Production', NULL),
                   exact.fGetEntityAccKey(v.EntityType, v.ID, 'Stock', NULL)) AS EntityAccKey,
-         v.IsLion
-  FROM (SELECT ID, 'Comp'::citext AS EntityType, Description, UnitCode, EntityAccKey AS OwnKey, IsLion FROM Component
-        UNION ALL SELECT MaterialCode, 'Mats'::citext, Description, UnitCode, NULL, NULL FROM Materials
-        UNION ALL SELECT InstrumentID, 'Inst'::citext, Description, NULL::citext, NULL, NULL FROM Instruments
-        UNION ALL SELECT ID, 'MInst'::citext, Description, NULL::citext, NULL, NULL FROM MeasurementInstruments) v;
+         v.IsLion, v.ClassID, v.DescriptionEng, v.Status, v.Obsolete
+  FROM (SELECT ID, 'Comp'::citext AS EntityType, Description, UnitCode, EntityAccKey AS OwnKey, IsLion, ClassID, DescriptionEng,
+               Status, CASE WHEN Status = 2 THEN 1 ELSE 0 END AS Obsolete FROM Component
+        UNION ALL SELECT MaterialCode, 'Mats'::citext, Description, UnitCode, NULL, NULL, NULL, NULL, NULL, coalesce(Obsolete, 0) FROM Materials
+        UNION ALL SELECT InstrumentID, 'Inst'::citext, Description, NULL::citext, NULL, NULL, NULL, NULL, NULL, 0 FROM Instruments
+        UNION ALL SELECT ID, 'MInst'::citext, Description, NULL::citext, NULL, NULL, NULL, NULL, NULL, 0 FROM MeasurementInstruments) v;
 
 -- Fixed assets (AmortCounting): a depreciation row's amount; an asset's accounts (Amort: accumulated
 -- depreciation, Exp: expense, End: where the expense ends up), its own or else its folder's, the nearest
