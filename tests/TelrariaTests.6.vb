@@ -125,4 +125,16 @@ Partial Public Class TelrariaTests
             INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, DM, DL, VPC) VALUES (83, 'P1', 20, 10, 5, 2)", Day)
         Assert.Equal("90 80 3 10 0.13", rows(TelrariaCommon.InternalCircGoodsReport(Day, Day.AddDays(27), 83, 0), {"AmountBGN", "ManAmount", "Markup", "ComMarkup", "ComMargin"}))
     End Sub
+
+    <Fact>
+    Public Sub FindComponentPriceInPriceListConvertsTheListsPriceToTheCurrencyAsked()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM PriceListHeader; DELETE FROM PriceList2Component; DELETE FROM CurrencyRates")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Type) VALUES ('P1', 2); INSERT INTO PriceListHeader (ID, Name, Currency, BGNRate) VALUES (5, 'EUR list', 'EUR', NULL), (6, 'Fixed', 'EUR', 2);
+            INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (5, 'P1', 10, @PARAM0), (6, 'P1', 10, @PARAM0);
+            INSERT INTO CurrencyRates (CurrencyID, Date, Rate) VALUES ('EUR', @PARAM0, 1.95583), ('USD', @PARAM0, 1.7)", Day.AddDays(-10))
+        ' 10 EUR in USD through BGN; in BGN at the list's own rate; in its own currency as it is
+        Assert.Equal(10 * 1.95583 / 1.7, TelrariaCommon.FindComponentPriceInPriceList(5, "P1", "USD", Day, True), 6)
+        Assert.Equal(20.0, TelrariaCommon.FindComponentPriceInPriceList(6, "P1", "BGN", Day, True), 6)
+        Assert.Equal(10.0, TelrariaCommon.FindComponentPriceInPriceList(5, "P1", "EUR", Day, False), 6)
+    End Sub
 End Class

@@ -2,11 +2,12 @@
 -- master-data jobs (issue 12, survey G4 J22-J42) read beyond the other schema files, in the mergeable form.
 
 -- exact.fCurrencyRate(from, to, date): what one unit of the currency `from` is worth in `to` on the date,
--- through the rates in BGN (CurrencyRates, the rate last set on or before the date; BGN itself is 1).
+-- through the rates in BGN (CurrencyRates, the rate last set on or before the date; BGN itself is 1), to
+-- 10 decimals.
 CREATE OR REPLACE FUNCTION exact.fCurrencyRate(p_from text, p_to text, p_date timestamp) RETURNS numeric
 LANGUAGE sql STABLE AS $$
-  SELECT (CASE WHEN upper(p_from) = 'BGN' THEN 1 ELSE exact.fGetCurencyRate(p_from, p_date) END)
-       / nullif(CASE WHEN upper(p_to) = 'BGN' THEN 1 ELSE exact.fGetCurencyRate(p_to, p_date) END, 0) $$;
+  SELECT round((CASE WHEN upper(p_from) = 'BGN' THEN 1 ELSE exact.fGetCurencyRate(p_from, p_date) END)
+       / nullif(CASE WHEN upper(p_to) = 'BGN' THEN 1 ELSE exact.fGetCurencyRate(p_to, p_date) END, 0), 10) $$;
 
 -- vEntities with each entity's stock account (EntityAccKey: a component's own key, else its folder's
 -- Materials, Production or Stock key, as GetEntityMaterialKey2 looks them up), IsLion, and for the stock
