@@ -137,4 +137,33 @@ Partial Public Class TelrariaTests
         Assert.Equal(20.0, TelrariaCommon.FindComponentPriceInPriceList(6, "P1", "BGN", Day, True), 6)
         Assert.Equal(10.0, TelrariaCommon.FindComponentPriceInPriceList(5, "P1", "EUR", Day, False), 6)
     End Sub
+
+    <Fact>
+    Public Sub MonthEndCostCostsTheMonthsLotsFromTheMaterialsTheyDrew()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ComponentFolderAccKeys; DELETE FROM MfgLot; DELETE FROM MfgLotAddComp; DELETE FROM OperationDef;
+            DELETE FROM OperationDetail; DELETE FROM TimeCard; DELETE FROM InventoryOperations; DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, Name) VALUES (1, 'Products'), (2, 'Materials');
+            INSERT INTO ComponentFolderAccKeys (ComponentFolderID, CompanyID, ProductionAccKey, ExpMatlAccKey, ExpMainAccKey, ExpSalaryAccKey, ExpCoopAccKey) VALUES (1, 1, '303', '601', '602', '611', '702');
+            INSERT INTO ComponentFolderAccKeys (ComponentFolderID, CompanyID, MaterialsAccKey) VALUES (2, 1, '302');
+            INSERT INTO Component (ID, Description, FolderID, UnitCode) VALUES ('P1', 'Chair', 1, 'pcs'), ('M1', 'Wood', 2, 'kg');
+            INSERT INTO MfgLot (MfgLotID, LotStatus, MfgDate, ComponentFinish) VALUES (1, 'Close', @PARAM0, 'P1'), (2, 'InProc', @PARAM0, 'P1');
+            INSERT INTO OperationDef (OperationID, IsCoop) VALUES (1, 0); INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, OperationID, TimeToPayPc) VALUES (11, 1, 1, 1, 60);
+            INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, ScrapQty) VALUES (1, 11, 10, 0);
+            INSERT INTO InventoryOperations (EntityType, EntityID, OperationCode, Date, SignQty, MfgLotID) VALUES ('Comp', 'M1', 'ManufacUsed', @PARAM0, -20, 1), ('Comp', 'M1', 'ManufacUsed', @PARAM0, -5, 2)", Day.AddDays(3))
+        ' 30 kg of wood bought for 90: 3 a kg
+        Dim j As New JournalHeader("X", Nothing, Day, "", "X", "1")
+        j.AddDetail("D", "302", 90, 30, "", 0, "M1")
+        j.AddDetail("C", "401", 90, 0)
+        j.Save()
+        Dim lots As List(Of GroupedMfgData) = Nothing
+        Dim log As String = Nothing
+        Dim ds = TelrariaCommon.MonthEndCost3(Day.Year, Day.Month, False, lots, log)
+        ' the closed lot: 10 chairs from 20 kg of wood at 3
+        Assert.Equal("P1 10 600", String.Join(", ", lots.Select(Function(g) g.EntityID & " " & g.Qty & " " & g.LabourCost)))
+        Dim r = ds.Tables(0).Rows.Cast(Of DataRow).Single(Function(x) CStr(x("EntityID")) = "P1")
+        Assert.Equal(6.0, CDbl(r("Cost")), 6)
+        ' the old procedure costs the same
+        ds = TelrariaCommon.MonthEndCost(Day.Year, Day.Month, lots)
+        Assert.Equal(6.0, CDbl(ds.Tables(0).Rows.Cast(Of DataRow).Single(Function(x) CStr(x("EntityID")) = "P1")("Cost")), 6)
+    End Sub
 End Class
