@@ -166,4 +166,25 @@ Partial Public Class TelrariaTests
         ds = TelrariaCommon.MonthEndCost(Day.Year, Day.Month, lots)
         Assert.Equal(6.0, CDbl(ds.Tables(0).Rows.Cast(Of DataRow).Single(Function(x) CStr(x("EntityID")) = "P1")("Cost")), 6)
     End Sub
+
+    <Fact>
+    Public Sub DMEstimateValuesTheMaterialsOfTheOpenOrdersAtTheirWeightedPrice()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ComponentFolderAccKeys; DELETE FROM ComponentStructure; DELETE FROM CurrencyRates;
+            DELETE FROM SalesOrderHeader; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderRelease")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, Name) VALUES (1, 'Products'); INSERT INTO ComponentFolderAccKeys (ComponentFolderID, CompanyID, ProductionAccKey) VALUES (1, 1, '303');
+            INSERT INTO Component (ID, Description, FolderID, SupplierID) VALUES ('P1', 'Chair', 1, NULL), ('M1', 'Wood', 1, 3); INSERT INTO ComponentStructure (ParentID, ChildID, Quantity) VALUES ('P1', 'M1', 2);
+            INSERT INTO CurrencyRates (CurrencyID, Date, Rate) VALUES ('EUR', @PARAM0, 2);
+            INSERT INTO SalesOrderHeader (SalesOrderHeaderID, OrderStatus, SecurityStatus, OrderDate, CurrencyID) VALUES (1, 'OPEN', 'APPR', @PARAM0, 'EUR'), (2, 'CLOSED', 'APPR', @PARAM0, 'EUR');
+            INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, ComponentID, UnitPrice, Status) VALUES ('1', 1, 'P1', 20, 'OPEN'), ('2', 2, 'P1', 20, 'OPEN');
+            INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty, ProductDate) VALUES ('1', '1', 5, @PARAM1), ('2', '2', 7, @PARAM1)", Day.AddMonths(-1), Day.AddDays(5))
+        ' 30 kg of wood bought last month for 90: 3 a kg
+        Dim j As New JournalHeader("X", Nothing, Day.AddMonths(-1), "", "X", "1")
+        j.AddDetail("D", "302", 90, 30, "", 0, "M1")
+        j.AddDetail("C", "401", 90, 0)
+        j.Save()
+        ' 5 chairs of the open order need 10 kg: 30; sold for 5 x 20 EUR at 2 (the summary's material is in ID: its EntityID stays empty)
+        Dim dt = TelrariaCommon.DMEstimate(Day, Day.AddDays(27), Nothing, Nothing)
+        Assert.Equal("M1 10 302 3 30 200", String.Join(", ", dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", {r("ID"), r("Qty"), r("AccKey"), r("UnitCost"), r("Amount"), r("TotalSales")}))))
+        Assert.Equal("P1 5 0", String.Join(", ", TelrariaCommon.LaborEstimate(Day, Day.AddDays(27), Nothing, Nothing).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", {r("ComponentID"), r("Qty"), r("TotalPay")}))))
+    End Sub
 End Class
