@@ -122,7 +122,7 @@ Partial Public Class TelrariaTests
         ' 4 chairs sold for 100 less 10 discount at rate 1; the production price 20 (DM 10, DL 5, VPC 2)
         db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName) VALUES (1, 'Acme'); INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceDate, PartnersID, CurrencyRate) VALUES (1, 'I', @PARAM0, 1, 1);
             INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityID, EntityType, Qty, UnitPrice, Amount, DiscountAmt) VALUES (1, 1, 'P1', 'Comp', 4, 25, 100, 10);
-            INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, DM, DL, VPC) VALUES (83, 'P1', 20, 10, 5, 2)", Day)
+            INSERT INTO PriceList2Component (ID, PriceListID, ComponentID, Price, DM, DL, VPC) VALUES (901, 83, 'P1', 20, 10, 5, 2)", Day)
         Assert.Equal("90 80 3 10 0.13", rows(TelrariaCommon.InternalCircGoodsReport(Day, Day.AddDays(27), 83, 0), {"AmountBGN", "ManAmount", "Markup", "ComMarkup", "ComMargin"}))
     End Sub
 
@@ -130,7 +130,7 @@ Partial Public Class TelrariaTests
     Public Sub FindComponentPriceInPriceListConvertsTheListsPriceToTheCurrencyAsked()
         db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM PriceListHeader; DELETE FROM PriceList2Component; DELETE FROM CurrencyRates")
         db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Type) VALUES ('P1', 2); INSERT INTO PriceListHeader (ID, Name, Currency, BGNRate) VALUES (5, 'EUR list', 'EUR', NULL), (6, 'Fixed', 'EUR', 2);
-            INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (5, 'P1', 10, @PARAM0), (6, 'P1', 10, @PARAM0);
+            INSERT INTO PriceList2Component (ID, PriceListID, ComponentID, Price, StartDate) VALUES (902, 5, 'P1', 10, @PARAM0), (903, 6, 'P1', 10, @PARAM0);
             INSERT INTO CurrencyRates (CurrencyID, Date, Rate) VALUES ('EUR', @PARAM0, 1.95583), ('USD', @PARAM0, 1.7)", Day.AddDays(-10))
         ' 10 EUR in USD through BGN; in BGN at the list's own rate; in its own currency as it is
         Assert.Equal(10 * 1.95583 / 1.7, TelrariaCommon.FindComponentPriceInPriceList(5, "P1", "USD", Day, True), 6)
@@ -157,7 +157,12 @@ Partial Public Class TelrariaTests
         j.Save()
         Dim lots As List(Of GroupedMfgData) = Nothing
         Dim log As String = Nothing
-        Dim ds = TelrariaCommon.MonthEndCost3(Day.Year, Day.Month, False, lots, log)
+        Dim ds As DataSet
+        Try
+            ds = TelrariaCommon.MonthEndCost3(Day.Year, Day.Month, False, lots, log)
+        Finally
+            GroupedMfgData.IsNewProcedure = False  ' the procedure leaves its shared flag set
+        End Try
         ' the closed lot: 10 chairs from 20 kg of wood at 3
         Assert.Equal("P1 10 600", String.Join(", ", lots.Select(Function(g) g.EntityID & " " & g.Qty & " " & g.LabourCost)))
         Dim r = ds.Tables(0).Rows.Cast(Of DataRow).Single(Function(x) CStr(x("EntityID")) = "P1")
@@ -186,5 +191,31 @@ Partial Public Class TelrariaTests
         Dim dt = TelrariaCommon.DMEstimate(Day, Day.AddDays(27), Nothing, Nothing)
         Assert.Equal("M1 10 302 3 30 200", String.Join(", ", dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", {r("ID"), r("Qty"), r("AccKey"), r("UnitCost"), r("Amount"), r("TotalSales")}))))
         Assert.Equal("P1 5 0", String.Join(", ", TelrariaCommon.LaborEstimate(Day, Day.AddDays(27), Nothing, Nothing).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", {r("ComponentID"), r("Qty"), r("TotalPay")}))))
+    End Sub
+
+    <Fact>
+    Public Sub GetReplenishmentDataShowsStockConsumptionOrdersAndSupplierOfEachItem()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ComponentFolderAccKeys; DELETE FROM LotMaster; DELETE FROM WarehouseOperations; DELETE FROM Partners;
+            DELETE FROM SupplierInvoiceMaster; DELETE FROM SupplierInvoiceDetail; DELETE FROM EntityToSupplier; DELETE FROM SalesOrderHeader; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderRelease; DELETE FROM ComponentStructure")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, Name) VALUES (1, 'Stock'); INSERT INTO ComponentFolderAccKeys (ComponentFolderID, CompanyID, MaterialsAccKey) VALUES (1, 1, '302');
+            INSERT INTO Component (ID, Description, FolderID, Status) VALUES ('M1', 'Wood', 1, 1);
+            DELETE FROM WarehouseMaster WHERE WarehouseMasterID = 31; INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (31, 'Main');
+            INSERT INTO LotMaster (LotMasterID, EntityID, EntityType, WarehouseMasterID) VALUES (1, 'M1', 'Comp', 31); INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Date, SignQty) VALUES (1, 'Receipt', @PARAM0, 30);
+            INSERT INTO Partners (PartnersID, PartnerName) VALUES (9, 'Дървар'); INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, SupplierID, InvoiceDate) VALUES (1, 9, @PARAM0);
+            INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, SupplierInvoiceID, EntityID) VALUES (1, 1, 'M1'); INSERT INTO EntityToSupplier (EntityID, SupplierID, VendorCode, LeadTime) VALUES ('M1', 9, 'W-1', 14);
+            INSERT INTO SalesOrderHeader (SalesOrderHeaderID, OrderStatus, SecurityStatus) VALUES (1, 'OPEN', 'APPR'); INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, ComponentID, Status) VALUES ('1', 1, 'M1', 'Open');
+            INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty, ProductDate) VALUES ('1', '1', 3, @PARAM1)", Day.AddDays(-200), Day.AddDays(10))
+        ' 30 bought for 90, 10 of them used since
+        Dim j As New JournalHeader("X", Nothing, Day.AddDays(-200), "", "X", "1")
+        j.AddDetail("D", "302", 90, 30, "", 0, "M1")
+        j.AddDetail("C", "401", 90, 0)
+        j.Save()
+        j = New JournalHeader("X", Nothing, Day.AddDays(-100), "", "Y", "1")
+        j.AddDetail("C", "302", 30, 10, "", 0, "M1")
+        j.AddDetail("D", "601", 30, 0)
+        j.Save()
+        Dim dt = TelrariaCommon.GetReplenishmentData(Day, "Y", "MAN", "MAN", Nothing, "N", "N", False, True)
+        Assert.Equal("M1 W-1 Darvar 3 20 10 3 14 Active Main", String.Join(", ", dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ",
+            {r("EntityID"), r("SupplierEntityCode"), r("SupplierID"), r("CostPerUnit"), r("CurrentInventory"), r("ConsumptionPerYear"), r("CurrentSO"), r("LeadTime"), r("StatusFlag1"), r("Warehouse")}))))
     End Sub
 End Class

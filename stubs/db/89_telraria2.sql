@@ -227,3 +227,87 @@ ALTER TABLE InvoiceDetail ADD COLUMN IF NOT EXISTS EntityDesc citext, ADD COLUMN
 ALTER TABLE Partners ADD COLUMN IF NOT EXISTS CustomerType citext;
 ALTER TABLE PriceList2Component ADD COLUMN IF NOT EXISTS DM numeric, ADD COLUMN IF NOT EXISTS DL numeric,
   ADD COLUMN IF NOT EXISTS VPC numeric;
+
+-- Replenishment, SKU, turnover and ageing reports (J32).
+ALTER TABLE Partners ADD COLUMN IF NOT EXISTS PartnerNameOriginal citext;
+ALTER TABLE EntityToSupplier ADD COLUMN IF NOT EXISTS LeadTime numeric;
+ALTER TABLE Component ADD COLUMN IF NOT EXISTS LeadTime numeric;
+ALTER TABLE Materials ADD COLUMN IF NOT EXISTS LeadTime numeric;
+ALTER TABLE PODetail ADD COLUMN IF NOT EXISTS EntityID citext, ADD COLUMN IF NOT EXISTS EntityType citext;
+ALTER TABLE PORelease ADD COLUMN IF NOT EXISTS DueDate timestamp;
+ALTER TABLE SalesOrderRelease ADD COLUMN IF NOT EXISTS DueDate timestamp;
+-- Units of measure with their English code.
+CREATE TABLE IF NOT EXISTS UnitCodes (UnitCode citext PRIMARY KEY);
+ALTER TABLE UnitCodes ADD COLUMN IF NOT EXISTS Description citext, ADD COLUMN IF NOT EXISTS UnitCodeEN citext;
+
+-- exact.GetEntityProductGroup(type, entity): a component's product group.
+CREATE OR REPLACE FUNCTION exact.GetEntityProductGroup(p_type text, p_id text) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN p_type = 'Comp' THEN exact.fGetProductGroup(p_id) END $$;
+
+-- exact.GetEntityUnitCodeEN(type, entity): the entity's unit in English (its unit where none is set).
+CREATE OR REPLACE FUNCTION exact.GetEntityUnitCodeEN(p_type text, p_id text) RETURNS citext LANGUAGE sql STABLE AS $$
+  SELECT coalesce((SELECT u.UnitCodeEN FROM UnitCodes u WHERE u.UnitCode = x.UnitCode), x.UnitCode)
+  FROM (SELECT exact.GetEntityUnitCode(p_type, p_id) AS UnitCode) x $$;
+
+-- dbo.Transliterate(text): Bulgarian Cyrillic in Latin letters (the streamlined system of the Transliteration Act).
+CREATE OR REPLACE FUNCTION dbo.Transliterate(p text) RETURNS citext LANGUAGE sql IMMUTABLE AS $$
+  SELECT translate(
+           replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(
+             p::text, 'Щ', 'Sht'), 'щ', 'sht'), 'Ш', 'Sh'), 'ш', 'sh'), 'Ч', 'Ch'), 'ч', 'ch'), 'Ц', 'Ts'), 'ц', 'ts'), 'Ж', 'Zh'), 'ж', 'zh'),
+             'Ю', 'Yu'), 'ю', 'yu'), 'Я', 'Ya'), 'я', 'ya'), 'Х', 'H'), 'х', 'h'), 'Й', 'Y'), 'й', 'y'), 'Ь', 'Y'), 'ь', 'y'),
+           'АБВГДЕЗИКЛМНОПРСТУФЪабвгдезиклмнопрстуфъ', 'ABVGDEZIKLMNOPRSTUFAabvgdeziklmnoprstufa')::citext $$;
+
+-- dbo.concat(value, separator): the values joined by the separator (an aggregate).
+CREATE OR REPLACE FUNCTION dbo.concat_step(acc text, v text, sep text) RETURNS text LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE WHEN v IS NULL THEN acc WHEN acc IS NULL THEN v ELSE acc || sep || v END $$;
+DROP AGGREGATE IF EXISTS dbo.concat(text, text);
+CREATE AGGREGATE dbo.concat(text, text) (SFUNC = dbo.concat_step, STYPE = text);
+
+-- dbo.EntityGroupComponents(group, component): the components accepted into the entity group (not just
+-- proposed); a component given, only that one.
+CREATE OR REPLACE FUNCTION dbo.EntityGroupComponents(p_group integer, p_comp text)
+RETURNS TABLE (EntityGroupID integer, ComponentID citext) LANGUAGE sql STABLE AS $$
+  SELECT DISTINCT g.EntityGroupID, g.ComponentID FROM ComponentEntityGroups g
+  WHERE g.EntityGroupID = p_group AND coalesce(g.IsProposed, 0) = 0 AND (p_comp IS NULL OR g.ComponentID = p_comp) $$;
+
+-- exact.fStandardLeadTimeSupplier(entity, supplier) / fStandardLeadTime(entity, type): the days it takes to
+-- get the entity from the supplier (EntityToSupplier.LeadTime) or to make it (its own LeadTime).
+CREATE OR REPLACE FUNCTION exact.fStandardLeadTimeSupplier(p_id text, p_supplier integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT max(LeadTime) FROM EntityToSupplier WHERE EntityID = p_id AND SupplierID = p_supplier $$;
+CREATE OR REPLACE FUNCTION exact.fStandardLeadTime(p_id text, p_type text) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN p_type IN ('Matl', 'Mats') THEN (SELECT LeadTime FROM Materials WHERE MaterialCode = p_id)
+              ELSE (SELECT LeadTime FROM Component WHERE ID = p_id) END $$;
+
+-- exact.fIsNewEntityToDate(entity, date): 1 when its first warehouse operation is less than a year before
+-- the date (or it has none yet).
+CREATE OR REPLACE FUNCTION exact.fIsNewEntityToDate(p_id text, p_date timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN min(o.Date) IS NULL OR min(o.Date) >= p_date - interval '12 months' THEN 1 ELSE 0 END
+  FROM WarehouseOperations o JOIN LotMaster l ON l.LotMasterID = o.LotMasterID WHERE l.EntityID = p_id $$;
+
+-- exact.fGetPOExpectedQtyUpToDate(entity, type, date): what the open purchase orders still bring of the entity
+-- by the date (their releases due by then less what was received against them).
+CREATE OR REPLACE FUNCTION exact.fGetPOExpectedQtyUpToDate(p_id text, p_type text, p_date timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(greatest(coalesce(r.ReleaseQty, 0) - coalesce((SELECT sum(t.Qty) FROM ReceiptToRelease t
+                                                             WHERE t.POReleaseID = r.POReleaseID AND coalesce(t.Rejected, 0) = 0), 0), 0))
+  FROM PORelease r JOIN PODetail d ON d.PODetailID = r.PODetailID LEFT JOIN POHeader h ON h.POHeaderID = d.POHeaderID
+  WHERE d.EntityID = p_id AND coalesce(d.EntityType, p_type) = p_type AND coalesce(r.DueDate, p_date) <= p_date
+    AND upper(coalesce(h.Status, '')) NOT IN ('CLOSE', 'CLOSEUSR', 'CANCEL') AND upper(coalesce(d.Status, '')) NOT IN ('CLOSE', 'CLOSEUSR', 'CANCEL') $$;
+
+-- exact.fGetMfgExpectedQtyUpToDate(component, date): what the lots still in process will make of it by the
+-- date (their orders due by then): the lot quantity less what they made already.
+CREATE OR REPLACE FUNCTION exact.fGetMfgExpectedQtyUpToDate(p_id text, p_date timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(greatest(coalesce(l.LotQty, 0) - coalesce(exact.fMfgLotActQty(l.MfgLotID), 0), 0)) FROM MfgLot l
+  WHERE l.ComponentFinish = p_id AND coalesce(l.LotStatus, '') NOT IN ('Close', 'CloseUsr', 'InCompGo', 'InCompStop')
+    AND coalesce((SELECT min(o.DueDate) FROM MfgOrder2MfgLot m JOIN MfgOrder o ON o.MfgOrderID = m.MfgOrderID WHERE m.MfgLotID = l.MfgLotID), p_date) <= p_date $$;
+
+-- exact.fEntitySalesUnitPrice(entity, from, to): its average sales price in BGN over the period's invoices.
+CREATE OR REPLACE FUNCTION exact.fEntitySalesUnitPrice(p_id text, p_from timestamp, p_to timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(d.AmountBGN) / nullif(sum(d.Qty), 0) FROM InvoiceDetail d JOIN InvoiceMaster m ON m.InvoiceID = d.InvoiceID
+  WHERE d.EntityID = p_id AND coalesce(m.InvoiceType, 'I') = 'I' AND coalesce(m.Rejected, 0) = 0
+    AND m.InvoiceDate >= p_from AND m.InvoiceDate < p_to::date + 1 $$;
+
+-- exact.fGetQtyOnHandAllDepartments(entity, type, department): what the departments (the one given, NULL all)
+-- hold of the entity (its inventory operations).
+CREATE OR REPLACE FUNCTION exact.fGetQtyOnHandAllDepartments(p_id text, p_type text, p_dept integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(SignQty), 0) FROM InventoryOperations
+  WHERE EntityID = p_id AND coalesce(EntityType, 'Comp') = p_type AND (p_dept IS NULL OR DepartmentID = p_dept) $$;
