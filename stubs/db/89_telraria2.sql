@@ -101,14 +101,15 @@ LANGUAGE sql STABLE AS $$
     FROM e)
   SELECT * FROM q WHERE q.EndQty <> 0 OR q.EndQtyDept <> 0 ORDER BY q.ID $$;
 
--- exact.fGetUsedQtyInProcTodate(entity, type, date): what of the entity production has drawn (ManufacUsed)
--- by the end of the date into lots still in process then (not closed, or closed after the date).
+-- exact.fGetUsedQtyInProcTodate(entity, type, date): what of the entity production has drawn (ManufacUsed,
+-- ManufacComp, less what went back through them) by the end of the date into lots still in process then
+-- (not closed, or closed after the date).
 CREATE OR REPLACE FUNCTION exact.fGetUsedQtyInProcTodate(p_id text, p_type text, p_date timestamp) RETURNS numeric
 LANGUAGE sql STABLE AS $$
   SELECT coalesce(sum(-i.SignQty), 0) FROM InventoryOperations i
   LEFT JOIN OperationDetail od ON od.ID = i.OperationDetailID
   JOIN MfgLot l ON l.MfgLotID = coalesce(i.MfgLotID, od.MfgLotID)
-  WHERE i.EntityID = p_id AND coalesce(i.EntityType, 'Comp') = p_type AND i.OperationCode = 'ManufacUsed'
+  WHERE i.EntityID = p_id AND coalesce(i.EntityType, 'Comp') = p_type AND i.OperationCode IN ('ManufacUsed', 'ManufacComp')
     AND i.Date < p_date::date + 1
     AND (coalesce(l.LotStatus, '') NOT IN ('Close', 'CloseUsr', 'InCompGo', 'InCompStop') OR l.MfgDate >= p_date::date + 1) $$;
 
@@ -143,14 +144,14 @@ CREATE OR REPLACE FUNCTION exact.fGetMfgLotLabourCost(p_lot bigint) RETURNS nume
 CREATE OR REPLACE FUNCTION exact.fGetCostPct(p_lot bigint) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT 100 - coalesce((SELECT sum(CostPct) FROM MfgLotAddComp WHERE MfgLotID = p_lot), 0) $$;
 
--- exact.fGetMonthInventory2(month, year): what production drew (ManufacUsed, less what went back) into each
--- lot in the month, per entity.
+-- exact.fGetMonthInventory2(month, year): what production drew (ManufacUsed/ManufacComp, less what went back
+-- through them) into each lot in the month, per entity.
 CREATE OR REPLACE FUNCTION exact.fGetMonthInventory2(p_month integer, p_year integer)
 RETURNS TABLE (MfgLotID bigint, EntityID citext, EntityType citext, UnitCode citext, SumQty numeric) LANGUAGE sql STABLE AS $$
   SELECT coalesce(i.MfgLotID, o.MfgLotID)::bigint, i.EntityID, coalesce(i.EntityType, 'Comp')::citext,
          coalesce(max(i.UnitCode), exact.GetEntityUnitCode(coalesce(i.EntityType, 'Comp'), i.EntityID)), sum(-i.SignQty)
   FROM InventoryOperations i LEFT JOIN OperationDetail o ON o.ID = i.OperationDetailID
-  WHERE i.OperationCode = 'ManufacUsed' AND extract(month FROM i.Date) = p_month AND extract(year FROM i.Date) = p_year
+  WHERE i.OperationCode IN ('ManufacUsed', 'ManufacComp') AND extract(month FROM i.Date) = p_month AND extract(year FROM i.Date) = p_year
   GROUP BY coalesce(i.MfgLotID, o.MfgLotID), i.EntityID, coalesce(i.EntityType, 'Comp') $$;
 
 -- exact.fGetFinGoodsMfgLots(month, year): the lots finished in the month whose output no later lot takes
