@@ -2,24 +2,29 @@
 -- master-data jobs (issue 12, survey G4 J22-J42) read beyond the other schema files, in the mergeable form.
 
 -- exact.fCurrencyRate(from, to, date): what one unit of the currency `from` is worth in `to` on the date,
--- through the rates in BGN (CurrencyRates, the rate last set on or before the date; BGN itself is 1).
+-- through the rates in BGN (CurrencyRates, the rate last set on or before the date; BGN itself is 1), to
+-- 10 decimals.
 CREATE OR REPLACE FUNCTION exact.fCurrencyRate(p_from text, p_to text, p_date timestamp) RETURNS numeric
 LANGUAGE sql STABLE AS $$
-  SELECT (CASE WHEN upper(p_from) = 'BGN' THEN 1 ELSE exact.fGetCurencyRate(p_from, p_date) END)
-       / nullif(CASE WHEN upper(p_to) = 'BGN' THEN 1 ELSE exact.fGetCurencyRate(p_to, p_date) END, 0) $$;
+  SELECT round((CASE WHEN upper(p_from) = 'BGN' THEN 1 ELSE exact.fGetCurencyRate(p_from, p_date) END)
+       / nullif(CASE WHEN upper(p_to) = 'BGN' THEN 1 ELSE exact.fGetCurencyRate(p_to, p_date) END, 0), 10) $$;
 
 -- vEntities with each entity's stock account (EntityAccKey: a component's own key, else its folder's
--- Materials, Production or Stock key, as GetEntityMaterialKey2 looks them up) and IsLion (components only).
+-- Materials, Production or Stock key, as GetEntityMaterialKey2 looks them up), IsLion, and for the stock
+-- reports the class, English description, status and whether it is obsolete (a stopped component, Status 2;
+-- a material marked Obsolete).
+ALTER TABLE Materials ADD COLUMN IF NOT EXISTS Obsolete integer;
 CREATE OR REPLACE VIEW vEntities AS
   SELECT v.ID, v.EntityType, v.Description, v.UnitCode,
          coalesce(v.OwnKey, exact.fGetEntityAccKey(v.EntityType, v.ID, 'Materials', NULL),
                   exact.fGetEntityAccKey(v.EntityType, v.ID, 'Production', NULL),
                   exact.fGetEntityAccKey(v.EntityType, v.ID, 'Stock', NULL)) AS EntityAccKey,
-         v.IsLion
-  FROM (SELECT ID, 'Comp'::citext AS EntityType, Description, UnitCode, EntityAccKey AS OwnKey, IsLion FROM Component
-        UNION ALL SELECT MaterialCode, 'Mats'::citext, Description, UnitCode, NULL, NULL FROM Materials
-        UNION ALL SELECT InstrumentID, 'Inst'::citext, Description, NULL::citext, NULL, NULL FROM Instruments
-        UNION ALL SELECT ID, 'MInst'::citext, Description, NULL::citext, NULL, NULL FROM MeasurementInstruments) v;
+         v.IsLion, v.ClassID, v.DescriptionEng, v.Status, v.Obsolete
+  FROM (SELECT ID, 'Comp'::citext AS EntityType, Description, UnitCode, EntityAccKey AS OwnKey, IsLion, ClassID, DescriptionEng,
+               Status, CASE WHEN Status = 2 THEN 1 ELSE 0 END AS Obsolete FROM Component
+        UNION ALL SELECT MaterialCode, 'Mats'::citext, Description, UnitCode, NULL, NULL, NULL, NULL, NULL, coalesce(Obsolete, 0) FROM Materials
+        UNION ALL SELECT InstrumentID, 'Inst'::citext, Description, NULL::citext, NULL, NULL, NULL, NULL, NULL, 0 FROM Instruments
+        UNION ALL SELECT ID, 'MInst'::citext, Description, NULL::citext, NULL, NULL, NULL, NULL, NULL, 0 FROM MeasurementInstruments) v;
 
 -- Fixed assets (AmortCounting): a depreciation row's amount; an asset's accounts (Amort: accumulated
 -- depreciation, Exp: expense, End: where the expense ends up), its own or else its folder's, the nearest
@@ -96,14 +101,15 @@ LANGUAGE sql STABLE AS $$
     FROM e)
   SELECT * FROM q WHERE q.EndQty <> 0 OR q.EndQtyDept <> 0 ORDER BY q.ID $$;
 
--- exact.fGetUsedQtyInProcTodate(entity, type, date): what of the entity production has drawn (ManufacUsed)
--- by the end of the date into lots still in process then (not closed, or closed after the date).
+-- exact.fGetUsedQtyInProcTodate(entity, type, date): what of the entity production has drawn (ManufacUsed,
+-- ManufacComp, less what went back through them) by the end of the date into lots still in process then
+-- (not closed, or closed after the date).
 CREATE OR REPLACE FUNCTION exact.fGetUsedQtyInProcTodate(p_id text, p_type text, p_date timestamp) RETURNS numeric
 LANGUAGE sql STABLE AS $$
   SELECT coalesce(sum(-i.SignQty), 0) FROM InventoryOperations i
   LEFT JOIN OperationDetail od ON od.ID = i.OperationDetailID
   JOIN MfgLot l ON l.MfgLotID = coalesce(i.MfgLotID, od.MfgLotID)
-  WHERE i.EntityID = p_id AND coalesce(i.EntityType, 'Comp') = p_type AND i.OperationCode = 'ManufacUsed'
+  WHERE i.EntityID = p_id AND coalesce(i.EntityType, 'Comp') = p_type AND i.OperationCode IN ('ManufacUsed', 'ManufacComp')
     AND i.Date < p_date::date + 1
     AND (coalesce(l.LotStatus, '') NOT IN ('Close', 'CloseUsr', 'InCompGo', 'InCompStop') OR l.MfgDate >= p_date::date + 1) $$;
 
@@ -138,14 +144,14 @@ CREATE OR REPLACE FUNCTION exact.fGetMfgLotLabourCost(p_lot bigint) RETURNS nume
 CREATE OR REPLACE FUNCTION exact.fGetCostPct(p_lot bigint) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT 100 - coalesce((SELECT sum(CostPct) FROM MfgLotAddComp WHERE MfgLotID = p_lot), 0) $$;
 
--- exact.fGetMonthInventory2(month, year): what production drew (ManufacUsed, less what went back) into each
--- lot in the month, per entity.
+-- exact.fGetMonthInventory2(month, year): what production drew (ManufacUsed/ManufacComp, less what went back
+-- through them) into each lot in the month, per entity.
 CREATE OR REPLACE FUNCTION exact.fGetMonthInventory2(p_month integer, p_year integer)
 RETURNS TABLE (MfgLotID bigint, EntityID citext, EntityType citext, UnitCode citext, SumQty numeric) LANGUAGE sql STABLE AS $$
   SELECT coalesce(i.MfgLotID, o.MfgLotID)::bigint, i.EntityID, coalesce(i.EntityType, 'Comp')::citext,
          coalesce(max(i.UnitCode), exact.GetEntityUnitCode(coalesce(i.EntityType, 'Comp'), i.EntityID)), sum(-i.SignQty)
   FROM InventoryOperations i LEFT JOIN OperationDetail o ON o.ID = i.OperationDetailID
-  WHERE i.OperationCode = 'ManufacUsed' AND extract(month FROM i.Date) = p_month AND extract(year FROM i.Date) = p_year
+  WHERE i.OperationCode IN ('ManufacUsed', 'ManufacComp') AND extract(month FROM i.Date) = p_month AND extract(year FROM i.Date) = p_year
   GROUP BY coalesce(i.MfgLotID, o.MfgLotID), i.EntityID, coalesce(i.EntityType, 'Comp') $$;
 
 -- exact.fGetFinGoodsMfgLots(month, year): the lots finished in the month whose output no later lot takes
@@ -167,3 +173,142 @@ CREATE OR REPLACE FUNCTION exact.fInvDetlCDMemoCorrQty(p_detail integer) RETURNS
 CREATE OR REPLACE FUNCTION exact.fGetQtyOnHandByDate(p_date timestamp, p_id text, p_type text) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT coalesce(sum(coalesce(o.SignQty, o.Qty)), 0) FROM WarehouseOperations o JOIN LotMaster l ON l.LotMasterID = o.LotMasterID
   WHERE l.EntityID = p_id AND coalesce(l.EntityType, 'Comp') = p_type AND o.Date < p_date::date + 1 $$;
+
+-- exact.CheckEntityID(code): what already uses the code as its ID: 'Comp' a component, 'Matl' a material,
+-- 'Inst' an instrument, 'MIsn' a measurement instrument, 'Mach' a machine, 'Unit' a work unit; NULL if none.
+CREATE OR REPLACE FUNCTION exact.CheckEntityID(p_id text) RETURNS citext LANGUAGE sql STABLE AS $$
+  SELECT CASE
+    WHEN EXISTS (SELECT 1 FROM Component WHERE ID = p_id) THEN 'Comp'
+    WHEN EXISTS (SELECT 1 FROM Materials WHERE MaterialCode = p_id) THEN 'Matl'
+    WHEN EXISTS (SELECT 1 FROM Instruments WHERE InstrumentID = p_id) THEN 'Inst'
+    WHEN EXISTS (SELECT 1 FROM MeasurementInstruments WHERE ID = p_id) THEN 'MIsn'
+    WHEN EXISTS (SELECT 1 FROM MachineMaster WHERE MachineID = p_id) THEN 'Mach'
+    WHEN EXISTS (SELECT 1 FROM WorkUnits WHERE WorkUnitsID::text = p_id) THEN 'Unit' END::citext $$;
+
+-- A user's favourite components (MergeComponents drops those of the component merged away).
+CREATE TABLE IF NOT EXISTS ComponentFavorites (ID integer GENERATED BY DEFAULT AS IDENTITY PRIMARY KEY);
+ALTER TABLE ComponentFavorites ADD COLUMN IF NOT EXISTS ComponentID citext, ADD COLUMN IF NOT EXISTS EmployeeID integer;
+
+-- EXEC procGivenProdSort start, end, warehouse, department, employee: the production given into the
+-- warehouses (Manufac operations, SourceID the operation) from start to the end of the end date, per
+-- entity and sort (the lot's Quality); warehouse, department (of the time cards' work units) and employee
+-- (with a time card on the operation) 0 or NULL for all.
+CREATE OR REPLACE FUNCTION procGivenProdSort(p_start timestamp, p_end timestamp, p_wh integer, p_dept integer, p_empl integer)
+RETURNS TABLE (EntityID citext, EntityType citext, Description citext, UnitCode citext, Quality integer, Qty numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT l.EntityID, coalesce(l.EntityType, 'Comp')::citext, exact.GetEntityDescription(coalesce(l.EntityType, 'Comp'), l.EntityID),
+         exact.GetEntityUnitCode(coalesce(l.EntityType, 'Comp'), l.EntityID), l.Quality, sum(coalesce(o.SignQty, o.Qty))
+  FROM WarehouseOperations o JOIN LotMaster l ON l.LotMasterID = o.LotMasterID
+  WHERE o.OperationCode = 'Manufac' AND o.Date >= p_start AND o.Date < p_end::date + 1
+    AND (coalesce(p_wh, 0) = 0 OR l.WarehouseMasterID = p_wh)
+    AND ((coalesce(p_dept, 0) = 0 AND coalesce(p_empl, 0) = 0)
+         OR EXISTS (SELECT 1 FROM TimeCard t LEFT JOIN WorkUnits w ON w.WorkUnitsID = t.WorkUnitsID
+                    WHERE t.OperationDetailID = o.SourceID AND (coalesce(p_dept, 0) = 0 OR w.DepartmentID = p_dept)
+                      AND (coalesce(p_empl, 0) = 0 OR t.EmployeeID = p_empl)))
+  GROUP BY l.EntityID, coalesce(l.EntityType, 'Comp'), l.Quality
+  ORDER BY 1, 5 $$;
+
+-- exact.fFirstInvoiceDate(component): the date of its first sales invoice (not rejected).
+CREATE OR REPLACE FUNCTION exact.fFirstInvoiceDate(p_comp text) RETURNS timestamp LANGUAGE sql STABLE AS $$
+  SELECT min(m.InvoiceDate) FROM InvoiceDetail d JOIN InvoiceMaster m ON m.InvoiceID = d.InvoiceID
+  WHERE d.EntityID = p_comp AND coalesce(m.InvoiceType, 'I') = 'I' AND coalesce(m.Rejected, 0) = 0 $$;
+
+-- exact.fGetEntityAccValue(entity, date): the entity's unit value on its stock account (vEntities.EntityAccKey)
+-- at the end of the date: the balance of its journal lines there over their quantity; NULL without quantity.
+CREATE OR REPLACE FUNCTION exact.fGetEntityAccValue(p_id text, p_date timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(coalesce(d.DebitAmount, 0) - coalesce(d.CreditAmount, 0)) / nullif(sum(coalesce(d.DebitQty, 0) - coalesce(d.CreditQty, 0)), 0)
+  FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID
+  WHERE d.EntityID = p_id AND coalesce(h.Rejected, 0) = 0 AND h.Date < p_date::date + 1
+    AND d.AccountKey = (SELECT e.EntityAccKey FROM vEntities e WHERE e.ID = p_id LIMIT 1) $$;
+
+-- The invoice line columns the sales-margin reports read.
+ALTER TABLE InvoiceDetail ADD COLUMN IF NOT EXISTS EntityDesc citext, ADD COLUMN IF NOT EXISTS EntityDescEN citext,
+  ADD COLUMN IF NOT EXISTS UnitPrice numeric, ADD COLUMN IF NOT EXISTS Amount numeric,
+  ADD COLUMN IF NOT EXISTS DiscountPerCent numeric, ADD COLUMN IF NOT EXISTS DiscountAmt numeric;
+ALTER TABLE Partners ADD COLUMN IF NOT EXISTS CustomerType citext;
+ALTER TABLE PriceList2Component ADD COLUMN IF NOT EXISTS DM numeric, ADD COLUMN IF NOT EXISTS DL numeric,
+  ADD COLUMN IF NOT EXISTS VPC numeric;
+
+-- Replenishment, SKU, turnover and ageing reports (J32).
+ALTER TABLE Partners ADD COLUMN IF NOT EXISTS PartnerNameOriginal citext;
+ALTER TABLE EntityToSupplier ADD COLUMN IF NOT EXISTS LeadTime numeric;
+ALTER TABLE Component ADD COLUMN IF NOT EXISTS LeadTime numeric;
+ALTER TABLE Materials ADD COLUMN IF NOT EXISTS LeadTime numeric;
+ALTER TABLE PODetail ADD COLUMN IF NOT EXISTS EntityID citext, ADD COLUMN IF NOT EXISTS EntityType citext;
+ALTER TABLE PORelease ADD COLUMN IF NOT EXISTS DueDate timestamp;
+ALTER TABLE SalesOrderRelease ADD COLUMN IF NOT EXISTS DueDate timestamp;
+-- Units of measure with their English code.
+CREATE TABLE IF NOT EXISTS UnitCodes (UnitCode citext PRIMARY KEY);
+ALTER TABLE UnitCodes ADD COLUMN IF NOT EXISTS Description citext, ADD COLUMN IF NOT EXISTS UnitCodeEN citext;
+
+-- exact.GetEntityProductGroup(type, entity): a component's product group.
+CREATE OR REPLACE FUNCTION exact.GetEntityProductGroup(p_type text, p_id text) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN p_type = 'Comp' THEN exact.fGetProductGroup(p_id) END $$;
+
+-- exact.GetEntityUnitCodeEN(type, entity): the entity's unit in English (its unit where none is set).
+CREATE OR REPLACE FUNCTION exact.GetEntityUnitCodeEN(p_type text, p_id text) RETURNS citext LANGUAGE sql STABLE AS $$
+  SELECT coalesce((SELECT u.UnitCodeEN FROM UnitCodes u WHERE u.UnitCode = x.UnitCode), x.UnitCode)
+  FROM (SELECT exact.GetEntityUnitCode(p_type, p_id) AS UnitCode) x $$;
+
+-- dbo.Transliterate(text): Bulgarian Cyrillic in Latin letters (the streamlined system of the Transliteration Act).
+CREATE OR REPLACE FUNCTION dbo.Transliterate(p text) RETURNS citext LANGUAGE sql IMMUTABLE AS $$
+  SELECT translate(
+           replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(replace(
+             p::text, 'Щ', 'Sht'), 'щ', 'sht'), 'Ш', 'Sh'), 'ш', 'sh'), 'Ч', 'Ch'), 'ч', 'ch'), 'Ц', 'Ts'), 'ц', 'ts'), 'Ж', 'Zh'), 'ж', 'zh'),
+             'Ю', 'Yu'), 'ю', 'yu'), 'Я', 'Ya'), 'я', 'ya'), 'Х', 'H'), 'х', 'h'), 'Й', 'Y'), 'й', 'y'), 'Ь', 'Y'), 'ь', 'y'),
+           'АБВГДЕЗИКЛМНОПРСТУФЪабвгдезиклмнопрстуфъ', 'ABVGDEZIKLMNOPRSTUFAabvgdeziklmnoprstufa')::citext $$;
+
+-- dbo.concat(value, separator): the values joined by the separator (an aggregate).
+CREATE OR REPLACE FUNCTION dbo.concat_step(acc text, v text, sep text) RETURNS text LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE WHEN v IS NULL THEN acc WHEN acc IS NULL THEN v ELSE acc || sep || v END $$;
+DROP AGGREGATE IF EXISTS dbo.concat(text, text);
+CREATE AGGREGATE dbo.concat(text, text) (SFUNC = dbo.concat_step, STYPE = text);
+
+-- dbo.EntityGroupComponents(group, component): the components accepted into the entity group (not just
+-- proposed); a component given, only that one.
+CREATE OR REPLACE FUNCTION dbo.EntityGroupComponents(p_group integer, p_comp text)
+RETURNS TABLE (EntityGroupID integer, ComponentID citext) LANGUAGE sql STABLE AS $$
+  SELECT DISTINCT g.EntityGroupID, g.ComponentID FROM ComponentEntityGroups g
+  WHERE g.EntityGroupID = p_group AND coalesce(g.IsProposed, 0) = 0 AND (p_comp IS NULL OR g.ComponentID = p_comp) $$;
+
+-- exact.fStandardLeadTimeSupplier(entity, supplier) / fStandardLeadTime(entity, type): the days it takes to
+-- get the entity from the supplier (EntityToSupplier.LeadTime) or to make it (its own LeadTime).
+CREATE OR REPLACE FUNCTION exact.fStandardLeadTimeSupplier(p_id text, p_supplier integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT max(LeadTime) FROM EntityToSupplier WHERE EntityID = p_id AND SupplierID = p_supplier $$;
+CREATE OR REPLACE FUNCTION exact.fStandardLeadTime(p_id text, p_type text) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN p_type IN ('Matl', 'Mats') THEN (SELECT LeadTime FROM Materials WHERE MaterialCode = p_id)
+              ELSE (SELECT LeadTime FROM Component WHERE ID = p_id) END $$;
+
+-- exact.fIsNewEntityToDate(entity, date): 1 when its first warehouse operation is less than a year before
+-- the date (or it has none yet).
+CREATE OR REPLACE FUNCTION exact.fIsNewEntityToDate(p_id text, p_date timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN min(o.Date) IS NULL OR min(o.Date) >= p_date - interval '12 months' THEN 1 ELSE 0 END
+  FROM WarehouseOperations o JOIN LotMaster l ON l.LotMasterID = o.LotMasterID WHERE l.EntityID = p_id $$;
+
+-- exact.fGetPOExpectedQtyUpToDate(entity, type, date): what the open purchase orders still bring of the entity
+-- by the date (their releases due by then less what was received against them).
+CREATE OR REPLACE FUNCTION exact.fGetPOExpectedQtyUpToDate(p_id text, p_type text, p_date timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(greatest(coalesce(r.ReleaseQty, 0) - coalesce((SELECT sum(t.Qty) FROM ReceiptToRelease t
+                                                             WHERE t.POReleaseID = r.POReleaseID AND coalesce(t.Rejected, 0) = 0), 0), 0))
+  FROM PORelease r JOIN PODetail d ON d.PODetailID = r.PODetailID LEFT JOIN POHeader h ON h.POHeaderID = d.POHeaderID
+  WHERE d.EntityID = p_id AND coalesce(d.EntityType, p_type) = p_type AND coalesce(r.DueDate, p_date) <= p_date
+    AND upper(coalesce(h.Status, '')) NOT IN ('CLOSE', 'CLOSEUSR', 'CANCEL') AND upper(coalesce(d.Status, '')) NOT IN ('CLOSE', 'CLOSEUSR', 'CANCEL') $$;
+
+-- exact.fGetMfgExpectedQtyUpToDate(component, date): what the lots still in process will make of it by the
+-- date (their orders due by then): the lot quantity less what they made already.
+CREATE OR REPLACE FUNCTION exact.fGetMfgExpectedQtyUpToDate(p_id text, p_date timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(greatest(coalesce(l.LotQty, 0) - coalesce(exact.fMfgLotActQty(l.MfgLotID), 0), 0)) FROM MfgLot l
+  WHERE l.ComponentFinish = p_id AND coalesce(l.LotStatus, '') NOT IN ('Close', 'CloseUsr', 'InCompGo', 'InCompStop')
+    AND coalesce((SELECT min(o.DueDate) FROM MfgOrder2MfgLot m JOIN MfgOrder o ON o.MfgOrderID = m.MfgOrderID WHERE m.MfgLotID = l.MfgLotID), p_date) <= p_date $$;
+
+-- exact.fEntitySalesUnitPrice(entity, from, to): its average sales price in BGN over the period's invoices.
+CREATE OR REPLACE FUNCTION exact.fEntitySalesUnitPrice(p_id text, p_from timestamp, p_to timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(d.AmountBGN) / nullif(sum(d.Qty), 0) FROM InvoiceDetail d JOIN InvoiceMaster m ON m.InvoiceID = d.InvoiceID
+  WHERE d.EntityID = p_id AND coalesce(m.InvoiceType, 'I') = 'I' AND coalesce(m.Rejected, 0) = 0
+    AND m.InvoiceDate >= p_from AND m.InvoiceDate < p_to::date + 1 $$;
+
+-- exact.fGetQtyOnHandAllDepartments(entity, type, department): what the departments (the one given, NULL all)
+-- hold of the entity (its inventory operations).
+CREATE OR REPLACE FUNCTION exact.fGetQtyOnHandAllDepartments(p_id text, p_type text, p_dept integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(SignQty), 0) FROM InventoryOperations
+  WHERE EntityID = p_id AND coalesce(EntityType, 'Comp') = p_type AND (p_dept IS NULL OR DepartmentID = p_dept) $$;
