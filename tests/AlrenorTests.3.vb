@@ -58,4 +58,19 @@ Public Class AlrenorTests3
         Assert.Equal({"WHRecv:77:M1:4:1:1:", "RepairUsed:77:M1:4:1::True"}, Look.Rows(db, "SELECT i.OperationCode, i.DepartmentID, i.EntityID, i.Qty, i.Status, i.Closed, i.SourceOperID=(SELECT min(ID) FROM InventoryOperations) FROM InventoryOperations i ORDER BY i.ID"))
     End Sub
 
+    <Fact>
+    Public Sub APackingNoteLineWithoutAReleaseGetsANewReleaseNumberedAfterItsOrderLine()
+        db.Sql.ExecuteNonQuery("DELETE FROM GroupPacking; DELETE FROM PackingNoteDetail; DELETE FROM PackingNoteHeader; DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader; DELETE FROM DepartmentMOL")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID) VALUES (8)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID) VALUES ('8-1', 8)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty, IsBlanket) VALUES ('8-1-01', '8-1', 50, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PackingNoteHeader (ID, Status) VALUES (16, 'APPR')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PackingNoteDetail (ID, PackingNoteHeaderID, SalesOrderDetailID, EntityID, Qty, UnitPrice) VALUES (161, 16, '8-1', 'P8', 4, 2.5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO GroupPacking (PackingNoteDetailID, EntityID) VALUES (161, 'BOX')")
+        Assert.True(New AlrenorCommon().PackingNotePosting(Ledger.Load("OrderProcessing", "PackingNote", 16), New List(Of String)))
+        Assert.Equal({"8-1-01:50:1:", "8-1-02:4:0:2.5"}, Look.Rows(db, "SELECT SalesOrderReleaseID, ReleaseQty, IsBlanket, UnitPrice FROM SalesOrderRelease ORDER BY 1"))
+        Assert.Equal({"8-1-02"}, Look.Rows(db, "SELECT SalesOrderReleaseID FROM PackingNoteDetail"))
+        Assert.Equal({"8-1-02"}, Look.Rows(db, "SELECT SalesOrderReleaseID FROM GroupPacking"))
+    End Sub
+
 End Class

@@ -23,4 +23,19 @@ Public Class DravovexTests3
         Assert.Equal({"Close"}, Look.Rows(db, "SELECT AccStatus FROM AccProtocol"))
     End Sub
 
+    <Fact>
+    Public Sub ASalesOrdersOpenBalancesOfTheWarehousesCategoriesBecomeAWarehouseRequest()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader; DELETE FROM Component WHERE ID IN ('D16.A', 'D16.B'); DELETE FROM ComponentFolder WHERE ID IN (161, 162); DELETE FROM ProductCategory WHERE ID IN (161, 162)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, Code) VALUES (161, 'ACC-1'), (162, 'PVC-1')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, ProductCategoryID) VALUES (161, 161), (162, 162)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, FolderID) VALUES ('D16.A', 161), ('D16.B', 162)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID, PartnersID) VALUES (16, 4)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, ComponentID, EntityType) VALUES ('16-1', 16, 'D16.A', 'Comp'), ('16-2', 16, 'D16.B', 'Comp')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty) VALUES ('16-1-01', '16-1', 5), ('16-1-02', '16-1', 2), ('16-2-01', '16-2', 3)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Status) VALUES (160, 'DONE'); INSERT INTO WarehouseRequestDetail (WarehouseRequestHeaderID, SalesOrderReleaseID, Qty) VALUES (160, '16-1-01', 2), (160, '16-1-02', 2)")
+        Dim id = DravovexCommon.CreateWrhRequestFromSalesOrder(Ledger.Load("OrderProcessing", "SalesOrder", 16), True, 102)
+        Assert.Equal({"S:T:NEW:4:16:102"}, Look.Rows(db, "SELECT Type, ShippingListType, Status, PartnersID, SalesOrderHeaderID, WarehouseMasterID FROM WarehouseRequestHeader WHERE WarehouseRequestHeaderID=@PARAM0", id))
+        Assert.Equal({"16-1-01:3"}, Look.Rows(db, "SELECT SalesOrderReleaseID, Qty FROM WarehouseRequestDetail WHERE WarehouseRequestHeaderID=@PARAM0", id))
+    End Sub
+
 End Class

@@ -4,6 +4,9 @@
 ' @PARAM0. KeyField is the column holding the document ID (the header's gets a new ID from the table counter
 ' on AddNew; the other tables' get the header's on Save); CounterField is a number the document gets on its
 ' first Save. A table whose SelectSql reads no table (VIEW) holds the form's own fields and is not saved.
+' ParentTable/ParentKey relate a table's rows to the form's table they belong to (the relation
+' <ParentTable>To<TableName>, on the column ParentKey of both); such a table's own key (its CounterField) is
+' numbered on Save for each new row: the parent's key, "-", and the next free two-digit number.
 Imports System.Data.SqlClient
 
 Namespace RKbaseCommon
@@ -51,7 +54,7 @@ Namespace RKbaseCommon
             Me.ModuleName = moduleName
             Me.FormName = formName
             DS.ThisViewCalcs = calcs
-            mTables = mHelper.LoadDataTable("SELECT TableName, SelectSql, KeyField, CounterField FROM FormTables WHERE Module=@PARAM0 AND Form=@PARAM1 ORDER BY Ord", False, moduleName, formName)
+            mTables = mHelper.LoadDataTable("SELECT TableName, SelectSql, KeyField, CounterField, ParentTable, ParentKey FROM FormTables WHERE Module=@PARAM0 AND Form=@PARAM1 ORDER BY Ord", False, moduleName, formName)
             If mTables.Rows.Count = 0 Then Throw New InvalidOperationException("No tables are defined for the form " & moduleName & "." & formName)
         End Sub
 
@@ -64,6 +67,9 @@ Namespace RKbaseCommon
                 Dim dt = If(DS.Tables.Contains(name), DS.Tables(name), DS.Tables.Add(name))
                 mHelper.FillDataTable(dt, CStr(t("SelectSql")), True, id)
                 If IsView(t) AndAlso dt.Rows.Count = 0 Then dt.Rows.Add(dt.NewRow())
+            Next
+            For Each t As DataRow In mTables.Rows
+                If IsNumberedChild(t) Then Relate(t)
             Next
             DS.AcceptChanges()
             Return DS.Tables(0).Rows.Count > 0
@@ -82,6 +88,37 @@ Namespace RKbaseCommon
             Return True
         End Function
 
+        Private Shared Function IsNumberedChild(ByVal t As DataRow) As Boolean
+            Return CommonRes.GetStr(t("ParentTable")) <> ""
+        End Function
+
+        ''' <summary>The relation to the parent table; the own key is left empty on new rows until Save numbers it.</summary>
+        Private Sub Relate(ByVal t As DataRow)
+            Dim child = DS.Tables(CStr(t("TableName"))), parent = DS.Tables(CStr(t("ParentTable"))), key = CStr(t("ParentKey"))
+            Dim name = parent.TableName & "To" & child.TableName
+            If Not DS.Relations.Contains(name) Then DS.Relations.Add(name, parent.Columns(key), child.Columns(key), False)
+            Dim own = CommonRes.GetStr(t("CounterField"))
+            If own = "" OrElse Not child.Columns.Contains(own) Then Return
+            If child.PrimaryKey.Contains(child.Columns(own)) Then child.PrimaryKey = New DataColumn() {}
+            child.Columns(own).AllowDBNull = True
+        End Sub
+
+        ''' <summary>Numbers the new rows of a related table: parent key, "-", the next two-digit number not yet taken.</summary>
+        Private Sub NumberChildRows(ByVal t As DataRow, ByVal dt As DataTable)
+            Dim own = CommonRes.GetStr(t("CounterField")), key = CStr(t("ParentKey"))
+            If own = "" OrElse Not dt.Columns.Contains(own) Then Return
+            For Each r As DataRow In dt.Rows
+                If r.RowState <> DataRowState.Added OrElse Not r.IsNull(own) Then Continue For
+                Dim n = 0, id As String
+                Do
+                    n += 1
+                    id = CommonRes.GetStr(r(key)) & "-" & n.ToString("00")
+                Loop While dt.Select(own & "='" & id.Replace("'", "''") & "'").Length > 0 OrElse
+                    CommonRes.GetInt(mHelper.ExecuteScalar("SELECT COUNT(*) FROM " & dt.TableName & " WHERE " & own & "=@PARAM0", id)) > 0
+                r(own) = id
+            Next
+        End Sub
+
         Private Shared Function IsView(ByVal t As DataRow) As Boolean
             Return Not CStr(t("SelectSql")).ToUpperInvariant().Contains(" FROM ")
         End Function
@@ -99,6 +136,7 @@ Namespace RKbaseCommon
                         If r.RowState <> DataRowState.Deleted AndAlso r.IsNull(key) Then r(key) = DS.Tables(0).Rows(0)(headKey)
                     Next
                 End If
+                If IsNumberedChild(t) Then NumberChildRows(t, dt)
                 mHelper.Update(dt)
             Next
             If headKey <> "" Then RecordID = DS.Tables(0).Rows(0)(headKey)
@@ -126,7 +164,7 @@ Namespace RKbaseCommon
             For Each t As DataRow In mTables.Rows
                 Dim field = CommonRes.GetStr(t("CounterField"))
                 Dim dt = DS.Tables(CStr(t("TableName")))
-                If field = "" OrElse dt.Rows.Count = 0 OrElse Not dt.Columns.Contains(field) OrElse Not dt.Rows(0).IsNull(field) Then Continue For
+                If field = "" OrElse IsNumberedChild(t) OrElse dt.Rows.Count = 0 OrElse Not dt.Columns.Contains(field) OrElse Not dt.Rows(0).IsNull(field) Then Continue For
                 Dim e As New CountersEventArgs With {.TableName = dt.TableName}
                 RaiseEvent CountersGetting(Me, e)
                 If e.Handled Then

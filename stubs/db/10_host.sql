@@ -2,7 +2,7 @@
 -- table layouts (RKbaseDSManager) and the users' roles.
 CREATE TABLE Settings (Name citext PRIMARY KEY, Value citext);
 CREATE TABLE TableCounters (TableName citext PRIMARY KEY, Counter integer NOT NULL);
-CREATE TABLE FormTables (Module citext, Form citext, Ord integer, TableName citext, SelectSql text, KeyField citext, CounterField citext, PRIMARY KEY (Module, Form, Ord));
+CREATE TABLE FormTables (Module citext, Form citext, Ord integer, TableName citext, SelectSql text, KeyField citext, CounterField citext, ParentTable citext, ParentKey citext, PRIMARY KEY (Module, Form, Ord));
 CREATE TABLE appmgr.tblUserRoles (EmployeeID integer, RoleName citext, PRIMARY KEY (EmployeeID, RoleName));
 CREATE TABLE HostStrings (Name citext PRIMARY KEY, Value citext);
 INSERT INTO HostStrings VALUES

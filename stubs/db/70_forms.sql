@@ -416,10 +416,11 @@ INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, Count
 ('Warehouse', 'Receipt', 1, 'Receipt', 'SELECT * FROM Receipt WHERE ReceiptID = CAST(@PARAM0 AS integer)', 'ReceiptID', NULL),
 ('Warehouse', 'Receipt', 2, 'ReceiptToRelease', 'SELECT * FROM ReceiptToRelease WHERE ReceiptID = CAST(@PARAM0 AS integer) ORDER BY ReceiptToReleaseID', 'ReceiptID', NULL),
 ('Warehouse', 'Receipt', 3, 'Departments', 'SELECT * FROM Departments WHERE DepartmentID IN (SELECT DepartmentID FROM Receipt WHERE ReceiptID = CAST(@PARAM0 AS integer))', NULL, NULL),
--- A sales order: header, lines, releases (reached through the lines) and the customer (NeededQuality).
+-- A sales order: header, lines (with their component's product category), releases (reached through the lines,
+-- with the quantity still to ship; a new one is numbered after its line) and the customer (NeededQuality).
 ('OrderProcessing', 'SalesOrder', 1, 'SalesOrderHeader', 'SELECT * FROM SalesOrderHeader WHERE SalesOrderHeaderID = CAST(@PARAM0 AS integer)', 'SalesOrderHeaderID', NULL),
-('OrderProcessing', 'SalesOrder', 2, 'SalesOrderDetail', 'SELECT * FROM SalesOrderDetail WHERE SalesOrderHeaderID = CAST(@PARAM0 AS integer) ORDER BY SalesOrderDetailID', 'SalesOrderHeaderID', NULL),
-('OrderProcessing', 'SalesOrder', 3, 'SalesOrderRelease', 'SELECT * FROM SalesOrderRelease WHERE SalesOrderDetailID IN (SELECT SalesOrderDetailID FROM SalesOrderDetail WHERE SalesOrderHeaderID = CAST(@PARAM0 AS integer)) ORDER BY SalesOrderReleaseID', NULL, NULL),
+('OrderProcessing', 'SalesOrder', 2, 'SalesOrderDetail', 'SELECT d.*, c.ProductCategoryID, c.ProductCategoryCode FROM SalesOrderDetail d LEFT JOIN vComponentWithAttributes c ON c.ID = d.ComponentID WHERE d.SalesOrderHeaderID = CAST(@PARAM0 AS integer) ORDER BY d.SalesOrderDetailID', 'SalesOrderHeaderID', NULL),
+('OrderProcessing', 'SalesOrder', 3, 'SalesOrderRelease', 'SELECT r.*, r.ReleaseQty - coalesce(exact.fShipQty(r.SalesOrderReleaseID), 0) AS BalQty FROM SalesOrderRelease r WHERE r.SalesOrderDetailID IN (SELECT SalesOrderDetailID FROM SalesOrderDetail WHERE SalesOrderHeaderID = CAST(@PARAM0 AS integer)) ORDER BY r.SalesOrderReleaseID', NULL, 'SalesOrderReleaseID'),
 ('OrderProcessing', 'SalesOrder', 4, 'Partners', 'SELECT * FROM Partners WHERE PartnersID IN (SELECT PartnersID FROM SalesOrderHeader WHERE SalesOrderHeaderID = CAST(@PARAM0 AS integer))', NULL, NULL),
 -- A packing note and its lines.
 ('OrderProcessing', 'PackingNote', 1, 'PackingNoteHeader', 'SELECT * FROM PackingNoteHeader WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
@@ -465,3 +466,6 @@ INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, Count
 -- A component order (stop of components) and the components it names.
 ('DMS', 'ComponentOrder', 1, 'ComponentOrder', 'SELECT * FROM ComponentOrder WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
 ('DMS', 'ComponentOrder', 2, 'CompOrderRelatedComp', 'SELECT * FROM CompOrderRelatedComp WHERE ComponentOrderID = CAST(@PARAM0 AS integer) ORDER BY ID', 'ComponentOrderID', NULL);
+-- Tables whose rows belong to a row of another table of the form (a relation ParentTableToTableName).
+UPDATE FormTables SET ParentTable = 'SalesOrderDetail', ParentKey = 'SalesOrderDetailID'
+WHERE Module = 'OrderProcessing' AND Form = 'SalesOrder' AND TableName = 'SalesOrderRelease';

@@ -53,10 +53,11 @@ CREATE TABLE IF NOT EXISTS UsersToFoldersRights (UserID integer, FolderID intege
 ALTER TABLE UsersToFoldersRights ADD COLUMN IF NOT EXISTS Read citext;
 
 -- The sales order form's releases carry the quantity reserved for each (AllocQty, from ProductAllocations), which
--- the user edits and CommonDAL.MakeSOAllocation reserves.
+-- the user edits and CommonDAL.MakeSOAllocation reserves, and the quantity still to ship (BalQty).
 CREATE OR REPLACE FUNCTION fSOReleaseAllocQty(p_release anyelement) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT sum(Qty) FROM ProductAllocations WHERE SalesOrderReleaseID::text = p_release::text $$;
-UPDATE FormTables SET SelectSql = 'SELECT r.*, fSOReleaseAllocQty(r.SalesOrderReleaseID) AS AllocQty FROM SalesOrderRelease r ' ||
+UPDATE FormTables SET SelectSql = 'SELECT r.*, fSOReleaseAllocQty(r.SalesOrderReleaseID) AS AllocQty, ' ||
+  'r.ReleaseQty - coalesce(exact.fShipQty(r.SalesOrderReleaseID), 0) AS BalQty FROM SalesOrderRelease r ' ||
   'WHERE r.SalesOrderDetailID IN (SELECT SalesOrderDetailID FROM SalesOrderDetail WHERE SalesOrderHeaderID = CAST(@PARAM0 AS integer)) ' ||
   'ORDER BY r.SalesOrderReleaseID'
   WHERE Module = 'OrderProcessing' AND Form = 'SalesOrder' AND TableName = 'SalesOrderRelease';
