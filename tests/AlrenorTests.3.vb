@@ -73,4 +73,21 @@ Public Class AlrenorTests3
         Assert.Equal({"8-1-02"}, Look.Rows(db, "SELECT SalesOrderReleaseID FROM GroupPacking"))
     End Sub
 
+    <Fact>
+    Public Sub AttendanceSumsTheHoursInOfficePerDayAndTheRawMaterialReportCountsEachDocumentOnce()
+        db.Sql.ExecuteNonQuery("DELETE FROM EmplInOutEvents; DELETE FROM EmployeeMaster; DELETE FROM ReceiptToRelease; DELETE FROM Receipt; DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster; DELETE FROM SupplierPayDetl; DELETE FROM InvoiceMaster WHERE InvoiceID=21")
+        db.Sql.ExecuteNonQuery("INSERT INTO EmployeeMaster (EmployeeNo, EmployeeName) VALUES (41, 'Ann')")
+        db.Sql.ExecuteNonQuery("INSERT INTO EmplInOutEvents (EmployeeNo, EventTime, Direction) VALUES (41, '2024-03-04 08:00', 'IN'), (41, '2024-03-04 12:00', 'OUT'), (41, '2024-03-04 12:30', 'IN'), (41, '2024-03-04 17:00', 'OUT'), (41, '2024-03-05 09:00', 'IN')")
+        Dim att = AlrenorCommon.AttendanceListData(#3/4/2024#, #3/5/2024#)
+        Assert.Equal({"41:Ann:8.50:0.00:8.5:1"}, att.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray)).ToArray())
+        db.Sql.ExecuteNonQuery("INSERT INTO Receipt (ReceiptID, Date, SupplierID) VALUES (1, '2024-09-10', 3)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, TaxBase, VATAmt, InvoiceAmt) VALUES (11, 100, 20, 120)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, SupplierInvoiceID, UnitPrice) VALUES (111, 11, 0.123456789), (112, 11, 0.2)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ReceiptToRelease (ReceiptToReleaseID, ReceiptID, EntityID, Qty, SupplierInvoiceDetailID) VALUES (1, 1, 'GR1', 500, 111), (2, 1, 'GR1', 200, 112)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierPayDetl (SupplierPayDetlID, SupplierInvoiceID, Amount) VALUES (1, 11, 50)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceDate, PartnersID, InvoiceAmt) VALUES (21, '2024-09-12', 3, 30)")
+        Dim rep = AlrenorCommon.GetRawMatlSupplReportData("GR1", 0, 3, #9/1/2024#, #9/30/2024#)
+        Assert.Equal({"1:500:0.12346:11:120:70:21:30", "2:200:0.2:11:::21:"}, rep.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("ReceiptToReleaseID"), r("Qty"), r("UnitPrice"), r("SupplierInvoiceID"), r("InvoiceAmt"), r("BalDue"), r("InvoiceID"), r("BalDueInvoice")})).ToArray())
+    End Sub
+
 End Class
