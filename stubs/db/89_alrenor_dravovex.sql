@@ -119,3 +119,30 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN si ON si.SupplierInvoiceID = r.SupplierInvoiceID
   LEFT JOIN inv ON inv.PartnersID = r.SupplierID
   ORDER BY r.SupplierID, r.Date, r.ReceiptToReleaseID, inv.InvoiceID $$;
+
+-- Sales orders: the price list and the terms of payment the invoices made from them take (DravovexCommon.10);
+-- invoice lines: the goods' name as printed (DravovexCommon.12 CreateInvoice), their order on the invoice and the
+-- price groups whose price and weight they were priced by (frmCalcPrice).
+ALTER TABLE SalesOrderHeader ADD COLUMN IF NOT EXISTS PriceListHeaderID integer, ADD COLUMN IF NOT EXISTS TermsOfPayment citext;
+ALTER TABLE InvoiceDetail ADD COLUMN IF NOT EXISTS GoodName citext, ADD COLUMN IF NOT EXISTS LineNo integer,
+  ADD COLUMN IF NOT EXISTS PriceGroupedComponentQtyID integer, ADD COLUMN IF NOT EXISTS WeightGroupedComponentQtyID integer;
+
+-- dbo.IsComponentInEntityGroup(component, group, proposed): 1 when the component is a member of the entity group
+-- (a proposed membership counts only when the third argument is 1), else 0.
+CREATE OR REPLACE FUNCTION dbo.IsComponentInEntityGroup(p_comp text, p_group integer, p_proposed integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN EXISTS (SELECT 1 FROM ComponentEntityGroups WHERE ComponentID = p_comp AND EntityGroupID = p_group
+    AND coalesce(IsProposed, 0) <= coalesce(p_proposed, 0)) THEN 1 ELSE 0 END $$;
+
+-- ApplySort @DocumentID, @TableName: numbers the document's rows of a form's table (the column pointing at the
+-- document: the table's KeyField in FormTables) 1, 2, 3 … in LineNo (else SortOrder): numbered rows first in their
+-- order, then the others in the order they were made. A table without either column is left as it is.
+CREATE OR REPLACE FUNCTION ApplySort(p_id integer, p_table text) RETURNS void LANGUAGE plpgsql AS $$
+DECLARE
+  v_key text := (SELECT KeyField FROM FormTables WHERE TableName = p_table AND KeyField IS NOT NULL ORDER BY Ord LIMIT 1);
+  v_col text := (SELECT column_name FROM information_schema.columns WHERE table_schema = 'exact' AND table_name = lower(p_table)
+                 AND column_name IN ('lineno', 'sortorder') ORDER BY column_name LIMIT 1);
+BEGIN
+  IF v_key IS NULL OR v_col IS NULL THEN RETURN; END IF;
+  EXECUTE format('UPDATE %I t SET %I = s.n FROM (SELECT ctid AS c, row_number() OVER (ORDER BY %I NULLS LAST, ctid) AS n FROM %I WHERE %I = $1) s WHERE t.ctid = s.c',
+                 lower(p_table), v_col, v_col, lower(p_table), lower(v_key)) USING p_id;
+END $$;
