@@ -244,6 +244,7 @@ OTKStatus IN('APPROVED','DONOTAPPR','APPRCIRC') AND LotDate<=@PARAM4 "
                         drR("EntityID") = dr("EntityID")
                         drR("EntityType") = dr("EntityType")
                         drR("MachineMasterID") = dr("MachineMasterID")
+                        drR("Qty") = dr("Qty")
                         dmTelrariaR.DS.Tables("ReceiptToRelease").Rows.Add(drR)
                     Next
                     dmTelrariaR.Save()

@@ -38,4 +38,18 @@ Public Class DravovexTests3
         Assert.Equal({"16-1-01:3"}, Look.Rows(db, "SELECT SalesOrderReleaseID, Qty FROM WarehouseRequestDetail WHERE WarehouseRequestHeaderID=@PARAM0", id))
     End Sub
 
+    <Fact>
+    Public Sub ATransferBetweenTransitWarehousesIsSentAndReceivedAtOnce()
+        db.Sql.ExecuteNonQuery("DELETE FROM ReceiptToRelease; DELETE FROM Receipt; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM WHEmplInCharge")
+        db.Sql.ExecuteNonQuery("INSERT INTO WHEmplInCharge (WHMasterID, EmployeeID) VALUES (303, @PARAM0)", CommonRes.CurrentUser.EmployeeID)
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, LotNo, EntityType, EntityID, WarehouseMasterID) VALUES (601, 'L1', 'Comp', 'P1', 302)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty) VALUES (601, 'Recv', 10, 10)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, WarehouseMasterID, NewWarehouseMasterID, GivenBy, RequestFrom) VALUES (12, 'T', '2024-05-02', 302, 303, 1, '1')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty, LotMasterID, MachineMasterID) VALUES (121, 12, 'Comp', 'P1', 4, 601, 6)")
+        Dim ds = Ledger.Load("Warehouse", "WarehouseRequest", 12)
+        Assert.True(New DravovexCommon().WHRequestPost(ds))
+        Assert.Equal({"302:WHSent:-4", "303:WHRecv:4"}, Look.Rows(db, "SELECT l.WarehouseMasterID, o.OperationCode, o.SignQty FROM WarehouseOperations o JOIN LotMaster l ON l.LotMasterID=o.LotMasterID WHERE o.SourceID IS NOT NULL ORDER BY o.WarehouseOperationID"))
+        Assert.Equal({"T:303:12:121:P1:6"}, Look.Rows(db, "SELECT r.ReceiptType, r.WarehouseMasterID, r.WarehouseRequestHeaderID, t.WarehouseRequestDetailID, t.EntityID, t.MachineMasterID FROM Receipt r JOIN ReceiptToRelease t ON t.ReceiptID=r.ReceiptID"))
+    End Sub
+
 End Class
