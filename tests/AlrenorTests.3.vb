@@ -90,4 +90,20 @@ Public Class AlrenorTests3
         Assert.Equal({"1:500:0.12346:11:120:70:21:30", "2:200:0.2:11:::21:"}, rep.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("ReceiptToReleaseID"), r("Qty"), r("UnitPrice"), r("SupplierInvoiceID"), r("InvoiceAmt"), r("BalDue"), r("InvoiceID"), r("BalDueInvoice")})).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub TheDaysReceivedRawMaterialIsSharedOverTheOperationsByTheirNormsAndAFixedNormTakesItsOwn()
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM TimeCard; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail WHERE ID IN (101, 102); DELETE FROM MfgLot WHERE MfgLotID IN (101, 102); DELETE FROM WorkUnits WHERE WorkUnitsID=10; DELETE FROM Materials WHERE MaterialCode IN ('RM', 'GLUE')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Materials (MaterialCode, UnitCode) VALUES ('RM', 'kg'), ('GLUE', 'kg')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WorkUnits (WorkUnitsID, DepartmentID) VALUES (10, 3)")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, ComponentFinish) VALUES (101, 'P1'), (102, 'P2')")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID) VALUES (101, 101), (102, 102)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetailToMatl (OperationDetailID, MaterialCode, ExpenseRate, FixedNorm, Distrib) VALUES (101, 'RM', 2, 0, 1), (102, 'RM', 1, 0, 1), (102, 'GLUE', 3, 1, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO TimeCard (ID, OperationDetailID, WorkUnitsID, GoodQty, ScrapQty, EndTime) VALUES (1, 101, 10, 25, 5, '2024-06-03 10:00'), (2, 102, 10, 30, 0, '2024-06-03 14:00'), (3, 102, 10, 99, 0, '2024-06-04 08:00')")
+        db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (ID, EntityType, EntityID, DepartmentID, OperationCode, Status, Qty, SignQty, Date) VALUES (501, 'Mats', 'RM', 3, 'WHRecv', '1', 45, 45, '2024-06-03'), (502, 'Mats', 'GLUE', 3, 'WHRecv', '1', 10, 10, '2024-06-03')")
+        AlrenorCommon.CalcMaterialConsumForDay(#6/3/2024#)
+        Assert.Equal({"RM:101:-30", "RM:102:-15", "GLUE:102:-3"}, Look.Rows(db, "SELECT EntityID, OperationDetailID, SignQty FROM InventoryOperations WHERE OperationCode='ManufacUsed' ORDER BY ID"))
+        AlrenorCommon.CalcMaterialConsumForDay(#6/3/2024#)
+        Assert.Equal({"-48"}, Look.Rows(db, "SELECT sum(SignQty) FROM InventoryOperations WHERE OperationCode='ManufacUsed'"))
+    End Sub
+
 End Class

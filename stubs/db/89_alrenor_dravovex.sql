@@ -146,3 +146,22 @@ BEGIN
   EXECUTE format('UPDATE %I t SET %I = s.n FROM (SELECT ctid AS c, row_number() OVER (ORDER BY %I NULLS LAST, ctid) AS n FROM %I WHERE %I = $1) s WHERE t.ctid = s.c',
                  lower(p_table), v_col, v_col, lower(p_table), lower(v_key)) USING p_id;
 END $$;
+
+-- An operation's good and scrap quantity booked on the day (its time cards ending that day).
+CREATE OR REPLACE FUNCTION exact.fActGoodQtyForDay(p_oper bigint, p_day timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(GoodQty) FROM TimeCard WHERE OperationDetailID = p_oper AND CAST(EndTime AS date) = CAST(p_day AS date) $$;
+CREATE OR REPLACE FUNCTION exact.fActScrapQtyForDay(p_oper bigint, p_day timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(ScrapQty) FROM TimeCard WHERE OperationDetailID = p_oper AND CAST(EndTime AS date) = CAST(p_day AS date) $$;
+
+-- exact.fGetComponentRawMaterials2(component, quantity, operation): the raw materials that quantity pieces of the
+-- component take at the operation (its materials, OperationDetailToMatl, alternates left out): NormQty the rate
+-- per piece times the quantity, or the rate itself for a fixed norm (FixedNorm 1: a set amount per operation);
+-- Distrib 1 for a material whose day's receipts are shared out over the operations that used it.
+ALTER TABLE OperationDetailToMatl ADD COLUMN IF NOT EXISTS FixedNorm integer, ADD COLUMN IF NOT EXISTS Distrib integer;
+CREATE OR REPLACE FUNCTION exact.fGetComponentRawMaterials2(p_comp text, p_qty numeric, p_oper bigint)
+RETURNS TABLE (ComponentID citext, RawMatlID citext, NormQty numeric, FixedNorm integer, Distrib integer) LANGUAGE sql STABLE AS $$
+  SELECT p_comp::citext, m.MaterialCode,
+         CASE WHEN coalesce(m.FixedNorm, 0) = 1 THEN coalesce(m.ExpenseRate, 0) ELSE coalesce(m.ExpenseRate, 0) * coalesce(p_qty, 0) END,
+         coalesce(m.FixedNorm, 0), coalesce(m.Distrib, 0)
+  FROM OperationDetailToMatl m
+  WHERE m.OperationDetailID = p_oper AND coalesce(m.AlternateToMaterialCode, '') = '' ORDER BY m.ID $$;
