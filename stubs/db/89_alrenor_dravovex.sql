@@ -165,3 +165,58 @@ RETURNS TABLE (ComponentID citext, RawMatlID citext, NormQty numeric, FixedNorm 
          coalesce(m.FixedNorm, 0), coalesce(m.Distrib, 0)
   FROM OperationDetailToMatl m
   WHERE m.OperationDetailID = p_oper AND coalesce(m.AlternateToMaterialCode, '') = '' ORDER BY m.ID $$;
+
+-- Month-end costing over a period (AlrenorCommon MonthEndPackingReport, MondEndPacking, MonthEndCost3): what a
+-- lot made and took in the period, by its time cards ending in it.
+-- exact.fGetMfgLotsForPeriod(from, to): the lots worked on in the period (a time card of theirs ends in it).
+CREATE OR REPLACE FUNCTION exact.fGetMfgLotsForPeriod(p_from timestamp, p_to timestamp) RETURNS SETOF exact.MfgLot LANGUAGE sql STABLE AS $$
+  SELECT l.* FROM MfgLot l WHERE EXISTS (SELECT 1 FROM OperationDetail o JOIN TimeCard t ON t.OperationDetailID = o.ID
+    WHERE o.MfgLotID = l.MfgLotID AND t.EndTime >= p_from AND t.EndTime < p_to::date + 1) $$;
+-- exact.fMfgLotActQtyForPeriod(lot, from, to): the good quantity booked in the period on the lot's last operation.
+CREATE OR REPLACE FUNCTION exact.fMfgLotActQtyForPeriod(p_lot bigint, p_from timestamp, p_to timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce((SELECT (SELECT sum(t.GoodQty) FROM TimeCard t WHERE t.OperationDetailID = d.ID AND t.EndTime >= p_from AND t.EndTime < p_to::date + 1)
+                   FROM OperationDetail d WHERE d.MfgLotID = p_lot ORDER BY d.OrderNum DESC, d.ID DESC LIMIT 1), 0) $$;
+-- exact.fGetMfgLotCoopCostPeriod / fGetMfgLotLabourCostPeriod(lot, from, to): as fGetMfgLotCoopCost and
+-- fGetMfgLotLabourCost, on the pieces booked in the period.
+CREATE OR REPLACE FUNCTION exact.fGetMfgLotCoopCostPeriod(p_lot bigint, p_from timestamp, p_to timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(coalesce((SELECT sum(t.GoodQty) FROM TimeCard t WHERE t.OperationDetailID = o.ID AND t.EndTime >= p_from AND t.EndTime < p_to::date + 1), 0)
+                      * coalesce(o.UnitPrice, 0)), 0)
+  FROM OperationDetail o JOIN OperationDef d ON d.OperationID = o.OperationID
+  WHERE o.MfgLotID = p_lot AND coalesce(d.IsCoop, 0) = 1 $$;
+CREATE OR REPLACE FUNCTION exact.fGetMfgLotLabourCostPeriod(p_lot bigint, p_from timestamp, p_to timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(coalesce((SELECT sum(coalesce(t.GoodQty, 0) + coalesce(t.ScrapQty, 0)) FROM TimeCard t
+                                WHERE t.OperationDetailID = o.ID AND t.EndTime >= p_from AND t.EndTime < p_to::date + 1), 0)
+                      * coalesce(o.TimeToPayPc, 0)), 0)
+  FROM OperationDetail o LEFT JOIN OperationDef d ON d.OperationID = o.OperationID
+  WHERE o.MfgLotID = p_lot AND coalesce(d.IsCoop, 0) = 0 $$;
+-- exact.fGetPeriodInventory3(from, to): what production drew (ManufacUsed) into each lot in the period, per
+-- entity; fGetMonthInventory3(month, year) the same for a month.
+CREATE OR REPLACE FUNCTION exact.fGetPeriodInventory3(p_from timestamp, p_to timestamp)
+RETURNS TABLE (MfgLotID bigint, EntityID citext, EntityType citext, UnitCode citext, SumQty numeric) LANGUAGE sql STABLE AS $$
+  SELECT coalesce(i.MfgLotID, o.MfgLotID)::bigint, i.EntityID, coalesce(i.EntityType, 'Comp')::citext,
+         coalesce(max(i.UnitCode), exact.GetEntityUnitCode(coalesce(i.EntityType, 'Comp'), i.EntityID)), sum(-i.SignQty)
+  FROM InventoryOperations i LEFT JOIN OperationDetail o ON o.ID = i.OperationDetailID
+  WHERE i.OperationCode = 'ManufacUsed' AND i.Date >= p_from AND i.Date < p_to::date + 1
+  GROUP BY coalesce(i.MfgLotID, o.MfgLotID), i.EntityID, coalesce(i.EntityType, 'Comp') $$;
+CREATE OR REPLACE FUNCTION exact.fGetMonthInventory3(p_month integer, p_year integer)
+RETURNS TABLE (MfgLotID bigint, EntityID citext, EntityType citext, UnitCode citext, SumQty numeric) LANGUAGE sql STABLE AS $$
+  SELECT * FROM exact.fGetPeriodInventory3(make_date(p_year, p_month, 1), (make_date(p_year, p_month, 1) + interval '1 month' - interval '1 day')::timestamp) $$;
+
+-- exact.fGetAssemblyMainComponent(assembly, quantity): the component the assembly is mainly made of (the first
+-- component, not material, of its structure, options left out) and how many of it quantity pieces take.
+CREATE OR REPLACE FUNCTION exact.fGetAssemblyMainComponent(p_comp text, p_qty numeric)
+RETURNS TABLE (ComponentID citext, Qty numeric) LANGUAGE sql STABLE AS $$
+  SELECT s.ChildID, coalesce(s.Quantity, 1) * coalesce(p_qty, 0) FROM ComponentStructure s JOIN Component c ON c.ID = s.ChildID
+  WHERE s.ParentID = p_comp AND coalesce(s.IsOption, 0) = 0 ORDER BY s.Serial NULLS LAST, s.ID LIMIT 1 $$;
+
+-- exact.fGetEntityMatlKey(entity): the entity's stock account (vEntities.EntityAccKey, made by a later file).
+CREATE OR REPLACE FUNCTION exact.fGetEntityMatlKey(p_id text) RETURNS citext LANGUAGE plpgsql STABLE AS $$
+BEGIN
+  RETURN (SELECT EntityAccKey FROM vEntities WHERE ID = p_id AND EntityAccKey IS NOT NULL LIMIT 1);
+END $$;
+-- exact.fGetEntityPackUnitPricePeriodBGN(entity, from, to): the entity's average sale price in BGN on the
+-- invoices (not rejected, credit memos less) dated in the period.
+CREATE OR REPLACE FUNCTION exact.fGetEntityPackUnitPricePeriodBGN(p_id text, p_from timestamp, p_to timestamp) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(CASE WHEN m.InvoiceType = 'C' THEN -1 ELSE 1 END * d.AmountBGN) / nullif(sum(CASE WHEN m.InvoiceType = 'C' THEN -1 ELSE 1 END * d.Qty), 0)
+  FROM InvoiceDetail d JOIN InvoiceMaster m ON m.InvoiceID = d.InvoiceID
+  WHERE d.EntityID = p_id AND coalesce(m.Rejected, 0) = 0 AND m.InvoiceDate >= p_from AND m.InvoiceDate < p_to::date + 1 $$;
