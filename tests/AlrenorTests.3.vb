@@ -121,4 +121,20 @@ Public Class AlrenorTests3
         Assert.Equal({"PK1:100:BULK:50:4:250"}, rep.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("Qty"), r("MainCompID"), r("MainCompQty"), r("LabourHrs"), r("NetWeight")})).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub MonthEndCostingTakesTheMonthsLotsWithTheMaterialsTheyDrewAndMarksFinishedGoods()
+        Ledger.Prepare(db)
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM TimeCard; DELETE FROM OperationDetail WHERE ID=131; DELETE FROM MfgLot WHERE MfgLotID=131; DELETE FROM exact.ComponentAttr WHERE ComponentID IN ('P13', 'R13'); DELETE FROM Component WHERE ID IN ('P13', 'R13')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode, EntityAccKey) VALUES ('P13', 'Product', 'pcs', '303'), ('R13', 'Raw', 'kg', '302')")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, ComponentFinish, LotStatus, MfgDate) VALUES (131, 'P13', 'Close', CURRENT_DATE)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum) VALUES (131, 131, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, ScrapQty, EndTime) VALUES (13, 131, 10, 0, CURRENT_DATE)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (ID, EntityType, EntityID, OperationCode, SignQty, Date, OperationDetailID) VALUES (13, 'Comp', 'R13', 'ManufacUsed', -5, CURRENT_DATE, 131)")
+        Dim sg As List(Of GroupedMfgData) = Nothing, err As String = ""
+        Dim res = AlrenorCommon.MonthEndCost3(Date.Today.Year, Date.Today.Month, False, sg, err)
+        Assert.Equal("", err)
+        Assert.Equal({"P13:10:", "R13::5"}, res.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("QtyIn"), r("QtyOut")})).ToArray())
+        Assert.Equal({"P13:True", "R13:"}, res.Tables(1).Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("IsFinGood")})).ToArray())
+    End Sub
+
 End Class
