@@ -52,4 +52,38 @@ Public Class DravovexTests3
         Assert.Equal({"T:303:12:121:P1:6"}, Look.Rows(db, "SELECT r.ReceiptType, r.WarehouseMasterID, r.WarehouseRequestHeaderID, t.WarehouseRequestDetailID, t.EntityID, t.MachineMasterID FROM Receipt r JOIN ReceiptToRelease t ON t.ReceiptID=r.ReceiptID"))
     End Sub
 
+    <Fact>
+    Public Sub TheInventoryOfEachOfTheUsersWarehousesStandsBesideTheComponentOnTheCutDate()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WHEmplInCharge; DELETE FROM WarehouseMaster WHERE WarehouseMasterID IN (51, 52); DELETE FROM exact.ComponentAttr WHERE ComponentID='D11.P'; DELETE FROM Component WHERE ID='D11.P'")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (51, 'North'), (52, 'South')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WHEmplInCharge (WHMasterID, EmployeeID) VALUES (51, @PARAM0), (52, @PARAM0)", CommonRes.CurrentUser.EmployeeID)
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D11.P', 'Profile', 'pcs')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D11.P', 'LENGTH', '6'), ('D11.P', 'NET_WEIGHT', '2')")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID) VALUES (1101, 'Comp', 'D11.P', 51), (1102, 'Comp', 'D11.P', 52)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty, Date) VALUES (1101, 'Recv', 10, 10, '2024-02-01'), (1101, 'Ship', 3, -3, '2024-02-10'), (1102, 'Recv', 4, 4, '2024-02-01'), (1102, 'Recv', 9, 9, '2024-03-01')")
+        Dim dt = DravovexCommon.Report_AllWarehouseInventory(#2/28/2024#, "D11.P", 0, 0, 0, Nothing, "m")
+        Assert.Equal({"D11.P:North:42:South:24:m"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("ID"), r("WarehouseName_51"), r("QtyOnHand_51"), r("WarehouseName_52"), r("QtyOnHand_52"), r("OutUnitCode")})).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheTurnoverDetailCostsEachSaleAtTheBookValueWhenNoCostPriceIsFound()
+        Ledger.Prepare(db, "304")
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=61; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=61; DELETE FROM exact.ComponentAttr WHERE ComponentID='D11.S'; DELETE FROM Component WHERE ID='D11.S'")
+        db.Sql.ExecuteNonQuery("UPDATE Company SET CompanyName='Dravovex'")
+        db.Sql.ExecuteNonQuery("DELETE FROM ComponentEntityGroups WHERE ComponentID='D11.S'; DELETE FROM ComponentFolder WHERE ID=611; DELETE FROM ProductCategory WHERE ID=611")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, Code) VALUES (611, 'PVC'); INSERT INTO ComponentFolder (ID, ProductCategoryID) VALUES (611, 611)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentEntityGroups (ComponentID, EntityGroupID) VALUES ('D11.S', 612)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName, DistributorID) VALUES (61, 'Buyer', 7)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (61, 'Shop')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode, FolderID, ClassID) VALUES ('D11.S', 'Sash', 'pcs', 611, 'SASH')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D11.S', 'NET_WEIGHT', '2')")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceNo, InvoiceDate, CompanyID, PartnersID, WarehouseMasterID) VALUES (611, 'I', '611', CURRENT_DATE, 1, 61, 61), (612, 'I', '612', CURRENT_DATE, 1, 61, 61)")
+        db.Sql.ExecuteNonQuery("UPDATE InvoiceMaster SET Rejected=1 WHERE InvoiceID=612")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityType, EntityID, Qty, AmountBGN) VALUES (6111, 611, 'Comp', 'D11.S', 5, 100), (6121, 612, 'Comp', 'D11.S', 9, 90)")
+        db.Sql.ExecuteNonQuery("INSERT INTO GLJournalHeader (ID, Date, CompanyCode, Rejected, JournalCode) VALUES (961, CURRENT_DATE, 1, 0, 'Recv')")
+        db.Sql.ExecuteNonQuery("INSERT INTO GLJournalDetail (GLJournalHeaderID, AccountKey, DebitAmount, DebitQty, CreditAmount, CreditQty, EntityID) VALUES (961, '304', 40, 4, 0, 0, 'D11.S')")
+        Dim dt As DataTable = DravovexCommon.OborotDetail(Nothing, Date.Today.AddDays(-1), Date.Today, 1, Nothing, 0, 0, "D11.S", 611, 611, 612, Nothing, Nothing, "SASH", 7)
+        Assert.Equal({"D11.S:Buyer:Shop:5:100:10:5"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("PartnerName"), r("WarehouseName"), r("Qty"), r("Amount"), r("UnitCost"), r("UnitCostKg")})).ToArray())
+    End Sub
+
 End Class

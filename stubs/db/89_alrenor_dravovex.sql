@@ -220,3 +220,57 @@ CREATE OR REPLACE FUNCTION exact.fGetEntityPackUnitPricePeriodBGN(p_id text, p_f
   SELECT sum(CASE WHEN m.InvoiceType = 'C' THEN -1 ELSE 1 END * d.AmountBGN) / nullif(sum(CASE WHEN m.InvoiceType = 'C' THEN -1 ELSE 1 END * d.Qty), 0)
   FROM InvoiceDetail d JOIN InvoiceMaster m ON m.InvoiceID = d.InvoiceID
   WHERE d.EntityID = p_id AND coalesce(m.Rejected, 0) = 0 AND m.InvoiceDate >= p_from AND m.InvoiceDate < p_to::date + 1 $$;
+
+-- Dravovex reports (DravovexCommon.8, .11): which partners are the group's own companies (CompanyID) and their
+-- distributor; the entities each warehouse holds (its lots).
+ALTER TABLE Partners ADD COLUMN IF NOT EXISTS CompanyID integer, ADD COLUMN IF NOT EXISTS DistributorID integer;
+CREATE OR REPLACE VIEW vWarehouseEntities AS
+  SELECT DISTINCT WarehouseMasterID, coalesce(EntityType, 'Comp')::citext AS EntityType, EntityID FROM LotMaster WHERE EntityID IS NOT NULL;
+
+-- exact.fGetQtyOnHandWarehouseToDate(date, entity, entity type, warehouse, lot): what the entity's lots (of the
+-- type, in the warehouse, the one lot; each NULL: any) held at the end of the date.
+CREATE OR REPLACE FUNCTION exact.fGetQtyOnHandWarehouseToDate(p_date timestamp, p_id text, p_type text, p_wh integer, p_lot integer)
+RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(coalesce(o.SignQty, o.Qty)), 0) FROM WarehouseOperations o JOIN LotMaster l ON l.LotMasterID = o.LotMasterID
+  WHERE l.EntityID = p_id AND (p_type IS NULL OR coalesce(l.EntityType, 'Comp') = p_type) AND (p_wh IS NULL OR l.WarehouseMasterID = p_wh)
+    AND (p_lot IS NULL OR l.LotMasterID = p_lot) AND o.Date < p_date::date + 1 $$;
+
+-- exact.fSalesOborotDetail(warehouse, from, to, company, partner, with protocols): the sales turnover of the
+-- period line by line: the invoices' lines (credit and debit memos with the quantity they correct, a credit
+-- memo less), not rejected, and with protocols 1 also the accounting protocols' goods lines; each with its
+-- amount in BGN, the piece's net weight (NET_WEIGHT) and length (LENGTH). A NULL filter (warehouse, company,
+-- partner) takes every one.
+CREATE OR REPLACE FUNCTION exact.fSalesOborotDetail(p_wh integer, p_from timestamp, p_to timestamp, p_company integer, p_partner integer, p_protocols integer)
+RETURNS TABLE (DocType citext, DocID integer, DocNo citext, DocDate timestamp, CompanyID integer, PartnersID integer, WarehouseMasterID integer,
+  EntityType citext, EntityID citext, UnitCode citext, Qty numeric, UnitPrice numeric, Amount numeric, NetWeight numeric,
+  NetWeightAttr numeric, Length numeric) LANGUAGE plpgsql STABLE AS $$
+#variable_conflict use_column
+BEGIN
+  RETURN QUERY
+  WITH s AS (
+    SELECT ('Invoice' || m.InvoiceType)::citext AS DocType, m.InvoiceID AS DocID, m.InvoiceNo::citext AS DocNo, m.InvoiceDate AS DocDate,
+           m.CompanyID, m.PartnersID, m.WarehouseMasterID, coalesce(d.EntityType, 'Comp')::citext AS EntityType, d.EntityID, d.UnitCode,
+           CASE WHEN m.InvoiceType IN ('C', 'D') THEN exact.fInvDetlCDMemoCorrQty(d.InvoiceDetailID) ELSE d.Qty END AS Qty,
+           CASE WHEN m.InvoiceType = 'C' THEN -1 ELSE 1 END * coalesce(d.AmountBGN, d.Amount) AS Amount
+    FROM InvoiceDetail d JOIN InvoiceMaster m ON m.InvoiceID = d.InvoiceID
+    WHERE coalesce(m.Rejected, 0) = 0 AND m.InvoiceDate >= p_from AND m.InvoiceDate < p_to::date + 1
+    UNION ALL
+    SELECT 'Protocol'::citext, p.ID, p.ID::text::citext, p.Date, p.CompanyID, p.PartnersID, NULL::integer,
+           coalesce(d.EntityType, 'Comp')::citext, d.EntityID, exact.GetEntityUnitCode(coalesce(d.EntityType, 'Comp'), d.EntityID), d.Qty, d.Amount
+    FROM AccProtocolDetail d JOIN AccProtocol p ON p.ID = d.AccProtocolID
+    WHERE coalesce(p_protocols, 0) = 1 AND d.EntityID IS NOT NULL AND p.Date >= p_from AND p.Date < p_to::date + 1)
+  SELECT s.DocType, s.DocID, s.DocNo, s.DocDate, s.CompanyID, s.PartnersID, s.WarehouseMasterID, s.EntityType, s.EntityID,
+         coalesce(s.UnitCode, exact.GetEntityUnitCode(s.EntityType, s.EntityID)), s.Qty, s.Amount / nullif(s.Qty, 0), s.Amount,
+         w.v, w.v, exact.ParseFloat(exact.fCompAttrValue(s.EntityID, 'LENGTH'))::numeric
+  FROM s CROSS JOIN LATERAL (SELECT exact.ParseFloat(exact.fCompAttrValue(s.EntityID, 'NET_WEIGHT'))::numeric AS v) w
+  WHERE (p_wh IS NULL OR s.WarehouseMasterID = p_wh) AND (p_company IS NULL OR s.CompanyID = p_company)
+    AND (p_partner IS NULL OR s.PartnersID = p_partner);
+END $$;
+
+-- exact.fAccValueForPeriod(entity, from, to, company): the entity's unit value in the books over the period: what
+-- came onto its stock account (the journals' debit lines naming it) over the quantity that came.
+CREATE OR REPLACE FUNCTION exact.fAccValueForPeriod(p_id text, p_from timestamp, p_to timestamp, p_company integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(d.DebitAmount) / nullif(sum(d.DebitQty), 0)
+  FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID
+  WHERE d.EntityID = p_id AND coalesce(d.DebitAmount, 0) <> 0 AND coalesce(h.Rejected, 0) = 0 AND coalesce(h.CompanyCode, 1) = coalesce(p_company, 1)
+    AND h.Date >= p_from AND h.Date < p_to::date + 1 AND d.AccountKey LIKE '3%' $$;
