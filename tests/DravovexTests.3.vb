@@ -86,4 +86,28 @@ Public Class DravovexTests3
         Assert.Equal({"D11.S:Buyer:Shop:5:100:10:5"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("PartnerName"), r("WarehouseName"), r("Qty"), r("Amount"), r("UnitCost"), r("UnitCostKg")})).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub TheSelectedPriceRulesDiscountsAreLoweredByTheEnteredPercent()
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceProfileDetail")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfileDetail (ID, CorrectionPerCent) VALUES (1, -5), (2, NULL), (3, 4)")
+        Dim dt As New DataTable()
+        dt.Columns.Add("ID", GetType(Integer))
+        dt.Rows.Add(1)
+        dt.Rows.Add(2)
+        Dim ok As Boolean
+        UserAnswers.Answering(Sub() ok = DravovexCommon.UpdatePricesCorrections(New ActionData(dt.DefaultView)), UserAnswers.Fill(2D), UserAnswers.Reply(DialogResult.Yes), UserAnswers.Reply(DialogResult.OK))
+        Assert.True(ok)
+        Assert.Equal({"1:-7", "2:", "3:4"}, Look.Rows(db, "SELECT ID, CorrectionPerCent FROM PriceProfileDetail ORDER BY ID"))
+    End Sub
+
+    <Fact>
+    Public Sub EachAluminiumProfileGetsTheMostSpecificPriceGroupItsAttributesFit()
+        db.Sql.ExecuteNonQuery("DELETE FROM exact.ComponentAttr WHERE ComponentID LIKE 'D10.%'; DELETE FROM Component WHERE ID LIKE 'D10.%'; DELETE FROM Component WHERE Type=9; DELETE FROM ComponentFolder WHERE ID=101; DELETE FROM ProductCategory WHERE ID=101")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, Code) VALUES (101, 'AL'); INSERT INTO ComponentFolder (ID, ProductCategoryID) VALUES (101, 101)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, FolderID, Type) VALUES ('D10.A', 'Anodised', 101, 1), ('D10.B', 'Raw', 101, 1), ('D10.G1', 'All profiles', NULL, 9), ('D10.G2', 'Anodised profiles', NULL, 9)")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D10.A', 'COVER', 'ANOD'), ('D10.B', 'COVER', 'RAW'), ('D10.G1', 'KIND', NULL), ('D10.G2', 'COVER', 'ANOD')")
+        Dim dt = DravovexCommon.Report_AluminiumPriceGroups()
+        Assert.Equal({"D10.A:D10.G2:Anodised profiles", "D10.B:D10.G1:All profiles"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("ID"), r("PriceGroupID"), r("PriceGroupDescription")})).OrderBy(Function(x) x).ToArray())
+    End Sub
+
 End Class
