@@ -110,4 +110,25 @@ Public Class DravovexTests3
         Assert.Equal({"D10.A:D10.G2:Anodised profiles", "D10.B:D10.G1:All profiles"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("ID"), r("PriceGroupID"), r("PriceGroupDescription")})).OrderBy(Function(x) x).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub CustomerAdvancesAreImportedAsAdvanceInvoicesPaidAtOnceAndReplacedOnASecondRun()
+        db.Sql.ExecuteNonQuery("DELETE FROM CustomerPayDetl; DELETE FROM CustomerPay; DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=14; DELETE FROM WarehouseMaster WHERE WarehouseMasterID IN (101, 114)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName, EIK, Status) VALUES (14, 'Buyer Ltd', '555', 'A')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName, ExternalID) VALUES (101, 'Main', NULL), (114, 'Branch', '7')")
+        Dim dt As New DataTable()
+        For Each c In {"Customer", "EIK", "CurrencyID", "InvoiceNo", "Description", "DetailDescription", "AccKey"}
+            dt.Columns.Add(c)
+        Next
+        dt.Columns.Add("IsRecordSelected", GetType(Boolean))
+        dt.Columns.Add("Balance", GetType(Double))
+        dt.Columns.Add("InvoiceDate", GetType(Date))
+        dt.Columns.Add("DueDate", GetType(Date))
+        dt.Columns.Add("InvoiceID", GetType(Long))
+        dt.Rows.Add("Buyer Ltd", "555", "BGN", "0512345", "advance", "goods", "411, 1, 7", True, 100, #1/10/2024#, #1/10/2024#)
+        Look.Said(Sub() DravovexCommon.ImportInvoiceAdvances(New ActionData(dt.DefaultView)), DialogResult.OK)
+        Look.Said(Sub() DravovexCommon.ImportInvoiceAdvances(New ActionData(dt.DefaultView)), DialogResult.OK)
+        Assert.Equal({"512345:A:14:114:100:20:goods"}, Look.Rows(db, "SELECT m.InvoiceID, m.InvoiceType, m.PartnersID, m.WarehouseMasterID, m.InvoiceAmt, m.VATAmt, d.GoodName FROM InvoiceMaster m JOIN InvoiceDetail d ON d.InvoiceID=m.InvoiceID"))
+        Assert.Equal({"14:IMPORT:512345:-100"}, Look.Rows(db, "SELECT p.CustomerID, p.BankStatementNo, d.InvoiceID, d.Amount FROM CustomerPay p JOIN CustomerPayDetl d ON d.CustomerPayID=p.CustomerPayID"))
+    End Sub
+
 End Class
