@@ -131,4 +131,18 @@ Public Class DravovexTests3
         Assert.Equal({"14:IMPORT:512345:-100"}, Look.Rows(db, "SELECT p.CustomerID, p.BankStatementNo, d.InvoiceID, d.Amount FROM CustomerPay p JOIN CustomerPayDetl d ON d.CustomerPayID=p.CustomerPayID"))
     End Sub
 
+    <Fact>
+    Public Sub TheInventoryValueListsTheStockOfTheWarehouseWithItsWeightAndLength()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=53; DELETE FROM exact.ComponentAttr WHERE ComponentID='D11.V'; DELETE FROM Component WHERE ID='D11.V'; DELETE FROM ComponentFolder WHERE ID=530; DELETE FROM PriceProfile WHERE ID=53")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (53, 'Cost')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID) VALUES (530)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName, CompanyID) VALUES (53, 'Yard', 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode, FolderID) VALUES ('D11.V', 'Bar', 'pcs', 530)")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D11.V', 'LENGTH', '6'), ('D11.V', 'NET_WEIGHT', '2')")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID) VALUES (1131, 'Comp', 'D11.V', 53)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty, Date) VALUES (1131, 'Recv', 5, 5, '2024-02-01'), (1131, 'Recv', 7, 7, '2024-04-01')")
+        Dim dt = DravovexCommon.Report_InventoryValue(53, 53, #3/1/2024#, 530, 1)
+        Assert.Equal({"Yard:D11.V:5:10:30:1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("WarehouseName"), r("EntityID"), r("Qty"), r("TotalWeight"), r("TotalLength"), r("NoCost")})).ToArray())
+    End Sub
+
 End Class

@@ -274,3 +274,14 @@ CREATE OR REPLACE FUNCTION exact.fAccValueForPeriod(p_id text, p_from timestamp,
   FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID
   WHERE d.EntityID = p_id AND coalesce(d.DebitAmount, 0) <> 0 AND coalesce(h.Rejected, 0) = 0 AND coalesce(h.CompanyCode, 1) = coalesce(p_company, 1)
     AND h.Date >= p_from AND h.Date < p_to::date + 1 AND d.AccountKey LIKE '3%' $$;
+
+-- SQL Server converts a text to a FLOAT or DECIMAL column on assignment (DravovexCommon.Report_InventoryValue
+-- puts vComponentWithAttributes' attribute texts NET_WEIGHT and LENGTH into its FLOAT table columns).
+DO $$ BEGIN
+  CREATE CAST (citext AS double precision) WITH INOUT AS ASSIGNMENT;
+EXCEPTION WHEN duplicate_object THEN NULL;
+END $$;
+DO $$ BEGIN
+  CREATE CAST (citext AS numeric) WITH INOUT AS ASSIGNMENT;
+EXCEPTION WHEN duplicate_object THEN NULL;
+END $$;
