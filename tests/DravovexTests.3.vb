@@ -23,4 +23,126 @@ Public Class DravovexTests3
         Assert.Equal({"Close"}, Look.Rows(db, "SELECT AccStatus FROM AccProtocol"))
     End Sub
 
+    <Fact>
+    Public Sub ASalesOrdersOpenBalancesOfTheWarehousesCategoriesBecomeAWarehouseRequest()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader; DELETE FROM Component WHERE ID IN ('D16.A', 'D16.B'); DELETE FROM ComponentFolder WHERE ID IN (161, 162); DELETE FROM ProductCategory WHERE ID IN (161, 162)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, Code) VALUES (161, 'ACC-1'), (162, 'PVC-1')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, ProductCategoryID) VALUES (161, 161), (162, 162)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, FolderID) VALUES ('D16.A', 161), ('D16.B', 162)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID, PartnersID) VALUES (16, 4)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, ComponentID, EntityType) VALUES ('16-1', 16, 'D16.A', 'Comp'), ('16-2', 16, 'D16.B', 'Comp')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty) VALUES ('16-1-01', '16-1', 5), ('16-1-02', '16-1', 2), ('16-2-01', '16-2', 3)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Status) VALUES (160, 'DONE'); INSERT INTO WarehouseRequestDetail (WarehouseRequestHeaderID, SalesOrderReleaseID, Qty) VALUES (160, '16-1-01', 2), (160, '16-1-02', 2)")
+        Dim id = DravovexCommon.CreateWrhRequestFromSalesOrder(Ledger.Load("OrderProcessing", "SalesOrder", 16), True, 102)
+        Assert.Equal({"S:T:NEW:4:16:102"}, Look.Rows(db, "SELECT Type, ShippingListType, Status, PartnersID, SalesOrderHeaderID, WarehouseMasterID FROM WarehouseRequestHeader WHERE WarehouseRequestHeaderID=@PARAM0", id))
+        Assert.Equal({"16-1-01:3"}, Look.Rows(db, "SELECT SalesOrderReleaseID, Qty FROM WarehouseRequestDetail WHERE WarehouseRequestHeaderID=@PARAM0", id))
+    End Sub
+
+    <Fact>
+    Public Sub ATransferBetweenTransitWarehousesIsSentAndReceivedAtOnce()
+        db.Sql.ExecuteNonQuery("DELETE FROM ReceiptToRelease; DELETE FROM Receipt; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM WHEmplInCharge")
+        db.Sql.ExecuteNonQuery("INSERT INTO WHEmplInCharge (WHMasterID, EmployeeID) VALUES (303, @PARAM0)", CommonRes.CurrentUser.EmployeeID)
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, LotNo, EntityType, EntityID, WarehouseMasterID) VALUES (601, 'L1', 'Comp', 'P1', 302)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty) VALUES (601, 'Recv', 10, 10)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, WarehouseMasterID, NewWarehouseMasterID, GivenBy, RequestFrom) VALUES (12, 'T', '2024-05-02', 302, 303, 1, '1')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty, LotMasterID, MachineMasterID) VALUES (121, 12, 'Comp', 'P1', 4, 601, 6)")
+        Dim ds = Ledger.Load("Warehouse", "WarehouseRequest", 12)
+        Assert.True(New DravovexCommon().WHRequestPost(ds))
+        Assert.Equal({"302:WHSent:-4", "303:WHRecv:4"}, Look.Rows(db, "SELECT l.WarehouseMasterID, o.OperationCode, o.SignQty FROM WarehouseOperations o JOIN LotMaster l ON l.LotMasterID=o.LotMasterID WHERE o.SourceID IS NOT NULL ORDER BY o.WarehouseOperationID"))
+        Assert.Equal({"T:303:12:121:P1:6"}, Look.Rows(db, "SELECT r.ReceiptType, r.WarehouseMasterID, r.WarehouseRequestHeaderID, t.WarehouseRequestDetailID, t.EntityID, t.MachineMasterID FROM Receipt r JOIN ReceiptToRelease t ON t.ReceiptID=r.ReceiptID"))
+    End Sub
+
+    <Fact>
+    Public Sub TheInventoryOfEachOfTheUsersWarehousesStandsBesideTheComponentOnTheCutDate()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WHEmplInCharge; DELETE FROM WarehouseMaster WHERE WarehouseMasterID IN (51, 52); DELETE FROM exact.ComponentAttr WHERE ComponentID='D11.P'; DELETE FROM Component WHERE ID='D11.P'")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (51, 'North'), (52, 'South')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WHEmplInCharge (WHMasterID, EmployeeID) VALUES (51, @PARAM0), (52, @PARAM0)", CommonRes.CurrentUser.EmployeeID)
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D11.P', 'Profile', 'pcs')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D11.P', 'LENGTH', '6'), ('D11.P', 'NET_WEIGHT', '2')")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID) VALUES (1101, 'Comp', 'D11.P', 51), (1102, 'Comp', 'D11.P', 52)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty, Date) VALUES (1101, 'Recv', 10, 10, '2024-02-01'), (1101, 'Ship', 3, -3, '2024-02-10'), (1102, 'Recv', 4, 4, '2024-02-01'), (1102, 'Recv', 9, 9, '2024-03-01')")
+        Dim dt = DravovexCommon.Report_AllWarehouseInventory(#2/28/2024#, "D11.P", 0, 0, 0, Nothing, "m")
+        Assert.Equal({"D11.P:North:42:South:24:m"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("ID"), r("WarehouseName_51"), r("QtyOnHand_51"), r("WarehouseName_52"), r("QtyOnHand_52"), r("OutUnitCode")})).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheTurnoverDetailCostsEachSaleAtTheBookValueWhenNoCostPriceIsFound()
+        Ledger.Prepare(db, "304")
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=61; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=61; DELETE FROM exact.ComponentAttr WHERE ComponentID='D11.S'; DELETE FROM Component WHERE ID='D11.S'")
+        db.Sql.ExecuteNonQuery("UPDATE Company SET CompanyName='Dravovex'")
+        db.Sql.ExecuteNonQuery("DELETE FROM ComponentEntityGroups WHERE ComponentID='D11.S'; DELETE FROM ComponentFolder WHERE ID=611; DELETE FROM ProductCategory WHERE ID=611")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, Code) VALUES (611, 'PVC'); INSERT INTO ComponentFolder (ID, ProductCategoryID) VALUES (611, 611)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentEntityGroups (ComponentID, EntityGroupID) VALUES ('D11.S', 612)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName, DistributorID) VALUES (61, 'Buyer', 7)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (61, 'Shop')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode, FolderID, ClassID) VALUES ('D11.S', 'Sash', 'pcs', 611, 'SASH')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D11.S', 'NET_WEIGHT', '2')")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceNo, InvoiceDate, CompanyID, PartnersID, WarehouseMasterID) VALUES (611, 'I', '611', CURRENT_DATE, 1, 61, 61), (612, 'I', '612', CURRENT_DATE, 1, 61, 61)")
+        db.Sql.ExecuteNonQuery("UPDATE InvoiceMaster SET Rejected=1 WHERE InvoiceID=612")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityType, EntityID, Qty, AmountBGN) VALUES (6111, 611, 'Comp', 'D11.S', 5, 100), (6121, 612, 'Comp', 'D11.S', 9, 90)")
+        db.Sql.ExecuteNonQuery("INSERT INTO GLJournalHeader (ID, Date, CompanyCode, Rejected, JournalCode) VALUES (961, CURRENT_DATE, 1, 0, 'Recv')")
+        db.Sql.ExecuteNonQuery("INSERT INTO GLJournalDetail (GLJournalHeaderID, AccountKey, DebitAmount, DebitQty, CreditAmount, CreditQty, EntityID) VALUES (961, '304', 40, 4, 0, 0, 'D11.S')")
+        Dim dt As DataTable = DravovexCommon.OborotDetail(Nothing, Date.Today.AddDays(-1), Date.Today, 1, Nothing, 0, 0, "D11.S", 611, 611, 612, Nothing, Nothing, "SASH", 7)
+        Assert.Equal({"D11.S:Buyer:Shop:5:100:10:5"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("PartnerName"), r("WarehouseName"), r("Qty"), r("Amount"), r("UnitCost"), r("UnitCostKg")})).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheSelectedPriceRulesDiscountsAreLoweredByTheEnteredPercent()
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceProfileDetail")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfileDetail (ID, CorrectionPerCent) VALUES (1, -5), (2, NULL), (3, 4)")
+        Dim dt As New DataTable()
+        dt.Columns.Add("ID", GetType(Integer))
+        dt.Rows.Add(1)
+        dt.Rows.Add(2)
+        Dim ok As Boolean
+        UserAnswers.Answering(Sub() ok = DravovexCommon.UpdatePricesCorrections(New ActionData(dt.DefaultView)), UserAnswers.Fill(2D), UserAnswers.Reply(DialogResult.Yes), UserAnswers.Reply(DialogResult.OK))
+        Assert.True(ok)
+        Assert.Equal({"1:-7", "2:", "3:4"}, Look.Rows(db, "SELECT ID, CorrectionPerCent FROM PriceProfileDetail ORDER BY ID"))
+    End Sub
+
+    <Fact>
+    Public Sub EachAluminiumProfileGetsTheMostSpecificPriceGroupItsAttributesFit()
+        db.Sql.ExecuteNonQuery("DELETE FROM exact.ComponentAttr WHERE ComponentID LIKE 'D10.%'; DELETE FROM Component WHERE ID LIKE 'D10.%'; DELETE FROM Component WHERE Type=9; DELETE FROM ComponentFolder WHERE ID=101; DELETE FROM ProductCategory WHERE ID=101")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, Code) VALUES (101, 'AL'); INSERT INTO ComponentFolder (ID, ProductCategoryID) VALUES (101, 101)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, FolderID, Type) VALUES ('D10.A', 'Anodised', 101, 1), ('D10.B', 'Raw', 101, 1), ('D10.G1', 'All profiles', NULL, 9), ('D10.G2', 'Anodised profiles', NULL, 9)")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D10.A', 'COVER', 'ANOD'), ('D10.B', 'COVER', 'RAW'), ('D10.G1', 'KIND', NULL), ('D10.G2', 'COVER', 'ANOD')")
+        Dim dt = DravovexCommon.Report_AluminiumPriceGroups()
+        Assert.Equal({"D10.A:D10.G2:Anodised profiles", "D10.B:D10.G1:All profiles"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("ID"), r("PriceGroupID"), r("PriceGroupDescription")})).OrderBy(Function(x) x).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub CustomerAdvancesAreImportedAsAdvanceInvoicesPaidAtOnceAndReplacedOnASecondRun()
+        db.Sql.ExecuteNonQuery("DELETE FROM CustomerPayDetl; DELETE FROM CustomerPay; DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=14; DELETE FROM WarehouseMaster WHERE WarehouseMasterID IN (101, 114)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName, EIK, Status) VALUES (14, 'Buyer Ltd', '555', 'A')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName, ExternalID) VALUES (101, 'Main', NULL), (114, 'Branch', '7')")
+        Dim dt As New DataTable()
+        For Each c In {"Customer", "EIK", "CurrencyID", "InvoiceNo", "Description", "DetailDescription", "AccKey"}
+            dt.Columns.Add(c)
+        Next
+        dt.Columns.Add("IsRecordSelected", GetType(Boolean))
+        dt.Columns.Add("Balance", GetType(Double))
+        dt.Columns.Add("InvoiceDate", GetType(Date))
+        dt.Columns.Add("DueDate", GetType(Date))
+        dt.Columns.Add("InvoiceID", GetType(Long))
+        dt.Rows.Add("Buyer Ltd", "555", "BGN", "0512345", "advance", "goods", "411, 1, 7", True, 100, #1/10/2024#, #1/10/2024#)
+        Look.Said(Sub() DravovexCommon.ImportInvoiceAdvances(New ActionData(dt.DefaultView)), DialogResult.OK)
+        Look.Said(Sub() DravovexCommon.ImportInvoiceAdvances(New ActionData(dt.DefaultView)), DialogResult.OK)
+        Assert.Equal({"512345:A:14:114:100:20:goods"}, Look.Rows(db, "SELECT m.InvoiceID, m.InvoiceType, m.PartnersID, m.WarehouseMasterID, m.InvoiceAmt, m.VATAmt, d.GoodName FROM InvoiceMaster m JOIN InvoiceDetail d ON d.InvoiceID=m.InvoiceID"))
+        Assert.Equal({"14:IMPORT:512345:-100"}, Look.Rows(db, "SELECT p.CustomerID, p.BankStatementNo, d.InvoiceID, d.Amount FROM CustomerPay p JOIN CustomerPayDetl d ON d.CustomerPayID=p.CustomerPayID"))
+    End Sub
+
+    <Fact>
+    Public Sub TheInventoryValueListsTheStockOfTheWarehouseWithItsWeightAndLength()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=53; DELETE FROM exact.ComponentAttr WHERE ComponentID='D11.V'; DELETE FROM Component WHERE ID='D11.V'; DELETE FROM ComponentFolder WHERE ID=530; DELETE FROM PriceProfile WHERE ID=53")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (53, 'Cost')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID) VALUES (530)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName, CompanyID) VALUES (53, 'Yard', 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode, FolderID) VALUES ('D11.V', 'Bar', 'pcs', 530)")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D11.V', 'LENGTH', '6'), ('D11.V', 'NET_WEIGHT', '2')")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID) VALUES (1131, 'Comp', 'D11.V', 53)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty, Date) VALUES (1131, 'Recv', 5, 5, '2024-02-01'), (1131, 'Recv', 7, 7, '2024-04-01')")
+        Dim dt = DravovexCommon.Report_InventoryValue(53, 53, #3/1/2024#, 530, 1)
+        Assert.Equal({"Yard:D11.V:5:10:30:1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("WarehouseName"), r("EntityID"), r("Qty"), r("TotalWeight"), r("TotalLength"), r("NoCost")})).ToArray())
+    End Sub
+
 End Class
