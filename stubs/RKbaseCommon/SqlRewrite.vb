@@ -61,6 +61,7 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "(\bIN\s*\(\s*)\u0001(\d+)\u0002(\s*\))", Function(m) If(literals(CInt(m.Groups(2).Value)) = "''", m.Value.Substring(0, m.Length - m.Groups(3).Length) & "::text" & m.Groups(3).Value, m.Value), RegexOptions.IgnoreCase)
             s = Top(s)
             s = Batch(s)
+            s = NullsOrder(s)
             s = Regex.Replace(s, "\bDELETE\s+(?:FROM\s+)?([\w.]+)\s+FROM\s+((?:[^;(]|\([^()]*\))+)", AddressOf DeleteFrom, RegexOptions.IgnoreCase)
             s = UnionOrder(s)
             ' The literals go back in place.
@@ -107,6 +108,37 @@ Namespace RKbaseCommon
             If where <> "" Then conds.Add("(" & where & ")")
             Return "DELETE FROM " & main & If(tables.Count > 0, " USING " & String.Join(", ", tables), "") &
                    If(conds.Count > 0, " WHERE " & String.Join(" AND ", conds), "") & " "
+        End Function
+
+        ''' <summary>SQL Server sorts NULL as the lowest value: each ORDER BY item gets NULLS FIRST ascending, NULLS LAST descending.</summary>
+        Private Function NullsOrder(ByVal s As String) As String
+            Dim stops As New Regex("\G(LIMIT|OFFSET|FOR|UNION)\b", RegexOptions.IgnoreCase)
+            For Each m As Match In Regex.Matches(s, "\bORDER\s+BY\s+", RegexOptions.IgnoreCase).Cast(Of Match).Reverse()
+                Dim start = m.Index + m.Length, depth = 0, i = start
+                Dim items As New List(Of String), from = start
+                While i < s.Length
+                    Dim c = s(i)
+                    If c = "("c Then
+                        depth += 1
+                    ElseIf c = ")"c Then
+                        If depth = 0 Then Exit While
+                        depth -= 1
+                    ElseIf depth = 0 AndAlso (c = ";"c OrElse (Not Char.IsLetterOrDigit(s(i - 1)) AndAlso stops.IsMatch(s, i))) Then
+                        Exit While
+                    ElseIf depth = 0 AndAlso c = ","c Then
+                        items.Add(s.Substring(from, i - from)) : from = i + 1
+                    End If
+                    i += 1
+                End While
+                items.Add(s.Substring(from, i - from))
+                Dim list = String.Join(",", items.Select(Function(t)
+                                                              Dim core = t.TrimEnd()
+                                                              If core = "" OrElse Regex.IsMatch(core, "\bNULLS\s+(FIRST|LAST)$", RegexOptions.IgnoreCase) Then Return t
+                                                              Return core & If(Regex.IsMatch(core, "\bDESC$", RegexOptions.IgnoreCase), " NULLS LAST", " NULLS FIRST") & t.Substring(core.Length)
+                                                          End Function))
+                s = s.Substring(0, start) & list & s.Substring(i)
+            Next
+            Return s
         End Function
 
         ''' <summary>The ORDER BY of a UNION names the result's columns: their table aliases go.</summary>
