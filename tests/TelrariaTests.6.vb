@@ -30,14 +30,15 @@ Partial Public Class TelrariaTests
     End Sub
 
     <Fact>
-    Public Sub AmortCountingPostsTheMonthsDepreciationOnTheAssetsOrItsFoldersAccounts()
+    Public Sub AmortCountingPostsTheMonthsDepreciationOnTheAssetsOrItsFoldersAccountsSplitByWeight()
         db.Sql.ExecuteNonQuery("DELETE FROM DMAFolder; DELETE FROM DMA; DELETE FROM DMAAmort; DELETE FROM DMAExpAccKeys")
-        db.Sql.ExecuteNonQuery("INSERT INTO AccountMaster (AccountKey, Year, CompanyCode) SELECT k, @PARAM0, 1 FROM unnest('{241,603,6031,790}'::text[]) k", Day.Year)
+        db.Sql.ExecuteNonQuery("INSERT INTO AccountMaster (AccountKey, Year, CompanyCode) SELECT k, @PARAM0, 1 FROM unnest('{241,603,6031,6032,790}'::text[]) k", Day.Year)
         db.Sql.ExecuteNonQuery("INSERT INTO DMAFolder (ID, AmortAccKey, ExpAccKey, EndAccKey) VALUES (1, '241', '603', '790'), (2, NULL, NULL, NULL);
-            UPDATE DMAFolder SET ParentID = 1 WHERE ID = 2; INSERT INTO DMA (ID, Number, FolderID, ExpAccKey) VALUES (5, 'A-5', 2, NULL), (6, 'A-6', 1, '6031')")
+            UPDATE DMAFolder SET ParentID = 1 WHERE ID = 2; INSERT INTO DMA (ID, Number, FolderID, ExpAccKey) VALUES (5, 'A-5', 2, NULL), (6, 'A-6', 1, '6031');
+            INSERT INTO DMAExpAccKeys (DMAID, AccKey, Weight) VALUES (6, '6032', 40)")
         db.Sql.ExecuteNonQuery("INSERT INTO DMAAmort (DMAID, Date, Type, Amount) VALUES (5, @PARAM0, 'A', 120), (6, @PARAM0, 'A', 30), (6, @PARAM0, 'S', 99)", Day)
         TelrariaCommon.AmortCounting(Day)
-        Assert.Equal("241 0 150, 603 120 120, 6031 30 30, 790 150 0", Rows("SELECT d.AccountKey, sum(coalesce(d.DebitAmount, 0)), sum(coalesce(d.CreditAmount, 0)) FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID WHERE h.JournalCode = 'MEAMO' AND h.Reference = @PARAM0 GROUP BY d.AccountKey ORDER BY 1", Day.ToString("MM-yy")))
+        Assert.Equal("241 0 150, 603 120 120, 6031 18 18, 6032 12 12, 790 150 0", Rows("SELECT d.AccountKey, sum(coalesce(d.DebitAmount, 0)), sum(coalesce(d.CreditAmount, 0)) FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID WHERE h.JournalCode = 'MEAMO' AND h.Reference = @PARAM0 GROUP BY d.AccountKey ORDER BY 1", Day.ToString("MM-yy")))
         ' an asset without all its accounts stops the posting
         db.Sql.ExecuteNonQuery("UPDATE DMAFolder SET EndAccKey = NULL")
         Assert.Contains("A-5,A-6", Assert.Throws(Of Exception)(Sub() TelrariaCommon.AmortCounting(Day)).Message)
