@@ -189,14 +189,14 @@ CREATE OR REPLACE FUNCTION exact.fGetMfgLotLabourCostPeriod(p_lot bigint, p_from
                       * coalesce(o.TimeToPayPc, 0)), 0)
   FROM OperationDetail o LEFT JOIN OperationDef d ON d.OperationID = o.OperationID
   WHERE o.MfgLotID = p_lot AND coalesce(d.IsCoop, 0) = 0 $$;
--- exact.fGetPeriodInventory3(from, to): what production drew (ManufacUsed) into each lot in the period, per
--- entity; fGetMonthInventory3(month, year) the same for a month.
+-- exact.fGetPeriodInventory3(from, to): what production drew (ManufacUsed/ManufacComp, less what went back
+-- through them) into each lot in the period, per entity; fGetMonthInventory3(month, year) the same for a month.
 CREATE OR REPLACE FUNCTION exact.fGetPeriodInventory3(p_from timestamp, p_to timestamp)
 RETURNS TABLE (MfgLotID bigint, EntityID citext, EntityType citext, UnitCode citext, SumQty numeric) LANGUAGE sql STABLE AS $$
   SELECT coalesce(i.MfgLotID, o.MfgLotID)::bigint, i.EntityID, coalesce(i.EntityType, 'Comp')::citext,
          coalesce(max(i.UnitCode), exact.GetEntityUnitCode(coalesce(i.EntityType, 'Comp'), i.EntityID)), sum(-i.SignQty)
   FROM InventoryOperations i LEFT JOIN OperationDetail o ON o.ID = i.OperationDetailID
-  WHERE i.OperationCode = 'ManufacUsed' AND i.Date >= p_from AND i.Date < p_to::date + 1
+  WHERE i.OperationCode IN ('ManufacUsed', 'ManufacComp') AND i.Date >= p_from AND i.Date < p_to::date + 1
   GROUP BY coalesce(i.MfgLotID, o.MfgLotID), i.EntityID, coalesce(i.EntityType, 'Comp') $$;
 CREATE OR REPLACE FUNCTION exact.fGetMonthInventory3(p_month integer, p_year integer)
 RETURNS TABLE (MfgLotID bigint, EntityID citext, EntityType citext, UnitCode citext, SumQty numeric) LANGUAGE sql STABLE AS $$
