@@ -145,4 +145,34 @@ Public Class DravovexTests3
         Assert.Equal({"Yard:D11.V:5:10:30:1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("WarehouseName"), r("EntityID"), r("Qty"), r("TotalWeight"), r("TotalLength"), r("NoCost")})).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub AShippingNoteBecomesAnInvoiceWithItsOrdersTermsPriceListAndPrices()
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID, PartnersID, CompanyID, UNP, CurrencyID, Vat, PriceListHeaderID, TermsOfPayment) VALUES (15, 4, 1, 'U15', 'EUR', 20, 2, '45')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, ComponentID, UnitPrice, Discount) VALUES ('15-1', 15, 'C1', 7, 10)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty) VALUES ('15-1-01', '15-1', 5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, SalesOrderHeaderID, PartnersID, WarehouseMasterID) VALUES (150, 15, 4, 5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestHeaderID, SalesOrderReleaseID, EntityType, EntityID, Qty) VALUES (150, '15-1-01', 'Comp', 'C1', 3), (150, '15-1-01', 'Comp', 'C1', 0)")
+        Dim numbering As RKbaseDSManager.CountersEventHandler = Sub(sender, e)
+                                                                     e.Counters.Add(New CommonRes.DBCounter With {.CounterName = "InvoiceNo", .CounterVal = 7001})
+                                                                     e.Handled = True
+                                                                 End Sub
+        Dim ds = DravovexCommon.CreateInvoiceFromWarehouseRequest(150, numbering, Nothing)
+        Dim id = ds.SafeGet("InvoiceMaster", "InvoiceID", 0)
+        Assert.Equal({"7001:4:U15:1:2:15:EUR:20:45:NEW"}, Look.Rows(db, "SELECT InvoiceNo, PartnersID, UNP, CompanyID, PriceListHeaderID, SalesOrderHeaderID, CurrencyID, VATPct, TermsCode, Status FROM InvoiceMaster WHERE InvoiceID=@PARAM0", id))
+        Assert.Equal({"1:15-1-01:C1:3:7:10"}, Look.Rows(db, "SELECT LineNo, SalesOrderReleaseID, EntityID, Qty, UnitPrice, DiscountPerCent FROM InvoiceDetail WHERE InvoiceID=@PARAM0", id))
+    End Sub
+
+    <Fact>
+    Public Sub ThePriceReportGivesEachComponentsGroupPriceAndItsPricePerMetreAndPerKg()
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM exact.ComponentAttr WHERE ComponentID LIKE 'D10.%'; DELETE FROM Component WHERE ID LIKE 'D10.%'")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D10.A', 'Profile', 'pcs'), ('D10.B', 'Other', 'pcs')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D10.A', 'LENGTH', '6'), ('D10.A', 'NET_WEIGHT', '2'), ('D10.B', 'ABB', 'XB')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Currency, Status, Type, PriceGroupID) VALUES (101, 'BGN', 1, 'S', 4), (102, 'BGN', 1, 'S', NULL)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceList2Component (PriceListID, ComponentID, EntityType, Price, StartDate) VALUES (101, 'D10.A', 'Comp', 12, '2020-01-01'), (102, 'D10.A', 'Comp', 99, '2020-01-01')")
+        Dim dt = DravovexCommon.Report_Prices(4, 0, "D10.", "BGN", 0)
+        Assert.Equal({"D10.A:12:True:2:6", "D10.B:0:::"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("ID"), r("Price"), r("HasPrice"), r("PricePerMeter"), r("PricePerKg")})).OrderBy(Function(x) x).ToArray())
+        Assert.Equal({"D10.B"}, DravovexCommon.Report_Prices(4, 0, "XB", "BGN", 0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ID"))).ToArray())
+    End Sub
+
 End Class
