@@ -105,13 +105,24 @@ Namespace RKbaseCommon
             Return res.ConnectionString
         End Function
 
+        ''' <summary>
+        ''' The command for a statement and its @PARAMn values. A NULL value stands in the text as NULL: SQL Server
+        ''' takes an untyped NULL parameter where nothing types it (@PARAM0 IS NULL OR ...), PostgreSQL does not.
+        ''' </summary>
         Private Function NewCommand(ByVal sql As String, ByVal p() As Object) As NpgsqlCommand
-            Dim cmd As New NpgsqlCommand(SqlRewrite.ToPostgres(sql), Conn(), mTrans)
+            Dim text = SqlRewrite.ToPostgres(sql)
+            Dim cmd As New NpgsqlCommand(text, Conn(), mTrans)
             If p IsNot Nothing Then
                 For i = 0 To p.Length - 1
-                    cmd.Parameters.AddWithValue("PARAM" & i, ToDbValue(p(i)))
+                    Dim v = ToDbValue(p(i))
+                    If IsDBNull(v) Then
+                        text = Regex.Replace(text, "@PARAM" & i & "\b", "NULL")
+                    Else
+                        cmd.Parameters.AddWithValue("PARAM" & i, v)
+                    End If
                 Next
             End If
+            cmd.CommandText = text
             Return cmd
         End Function
 
