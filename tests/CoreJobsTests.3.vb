@@ -3,18 +3,7 @@ Imports CustCommon
 Imports RKbaseCommon
 
 ''' <summary>The shared core's jobs (survey G3 §1, issue 10): folders, classifications, statuses, copies, inspections.</summary>
-<Collection("db")>
-Public Class CoreJobsTests2
-    Private ReadOnly db As Database
-
-    Public Sub New(db As Database)
-        Me.db = db
-    End Sub
-
-    Private Sub Exec(sql As String, ParamArray p() As Object)
-        db.Sql.ExecuteNonQuery(sql, p)
-    End Sub
-
+Partial Public Class CoreJobsTests
     ' J2
     <Fact>
     Public Sub AFolderListsOnlyTheCurrentVersionsUnlessAllAreAskedFor()

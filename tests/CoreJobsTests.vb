@@ -3,7 +3,7 @@ Imports RKbaseCommon
 
 ''' <summary>The shared core's jobs (survey G3 §1): look-ups, numbering, formulas, documents, statuses, costing.</summary>
 <Collection("db")>
-Public Class CoreJobsTests
+Partial Public Class CoreJobsTests
     Private ReadOnly db As Database
 
     Public Sub New(db As Database)

@@ -4,7 +4,7 @@ Imports RKbaseCommon
 
 
 <Collection("db")>
-Public Class LorrobexTests2
+Partial Public Class LorrobexTests2
     Private ReadOnly db As Database
 
     Public Sub New(db As Database)

@@ -1,18 +1,7 @@
 Imports CustCommon
 Imports RKbaseCommon
 
-<Collection("db")>
-Public Class LorrobexTests4
-    Private ReadOnly db As Database
-
-    Public Sub New(db As Database)
-        Me.db = db
-    End Sub
-
-    Private Function Rows(sql As String) As String()
-        Return db.Sql.LoadDataTable(sql, False).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(v) If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString())))).ToArray()
-    End Function
-
+Partial Public Class LorrobexTests2
     <Fact>
     Public Sub AMoveTicketGathersTheApprovedLotsPostsTheirContainerAndSendsThePartsToTheNextDepartment()
         db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader; DELETE FROM TimeCard; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgLot; DELETE FROM MfgOrder; DELETE FROM OperationDef; DELETE FROM WorkUnitGroups; DELETE FROM WorkUnits; DELETE FROM Component; DELETE FROM ComponentStructure")
