@@ -1,9 +1,11 @@
 ' The host's part, as the ERP does it: settings from the config file, the global SQL helper, then the job
 ' named on the command line.
-'   call Namespace.Class.Member [arg...]                      a Shared member, or one of a new instance
+'   call Namespace.Class.Member [arg...]                      a Shared member, or one of a new instance (a list
+'                                                             argument comma-separated)
 '   action Class.Member "<SELECT giving the grid rows>" [parameter...]   a grid action, every row selected
 '   form FormClass [Member=Value...]                          a form, its properties or fields set, shown as a dialog
-'   hook Class.Member FormName DocumentID [arg...]            a document hook, given the document the ERP has open
+'   hook Class.Member FormName DocumentID [arg...] [Table.Field=Value...]   a document hook, given the document the ERP
+'                                                             has open, with the fields its form fills
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports RKbaseCommon
@@ -37,15 +39,21 @@ Module Program
                         field.SetValue(frm, Arg(value, field.FieldType))
                     End If
                 Next
-                Console.WriteLine(frm.ShowDialog())
+                Console.WriteLine(frm.ShowDialog().ToString())
             Case "hook"
-                ' The ERP opens the document as its form does (the tables FormTables lists), runs the hook on it,
-                ' and saves the document when the hook returns True.
+                ' The ERP opens the document as its form does (the tables FormTables lists), with the fields its form
+                ' computes (Table.Field=Value, on the table's first row), runs the hook on it, and saves the document
+                ' when the hook returns True.
                 Dim dot = args(1).LastIndexOf("."c)
                 Dim dsm As New RKbaseDSManager()
                 dsm.Init(CStr(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT Module FROM FormTables WHERE Form=@PARAM0", args(2))), args(2), New CustCommon.CommonCalcs())
                 dsm.LoadRecord(args(3), True)
-                Dim result = Invoke(FindType(args(1).Substring(0, dot)), args(1).Substring(dot + 1), args.Skip(4).ToArray(), dsm.DS)
+                Dim isField = Function(a As String) a.IndexOf("="c) > a.IndexOf("."c) AndAlso a.IndexOf("."c) > 0 AndAlso dsm.DS.Tables.Contains(a.Substring(0, a.IndexOf("."c)))
+                For Each f In args.Skip(4).Where(isField)
+                    Dim eq = f.IndexOf("="c), fdot = f.IndexOf("."c)
+                    dsm.DS.SafeSet(f.Substring(eq + 1), f.Substring(0, fdot), f.Substring(fdot + 1, eq - fdot - 1))
+                Next
+                Dim result = Invoke(FindType(args(1).Substring(0, dot)), args(1).Substring(dot + 1), args.Skip(4).Where(Function(a) Not isField(a)).ToArray(), dsm.DS)
                 Show(result)
                 If TypeOf result Is Boolean AndAlso CBool(result) Then dsm.Save()
         End Select
@@ -71,17 +79,19 @@ Module Program
     ''' <summary>
     ''' Calls the member whose parameters take the arguments (an MSSqlHelper parameter gets the global helper, a
     ''' hook's RKbaseDataSet parameter the document, neither taking an argument); an instance gets the global
-    ''' helper's connection. ByRef values are printed after.
+    ''' helper's connection. A DataTable or List parameter that no argument fills gets an empty one (the rows the user
+    ''' deleted: none). ByRef values are printed after.
     ''' </summary>
     Private Function Invoke(t As Type, name As String, args As Object(), Optional ds As RKbaseDataSet = Nothing) As Object
         Dim given = Function(p As ParameterInfo) As Object
                         If p.ParameterType Is GetType(MSSqlHelper) Then Return MSSqlHelper.GlobalMSSqlHelper
                         Return If(ds IsNot Nothing AndAlso p.ParameterType.IsInstanceOfType(ds), ds, Nothing)
                     End Function
+        Dim fillable = Function(p As ParameterInfo) p.ParameterType Is GetType(DataTable) OrElse (p.ParameterType.IsGenericType AndAlso p.ParameterType.GetGenericTypeDefinition() Is GetType(List(Of )))
         For Each m In t.GetMethods().Where(Function(x) x.Name = name)
             Dim ps = m.GetParameters().Where(Function(p) given(p) Is Nothing).ToArray()
             Dim rest = ps.LastOrDefault(Function(p) p.IsDefined(GetType(ParamArrayAttribute), False))
-            If ps.Count(Function(p) Not p.IsOptional AndAlso p IsNot rest) > args.Length OrElse (rest Is Nothing AndAlso ps.Length < args.Length) Then Continue For
+            If ps.Count(Function(p) Not p.IsOptional AndAlso p IsNot rest AndAlso Not fillable(p)) > args.Length OrElse (rest Is Nothing AndAlso ps.Length < args.Length) Then Continue For
             Dim values = m.GetParameters().Select(Function(p) As Object
                                                       Dim i = Array.IndexOf(ps, p)
                                                       If given(p) IsNot Nothing Then Return given(p)
@@ -92,6 +102,7 @@ Module Program
                                                           Next
                                                           Return items
                                                       End If
+                                                      If i >= args.Length AndAlso fillable(p) Then Return Activator.CreateInstance(p.ParameterType)
                                                       Return If(i < args.Length, Arg(args(i), p.ParameterType), Type.Missing)
                                                   End Function).ToArray()
             Dim target = If(m.IsStatic, Nothing, Activator.CreateInstance(t))
@@ -113,6 +124,13 @@ Module Program
     Private Function Arg(value As Object, type As Type) As Object
         If type.IsByRef Then type = type.GetElementType()
         If type.IsEnum Then Return [Enum].Parse(type, CStr(value), True)
+        If type.IsGenericType AndAlso type.GetGenericTypeDefinition() Is GetType(List(Of )) AndAlso TypeOf value Is String Then
+            Dim list = CType(Activator.CreateInstance(type), Collections.IList)
+            For Each item In CStr(value).Split({","c}, StringSplitOptions.RemoveEmptyEntries)
+                list.Add(Arg(item.Trim(), type.GetGenericArguments()(0)))
+            Next
+            Return list
+        End If
         If (Nullable.GetUnderlyingType(type) IsNot Nothing OrElse Not (type.IsValueType OrElse type Is GetType(String))) AndAlso Equals(value, "") Then Return Nothing
         If type Is GetType(Object) OrElse type.IsInstanceOfType(value) Then Return value
         Return Convert.ChangeType(value, If(Nullable.GetUnderlyingType(type), type), Globalization.CultureInfo.InvariantCulture)
@@ -122,6 +140,10 @@ Module Program
         If TypeOf result Is DataSet Then
             For Each t As DataTable In CType(result, DataSet).Tables
                 Show(t)
+            Next
+        ElseIf TypeOf result Is Collections.IDictionary Then
+            For Each e As Collections.DictionaryEntry In CType(result, Collections.IDictionary)
+                Console.WriteLine("{0}{1}{2}", e.Key, vbTab, e.Value)
             Next
         ElseIf TypeOf result Is DataTable Then
             Dim dt = CType(result, DataTable)
