@@ -1,7 +1,7 @@
 Imports CustCommon
 Imports RKbaseCommon
 
-''' <summary>The shared core's manufacturing jobs (survey G3 §1, J11-J17): reservations, order, lot and operation
+''' <summary>The shared core's manufacturing jobs: reservations, order, lot and operation
 ''' posting, department stock, lot planning and material requirements.</summary>
 <Collection("db")>
 Public Class CoreJobsMfgTests
@@ -43,7 +43,6 @@ Public Class CoreJobsMfgTests
         Exec("INSERT INTO OperationDetailToMatl (OperationDetailID, MaterialCode, ExpenseRate, IsBasic) VALUES (11, 'OIL', 0.5, 0)")
     End Sub
 
-    ' J11
     <Fact>
     Public Sub AnOrdersLotReservesItsStartComponentWithTheCustomersQualityAndItsOperationsMaterials()
         OneLot("InProc")
@@ -51,7 +50,6 @@ Public Class CoreJobsMfgTests
         Assert.Equal({"1::BAR:5:3", "1:11:OIL:5:"}, Rows("SELECT MfgLotID, OperationDetailID, EntityID, Qty, Quality FROM ProductAllocations ORDER BY ID"))
     End Sub
 
-    ' J12
     <Fact>
     Public Sub AnOrderInProcessStartsItsLotsAndAClosedLotGetsItsDateAndClosesTheOrder()
         OneLot("InProc")
@@ -70,7 +68,6 @@ Public Class CoreJobsMfgTests
         Assert.Empty(Rows("SELECT ID FROM ProductAllocations"))
     End Sub
 
-    ' J13
     <Fact>
     Public Sub AReadyOperationWithItsTimeCardsDrawsTheStartComponentClosesAndReadiesTheNext()
         OneLot("InProc", "InProc")
@@ -85,7 +82,6 @@ Public Class CoreJobsMfgTests
         Assert.Equal({"BAR:5:902", "OIL:5:"}, Rows("SELECT EntityID, Qty, SourceOperID FROM InventoryOperations WHERE OperationCode = 'ManufacUsed' AND OperationDetailID = 11 ORDER BY EntityID"))
     End Sub
 
-    ' J14
     <Fact>
     Public Sub AContainerDrawsItsStartComponentsFirstFromTheLotItFollowsAndBooksItsMaterials()
         OneLot("InProc", "InProc")
@@ -101,7 +97,6 @@ Public Class CoreJobsMfgTests
         Assert.Equal({"BAR:3:902:3", "BAR:1:901:3", "OIL:3.5::3"}, Rows("SELECT EntityID, Qty, SourceOperID, ContainerID FROM InventoryOperations WHERE OperationCode = 'ManufacUsed' ORDER BY EntityID, Qty DESC"))
     End Sub
 
-    ' J15
     <Fact>
     Public Sub StockSentFromADepartmentToAWarehouseBecomesALotOfTheManufacturingLotThatMadeIt()
         OneLot("InProc", "InProc")
@@ -112,7 +107,6 @@ Public Class CoreJobsMfgTests
         Assert.Equal({"PART:2:1:DeptRecv:8"}, Rows("SELECT l.EntityID, l.WarehouseMasterID, l.MfgLotID, o.OperationCode, o.Qty FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID = l.LotMasterID"))
     End Sub
 
-    ' J16
     <Fact>
     Public Sub AnOrderIsPlannedAsALotWithTheRoutesOperationsTheFirstOneActive()
         Exec("DELETE FROM RouteDefToOperDef; DELETE FROM RouteDefStructure; DELETE FROM RouteDef2InComponent; DELETE FROM RouteDef2OutComponent")
@@ -135,7 +129,6 @@ Public Class CoreJobsMfgTests
         Assert.Equal({"1:1:12:Active", "2:2:12:"}, Rows("SELECT OrderNum, OperationID, ProcessQty, Status FROM OperationDetail ORDER BY OrderNum"))
     End Sub
 
-    ' J17
     <Fact>
     Public Sub ASalesOrdersMaterialsListBoughtComponentsWithTheirStockAndComponentsWithoutRoute()
         Exec("INSERT INTO Component (ID, Name, UnitCode, SupplierID) VALUES ('A', 'a', 'pc', NULL), ('B', 'b', 'pc', 7), ('C', 'c', 'pc', NULL)")
@@ -152,7 +145,7 @@ Public Class CoreJobsMfgTests
         Assert.Equal({"A:5", "C:15"}, ds.Tables("MissTech").Rows.Cast(Of DataRow).Select(Function(r) $"{r("ComponentID")}:{CDbl(r("Qty"))}"))
     End Sub
 
-    ' J13: the output of a lot's last operation, posted again, replaces the lot it made before and no other.
+    ' The output of a lot's last operation, posted again, replaces the lot it made before and no other.
     <Fact>
     Public Sub TheLastOperationsOutputReplacesOnlyTheLotItMadeBefore()
         OneLot("InProc", "InProc")

@@ -2,9 +2,8 @@ Imports System.Windows.Forms
 Imports CustCommon
 Imports RKbaseCommon
 
-''' <summary>The shared core's jobs (survey G3 §1, issue 10): folders, classifications, statuses, copies, inspections.</summary>
+''' <summary>The shared core's jobs: folders, classifications, statuses, copies, inspections.</summary>
 Partial Public Class CoreJobsTests
-    ' J2
     <Fact>
     Public Sub AFolderListsOnlyTheCurrentVersionsUnlessAllAreAskedFor()
         Exec("DELETE FROM Component")
@@ -13,7 +12,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(3, CommonDAL.GetComponentsInFolder(4, AllVersions:=True).Rows.Count)
     End Sub
 
-    ' J3
     <Fact>
     Public Sub ProductGroupAndCategoryComeFromTheNearestFolderThatSetsThem()
         Exec("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM Materials; DELETE FROM MaterialFolders")
@@ -29,7 +27,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal("", CommonDAL.GetEntityType("X9"))
     End Sub
 
-    ' J5
     <Fact>
     Public Sub FormulasShowTheFullNameOfTheirFolder()
         Exec("DELETE FROM FormulaDef; DELETE FROM FormulaDefFolder")
@@ -39,7 +36,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal("Sizes", CommonDAL.GetFoundFormulas("oth", "", "").Rows(0)("Folder"))
     End Sub
 
-    ' J7
     <Fact>
     Public Sub AUserWhoIsNoAdministratorSeesTheCompaniesOfHisWarehousesAndOfHisOwnFrames()
         Dim emp = CommonRes.CurrentUser.EmployeeID
@@ -52,7 +48,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal({"1 One", "3 Three"}, CommonDAL.GetCompaniesForEmplInvoices().Rows.Cast(Of DataRow).Select(Function(r) r("CompanyID") & " " & r("CompanyName")).OrderBy(Function(s) s))
     End Sub
 
-    ' J9
     <Fact>
     Public Sub BarcodesOfTheClassApplyWhereTheirControlFormulaHoldsForThePartnersFolders()
         Exec("DELETE FROM ComponentBarcode2Component; DELETE FROM ComponentBarcodeFolders; DELETE FROM ComponentBarcodeHeader; DELETE FROM ComponentAttr; DELETE FROM Component; DELETE FROM FormulaDef")
@@ -71,7 +66,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal({"444 P1"}, CommonDAL.FindComponentBarcode("P1", 5).Select(Function(b) b.Barcode & " " & b.ClassID))
     End Sub
 
-    ' J9
     <Fact>
     Public Sub AComponentsPriceGroupIsTheComponentOfItsConfirmedPriceGroup()
         Exec("DELETE FROM ComponentEntityGroups; DELETE FROM EntityGroup; DELETE FROM Component")
@@ -82,7 +76,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal("", CommonDAL.GetComponentPriceGroup("P2", 0))
     End Sub
 
-    ' J10
     <Fact>
     Public Sub PurchaseLinesCloseWhenTheirReleasesAreReceivedAndInvoicesKeepInterestOpenWhileItIsUnpaid()
         Exec("DELETE FROM ReceiptToRelease; DELETE FROM PORelease; DELETE FROM PODetail; DELETE FROM POHeader; DELETE FROM DailyDelivToRel")
@@ -106,7 +99,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal({"1 OPEN", "2 CLOSE"}, db.Sql.LoadDataTable("SELECT InvoiceID, InterestStatus FROM InvoiceMaster ORDER BY 1", False).Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1)))
     End Sub
 
-    ' J19
     <Fact>
     Public Sub ANewCurrencyMakesANewListOfTodaysPricesAtTheRate()
         Exec("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader")
@@ -121,7 +113,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal({"P1:0:6", "P1:100:4.5"}, db.Sql.LoadDataTable("SELECT ComponentID, MinQty, Price FROM PriceList2Component WHERE PriceListID=@PARAM0 ORDER BY MinQty", False, id).Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & CDbl(r(1)) & ":" & CDbl(r(2))))
     End Sub
 
-    ' J19
     <Fact>
     Public Sub AClonedReceiptHasNewLinesWithoutLotsOnACopyOfItsGroups()
         Exec("DELETE FROM ReceiptToRelease; DELETE FROM GroupedComponentQty; DELETE FROM Receipt")
@@ -135,7 +126,6 @@ Partial Public Class CoreJobsTests
         Assert.True(lines.Rows.Cast(Of DataRow).All(Function(r) CInt(r("ReceiptToReleaseID")) < 700 AndAlso r.IsNull("LotMasterID") AndAlso r.IsNull("Rejected") AndAlso CInt(r("SourceID")) = id))
     End Sub
 
-    ' J20
     <Fact>
     Public Sub RunsFromRequestsAreNumberedOnAndAFirstPieceHeaderTakesTheChecksOfTheBaseComponent()
         Exec("DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader")
@@ -156,7 +146,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(3L, CLng(db.Sql.ExecuteScalar("SELECT count(*) FROM FirstPieceInspectionDetail WHERE FirstPieceInspectionHeaderID=@PARAM0 AND InProcessQCDetailID=901", h)))
     End Sub
 
-    ' J28
     <Fact>
     Public Sub AWarehouseRequestsGraphReachesItsCashSaleItsInvoiceAndAPaymentsDocuments()
         Exec("DELETE FROM WarehouseRequestHeader; DELETE FROM CashSales; DELETE FROM CustomerPayDetl")
@@ -177,7 +166,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal({"CashSale 32", "Invoice 5"}, payment.Documents.Select(Function(d) d.DocumentType.ToString() & " " & d.ID).OrderBy(Function(s) s))
     End Sub
 
-    ' J29
     <Fact>
     Public Sub CoopOperationsOfTheSupplierInThePeriodGoToTheSpreadsheet()
         Exec("DELETE FROM TimeCard; DELETE FROM OperationDetail; DELETE FROM OperationDef; DELETE FROM MfgLot; DELETE FROM Component; DELETE FROM ComponentAttr; DELETE FROM Partners")

@@ -1,7 +1,7 @@
 Imports CustCommon
 Imports RKbaseCommon
 
-''' <summary>The shared core's jobs (survey G3 §1): look-ups, numbering, formulas, documents, statuses, costing.</summary>
+''' <summary>The shared core's jobs: look-ups, numbering, formulas, documents, statuses, costing.</summary>
 <Collection("db")>
 Partial Public Class CoreJobsTests
     Private ReadOnly db As Database
@@ -14,7 +14,6 @@ Partial Public Class CoreJobsTests
         db.Sql.ExecuteNonQuery(sql, p)
     End Sub
 
-    ' J1
     <Fact>
     Public Sub ComponentAttributeValueAndItsClassDefault()
         Exec("DELETE FROM ComponentAttr; DELETE FROM Component")
@@ -25,7 +24,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal("", CommonRes.GetStr(CommonDAL.GetComponentAttributeDefaultVal("P1", "W")))
     End Sub
 
-    ' J2
     <Fact>
     Public Sub ComponentsInFolderShowCodeAndNameAndCanLeaveArchivedOut()
         Exec("DELETE FROM Component")
@@ -37,7 +35,6 @@ Partial Public Class CoreJobsTests
         Assert.False(CommonDAL.IsComponentExist("P9"))
     End Sub
 
-    ' J3
     <Fact>
     Public Sub QualityControlComesFromTheFolderTreeButNotInAVirtualWarehouse()
         Exec("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM WarehouseMaster")
@@ -49,7 +46,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(CInt(CommonDAL.OTKStatus.None), CommonDAL.GetOTKStatus("Comp", "FREE"))
     End Sub
 
-    ' J4
     <Fact>
     Public Sub DefaultLotNoCountsOnPerYearAndWarehouse()
         Dim yy = CommonRes.GetServerDatePart().ToString("yy")
@@ -62,7 +58,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(yy & "/00010", CommonDAL.GetDefaultLotNo())
     End Sub
 
-    ' J5
     <Fact>
     Public Sub AFormulaIsAddedUpdatedAndDeleted()
         Exec("DELETE FROM FormulaDef")
@@ -76,7 +71,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(0, CommonDAL.GetFormula(id).Rows.Count)
     End Sub
 
-    ' J6
     <Fact>
     Public Sub DocumentsAreNumberedAndFoldersInheritTheirRemoteFolder()
         Exec("DELETE FROM Documents; DELETE FROM DocumentFolders")
@@ -93,7 +87,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(1, CommonDAL.GetRootFolder())
     End Sub
 
-    ' J7
     <Fact>
     Public Sub EmployeesInARoleComeOnceAndDepartmentsFromThePosition()
         Exec("DELETE FROM appmgr.tblUserRoles; DELETE FROM EmployeeMaster; DELETE FROM PositionToDepartments")
@@ -104,7 +97,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(301, CommonDAL.GetUserDepartment(2))
     End Sub
 
-    ' J8
     <Fact>
     Public Sub DefaultWarehouseAndCurrencyRate()
         Exec("DELETE FROM WHEmplInCharge; DELETE FROM WarehouseMaster; DELETE FROM CurrencyRates")
@@ -119,7 +111,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(1.96, CommonDAL.GetCurrencyRate("EUR", New Date(2024, 2, 1)))
     End Sub
 
-    ' J9
     <Fact>
     Public Sub PriceTakesTheTierOfTheQuantityAndFallsBackToTheComponentsCodes()
         Exec("DELETE FROM PriceList2Component; DELETE FROM ComponentAttr; DELETE FROM Component")
@@ -132,7 +123,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(0D, CommonDAL.FindComponentPrice_Simple(2, "P1", 1, New Date(2024, 5, 1)))
     End Sub
 
-    ' J10
     <Fact>
     Public Sub SupplierInvoiceReceivedStatusFollowsTheReceivedQuantities()
         Exec("DELETE FROM ReceiptToRelease; DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster")
@@ -148,7 +138,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal("OPEN", db.Sql.ExecuteScalar("SELECT ReceivedStatus FROM SupplierInvoiceMaster"))
     End Sub
 
-    ' J23
     <Fact>
     Public Sub WeightsWorkingDaysAndWildcards()
         Assert.Equal(New ArrayList From {0.2, 0.3, 0.5}, CommonDAL.GetWeights(2, 3, 5))
@@ -158,7 +147,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal("AB%", CommonDAL.ProcessWildChars("AB"))
         Assert.Equal("A%B_", CommonDAL.ProcessWildChars("A*B?"))
     End Sub
-    ' J17
     <Fact>
     Public Sub ComponentTreeQuantitiesAddUpOverEveryPath()
         Exec("DELETE FROM ComponentStructure; DELETE FROM Component")
@@ -168,7 +156,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal({"A:10", "B:20", "C:70"}, dt.Rows.Cast(Of DataRow).OrderBy(Function(r) r("ID")).Select(Function(r) r("ID") & ":" & CommonRes.GetDbl(r("QtyRequired"))))
     End Sub
 
-    ' J18
     <Fact>
     Public Sub InstrumentAmortizationCountsEveryPieceOfTheTimeCardsInThePeriod()
         Exec("DELETE FROM TimeCard; DELETE FROM OperationDetailToInst")
@@ -178,7 +165,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(11.0, CommonDAL.GetInstAmortization("I1", New Date(2024, 3, 1), New Date(2024, 3, 31)), 6)
     End Sub
 
-    ' J19
     <Fact>
     Public Sub ACloneOfASalesOrderIsANewOpenOrderWithRenumberedLines()
         Exec("DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader")
@@ -194,7 +180,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal({id & "-001-01:5:M", id & "-001-02:7:M"}, rels.Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & CInt(r(1)) & ":" & r(2)))
     End Sub
 
-    ' J20
     <Fact>
     Public Sub AnOperationHasOneInspectionHeaderAndItsTopRunsCount()
         Exec("DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader")
@@ -207,7 +192,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(0, CommonDAL.GetMaxFinalInspectionRunNo(71))
     End Sub
 
-    ' J21
     <Fact>
     Public Sub SubWorkcentersAreTheDepartmentsGroupsWithinThePrimeGroup()
         Exec("DELETE FROM WorkUnit2Group; DELETE FROM WorkUnitGroups")
@@ -217,7 +201,6 @@ Partial Public Class CoreJobsTests
         Assert.False(CommonDAL.ContainsWorkcenter("1", "4"))
         Assert.False(CommonDAL.ContainsWorkcenter("1", "9"))
     End Sub
-    ' J24
     <Fact>
     Public Sub AYearPeriodIsClosedUpToTheFirstCompanysClosedPeriod()
         Exec("DELETE FROM Company")
@@ -227,7 +210,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(New Date(2024, 6, 30), CompanyAccInfo.ClosedPeriod(db.Sql, 2))
     End Sub
 
-    ' J25
     <Fact>
     Public Sub AJournalIsSavedBalancedOnExistingAccountsAndNumbered()
         Dim year = CommonRes.GetServerDatePart().Year
@@ -256,7 +238,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(0L, CLng(db.Sql.ExecuteScalar("SELECT count(*) FROM GLJournalHeader WHERE ReferenceID IN ('78', '79')")))
     End Sub
 
-    ' J26
     <Fact>
     Public Sub ADistributionAccountSplitsByCategoryAndThroughItsParent()
         Exec("DELETE FROM GLJournalDetail; DELETE FROM GLJournalHeader; DELETE FROM AccountMaster")
@@ -275,7 +256,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(0.0, info.Cost23020Pct, 6)
     End Sub
 
-    ' J27
     <Fact>
     Public Sub AlrenorAdjustmentTypeComesFromTheCodeTheProductAttributeOrThePeaGroup()
         Exec("DELETE FROM ComponentEntityGroups; DELETE FROM ComponentAttr; DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ProductCategory")
@@ -296,7 +276,6 @@ Partial Public Class CoreJobsTests
         Assert.Equal(0.0, unset("10350001"))
     End Sub
 
-    ' J28
     <Fact>
     Public Sub AnInvoicesDocumentGraphReachesItsCashSalesAndTheirRequestsOnce()
         Exec("DELETE FROM WarehouseRequestHeader; DELETE FROM CashSales")
@@ -311,7 +290,6 @@ Partial Public Class CoreJobsTests
         Assert.Null(graph.FindDocument("33", DocumentType.CashSale))
     End Sub
 
-    ' J30
     <Fact>
     Public Sub DimensionSetsAreEqualWhateverTheirOrderAndCase()
         Dim a As New Dictionary(Of String, String) From {{"AD_UNIT", "u1"}, {"AD_TC", "x"}}

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports CustCommon
 
-''' <summary>The screens of issue 16, each opened as its caller opens it and its main action done.</summary>
+''' <summary>The customer screens, each opened as its caller opens it and its main action done.</summary>
 Partial Public Class FormsTests
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports CustCommon
 Imports RKbaseCommon
 
-''' <summary>The product-configuration formulas (survey G6 §1 G, G3 J5): BaseFormulaCalc, CompatFormulaCalc, CalcFormula.</summary>
+''' <summary>The product-configuration formulas: BaseFormulaCalc, CompatFormulaCalc, CalcFormula.</summary>
 <Collection("db")>
 Public Class FormulaTests
     Private ReadOnly db As Database
@@ -53,7 +53,7 @@ Public Class FormulaTests
         Assert.False(compat.EvaluateBool("attrvalue(""D"")<5"))
     End Sub
 
-    ' J5: a component's packing is the first packing whose use formula holds for it; its quantity formula counts.
+    ' A component's packing is the first packing whose use formula holds for it; its quantity formula counts.
     <Fact>
     Public Sub TheGroupPackingIsTheFirstWhoseFormulaHoldsForTheComponent()
         db.Sql.ExecuteNonQuery("DELETE FROM ComponentAttr; DELETE FROM Component; DELETE FROM FormulaDef")

@@ -7,7 +7,7 @@ Imports RKbaseCommon
 
 ''' <summary>
 ''' The archive on FTP, the Excel order import and the BriteTec messages, the fiscal receipt and the warnings
-''' indicator (survey G2). The archive is a real FTP server on 127.0.0.1 (FtpServer).
+''' indicator. The archive is a real FTP server on 127.0.0.1 (FtpServer).
 ''' </summary>
 <Collection("db")>
 Public Class TransferIntegrationTests

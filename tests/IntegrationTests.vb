@@ -8,7 +8,7 @@ Imports RKbaseCommon
 
 ''' <summary>
 ''' The bank payment order file, the Intrastat declarations, the customs duty spread and the customs and bank
-''' statement messages (survey G1). Files the jobs write go to a temporary folder of the test.
+''' statement messages. Files the jobs write go to a temporary folder of the test.
 ''' </summary>
 <Collection("db")>
 Public Class IntegrationTests

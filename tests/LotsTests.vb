@@ -1,7 +1,7 @@
 Imports CustCommon
 Imports RKbaseCommon
 
-''' <summary>Lots, their warehouse operations and the department operations made from them (survey G6 §1 B).</summary>
+''' <summary>Lots, their warehouse operations and the department operations made from them.</summary>
 <Collection("db")>
 Public Class LotsTests
     Private ReadOnly db As Database
@@ -20,7 +20,6 @@ Public Class LotsTests
         Return l.LotMasterID
     End Function
 
-    ' J21
     <Fact>
     Public Sub ANewLotWaitsForApprovalOnlyWhenItsFolderIsControlledAndCountsWithItsReceipts()
         Dim free = NewLot("FREE", 10)
@@ -37,7 +36,6 @@ Public Class LotsTests
         Assert.Equal(1, LotHelper.GetWHOperForLot(free).Count)
     End Sub
 
-    ' J22
     <Fact>
     Public Sub ClosingALotBooksItsRestOutOnItsLastMovement()
         Dim id = NewLot("FREE", 12.5, New Date(2024, 3, 4))
@@ -53,7 +51,6 @@ Public Class LotsTests
         Assert.Equal(2, CommonRes.GetInt(db.Sql.ExecuteScalar("SELECT Closed FROM LotMaster WHERE LotMasterID=@PARAM0", byUser)))
     End Sub
 
-    ' J23
     <Fact>
     Public Sub ADepartmentReceiptFromAWarehouseOperationClosesWhenUsedUp()
         Dim lotID = NewLot("FREE", 0)

@@ -3,7 +3,7 @@ Imports RKbaseCommon
 
 Partial Public Class TelrariaTests
 
-    ' ---- Issue 12: month-end, reports and master data (survey G4 J23-J41)
+    ' ---- Month-end, reports and master data
 
     <Fact>
     Public Sub CalculateSupplierInvoiceDetailUnitCostCountsTheInvoicesServicesWhenAskedTo()

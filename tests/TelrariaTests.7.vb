@@ -3,7 +3,7 @@ Imports RKbaseCommon
 
 Partial Public Class TelrariaTests
 
-    ' ---- Issue 11: entity groups, cash sales, warehouse and postings (survey G4 J1-J21)
+    ' ---- Entity groups, cash sales, warehouse and postings
 
     <Fact>
     Public Sub RebuildEntityGroupsPutsASavedComponentInTheGroupsWhoseQueriesFindIt()

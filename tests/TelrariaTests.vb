@@ -1,7 +1,7 @@
 Imports CustCommon
 Imports RKbaseCommon
 
-''' <summary>The jobs of TelrariaCommon (survey G4 §1): its ledger postings, payments, documents and reports.</summary>
+''' <summary>The jobs of TelrariaCommon: its ledger postings, payments, documents and reports.</summary>
 <Collection("db")>
 Partial Public Class TelrariaTests
     Private ReadOnly db As Database

@@ -1,4 +1,4 @@
--- Work calendar shifts and pauses read by TelrariaCommon.GetWorkTime/WorkUnitsStatsReport (J34).
+-- Work calendar shifts and pauses read by TelrariaCommon.GetWorkTime/WorkUnitsStatsReport.
 CREATE TABLE IF NOT EXISTS WorkCalendar ();
 ALTER TABLE WorkCalendar
   ADD COLUMN IF NOT EXISTS Shifts integer,

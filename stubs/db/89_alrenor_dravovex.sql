@@ -1,5 +1,5 @@
--- Stand-in for the ERP database objects that the Alrenor, Dravovex and Lorrobex warehouse jobs (issue 13, survey
--- G5 §1) read and the other files lack: exact./dbo. functions and procedures computed from the stand-in tables,
+-- Stand-in for the ERP database objects that the Alrenor, Dravovex and Lorrobex warehouse jobs
+-- read and the other files lack: exact./dbo. functions and procedures computed from the stand-in tables,
 -- and the columns those jobs use.
 
 -- A component's attribute: its value (as stored) and the description of that value (the value set's entry, by

@@ -1,4 +1,4 @@
--- Stand-in for the ERP database's routines that the shared core's jobs call (issue 10: CommonDAL, Document,
+-- Stand-in for the ERP database's routines that the shared core's jobs call (CommonDAL, Document,
 -- Postings): entity types and their folders' product group and category, folder trees and full names, price
 -- groups, barcode folders, purchase and interest balances, prices in effect, base components, co-operation
 -- operations; with the few columns they read.

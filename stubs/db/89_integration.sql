@@ -1,4 +1,4 @@
--- Stand-in for the ERP database routines the integration, Renlalor and route jobs call (issue 15).
+-- Stand-in for the ERP database routines the integration, Renlalor and route jobs call.
 
 -- The quantity a warehouse lot held at the end of a day: the sum of its warehouse operations up to that day
 -- (RenlalorCommon.GetContainerInventory draws a container's materials from what each lot held on its

@@ -1,5 +1,5 @@
 -- Stand-in for the ERP database (SQL Server, schema exact): the manufacturing functions the shared core's jobs
--- J11-J17 call (reservations, order, lot and operation posting, container posting, department stock, lot
+-- call (reservations, order, lot and operation posting, container posting, department stock, lot
 -- planning, material requirements), computed from the stand-in tables.
 
 -- exact.fMfgLotNeededQuality(lot): the quality the lot's input stock must have at least (a lower number is a

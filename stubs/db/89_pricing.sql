@@ -1,6 +1,6 @@
 -- The ERP's pricing routines (price profiles, their details and price sources, the price-list unit price, the
 -- sale price, adding and removing price-list lines) and the lot, inspection and costing objects the Lorrobex,
--- pricing and costing jobs read (issue 14), computed from the stand-in tables.
+-- pricing and costing jobs read, computed from the stand-in tables.
 
 -- Price profiles: a type ('P': price lists of the given partner only) and a parent profile tried when the
 -- profile prices nothing. A profile's details say, for a partner, a warehouse or the profile, for which

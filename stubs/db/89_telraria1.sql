@@ -1,5 +1,5 @@
--- Stand-in for the ERP database objects of issue 11 (TelrariaCommon jobs J1-J21, survey G4): the per-component
--- rebuild of the entity groups' components, the supplier invoice line's accounting amount.
+-- Stand-in for the ERP database objects of TelrariaCommon's entity group, cash sale, warehouse and posting jobs:
+-- the per-component rebuild of the entity groups' components, the supplier invoice line's accounting amount.
 
 -- dbo.RebuildComponentEntityGroups(component, proposed): what EntityGroupHelper.RebuildEntityGroups runs after a
 -- component is saved (TelrariaCommon.38.vb). It rebuilds exact.ComponentEntityGroups of the component (every

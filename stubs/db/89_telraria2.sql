@@ -1,5 +1,5 @@
 -- Stand-in for the ERP database: the routines and columns TelrariaCommon's month-end, fixed-asset, report and
--- master-data jobs (issue 12, survey G4 J22-J42) read beyond the other schema files, in the mergeable form.
+-- master-data jobs read beyond the other schema files, in the mergeable form.
 
 -- exact.fCurrencyRate(from, to, date): what one unit of the currency `from` is worth in `to` on the date,
 -- through the rates in BGN (CurrencyRates, the rate last set on or before the date; BGN itself is 1), to
@@ -229,7 +229,7 @@ ALTER TABLE Partners ADD COLUMN IF NOT EXISTS CustomerType citext;
 ALTER TABLE PriceList2Component ADD COLUMN IF NOT EXISTS DM numeric, ADD COLUMN IF NOT EXISTS DL numeric,
   ADD COLUMN IF NOT EXISTS VPC numeric;
 
--- Replenishment, SKU, turnover and ageing reports (J32).
+-- Replenishment, SKU, turnover and ageing reports.
 ALTER TABLE Partners ADD COLUMN IF NOT EXISTS PartnerNameOriginal citext;
 ALTER TABLE EntityToSupplier ADD COLUMN IF NOT EXISTS LeadTime numeric;
 ALTER TABLE Component ADD COLUMN IF NOT EXISTS LeadTime numeric;
