@@ -319,6 +319,7 @@ Partial Public Class TelrariaCommon
 				If GetStr(row("EntityType")) <> "Mats" Then
 					Dim r As DataRow = Whds.DS.Tables("ReceiptToRelease").NewRow
 					r("EntityID") = row("EntityID")
+					r("EntityType") = row("EntityType")
 					r("Qty") = row("Qty")
 					r("IsClaim") = True
 					Whds.DS.Tables("ReceiptToRelease").Rows.Add(r)

@@ -90,6 +90,16 @@ Partial Public Class TelrariaTests
     End Sub
 
     <Fact>
+    Public Sub CreateWHRequestReceivesAReverseSalesGoodsWithTheirEntityType()
+        db.Sql.ExecuteNonQuery("DELETE FROM CashSales; DELETE FROM CashSalesDetail; DELETE FROM ReceiptToRelease; DELETE FROM Receipt")
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSales (ID, Type, WarehouseMasterID, PartnersID) VALUES (312, 'REVERSE', 5, 7)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CashSalesDetail (CashSalesID, EntityType, EntityID, Qty) VALUES (312, 'Comp', 'P8', 3), (312, 'Mats', 'M1', 1)")
+        Dim id = TelrariaCommon.CreateWHRequest(True, Doc("OrderProcessing", "CashSales", 312))
+        ' The receipt's lot is made, and later issued, by the line's entity type.
+        Assert.Equal("Comp P8 3 1", Rows("SELECT EntityType, EntityID, Qty, IsClaim FROM ReceiptToRelease WHERE ReceiptID = @PARAM0", id))
+    End Sub
+
+    <Fact>
     Public Sub InvoiceCreateLotOperLetsEachLotsWarehouseKeepersApproveItsShipment()
         db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WHEmplInCharge; DELETE FROM Warnings")
         Lot(811, "A-1", "Q1", 5, 4, 2)
