@@ -510,7 +510,7 @@ Partial Public Class RenlalorCommon
 
         Else
             ' Other routes consume ComponentBegin 1:1 with the container quantity on position bit
-            ' 1 or 2. Availability comes from GetInvOperAvailableQty, not from CurrQty.
+            ' 1 or 2, from each lot's CurrQty as above.
             CompID = CommonRes.GetStr(GlobalMSSqlHelper.ExecuteScalar("select m.ComponentBegin from MfgLot m,OperationDetail o where o.MfgLotID=m.MfgLotID and o.[ID]=@PARAM0", OperationDetailID))
 
             If ((pos And 1) > 0 Or (pos And 2) > 0) And CompID <> Nothing Then
@@ -522,7 +522,7 @@ Partial Public Class RenlalorCommon
                 tblLotMaster = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(sql, False, CompID, WarehouseMasterID, Quality, ManufacDate)
 
                 For Each drLotMaster In tblLotMaster.Rows
-                    LotQty = LotHelper.GetInvOperAvailableQty(drLotMaster("ID"))
+                    LotQty = CommonRes.GetDbl(drLotMaster("CurrQty"))
                     If LotQty > 0.0000001 Then
                         If QtyToWrite <= LotQty Then WriteQty = QtyToWrite Else WriteQty = LotQty
                         WHOper = New WHOperation()

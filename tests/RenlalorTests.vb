@@ -99,6 +99,18 @@ Public Class RenlalorTests
     End Sub
 
     <Fact>
+    Public Sub ContainerPostingDrawsTheStartingComponentFromItsLots()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgLotAddComp; DELETE FROM MfgLot; DELETE FROM RouteDef WHERE RouteID=5")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDef (RouteID, MoveToWrhID, StoreAlways) VALUES (5, 4, 1); INSERT INTO MfgLot (MfgLotID, LotNo, LotStatus, ComponentBegin, ComponentFinish) VALUES (1, '7', 'InProc', 'RC-B', 'RC-P')")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, RouteDefID, RouteType, Status) VALUES (11, 1, 1, 5, 'M', 'Ready')")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, LotNo, EntityType, EntityID, WarehouseMasterID, Closed) VALUES (31, 'A', 'Comp', 'RC-B', 3, 0), (32, 'B', 'Comp', 'RC-B', 3, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Date, Qty, SignQty, Status) VALUES (31, 'Receipt', '2026-01-05', 6, 6, '1'), (32, 'Receipt', '2026-01-05', 8, 8, '1')")
+        ' 9 good and 1 scrap take 10 of the starting component.
+        Assert.True(RenlalorCommon.ContainerPosting(Ledger.Load("Manufacturing", "OperDetail", 11), 7, 9, 1, 3, 0, #2026-01-06#, 0, False, "", 0))
+        Assert.Equal({"31:ManufacUsed:6:7", "32:ManufacUsed:4:7"}, Look.Rows(db, "SELECT LotMasterID, OperationCode, Qty, ContainerID FROM WarehouseOperations WHERE OperationCode='ManufacUsed' ORDER BY 1"))
+    End Sub
+
+    <Fact>
     Public Sub WHRequestPostShipsFirstFromTheLotMadeForTheReleaseThenFromTheOldest()
         db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgOrder2Release")
         db.Sql.ExecuteNonQuery("DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader")
