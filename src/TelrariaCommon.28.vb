@@ -263,7 +263,7 @@ Partial Public Class TelrariaCommon
                 EmplID=@PARAM0 and PARAMS=@PARAM1", r("EmployeeID"), r("MachineMasterID") & "," & GetStr(r("ID")))) = 0 Then
                 WarningHelper.SendWarning(WarningType.View, "MachineMaster", "TechEquipment", "MachineMaster.MachineID", r("EmployeeID"),
                            0, False, 0, "Периодичен ремонт/обслужване на машина " & GetStr(r("MachDesc")) &
-                           ", от " & GetDate(r("PlanStart")).ToString("d") & " до " & GetDate(r("PlanEnd")).ToString("d"), r("MachineMasterID"))
+                           ", от " & GetDate(r("PlanStart")).ToString("d") & " до " & GetDate(r("PlanEnd")).ToString("d"), r("MachineMasterID") & "," & GetStr(r("ID")))
             End If
         Next
     End Sub

@@ -106,6 +106,16 @@ Partial Public Class TelrariaTests
     End Sub
 
     <Fact>
+    Public Sub SendWarningsForRecurrentWarnsOnceOfAPlanThatMakesNoTask()
+        db.Sql.ExecuteNonQuery("DELETE FROM MachineMaster; DELETE FROM RepairsRecurrent; DELETE FROM RepairsPlanned; DELETE FROM Warnings")
+        db.Sql.ExecuteNonQuery("INSERT INTO MachineMaster (MachineID, Description) VALUES ('12', 'Press'); INSERT INTO RepairsRecurrent (ID, CreateTask) VALUES (3, 0);
+            INSERT INTO RepairsPlanned (ID, RepairsRecurrentID, PlanStart, PlanEnd, EmployeeID, MachineMasterID) VALUES (345, 3, CURRENT_DATE + 2, CURRENT_DATE + 3, 7, '12')")
+        TelrariaCommon.SendWarningsForRecurrent()
+        TelrariaCommon.SendWarningsForRecurrent()
+        Assert.Equal("7 12,345", Rows("SELECT EmplID, Params FROM Warnings"))
+    End Sub
+
+    <Fact>
     Public Sub GrivenProdSordReportSumsTheDepartmentsProductionPerSortAndInternalCircGoodsReportItsMargin()
         db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ComponentFolderAccKeys; DELETE FROM LotMaster; DELETE FROM WarehouseOperations; DELETE FROM TimeCard; DELETE FROM WorkUnits;
             DELETE FROM Partners; DELETE FROM InvoiceMaster; DELETE FROM InvoiceDetail; DELETE FROM PriceList2Component; DELETE FROM ComponentAttr")
