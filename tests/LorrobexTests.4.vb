@@ -28,6 +28,30 @@ Partial Public Class LorrobexTests2
         Assert.Equal({"5 BAR -4", "7 PART 4", "99 PART -4"}, Rows($"SELECT DepartmentID, EntityID, sum(SignQty) FROM InventoryOperations WHERE ContainerID={ticket} OR SourceID={ticket} GROUP BY 1, 2 ORDER BY 1"))
     End Sub
     <Fact>
+    Public Sub OnTheLastOperationTheMoveTicketPutsTheComponentsInTheirWarehouseAndClosingTheOperationWarns()
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM Warnings; DELETE FROM appmgr.tblUserRoles; DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader; DELETE FROM TimeCard; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgLot; DELETE FROM MfgOrder; DELETE FROM OperationDef; DELETE FROM WorkUnitGroups; DELETE FROM Component; DELETE FROM ComponentStructure")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, UnitCode, Type) VALUES ('BAR', 'pc', 0), ('PART', 'pc', 0); INSERT INTO MfgOrder (MfgOrderID, MfgType) VALUES (100, 'M'); INSERT INTO appmgr.tblUserRoles (EmployeeID, RoleName) VALUES (3, 'Close_Operation')")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, LotNo, LotQty, ComponentBegin, ComponentFinish) VALUES (1, '1', 4, 'BAR', 'PART'); INSERT INTO MfgOrder2MfgLot (MfgOrderID, MfgLotID, RunNo) VALUES (100, 1, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WorkUnitGroups (ID, DepartmentID) VALUES (50, 5); INSERT INTO OperationDef (OperationID, MachineGroupID, IsCoop, IsQC) VALUES (1, 50, 0, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, OperationID, RequiredQty, ProcessQty, MultValue, RouteType, IsOptional) VALUES (11, 1, 1, 1, 4, 4, 1, 'M', 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (EntityType, EntityID, UnitCode, Status, Date, DepartmentID, OperationCode, Qty, SignQty) VALUES ('Comp', 'BAR', 'pc', '1', '2024-01-05', 5, 'DeptRecv', 20, 20)")
+        db.Sql.ExecuteNonQuery("INSERT INTO FinalInspectionHeader (ID, OperationDetailID) VALUES (1, 11); INSERT INTO FinalInspectionRun (ID, FinalInspectionHeaderID, Status, GoodQty, RejectQty, ScrapQty, ParentID) VALUES (31, 1, 'APR', 4, 0, 0, 0)")
+        Dim header = db.Sql.LoadDataTable("SELECT ID, OperationDetailID FROM FinalInspectionHeader", False)
+        Dim runs = db.Sql.LoadDataTable("SELECT ID, Status, GoodQty, RejectQty, ScrapQty, ParentID FROM FinalInspectionRun", False)
+        CommonRes.GlobalSettings("QUALITY_DEPT") = 99
+        Try
+            db.Sql.BeginTransaction()
+            UserAnswers.Answering(Sub() Assert.True(LorrobexCommon.Move(header, runs, 8)), UserAnswers.Reply(System.Windows.Forms.DialogResult.Yes))
+        Finally
+            CommonRes.GlobalSettings.Remove("QUALITY_DEPT")
+        End Try
+        Dim ticket = CInt(db.Sql.ExecuteScalar("SELECT ID FROM FinalInspectionRun WHERE Status='MVD'"))
+        ' the 4 good parts (a component) into the components' warehouse; the operation closed, with its warning
+        Assert.Equal({"15 PART 4"}, Rows("SELECT l.WarehouseMasterID, l.EntityID, o.SignQty FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID=l.LotMasterID"))
+        Assert.Equal({"Close"}, Rows("SELECT Status FROM OperationDetail"))
+        Assert.Equal({$"3 Operation 11 was closed. Move Ticket: {ticket}"}, Rows("SELECT EmplID, Text FROM Warnings"))
+    End Sub
+    <Fact>
     Public Sub AnOperationsMaterialsAreRebuiltFromItsRoutesDefaults()
         db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgLot; DELETE FROM MfgOrder; DELETE FROM OperationDef; DELETE FROM WorkUnitGroups; DELETE FROM Component; DELETE FROM Materials; DELETE FROM OperationDefToRawMaterial")
         db.Sql.ExecuteNonQuery("DELETE FROM RouteDef; DELETE FROM RouteDefToOperDef; DELETE FROM RouteDefStructure; DELETE FROM RouteDef2InComponent; DELETE FROM RouteDef2OutComponent")

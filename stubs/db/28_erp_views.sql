@@ -70,13 +70,14 @@ CREATE OR REPLACE VIEW vOperationDetail AS
   SELECT o.*, (SELECT min(ml.MfgOrderID) FROM MfgOrder2MfgLot ml WHERE ml.MfgLotID = o.MfgLotID) AS MfgOrderID
   FROM OperationDetail o;
 
--- An operation with the next one in its lot ("Next") and that one's department.
+-- An operation with the next one in its lot ("Next"), that one's department and whether it is a cooperation.
 CREATE OR REPLACE VIEW vNextOperDetails AS
-  SELECT o.ID AS OperationDetailID, n.ID AS "next", w.DepartmentID
+  SELECT o.ID AS OperationDetailID, n.ID AS "next", w.DepartmentID, d.IsCoop
   FROM OperationDetail o
   JOIN OperationDetail n ON n.MfgLotID = o.MfgLotID
    AND n.OrderNum = (SELECT min(x.OrderNum) FROM OperationDetail x WHERE x.MfgLotID = o.MfgLotID AND x.OrderNum > o.OrderNum)
-  LEFT JOIN WorkUnits w ON w.WorkUnitsID = n.EstWorkUnitsID;
+  LEFT JOIN WorkUnits w ON w.WorkUnitsID = n.EstWorkUnitsID
+  LEFT JOIN OperationDef d ON d.OperationID = n.OperationID;
 
 -- An operation with each earlier one in its lot.
 CREATE OR REPLACE VIEW vPrevOperDetails AS

@@ -30,6 +30,16 @@ CREATE OR REPLACE FUNCTION exact.fGetTimeCardFixedEnd(p_id bigint) RETURNS times
   SELECT max(r.DateCreated) FROM TimeCard t JOIN FinalInspectionRun r ON r.TimeCardID = t.ID
   WHERE t.ID = p_id AND t.EndTime IS NULL $$;
 
+-- exact.fComponentTypeStr(component): the name of the component's type (Component.Type): 'Component' for a
+-- detail (0), 'Assembly' for a node (2, 5).
+CREATE OR REPLACE FUNCTION exact.fComponentTypeStr(p_id text) RETURNS citext LANGUAGE sql STABLE AS $$
+  SELECT CASE Type WHEN 0 THEN 'Component' WHEN 2 THEN 'Assembly' WHEN 5 THEN 'Assembly' END::citext FROM Component WHERE ID = p_id $$;
+
+-- exact.fGetOperDepartment(operation): the department of the operation: that of its definition's work unit group.
+CREATE OR REPLACE FUNCTION exact.fGetOperDepartment(p_oper bigint) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT g.DepartmentID FROM OperationDetail o JOIN OperationDef d ON d.OperationID = o.OperationID
+  JOIN WorkUnitGroups g ON g.ID = d.MachineGroupID WHERE o.ID = p_oper $$;
+
 -- Price-list lines: the quantity a price is for and the values their control formula tests; a component's
 -- lines valid on a date for a quantity (PriceHelper.FindComponentInPriceList), the latest start and the
 -- largest quantity break first.
