@@ -116,6 +116,19 @@ Public Class AlrenorTests2
     End Sub
 
     <Fact>
+    Public Sub ACustomsEntryWithATransportInvoicePostsItsDutyAndImportVAT()
+        Ledger.Prepare(db, "304", "401", "4531")
+        db.Sql.ExecuteNonQuery("DELETE FROM CustomsEntryDetail; DELETE FROM CustomsEntryHeader; DELETE FROM SupplierInvoiceMaster; DELETE FROM Partners")
+        db.Sql.ExecuteNonQuery("UPDATE Company SET CustomAccKey='4531', ImportVATAccKey='401', PurchaseVATAccKey='4531'; INSERT INTO Partners (PartnersID, SupplierAccKey) VALUES (9, '401')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, SupplierID, InvoiceDate, InvoiceAmt, VATAmt, CurrencyRate) VALUES (77, 9, CURRENT_DATE, 100, 20, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomsEntryHeader (ID, Date, Type, TransportDocID, TotalCustom, VATAmount) VALUES (52, CURRENT_DATE, 'I', 77, 40, 160)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomsEntryDetail (ID, CustomsEntryHeaderID, ProdAccKey, CustomAmount, EntityID) VALUES (521, 52, '304', 25, 'G1'), (522, 52, '304', 15, 'G2')")
+        Assert.True(AlrenorCommon.CustomsEntryCounting(Ledger.Load("Purchasing", "CustomsEntry", 52)))
+        Assert.Equal({"C 4531 40", "D 304 25 G1", "D 304 15 G2", "C 401 160", "D 4531 160"}, Ledger.Journal(db, "CustEntry", "52"))
+        Assert.Equal({"Close"}, Look.Rows(db, "SELECT AccStatus FROM CustomsEntryHeader"))
+    End Sub
+
+    <Fact>
     Public Sub TheAPAgeingListsTheSuppliersOpenInvoicesBesideTheirAccountBalance()
         Ledger.Prepare(db, "401")
         db.Sql.ExecuteNonQuery("DELETE FROM SupplierPayDetl; DELETE FROM SupplierPay; DELETE FROM SupplierInvoiceMaster; DELETE FROM Partners; DELETE FROM GLYearEntity")

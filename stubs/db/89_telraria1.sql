@@ -80,7 +80,8 @@ CREATE OR REPLACE FUNCTION exact.fGetCashSalesWrhStatus(p_id integer) RETURNS in
                           WHERE h.CashSalesID = p_id AND r.EntityID = s.EntityID), 0) > 0.0001 $$;
 
 -- The customs entry (import declaration) the ERP hands to CustomsEntryCounting (TelrariaCommon.10.vb): the
--- header, its lines (each on a supplier invoice line) and the form's own fields (VIEW).
+-- header, its lines (each on a supplier invoice line), its transport invoice (TransportDocID) and the form's
+-- own fields (VIEW).
 ALTER TABLE CustomsEntryHeader ADD COLUMN IF NOT EXISTS Date timestamp, ADD COLUMN IF NOT EXISTS Type citext,
   ADD COLUMN IF NOT EXISTS TransportDocID integer, ADD COLUMN IF NOT EXISTS DimGroupID integer, ADD COLUMN IF NOT EXISTS MainDimension citext,
   ADD COLUMN IF NOT EXISTS TotalCustom numeric, ADD COLUMN IF NOT EXISTS TotalAmount numeric, ADD COLUMN IF NOT EXISTS VATAmount numeric;
@@ -90,7 +91,8 @@ DELETE FROM FormTables WHERE Module = 'Purchasing' AND Form = 'CustomsEntry';
 INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, CounterField) VALUES
 ('Purchasing', 'CustomsEntry', 1, 'CustomsEntryHeader', 'SELECT * FROM CustomsEntryHeader WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
 ('Purchasing', 'CustomsEntry', 2, 'CustomsEntryDetail', 'SELECT * FROM CustomsEntryDetail WHERE CustomsEntryHeaderID = CAST(@PARAM0 AS integer) ORDER BY ID', 'CustomsEntryHeaderID', NULL),
-('Purchasing', 'CustomsEntry', 3, 'VIEW', 'SELECT CAST(NULL AS citext) AS Reference, CAST(NULL AS citext) AS ForwDeliveryAccKey', NULL, NULL);
+('Purchasing', 'CustomsEntry', 3, 'SupplierInvoiceMaster', 'SELECT * FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = (SELECT TransportDocID FROM CustomsEntryHeader WHERE ID = CAST(@PARAM0 AS integer))', NULL, NULL),
+('Purchasing', 'CustomsEntry', 4, 'VIEW', 'SELECT CAST(NULL AS citext) AS Reference, CAST(NULL AS citext) AS ForwDeliveryAccKey', NULL, NULL);
 
 -- A new invoice is a plain invoice ('I') until its form or job says otherwise (CreateInvoiceFromCashSales).
 ALTER TABLE InvoiceMaster ALTER COLUMN InvoiceType SET DEFAULT 'I';
