@@ -175,4 +175,19 @@ Public Class DravovexTests3
         Assert.Equal({"D10.B"}, DravovexCommon.Report_Prices(4, 0, "XB", "BGN", 0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ID"))).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub ThePriceComparisonCostsEachLineOfTheOrderAtTheCostProfilesPrice()
+        db.Sql.ExecuteNonQuery("DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader; DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=9; DELETE FROM exact.ComponentAttr WHERE ComponentID LIKE 'D7.%'; DELETE FROM Component WHERE ID LIKE 'D7.%'")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D7.A', 'Profile', 'pcs'), ('D7.B', 'Bar', 'pcs')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D7.A', 'LENGTH', '6'), ('D7.A', 'NET_WEIGHT', '1.5'), ('D7.B', 'LENGTH', '6.5')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID, CompanyID, CurrencyID, OrderDate, OrderStatus) VALUES (71, 1, 'BGN', '2024-03-01', 'CLOSED')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, LineNo, ComponentID, UnitPrice, Discount) VALUES ('71-1', 71, 1, 'D7.A', 12, 10), ('71-2', 71, 2, 'D7.B', 13, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty) VALUES ('71-1-01', '71-1', 10), ('71-2-01', '71-2', 4)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (71, 'Cost', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (71, 'D7.A', 8, '2024-01-01'), (71, 'D7.B', 15, '2024-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (9, 'Cost'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (9, 71, 1)")
+        Dim dt = DravovexCommon.Report_SalesOrderPriceCompare(71, Nothing, Nothing, Nothing, "", Nothing, Nothing, "A")
+        ' 10 at 12 less 10 % is 108, 2 a metre of 6 m; 4 at 13 is 52 against a cost of 60: under cost
+        Assert.Equal({"1:D7.A:10:108:2:80:0", "2:D7.B:4:52:2:60:1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("LineNo"), r("ComponentID"), r("Qty"), r("Amount"), r("UnitPricePerM"), r("AmountCost"), r("UnderCost")})).ToArray())
+    End Sub
+
 End Class

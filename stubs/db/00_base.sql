@@ -51,6 +51,8 @@ BEGIN
 EXCEPTION WHEN others THEN
   RETURN NULL;
 END$$;
+-- given a number (SQL Server hands it over as its text): that number
+CREATE FUNCTION exact.parsefloat(double precision) RETURNS double precision LANGUAGE sql IMMUTABLE AS 'SELECT $1';
 
 -- LIKE as SQL Server reads it: case-insensitive, with [..] character classes. SqlRewrite turns LIKE into
 -- the operator ~~~ (NOT LIKE into !~~~).

@@ -176,7 +176,8 @@ ALTER TABLE SalesOrderDetail
   ADD COLUMN IF NOT EXISTS Status citext,
   ADD COLUMN IF NOT EXISTS CompName citext,
   ADD COLUMN IF NOT EXISTS CompDesc citext,
-  ADD COLUMN IF NOT EXISTS GroupedComponentQtyID integer;
+  ADD COLUMN IF NOT EXISTS GroupedComponentQtyID integer,
+  ADD COLUMN IF NOT EXISTS LineNo integer;
 
 CREATE TABLE IF NOT EXISTS SalesOrderHeader (SalesOrderHeaderID integer PRIMARY KEY);
 ALTER TABLE SalesOrderHeader

@@ -23,13 +23,13 @@ CREATE OR REPLACE VIEW vEntities AS
   UNION ALL SELECT InstrumentID, 'Inst'::citext, Description, NULL::citext FROM Instruments
   UNION ALL SELECT ID, 'MInst'::citext, Description, NULL::citext FROM MeasurementInstruments;
 
--- A component with the attributes the jobs read, one column each (their text, as stored), and its product
--- category's code.
+-- A component with the attributes the jobs read, one column each (their text, as stored; NET_WEIGHT and LENGTH
+-- the number), and its product category's code.
 CREATE OR REPLACE VIEW vComponentWithAttributes AS
   SELECT c.ID, c.Name, c.Description, c.Code, c.Type, c.Status, c.FolderID, c.ClassID, c.UnitCode,
          pc.Code AS ProductCategoryCode,
-         (SELECT a.Value FROM ComponentAttr a WHERE a.ComponentID = c.ID AND a.AttrID = 'NET_WEIGHT' LIMIT 1) AS NET_WEIGHT,
-         (SELECT a.Value FROM ComponentAttr a WHERE a.ComponentID = c.ID AND a.AttrID = 'LENGTH' LIMIT 1) AS LENGTH,
+         exact.ParseFloat((SELECT a.Value FROM ComponentAttr a WHERE a.ComponentID = c.ID AND a.AttrID = 'NET_WEIGHT' LIMIT 1)) AS NET_WEIGHT,
+         exact.ParseFloat((SELECT a.Value FROM ComponentAttr a WHERE a.ComponentID = c.ID AND a.AttrID = 'LENGTH' LIMIT 1)) AS LENGTH,
          (SELECT a.Value FROM ComponentAttr a WHERE a.ComponentID = c.ID AND a.AttrID = 'MACS' LIMIT 1) AS MACS
   FROM Component c
   LEFT JOIN ComponentFolder f ON f.ID = c.FolderID

@@ -1,12 +1,13 @@
 -- More of what the jobs of AlrenorCommon and DravovexCommon read and write (after 86_alrenor_dravovex.sql), in
 -- the mergeable form.
 
--- A sales order line's ordered, shipped and still open quantity: its releases, their shipped quantity.
-CREATE OR REPLACE FUNCTION exact.fSODetailQty(p_detail text) RETURNS numeric LANGUAGE sql STABLE AS $$
+-- A sales order line's ordered, shipped and still open quantity (a FLOAT, as Report_SalesOrderPriceCompare hands
+-- it on): its releases, their shipped quantity.
+CREATE OR REPLACE FUNCTION exact.fSODetailQty(p_detail text) RETURNS double precision LANGUAGE sql STABLE AS $$
   SELECT coalesce(sum(ReleaseQty), 0) FROM SalesOrderRelease WHERE SalesOrderDetailID = p_detail $$;
-CREATE OR REPLACE FUNCTION exact.fSODetailShipQty(p_detail text) RETURNS numeric LANGUAGE sql STABLE AS $$
+CREATE OR REPLACE FUNCTION exact.fSODetailShipQty(p_detail text) RETURNS double precision LANGUAGE sql STABLE AS $$
   SELECT coalesce(sum(exact.fShipQty(SalesOrderReleaseID)), 0) FROM SalesOrderRelease WHERE SalesOrderDetailID = p_detail $$;
-CREATE OR REPLACE FUNCTION exact.fSODetailBalQty(p_detail text) RETURNS numeric LANGUAGE sql STABLE AS $$
+CREATE OR REPLACE FUNCTION exact.fSODetailBalQty(p_detail text) RETURNS double precision LANGUAGE sql STABLE AS $$
   SELECT exact.fSODetailQty(p_detail) - exact.fSODetailShipQty(p_detail) $$;
 
 -- A warehouse request's posting: each line's material account and amount; the form's own (VIEW) expense and

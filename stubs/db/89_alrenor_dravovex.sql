@@ -13,13 +13,13 @@ CREATE OR REPLACE FUNCTION exact.fCompAttrDescription(p_comp text, p_attr text) 
 
 -- vComponentWithAttributes: the columns of 28_erp_views.sql, then the component's product category, catalogue
 -- prefix, minimum stock and label text, and the attributes the reports read (X_Value: the value, X_Description
--- and X_ValueDescription: its description; bare NET_WEIGHT, LENGTH, MACS, PACK_QTY: the value).
+-- and X_ValueDescription: its description; bare MACS, PACK_QTY: the value; NET_WEIGHT, LENGTH: the number).
 ALTER TABLE Component ADD COLUMN IF NOT EXISTS LabelDescription citext;
 CREATE OR REPLACE VIEW vComponentWithAttributes AS
   SELECT c.ID, c.Name, c.Description, c.Code, c.Type, c.Status, c.FolderID, c.ClassID, c.UnitCode,
          pc.Code AS ProductCategoryCode,
-         exact.fCompAttrValue(c.ID, 'NET_WEIGHT') AS NET_WEIGHT,
-         exact.fCompAttrValue(c.ID, 'LENGTH') AS LENGTH,
+         exact.ParseFloat(exact.fCompAttrValue(c.ID, 'NET_WEIGHT')) AS NET_WEIGHT,
+         exact.ParseFloat(exact.fCompAttrValue(c.ID, 'LENGTH')) AS LENGTH,
          exact.fCompAttrValue(c.ID, 'MACS') AS MACS,
          pc.ID AS ProductCategoryID, 'Comp'::citext AS EntityType, c.Name_Pref, c.MinStoreQty, c.LabelDescription,
          exact.fCompAttrValue(c.ID, 'PACK_QTY') AS PACK_QTY,
@@ -275,8 +275,7 @@ CREATE OR REPLACE FUNCTION exact.fAccValueForPeriod(p_id text, p_from timestamp,
   WHERE d.EntityID = p_id AND coalesce(d.DebitAmount, 0) <> 0 AND coalesce(h.Rejected, 0) = 0 AND coalesce(h.CompanyCode, 1) = coalesce(p_company, 1)
     AND h.Date >= p_from AND h.Date < p_to::date + 1 AND d.AccountKey LIKE '3%' $$;
 
--- SQL Server converts a text to a FLOAT or DECIMAL column on assignment (DravovexCommon.Report_InventoryValue
--- puts vComponentWithAttributes' attribute texts NET_WEIGHT and LENGTH into its FLOAT table columns).
+-- SQL Server converts a text to a FLOAT or DECIMAL column on assignment.
 DO $$ BEGIN
   CREATE CAST (citext AS double precision) WITH INOUT AS ASSIGNMENT;
 EXCEPTION WHEN duplicate_object THEN NULL;
