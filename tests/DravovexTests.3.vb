@@ -190,4 +190,18 @@ Public Class DravovexTests3
         Assert.Equal({"1:D7.A:10:108:2:80:0", "2:D7.B:4:52:2:60:1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("LineNo"), r("ComponentID"), r("Qty"), r("Amount"), r("UnitPricePerM"), r("AmountCost"), r("UnderCost")})).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub TheTurnoverDetailCostsEachSaleAtTheCostProfilesPriceInItsUnit()
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=62; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=62; DELETE FROM Component WHERE ID='D11.C'")
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=62")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName) VALUES (62, 'Buyer'); INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (62, 'Shop')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D11.C', 'Sash', 'pcs')")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceNo, InvoiceDate, CompanyID, PartnersID, WarehouseMasterID) VALUES (621, 'I', '621', CURRENT_DATE, 1, 62, 62)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityType, EntityID, Qty, AmountBGN) VALUES (6211, 621, 'Comp', 'D11.C', 5, 100)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (62, 'Cost', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (62, 'D11.C', 12, '2020-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (62, 'Cost'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (62, 62, 1)")
+        Dim dt As DataTable = DravovexCommon.OborotDetail(Nothing, Date.Today.AddDays(-1), Date.Today, 1, 62, 0, 0, "D11.C", Nothing, Nothing, Nothing, 62, Nothing, Nothing, Nothing)
+        Assert.Equal({"D11.C:pcs:5:12:60:40"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("UnitCode"), r("Qty"), r("UnitCost"), r("CostAmount"), r("Margin")})).ToArray())
+    End Sub
+
 End Class

@@ -150,12 +150,12 @@ END $$;
 -- with UsePurchasePrice) or the profile's sources in turn (price lists, delivery lists with their margin,
 -- the priced parts), else from the parent profile; then the details' corrections (percent and amount, not on
 -- a price of the details' own list) and those of the warehouse's or partner's details (the sources valued
--- from the books or from entity groups are left to PriceHelper). Price is in the currency asked, BaseUnitCode
--- the unit asked (the component's without one); no price: no row.
+-- from the books or from entity groups are left to PriceHelper). Price is in the currency asked, UnitCode and
+-- BaseUnitCode the unit asked (the component's without one); no price: no row.
 CREATE OR REPLACE FUNCTION dbo.FindSalePrice(p_profile integer, p_partner integer, p_wh integer, p_comp text, p_currency text,
   p_date timestamp, p_qty double precision, p_unit text, p_company integer)
 RETURNS TABLE (Price numeric, BasePrice numeric, CorrectionPercent numeric, CorrectionAmount numeric, Currency citext,
-  PriceSource citext, BaseUnitCode citext, PriceProfileID integer) LANGUAGE plpgsql STABLE AS $$
+  PriceSource citext, BaseUnitCode citext, UnitCode citext, PriceProfileID integer) LANGUAGE plpgsql STABLE AS $$
 DECLARE
   v_use boolean := false; v_item record; v_has_item boolean := false; v_list integer; v_det record; v_has_det boolean;
   v_prof record; v_src record; v_p double precision; v_base numeric; v_fixed boolean := false; v_name text;
@@ -269,7 +269,7 @@ BEGIN
     CorrectionPercent := (100 + CorrectionPercent) * (100 + coalesce(v_item.CorrectionPercent, 0)) / 100 - 100;
   END IF; END IF;
   Price := (v_base + CorrectionAmount) * (100 + CorrectionPercent) / 100;
-  Currency := p_currency; PriceSource := v_name; BaseUnitCode := p_unit; PriceProfileID := p_profile;
+  Currency := p_currency; PriceSource := v_name; BaseUnitCode := p_unit; UnitCode := p_unit; PriceProfileID := p_profile;
   RETURN NEXT;
 END $$;
 
