@@ -11,6 +11,9 @@ Public Class CommonCalcs
     ''' <summary>While True the calculations are off: RecalcAmounts leaves the document as it is.</summary>
     Public Property SupressCalcs As Boolean
 
+    ''' <summary>True when the document's prices are calculated in code as its manager fills it, not in the form.</summary>
+    Public Property CalculatePricesInDSManager As Boolean
+
     ''' <summary>
     ''' Recalculates an invoice document's amounts: a line without Amount gets Qty × UnitPrice less its
     ''' DiscountPerCent and DiscountAmt (and AmountBGN at the header's rate), the header InvAmtPlusDisc the lines

@@ -204,4 +204,23 @@ Public Class DravovexTests3
         Assert.Equal({"D11.C:pcs:5:12:60:40"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("UnitCode"), r("Qty"), r("UnitCost"), r("CostAmount"), r("Margin")})).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub AnInternalInvoiceFromAShippingNoteIsPricedByItsWeighedGroupAtTheOwnPartnersProfile()
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM GroupedComponentQty; DELETE FROM ComponentEntityGroups; DELETE FROM EntityGroup WHERE ID IN (55, 898)")
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=55; DELETE FROM Partners WHERE PartnersID=1")
+        db.Sql.ExecuteNonQuery("DELETE FROM exact.ComponentAttr WHERE ComponentID LIKE 'D5.%'; DELETE FROM Component WHERE ID LIKE 'D5.%'; DELETE FROM ComponentFolder WHERE ID=550; DELETE FROM ProductCategory WHERE ID=550")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, Code) VALUES (550, 'AL-PR'); INSERT INTO ComponentFolder (ID, ProductCategoryID) VALUES (550, 550)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, FolderID) VALUES ('D5.G', 'Profiles', 550), ('D5.A', 'Profile A', 550), ('D5.B', 'Profile B', 550)")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D5.A', 'NET_WEIGHT', '1.5'), ('D5.B', 'NET_WEIGHT', '2.5')")
+        db.Sql.ExecuteNonQuery("INSERT INTO EntityGroup (ID, ComponentID) VALUES (55, 'D5.G'), (898, NULL)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentEntityGroups (ComponentID, EntityGroupType, EntityGroupID, IsProposed) VALUES ('D5.A', 'PriceGroup', 55, 0), ('D5.B', 'PriceGroup', 55, 0), ('D5.A', NULL, 898, 0), ('D5.B', NULL, 898, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (55, 'Internal', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (55, 'D5.G', 5, '2020-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (55, 'Internal'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (55, 55, 1); INSERT INTO Partners (PartnersID, PriceProfileID) VALUES (1, 55)")
+        db.Sql.ExecuteNonQuery("INSERT INTO GroupedComponentQty (ID, WeightedQty, GroupComponentID) VALUES (501, 12, 'D5.G'); INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, WarehouseMasterID) VALUES (55, 5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestHeaderID, EntityType, EntityID, Qty, GroupedComponentQtyID) VALUES (55, 'Comp', 'D5.A', 4, 501), (55, 'Comp', 'D5.B', 2, 501)")
+        Dim ds = DravovexCommon.CreateInvoiceFromWarehouseRequest(55, Nothing, Nothing, True, 1, 55, #3/5/2024#)
+        ' 12 kg weighed at 5 a kg is 60, spread over the 11 catalogue kg, the larger line first
+        Assert.Equal({"D5.A:4:8.1825", "D5.B:2:13.635"}, Look.Rows(db, "SELECT EntityID, Qty, UnitPrice FROM InvoiceDetail WHERE InvoiceID=@PARAM0 ORDER BY LineNo", ds.SafeGet("InvoiceMaster", "InvoiceID")))
+    End Sub
+
 End Class

@@ -284,3 +284,14 @@ DO $$ BEGIN
   CREATE CAST (citext AS numeric) WITH INOUT AS ASSIGNMENT;
 EXCEPTION WHEN duplicate_object THEN NULL;
 END $$;
+
+-- exact.MaintainTableCountersFrame @TableName, @Frame: the next number of a table's documents in a numbering frame
+-- (the field its forms number, FormTables' CounterField, counted in TableCounters per table, field and frame):
+-- txtCounterName (that field) and intCurrentValue.
+CREATE OR REPLACE FUNCTION exact.MaintainTableCountersFrame(p_table text, p_frame integer)
+RETURNS TABLE (txtCounterName citext, intCurrentValue integer) LANGUAGE sql AS $$
+  INSERT INTO TableCounters AS c (TableName, Counter)
+  SELECT p_table || '.' || f.CounterField || '.' || p_frame, 1
+  FROM (SELECT t.CounterField FROM FormTables t WHERE t.TableName = p_table AND coalesce(t.CounterField, '') <> '' LIMIT 1) f
+  ON CONFLICT (TableName) DO UPDATE SET Counter = c.Counter + 1
+  RETURNING split_part(c.TableName, '.', 2)::citext, c.Counter $$;
