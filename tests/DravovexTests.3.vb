@@ -175,4 +175,52 @@ Public Class DravovexTests3
         Assert.Equal({"D10.B"}, DravovexCommon.Report_Prices(4, 0, "XB", "BGN", 0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ID"))).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub ThePriceComparisonCostsEachLineOfTheOrderAtTheCostProfilesPrice()
+        db.Sql.ExecuteNonQuery("DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader; DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=9; DELETE FROM exact.ComponentAttr WHERE ComponentID LIKE 'D7.%'; DELETE FROM Component WHERE ID LIKE 'D7.%'")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D7.A', 'Profile', 'pcs'), ('D7.B', 'Bar', 'pcs')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D7.A', 'LENGTH', '6'), ('D7.A', 'NET_WEIGHT', '1.5'), ('D7.B', 'LENGTH', '6.5')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID, CompanyID, CurrencyID, OrderDate, OrderStatus) VALUES (71, 1, 'BGN', '2024-03-01', 'CLOSED')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID, LineNo, ComponentID, UnitPrice, Discount) VALUES ('71-1', 71, 1, 'D7.A', 12, 10), ('71-2', 71, 2, 'D7.B', 13, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID, ReleaseQty) VALUES ('71-1-01', '71-1', 10), ('71-2-01', '71-2', 4)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (71, 'Cost', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (71, 'D7.A', 8, '2024-01-01'), (71, 'D7.B', 15, '2024-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (9, 'Cost'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (9, 71, 1)")
+        Dim dt = DravovexCommon.Report_SalesOrderPriceCompare(71, Nothing, Nothing, Nothing, "", Nothing, Nothing, "A")
+        ' 10 at 12 less 10 % is 108, 2 a metre of 6 m; 4 at 13 is 52 against a cost of 60: under cost
+        Assert.Equal({"1:D7.A:10:108:2:80:0", "2:D7.B:4:52:2:60:1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("LineNo"), r("ComponentID"), r("Qty"), r("Amount"), r("UnitPricePerM"), r("AmountCost"), r("UnderCost")})).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheTurnoverDetailCostsEachSaleAtTheCostProfilesPriceInItsUnit()
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=62; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=62; DELETE FROM Component WHERE ID='D11.C'")
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=62")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName) VALUES (62, 'Buyer'); INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (62, 'Shop')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D11.C', 'Sash', 'pcs')")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceNo, InvoiceDate, CompanyID, PartnersID, WarehouseMasterID) VALUES (621, 'I', '621', CURRENT_DATE, 1, 62, 62)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityType, EntityID, Qty, AmountBGN) VALUES (6211, 621, 'Comp', 'D11.C', 5, 100)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (62, 'Cost', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (62, 'D11.C', 12, '2020-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (62, 'Cost'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (62, 62, 1)")
+        Dim dt As DataTable = DravovexCommon.OborotDetail(Nothing, Date.Today.AddDays(-1), Date.Today, 1, 62, 0, 0, "D11.C", Nothing, Nothing, Nothing, 62, Nothing, Nothing, Nothing)
+        Assert.Equal({"D11.C:pcs:5:12:60:40"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("UnitCode"), r("Qty"), r("UnitCost"), r("CostAmount"), r("Margin")})).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub AnInternalInvoiceFromAShippingNoteIsPricedByItsWeighedGroupAtTheOwnPartnersProfile()
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM GroupedComponentQty; DELETE FROM ComponentEntityGroups; DELETE FROM EntityGroup WHERE ID IN (55, 898)")
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=55; DELETE FROM Partners WHERE PartnersID=1")
+        db.Sql.ExecuteNonQuery("DELETE FROM exact.ComponentAttr WHERE ComponentID LIKE 'D5.%'; DELETE FROM Component WHERE ID LIKE 'D5.%'; DELETE FROM ComponentFolder WHERE ID=550; DELETE FROM ProductCategory WHERE ID=550")
+        db.Sql.ExecuteNonQuery("INSERT INTO ProductCategory (ID, Code) VALUES (550, 'AL-PR'); INSERT INTO ComponentFolder (ID, ProductCategoryID) VALUES (550, 550)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, FolderID) VALUES ('D5.G', 'Profiles', 550), ('D5.A', 'Profile A', 550), ('D5.B', 'Profile B', 550)")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D5.A', 'NET_WEIGHT', '1.5'), ('D5.B', 'NET_WEIGHT', '2.5')")
+        db.Sql.ExecuteNonQuery("INSERT INTO EntityGroup (ID, ComponentID) VALUES (55, 'D5.G'), (898, NULL)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentEntityGroups (ComponentID, EntityGroupType, EntityGroupID, IsProposed) VALUES ('D5.A', 'PriceGroup', 55, 0), ('D5.B', 'PriceGroup', 55, 0), ('D5.A', NULL, 898, 0), ('D5.B', NULL, 898, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (55, 'Internal', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (55, 'D5.G', 5, '2020-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (55, 'Internal'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (55, 55, 1); INSERT INTO Partners (PartnersID, PriceProfileID) VALUES (1, 55)")
+        db.Sql.ExecuteNonQuery("INSERT INTO GroupedComponentQty (ID, WeightedQty, GroupComponentID) VALUES (501, 12, 'D5.G'); INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, WarehouseMasterID) VALUES (55, 5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestHeaderID, EntityType, EntityID, Qty, GroupedComponentQtyID) VALUES (55, 'Comp', 'D5.A', 4, 501), (55, 'Comp', 'D5.B', 2, 501)")
+        Dim ds = DravovexCommon.CreateInvoiceFromWarehouseRequest(55, Nothing, Nothing, True, 1, 55, #3/5/2024#)
+        ' 12 kg weighed at 5 a kg is 60, spread over the 11 catalogue kg, the larger line first
+        Assert.Equal({"D5.A:4:8.1825", "D5.B:2:13.635"}, Look.Rows(db, "SELECT EntityID, Qty, UnitPrice FROM InvoiceDetail WHERE InvoiceID=@PARAM0 ORDER BY LineNo", ds.SafeGet("InvoiceMaster", "InvoiceID")))
+    End Sub
+
 End Class
