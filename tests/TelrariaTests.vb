@@ -23,18 +23,6 @@ Partial Public Class TelrariaTests
         Return m.DS
     End Function
 
-    ''' <summary>A document of tables read by SQL (forms the code never opens itself), with a VIEW row.</summary>
-    Private Function Doc(view As Object(), ParamArray tables As String()) As RKbaseDataSet
-        Dim ds As New RKbaseDataSet()
-        For i = 0 To tables.Length - 1 Step 2
-            Dim t = db.Sql.LoadDataTable(tables(i + 1), False)
-            t.TableName = tables(i)
-            ds.Tables.Add(t)
-        Next
-        SetView(ds, view)
-        Return ds
-    End Function
-
     ''' <summary>Fills the VIEW fields (name, value, ...), adding the columns a form lacks.</summary>
     Private Shared Sub SetView(ds As RKbaseDataSet, view As Object())
         Dim v = If(ds.Tables.Contains("VIEW"), ds.Tables("VIEW"), ds.Tables.Add("VIEW"))
@@ -114,7 +102,8 @@ Partial Public Class TelrariaTests
     Public Sub CashOrderCountingBooksAnOutgoingOrderAndOnlyClearsARejectedOne()
         db.Sql.ExecuteNonQuery("DELETE FROM CashOrder")
         db.Sql.ExecuteNonQuery("INSERT INTO CashOrder (ID, Date, Status, Type, PaymentType, CashAccKey, DepartmentID, CompanyID) VALUES (81, @PARAM0, 'CLOSE', 'OUT', 'cash', '501', 4, 1)", Day)
-        Dim ds = Doc({"ClientAccKey", "412", "ClientAmt", 30D, "ClientQty", 30D}, "CashOrder", "SELECT * FROM CashOrder WHERE ID = 81")
+        Dim ds = Doc("Accounting", "CashOrder", 81)
+        SetView(ds, {"ClientAccKey", "412", "ClientAmt", 30D, "ClientQty", 30D})
         Assert.True(TelrariaCommon.CashOrderCounting(ds))
         Assert.Equal("C 501 30, D 412 30", Journal("CashOrder", 81))
         ds.Tables("CashOrder").Rows(0)("Status") = "REJECTED"
@@ -137,11 +126,14 @@ Partial Public Class TelrariaTests
 
     <Fact>
     Public Sub TechOrderCountingCreditsMaterialsAndDebitsTheProduct()
-        db.Sql.ExecuteNonQuery("DELETE FROM TechOrderHeader")
+        db.Sql.ExecuteNonQuery("DELETE FROM TechOrderHeader; DELETE FROM InventoryOperations; DELETE FROM Component WHERE ID IN ('TM1', 'TS1')")
         db.Sql.ExecuteNonQuery("INSERT INTO TechOrderHeader (ID, ClosedOn, CompDesc, GoodQty, BaseCompID) VALUES (95, @PARAM0, 'frame', 4, 'P9')", Day)
-        Dim ds = Doc({"AccType", 1, "ExpAccKey", "611", "ExpAmt", 40D, "DistAccKey", "9", "ProdAccKey", "304"},
-                     "TechOrderHeader", "SELECT * FROM TechOrderHeader WHERE ID = 95",
-                     "vTechOrderInventory", "SELECT '302'::text AS MatlAccKey, 40.0 AS MatlAmt, 2.0 AS Qty, 'M1'::text AS EntityID UNION ALL SELECT '303', 10.0, 1.0, 'S1'")
+        ' The order draws 2 TM1 (on 302 at 20 each) and 1 TS1 (on 303 at 10).
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, EntityAccKey) VALUES ('TM1', '302'), ('TS1', '303')")
+        db.Sql.ExecuteNonQuery("WITH h AS (INSERT INTO GLJournalHeader (Date, JournalCode) VALUES (@PARAM0, 'Stock') RETURNING ID) INSERT INTO GLJournalDetail (GLJournalHeaderID, AccountKey, EntityID, DebitAmount, DebitQty) SELECT h.ID, v.* FROM h, (VALUES ('302', 'TM1', 100, 5), ('303', 'TS1', 10, 1)) v", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (ID, TechOrderHeaderID, EntityID, SignQty, Date) VALUES (951, 95, 'TM1', -2, @PARAM0), (952, 95, 'TS1', -1, @PARAM0)", Day)
+        Dim ds = Doc("Manufacturing", "TechOrder", 95)
+        SetView(ds, {"AccType", 1, "ExpAccKey", "611", "ExpAmt", 40D, "DistAccKey", "9", "ProdAccKey", "304"})
         Assert.True(TelrariaCommon.TechOrderCounting(ds))
         Assert.Equal("C 302 40, D 611 40, C 611 40, D 9 40, C 303 10, C 9 40, D 304 50", Journal("TechOrder", 95))
         Assert.Equal(1, CInt(db.Sql.ExecuteScalar("SELECT AccStatus FROM TechOrderHeader WHERE ID = 95")))

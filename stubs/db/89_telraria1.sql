@@ -92,5 +92,15 @@ INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, Count
 ('Purchasing', 'CustomsEntry', 2, 'CustomsEntryDetail', 'SELECT * FROM CustomsEntryDetail WHERE CustomsEntryHeaderID = CAST(@PARAM0 AS integer) ORDER BY ID', 'CustomsEntryHeaderID', NULL),
 ('Purchasing', 'CustomsEntry', 3, 'VIEW', 'SELECT CAST(NULL AS citext) AS Reference, CAST(NULL AS citext) AS ForwDeliveryAccKey', NULL, NULL);
 
+-- The cash order the ERP hands to CashOrderCounting (TelrariaCommon.15.vb): the order, its bank account (a bank
+-- payment's AccountKey), its company (ConsolidationCompanyID) and the form's own fields (VIEW: the client's
+-- account, amount and quantity, the consolidating company's account).
+DELETE FROM FormTables WHERE Module = 'Accounting' AND Form = 'CashOrder';
+INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, CounterField) VALUES
+('Accounting', 'CashOrder', 1, 'CashOrder', 'SELECT * FROM CashOrder WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('Accounting', 'CashOrder', 2, 'BankAccounts', 'SELECT * FROM BankAccounts WHERE BankAccountID IN (SELECT BankAccountID FROM CashOrder WHERE ID = CAST(@PARAM0 AS integer))', NULL, NULL),
+('Accounting', 'CashOrder', 3, 'Company', 'SELECT * FROM Company WHERE CompanyID IN (SELECT CompanyID FROM CashOrder WHERE ID = CAST(@PARAM0 AS integer))', NULL, NULL),
+('Accounting', 'CashOrder', 4, 'VIEW', 'SELECT CAST(NULL AS citext) AS ClientAccKey, CAST(NULL AS numeric) AS ClientAmt, CAST(NULL AS numeric) AS ClientQty, CAST(NULL AS citext) AS KAOAccKey', NULL, NULL);
+
 -- A new invoice is a plain invoice ('I') until its form or job says otherwise (CreateInvoiceFromCashSales).
 ALTER TABLE InvoiceMaster ALTER COLUMN InvoiceType SET DEFAULT 'I';

@@ -221,6 +221,20 @@ CREATE OR REPLACE FUNCTION exact.fGetEntityAccValue(p_id text, p_date timestamp)
   WHERE d.EntityID = p_id AND coalesce(h.Rejected, 0) = 0 AND h.Date < p_date::date + 1
     AND d.AccountKey = (SELECT e.EntityAccKey FROM vEntities e WHERE e.ID = p_id LIMIT 1) $$;
 
+-- The tech (production) order the ERP hands to TechOrderCounting (TelrariaCommon.16.vb): the order, what it drew
+-- from the departments (vTechOrderInventory: its inventory operations that issue, each on the entity's stock
+-- account at its value there on the day) and the form's own fields (VIEW: how it is booked and its accounts).
+CREATE OR REPLACE VIEW vTechOrderInventory AS
+  SELECT i.ID, i.TechOrderHeaderID, i.EntityID, -i.SignQty AS Qty,
+         (SELECT e.EntityAccKey FROM vEntities e WHERE e.ID = i.EntityID LIMIT 1) AS MatlAccKey,
+         round(-i.SignQty * exact.fGetEntityAccValue(i.EntityID, i.Date), 2) AS MatlAmt
+  FROM InventoryOperations i WHERE i.TechOrderHeaderID IS NOT NULL AND i.SignQty < 0;
+DELETE FROM FormTables WHERE Module = 'Manufacturing' AND Form = 'TechOrder';
+INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, CounterField) VALUES
+('Manufacturing', 'TechOrder', 1, 'TechOrderHeader', 'SELECT * FROM TechOrderHeader WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('Manufacturing', 'TechOrder', 2, 'vTechOrderInventory', 'SELECT * FROM vTechOrderInventory WHERE TechOrderHeaderID = CAST(@PARAM0 AS integer) ORDER BY ID', 'TechOrderHeaderID', NULL),
+('Manufacturing', 'TechOrder', 3, 'VIEW', 'SELECT CAST(NULL AS integer) AS AccType, CAST(NULL AS citext) AS ExpAccKey, CAST(NULL AS numeric) AS ExpAmt, CAST(NULL AS citext) AS DistAccKey, CAST(NULL AS citext) AS ProdAccKey', NULL, NULL);
+
 -- The invoice line columns the sales-margin reports read.
 ALTER TABLE InvoiceDetail ADD COLUMN IF NOT EXISTS EntityDesc citext, ADD COLUMN IF NOT EXISTS EntityDescEN citext,
   ADD COLUMN IF NOT EXISTS UnitPrice numeric, ADD COLUMN IF NOT EXISTS Amount numeric,
