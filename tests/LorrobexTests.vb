@@ -53,13 +53,12 @@ Public Class LorrobexTests
 
     <Fact>
     Public Sub PackingNoteTakesTheLotsInTurnAndReportsAShortage()
-        db.Sql.ExecuteNonQuery("DELETE FROM LotMaster; DELETE FROM WarehouseOperations; DELETE FROM PackingNotesDetails")
+        db.Sql.ExecuteNonQuery("DELETE FROM LotMaster; DELETE FROM WarehouseOperations; DELETE FROM PackingNotesDetails; DELETE FROM PackingNotes")
         db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID) VALUES (1, 'Comp', 'P1', 5), (2, 'Comp', 'P1', 5), (3, 'Comp', 'P1', 6)")
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty) VALUES (1, 'Recv', 6, 6), (2, 'Recv', 8, 8), (3, 'Recv', 50, 50)")
-        db.Sql.ExecuteNonQuery("INSERT INTO PackingNotesDetails (ID, PackingNotesID) VALUES (7, 3); INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SourceID) VALUES (1, 'Sales', 99, 7)")
-        Dim ds As New RKbaseDataSet()
-        Table(ds, "PackingNotes", "ID,WarehouseMasterID,ShipDate", {3, 5, #2024-03-01#})
-        Table(ds, "PackingNotesDetails", "ID,Qty,SalesOrderReleaseID,ComponentID", {7, 10, "R1", "P1"})
+        db.Sql.ExecuteNonQuery("INSERT INTO PackingNotesDetails (ID, PackingNotesID, Qty, SalesOrderReleaseID, ComponentID) VALUES (7, 3, 10, 'R1', 'P1'); INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SourceID) VALUES (1, 'Sales', 99, 7)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PackingNotes (ID, WarehouseMasterID, ShipDate) VALUES (3, 5, '2024-03-01')")
+        Dim ds = Ledger.Load("OrderProcessing", "PackingNotes", 3)
         Dim msg As String = ""
         Assert.True(LorrobexCommon.PackingNoteGetInventory(ds, msg))
         Dim sales = db.Sql.LoadDataTable("SELECT LotMasterID, Qty FROM WarehouseOperations WHERE OperationCode='Sales' AND SourceID=7 ORDER BY LotMasterID", False)
@@ -104,6 +103,16 @@ Public Class LorrobexTests
         Assert.Equal("Close", Scalar("SELECT AccStatus FROM InvoiceMaster WHERE InvoiceID=40"))
         ds.Tables("InvoiceMaster").Rows(0)("InvoiceDate") = #2023-12-20#
         Assert.ThrowsAny(Of Exception)(Function() LorrobexCommon.InvoiceCounting(ds))
+    End Sub
+
+    <Fact>
+    Public Sub CDMemoCountingReversesTheClientAndTheLinesBeforeDiscount()
+        Ledger.Prepare(db, "411", "702", "703")
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceDate, InvoiceType) VALUES (41, CURRENT_DATE, 'C')")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, ProdAccKey, InvAmtNoDisc) VALUES (411, 41, '702', 30), (412, 41, '703', 20)")
+        Assert.True(LorrobexCommon.CDMemoCounting(Ledger.Load("OrderProcessing", "CreditDebitMemoNew", 41, "ClientAccKey", "411", "ClientAmtDt", 50)))
+        Assert.Equal({"C 411 50", "D 702 30", "D 703 20"}, Ledger.Journal(db, "DCMemo", "41"))
     End Sub
 
     <Fact>

@@ -46,6 +46,20 @@ RETURNS TABLE (LotMasterID integer, WarehouseMasterID integer, LotNo citext, Qty
   FROM LotMaster l WHERE l.EntityType = p_type AND l.EntityID = p_entity AND coalesce(l.Closed, 0) = 0
   ORDER BY l.LotMasterID $$;
 
+-- The packing note the ERP hands to LorrobexCommon.PackingNoteGetInventory: the note (the warehouse it ships
+-- from, on the day) and its lines (what of a release's component it ships).
+CREATE TABLE IF NOT EXISTS PackingNotes (ID integer PRIMARY KEY);
+ALTER TABLE PackingNotes ADD COLUMN IF NOT EXISTS WarehouseMasterID integer, ADD COLUMN IF NOT EXISTS ShipDate timestamp;
+ALTER TABLE PackingNotesDetails ADD COLUMN IF NOT EXISTS Qty numeric, ADD COLUMN IF NOT EXISTS SalesOrderReleaseID citext,
+  ADD COLUMN IF NOT EXISTS ComponentID citext;
+DELETE FROM FormTables WHERE Module = 'OrderProcessing' AND Form = 'PackingNotes';
+INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, CounterField) VALUES
+('OrderProcessing', 'PackingNotes', 1, 'PackingNotes', 'SELECT * FROM PackingNotes WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('OrderProcessing', 'PackingNotes', 2, 'PackingNotesDetails', 'SELECT * FROM PackingNotesDetails WHERE PackingNotesID = CAST(@PARAM0 AS integer) ORDER BY ID', 'PackingNotesID', NULL);
+
+-- A memo line's amount before discount, which LorrobexCommon.CDMemoCounting books on the product account.
+ALTER TABLE InvoiceDetail ADD COLUMN IF NOT EXISTS InvAmtNoDisc numeric;
+
 ALTER TABLE ScaleNote ADD COLUMN IF NOT EXISTS UnitPrice numeric, ADD COLUMN IF NOT EXISTS UnitPrice2 numeric,
   ADD COLUMN IF NOT EXISTS UnitPrice3 numeric;
 
