@@ -27,6 +27,7 @@ Partial Public Class LorrobexTests2
         ' 4 bars drawn for the container; the 4 good parts out of QC into the next operation's department
         Assert.Equal({"5 BAR -4", "7 PART 4", "99 PART -4"}, Rows($"SELECT DepartmentID, EntityID, sum(SignQty) FROM InventoryOperations WHERE ContainerID={ticket} OR SourceID={ticket} GROUP BY 1, 2 ORDER BY 1"))
     End Sub
+
     <Fact>
     Public Sub OnTheLastOperationTheMoveTicketPutsTheComponentsInTheirWarehouseAndClosingTheOperationWarns()
         db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM Warnings; DELETE FROM appmgr.tblUserRoles; DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader; DELETE FROM TimeCard; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgLot; DELETE FROM MfgOrder; DELETE FROM OperationDef; DELETE FROM WorkUnitGroups; DELETE FROM Component; DELETE FROM ComponentStructure")
