@@ -87,7 +87,7 @@ Module Program
                         If p.ParameterType Is GetType(MSSqlHelper) Then Return MSSqlHelper.GlobalMSSqlHelper
                         Return If(ds IsNot Nothing AndAlso p.ParameterType.IsInstanceOfType(ds), ds, Nothing)
                     End Function
-        Dim fillable = Function(p As ParameterInfo) p.ParameterType Is GetType(DataTable) OrElse (p.ParameterType.IsGenericType AndAlso p.ParameterType.GetGenericTypeDefinition() Is GetType(List(Of )))
+        Dim fillable = Function(p As ParameterInfo) p.ParameterType Is GetType(DataTable) OrElse IsList(p.ParameterType)
         For Each m In t.GetMethods().Where(Function(x) x.Name = name)
             Dim ps = m.GetParameters().Where(Function(p) given(p) Is Nothing).ToArray()
             Dim rest = ps.LastOrDefault(Function(p) p.IsDefined(GetType(ParamArrayAttribute), False))
@@ -124,7 +124,7 @@ Module Program
     Private Function Arg(value As Object, type As Type) As Object
         If type.IsByRef Then type = type.GetElementType()
         If type.IsEnum Then Return [Enum].Parse(type, CStr(value), True)
-        If type.IsGenericType AndAlso type.GetGenericTypeDefinition() Is GetType(List(Of )) AndAlso TypeOf value Is String Then
+        If IsList(type) AndAlso TypeOf value Is String Then
             Dim list = CType(Activator.CreateInstance(type), Collections.IList)
             For Each item In CStr(value).Split({","c}, StringSplitOptions.RemoveEmptyEntries)
                 list.Add(Arg(item.Trim(), type.GetGenericArguments()(0)))
@@ -134,6 +134,10 @@ Module Program
         If (Nullable.GetUnderlyingType(type) IsNot Nothing OrElse Not (type.IsValueType OrElse type Is GetType(String))) AndAlso Equals(value, "") Then Return Nothing
         If type Is GetType(Object) OrElse type.IsInstanceOfType(value) Then Return value
         Return Convert.ChangeType(value, If(Nullable.GetUnderlyingType(type), type), Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    Private Function IsList(type As Type) As Boolean
+        Return type.IsGenericType AndAlso type.GetGenericTypeDefinition() Is GetType(List(Of ))
     End Function
 
     Private Sub Show(result As Object)
