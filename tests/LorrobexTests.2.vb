@@ -47,6 +47,21 @@ Partial Public Class LorrobexTests2
     End Sub
 
     <Fact>
+    Public Sub CountedContainersGetTheirQuantityAndTheCustomersSamplingSizes()
+        db.Sql.ExecuteNonQuery("DELETE FROM FinalInspectionDetail; DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader; DELETE FROM OperationDetail; DELETE FROM MfgLot; DELETE FROM WorkUnits; DELETE FROM TimeCard; DELETE FROM OperationDef; DELETE FROM EmployeeMaster; DELETE FROM InProcessQCDetail; DELETE FROM SamplingPlan; DELETE FROM MajorSamplingRequirements; DELETE FROM MinorSamplingRequirements; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgOrder2Release; DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID, PartnersID) VALUES (1, 7); INSERT INTO SalesOrderDetail (SalesOrderDetailID, SalesOrderHeaderID) VALUES (11, 1); INSERT INTO SalesOrderRelease (SalesOrderReleaseID, SalesOrderDetailID) VALUES ('R1', 11)")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgOrder2Release (MfgOrderID, SalesOrderReleaseID) VALUES (5, 'R1'); INSERT INTO MfgOrder2MfgLot (MfgOrderID, MfgLotID) VALUES (5, 70); INSERT INTO MfgLot (MfgLotID, ComponentFinish) VALUES (70, 'F1')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WorkUnits (WorkUnitsID, DepartmentID) VALUES (5, 30); INSERT INTO OperationDef (OperationID) VALUES (3); INSERT INTO OperationDetail (ID, MfgLotID, OperationID, OrderNum) VALUES (701, 70, 3, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO EmployeeMaster (EmployeeNo) VALUES (9); INSERT INTO TimeCard (ID, OperationDetailID, OperationID, WorkUnitsID, EmployeeID) VALUES (2, 701, 3, 5, 9)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InProcessQCDetail (ID, OperationID, FinalInspection, Type) VALUES (1, 3, 1, 'Cr'), (2, 3, 1, 'Mj'), (3, 3, 1, 'Mi'), (4, 3, 0, 'Mj'); INSERT INTO SamplingPlan (PartnersID) VALUES (7)")
+        db.Sql.ExecuteNonQuery("INSERT INTO MajorSamplingRequirements (PartnersID, MaxLotSize, SamplingSize) VALUES (7, 1, 1), (7, 2, 2), (7, 50, 5), (0, 1, 9); INSERT INTO MinorSamplingRequirements (PartnersID, MaxLotSize, SamplingSize) VALUES (7, 1, 1), (7, 50, 3)")
+        Dim runs = CommonDAL.CreateFinalInspectionRun(2, 2, New List(Of Integer) From {3, 0})
+        Assert.Equal({$"{runs(0)} 1 3", $"{runs(1)} 2 "}, Rows("SELECT ID, RunNo, RunQty FROM FinalInspectionRun ORDER BY RunNo"))
+        ' the customer's plan: critical on the whole run, major and minor by the sizes below the run
+        Assert.Equal({"1 3", "2 2", "3 1"}, Rows($"SELECT InProcessQCDetailID, InspectedQty FROM FinalInspectionDetail WHERE FinalInspectionRunID={runs(0)} ORDER BY 1"))
+    End Sub
+
+    <Fact>
     Public Sub ImportTableCopiesAnM2MTableAndThenOnlyItsNewRows()
         db.Sql.ExecuteNonQuery("DELETE FROM Settings; DELETE FROM inonhd; DROP TABLE IF EXISTS exact.m2m_inonhd")
         db.Sql.ExecuteNonQuery("INSERT INTO Settings (Name, Value) VALUES ('M2M', @PARAM0)", CommonRes.ConfigStr("Conn.ConnectionString"))

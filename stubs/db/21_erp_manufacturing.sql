@@ -98,7 +98,8 @@ ALTER TABLE MachineMaster
 CREATE TABLE IF NOT EXISTS MajorSamplingRequirements ();
 ALTER TABLE MajorSamplingRequirements
   ADD COLUMN IF NOT EXISTS PartnersID integer,
-  ADD COLUMN IF NOT EXISTS MaxLotSize numeric;
+  ADD COLUMN IF NOT EXISTS MaxLotSize numeric,
+  ADD COLUMN IF NOT EXISTS SamplingSize numeric;
 
 CREATE TABLE IF NOT EXISTS MfgLot (MfgLotID integer PRIMARY KEY);
 ALTER TABLE MfgLot
@@ -146,7 +147,8 @@ ALTER TABLE MfgOrderRelations
 CREATE TABLE IF NOT EXISTS MinorSamplingRequirements ();
 ALTER TABLE MinorSamplingRequirements
   ADD COLUMN IF NOT EXISTS PartnersID integer,
-  ADD COLUMN IF NOT EXISTS MaxLotSize numeric;
+  ADD COLUMN IF NOT EXISTS MaxLotSize numeric,
+  ADD COLUMN IF NOT EXISTS SamplingSize numeric;
 
 CREATE TABLE IF NOT EXISTS OperationDef (OperationID integer PRIMARY KEY);
 ALTER TABLE OperationDef

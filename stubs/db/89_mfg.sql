@@ -205,6 +205,17 @@ CREATE OR REPLACE FUNCTION exact.fGetMfgLotCustomerType(p_lot bigint) RETURNS ci
     JOIN Partners p ON p.PartnersID = h.PartnersID
   WHERE ml.MfgLotID = p_lot AND p.CustomerType IS NOT NULL ORDER BY ml.MfgOrderID, mr.SalesOrderReleaseID LIMIT 1 $$;
 
+-- exact.fGetOperPartner(operation detail): the customer (PartnersID) of the sales order that the operation's lot
+-- is made for, by the path of exact.fGetMfgLotCustomerType.
+CREATE OR REPLACE FUNCTION exact.fGetOperPartner(p_od bigint) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT h.PartnersID FROM OperationDetail od
+    JOIN MfgOrder2MfgLot ml ON ml.MfgLotID = od.MfgLotID
+    JOIN MfgOrder2Release mr ON mr.MfgOrderID = ml.MfgOrderID
+    JOIN SalesOrderRelease r ON r.SalesOrderReleaseID = mr.SalesOrderReleaseID
+    JOIN SalesOrderDetail d ON d.SalesOrderDetailID = r.SalesOrderDetailID
+    JOIN SalesOrderHeader h ON h.SalesOrderHeaderID = d.SalesOrderHeaderID
+  WHERE od.ID = p_od AND h.PartnersID IS NOT NULL ORDER BY ml.MfgOrderID, mr.SalesOrderReleaseID LIMIT 1 $$;
+
 -- exact.fGetAvailableQty(entity, entity type): the stock on hand (exact.fGetQtyOnHand) less what is reserved
 -- of it (ProductAllocations; a material is 'Matl' or 'Mats').
 CREATE OR REPLACE FUNCTION exact.fGetAvailableQty(p_id text, p_type text) RETURNS numeric LANGUAGE sql STABLE AS $$
