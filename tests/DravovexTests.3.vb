@@ -205,6 +205,21 @@ Public Class DravovexTests3
     End Sub
 
     <Fact>
+    Public Sub TheTurnoverDetailRepricesEachSaleAtTheSalesProfileWithItsKgAndMetrePrices()
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=63; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=63; DELETE FROM exact.ComponentAttr WHERE ComponentID='D11.K'; DELETE FROM Component WHERE ID='D11.K'")
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=63")
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName) VALUES (63, 'Buyer'); INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (63, 'Shop')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D11.K', 'Sash', 'pcs'); INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D11.K', 'NET_WEIGHT', '2')")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceNo, InvoiceDate, CompanyID, PartnersID, WarehouseMasterID) VALUES (631, 'I', '631', CURRENT_DATE, 1, 63, 63)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityType, EntityID, Qty, AmountBGN) VALUES (6311, 631, 'Comp', 'D11.K', 5, 100)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (63, 'Sales', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (63, 'D11.K', 30, '2020-01-01')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (63, 'Sales'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (63, 63, 1)")
+        Dim dt As DataTable = DravovexCommon.OborotDetail(Nothing, Date.Today.AddDays(-1), Date.Today, 1, 63, 0, 0, "D11.K", Nothing, Nothing, Nothing, 63, 63, Nothing, Nothing)
+        ' 30 a piece of 2 kg and no length
+        Assert.Equal({"D11.K:30:150:15:"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("UnitPrice"), r("Amount"), r("UnitPriceKg"), r("UnitPriceM")})).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub AnInternalInvoiceFromAShippingNoteIsPricedByItsWeighedGroupAtTheOwnPartnersProfile()
         db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM GroupedComponentQty; DELETE FROM ComponentEntityGroups; DELETE FROM EntityGroup WHERE ID IN (55, 898)")
         db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=55; DELETE FROM Partners WHERE PartnersID=1")

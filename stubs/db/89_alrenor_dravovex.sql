@@ -238,12 +238,13 @@ RETURNS numeric LANGUAGE sql STABLE AS $$
 -- exact.fSalesOborotDetail(warehouse, from, to, company, partner, with protocols): the sales turnover of the
 -- period line by line: the invoices' lines (credit and debit memos with the quantity they correct, a credit
 -- memo less), not rejected, and with protocols 1 also the accounting protocols' goods lines; each with its
--- amount in BGN, the piece's net weight (NET_WEIGHT) and length (LENGTH). A NULL filter (warehouse, company,
+-- amount in BGN, the piece's net weight (NET_WEIGHT) and length (LENGTH), and its unit price per kg and per
+-- metre (NULL where the weight or length is not above 0.001). A NULL filter (warehouse, company,
 -- partner) takes every one.
 CREATE OR REPLACE FUNCTION exact.fSalesOborotDetail(p_wh integer, p_from timestamp, p_to timestamp, p_company integer, p_partner integer, p_protocols integer)
 RETURNS TABLE (DocType citext, DocID integer, DocNo citext, DocDate timestamp, CompanyID integer, PartnersID integer, WarehouseMasterID integer,
   EntityType citext, EntityID citext, UnitCode citext, Qty numeric, UnitPrice numeric, Amount numeric, NetWeight numeric,
-  NetWeightAttr numeric, Length numeric) LANGUAGE plpgsql STABLE AS $$
+  NetWeightAttr numeric, Length numeric, UnitPriceKg numeric, UnitPriceM numeric) LANGUAGE plpgsql STABLE AS $$
 #variable_conflict use_column
 BEGIN
   RETURN QUERY
@@ -261,8 +262,9 @@ BEGIN
     WHERE coalesce(p_protocols, 0) = 1 AND d.EntityID IS NOT NULL AND p.Date >= p_from AND p.Date < p_to::date + 1)
   SELECT s.DocType, s.DocID, s.DocNo, s.DocDate, s.CompanyID, s.PartnersID, s.WarehouseMasterID, s.EntityType, s.EntityID,
          coalesce(s.UnitCode, exact.GetEntityUnitCode(s.EntityType, s.EntityID)), s.Qty, s.Amount / nullif(s.Qty, 0), s.Amount,
-         w.v, w.v, exact.ParseFloat(exact.fCompAttrValue(s.EntityID, 'LENGTH'))::numeric
+         w.v, w.v, l.v, CASE WHEN w.v > 0.001 THEN s.Amount / nullif(s.Qty, 0) / w.v END, CASE WHEN l.v > 0.001 THEN s.Amount / nullif(s.Qty, 0) / l.v END
   FROM s CROSS JOIN LATERAL (SELECT exact.ParseFloat(exact.fCompAttrValue(s.EntityID, 'NET_WEIGHT'))::numeric AS v) w
+  CROSS JOIN LATERAL (SELECT exact.ParseFloat(exact.fCompAttrValue(s.EntityID, 'LENGTH'))::numeric AS v) l
   WHERE (p_wh IS NULL OR s.WarehouseMasterID = p_wh) AND (p_company IS NULL OR s.CompanyID = p_company)
     AND (p_partner IS NULL OR s.PartnersID = p_partner);
 END $$;
