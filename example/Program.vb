@@ -61,9 +61,15 @@ Module Program
         Return 0
     End Function
 
-    ''' <summary>The ERP stays open while work a job started in the background goes on: so does the example (a minute at most).</summary>
+    ''' <summary>
+    ''' The ERP stays open while work a job started in the background goes on: so does the example (a minute at most).
+    ''' Work queued before a marker of its own has started once the marker runs; then the pool is waited on.
+    ''' </summary>
     Private Sub WaitForBackgroundWork()
         Dim max, free, io As Integer
+        Dim started As New Threading.ManualResetEvent(False)
+        Threading.ThreadPool.QueueUserWorkItem(Sub(state) started.Set())
+        started.WaitOne(60000)
         Threading.ThreadPool.GetMaxThreads(max, io)
         For i = 1 To 1200
             Threading.ThreadPool.GetAvailableThreads(free, io)
@@ -79,8 +85,8 @@ Module Program
     ''' <summary>
     ''' Calls the member whose parameters take the arguments (an MSSqlHelper parameter gets the global helper, a
     ''' hook's RKbaseDataSet parameter the document, neither taking an argument); an instance gets the global
-    ''' helper's connection. A DataTable or List parameter that no argument fills gets an empty one (the rows the user
-    ''' deleted: none). ByRef values are printed after.
+    ''' helper's connection. A DataTable or List parameter that no argument fills and that isn't Optional gets an empty one
+    ''' (the rows the user deleted: none). ByRef values are printed after.
     ''' </summary>
     Private Function Invoke(t As Type, name As String, args As Object(), Optional ds As RKbaseDataSet = Nothing) As Object
         Dim given = Function(p As ParameterInfo) As Object
@@ -102,7 +108,7 @@ Module Program
                                                           Next
                                                           Return items
                                                       End If
-                                                      If i >= args.Length AndAlso fillable(p) Then Return Activator.CreateInstance(p.ParameterType)
+                                                      If i >= args.Length AndAlso fillable(p) AndAlso Not p.IsOptional Then Return Activator.CreateInstance(p.ParameterType)
                                                       Return If(i < args.Length, Arg(args(i), p.ParameterType), Type.Missing)
                                                   End Function).ToArray()
             Dim target = If(m.IsStatic, Nothing, Activator.CreateInstance(t))
@@ -155,6 +161,13 @@ Module Program
             For Each r As DataRow In dt.Rows
                 Console.WriteLine(String.Join(vbTab, r.ItemArray))
             Next
+        ElseIf TypeOf result Is Collections.IList Then
+            For Each item In CType(result, Collections.IList)
+                Show(item)
+            Next
+        ElseIf result IsNot Nothing AndAlso result.GetType().Assembly Is Library Then
+            Dim props = result.GetType().GetProperties().Where(Function(p) p.GetIndexParameters().Length = 0)
+            Console.WriteLine(String.Join(vbTab, props.Select(Function(p) p.Name & "=" & Convert.ToString(p.GetValue(result)))))
         Else
             Console.WriteLine(result)
         End If
