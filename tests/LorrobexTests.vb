@@ -88,6 +88,23 @@ Public Class LorrobexTests
     End Sub
 
     <Fact>
+    Public Sub CustomerPaymentPostsTheFormsTotalsWithDiscountAdjustmentAndAdvance()
+        Ledger.Prepare(db, "503", "609", "709", "411", "412")
+        db.Sql.ExecuteNonQuery("UPDATE Company SET ReceivableAccKey='411', DiscountGivenAccKey='609', AdjustmentGivenAccKey='709', AdvancePaymentReceivedAccKey='412'")
+        db.Sql.ExecuteNonQuery("DELETE FROM CustomerPay; DELETE FROM BankAccounts")
+        db.Sql.ExecuteNonQuery("INSERT INTO BankAccounts (BankAccountID, AccountKey) VALUES (3, '503'); INSERT INTO CustomerPay (CustomerPayID, PaymentDate, BankAccountID) VALUES (15, CURRENT_DATE, 3)")
+        Dim ds = Ledger.Load("OrderProcessing", "CustomerPay", 15, "TotalAmt", 100, "TotalDiscount", 5, "TotalAdjustment", 2, "TotalAdvances", 30)
+        CommonRes.GlobalSettings("AllowMultipleDebitCredit") = True
+        Try
+            Assert.True(LorrobexCommon.PaymentCounting(ds))
+        Finally
+            CommonRes.GlobalSettings.Remove("AllowMultipleDebitCredit")
+        End Try
+        ' the client is credited with the cash and the discount less the adjustment and the advance
+        Assert.Equal({"D 503 100", "D 609 5", "D 709 -2", "C 411 73", "C 412 30"}, Ledger.Journal(db, "Payment", "15"))
+    End Sub
+
+    <Fact>
     Public Sub InvoiceCountingPostsClientVatAndProductsAndRefusesAClosedPeriod()
         db.Sql.ExecuteNonQuery("DELETE FROM Company; DELETE FROM GLJournalHeader; DELETE FROM InvoiceMaster")
         db.Sql.ExecuteNonQuery("INSERT INTO Company (CompanyID, ClosedPeriod) VALUES (1, '2023-12-31'); INSERT INTO InvoiceMaster (InvoiceID) VALUES (40)")
