@@ -261,9 +261,10 @@ BEGIN
     FROM AccProtocolDetail d JOIN AccProtocol p ON p.ID = d.AccProtocolID
     WHERE coalesce(p_protocols, 0) = 1 AND d.EntityID IS NOT NULL AND p.Date >= p_from AND p.Date < p_to::date + 1)
   SELECT s.DocType, s.DocID, s.DocNo, s.DocDate, s.CompanyID, s.PartnersID, s.WarehouseMasterID, s.EntityType, s.EntityID,
-         coalesce(s.UnitCode, exact.GetEntityUnitCode(s.EntityType, s.EntityID)), s.Qty, s.Amount / nullif(s.Qty, 0), s.Amount,
-         w.v, w.v, l.v, CASE WHEN w.v > 0.001 THEN s.Amount / nullif(s.Qty, 0) / w.v END, CASE WHEN l.v > 0.001 THEN s.Amount / nullif(s.Qty, 0) / l.v END
-  FROM s CROSS JOIN LATERAL (SELECT exact.ParseFloat(exact.fCompAttrValue(s.EntityID, 'NET_WEIGHT'))::numeric AS v) w
+         coalesce(s.UnitCode, exact.GetEntityUnitCode(s.EntityType, s.EntityID)), s.Qty, u.v, s.Amount,
+         w.v, w.v, l.v, CASE WHEN w.v > 0.001 THEN u.v / w.v END, CASE WHEN l.v > 0.001 THEN u.v / l.v END
+  FROM s CROSS JOIN LATERAL (SELECT s.Amount / nullif(s.Qty, 0) AS v) u
+  CROSS JOIN LATERAL (SELECT exact.ParseFloat(exact.fCompAttrValue(s.EntityID, 'NET_WEIGHT'))::numeric AS v) w
   CROSS JOIN LATERAL (SELECT exact.ParseFloat(exact.fCompAttrValue(s.EntityID, 'LENGTH'))::numeric AS v) l
   WHERE (p_wh IS NULL OR s.WarehouseMasterID = p_wh) AND (p_company IS NULL OR s.CompanyID = p_company)
     AND (p_partner IS NULL OR s.PartnersID = p_partner);

@@ -2,6 +2,15 @@
 -- call (reservations, order, lot and operation posting, container posting, department stock, lot
 -- planning, material requirements), computed from the stand-in tables.
 
+-- The customers whose sales order releases a manufacturing lot's orders make: the lot, the order, the release and
+-- the sales order's partner.
+CREATE OR REPLACE VIEW vMfgLotCustomers AS
+  SELECT ml.MfgLotID, ml.MfgOrderID, mr.SalesOrderReleaseID, h.PartnersID FROM MfgOrder2MfgLot ml
+    JOIN MfgOrder2Release mr ON mr.MfgOrderID = ml.MfgOrderID
+    JOIN SalesOrderRelease r ON r.SalesOrderReleaseID = mr.SalesOrderReleaseID
+    JOIN SalesOrderDetail d ON d.SalesOrderDetailID = r.SalesOrderDetailID
+    JOIN SalesOrderHeader h ON h.SalesOrderHeaderID = d.SalesOrderHeaderID;
+
 -- exact.fMfgLotNeededQuality(lot): the quality the lot's input stock must have at least (a lower number is a
 -- better quality: stock of Quality up to it is drawn; 100 asks for none, as 0 does on a customer): the best
 -- of the lot's own Quality, the NeededQuality of the customers whose sales order releases its orders make,
@@ -15,12 +24,8 @@ CREATE OR REPLACE FUNCTION exact.fMfgLotNeededQuality(p_lot bigint) RETURNS inte
     SELECT m.Quality AS q FROM MfgLot m JOIN lots l ON l.MfgLotID = m.MfgLotID
     UNION ALL
     SELECT p.NeededQuality FROM lots l
-      JOIN MfgOrder2MfgLot ml ON ml.MfgLotID = l.MfgLotID
-      JOIN MfgOrder2Release mr ON mr.MfgOrderID = ml.MfgOrderID
-      JOIN SalesOrderRelease r ON r.SalesOrderReleaseID = mr.SalesOrderReleaseID
-      JOIN SalesOrderDetail d ON d.SalesOrderDetailID = r.SalesOrderDetailID
-      JOIN SalesOrderHeader h ON h.SalesOrderHeaderID = d.SalesOrderHeaderID
-      JOIN Partners p ON p.PartnersID = h.PartnersID) x $$;
+      JOIN vMfgLotCustomers c ON c.MfgLotID = l.MfgLotID
+      JOIN Partners p ON p.PartnersID = c.PartnersID) x $$;
 
 -- exact.fGetOperDetlMaterials(operation): the materials the operation uses per piece (OperationDetailToMatl;
 -- a row standing as an alternate to another material is left out), with the material's entity type and unit
@@ -197,24 +202,14 @@ CREATE OR REPLACE FUNCTION exact.fMfgLotCorresp(p_lot bigint, p_stocklot bigint,
 -- exact.fGetMfgLotCustomerType(lot): the CustomerType of the customer whose sales order the lot's (first) order
 -- makes.
 CREATE OR REPLACE FUNCTION exact.fGetMfgLotCustomerType(p_lot bigint) RETURNS citext LANGUAGE sql STABLE AS $$
-  SELECT p.CustomerType FROM MfgOrder2MfgLot ml
-    JOIN MfgOrder2Release mr ON mr.MfgOrderID = ml.MfgOrderID
-    JOIN SalesOrderRelease r ON r.SalesOrderReleaseID = mr.SalesOrderReleaseID
-    JOIN SalesOrderDetail d ON d.SalesOrderDetailID = r.SalesOrderDetailID
-    JOIN SalesOrderHeader h ON h.SalesOrderHeaderID = d.SalesOrderHeaderID
-    JOIN Partners p ON p.PartnersID = h.PartnersID
-  WHERE ml.MfgLotID = p_lot AND p.CustomerType IS NOT NULL ORDER BY ml.MfgOrderID, mr.SalesOrderReleaseID LIMIT 1 $$;
+  SELECT p.CustomerType FROM vMfgLotCustomers c JOIN Partners p ON p.PartnersID = c.PartnersID
+  WHERE c.MfgLotID = p_lot AND p.CustomerType IS NOT NULL ORDER BY c.MfgOrderID, c.SalesOrderReleaseID LIMIT 1 $$;
 
 -- exact.fGetOperPartner(operation detail): the customer (PartnersID) of the sales order that the operation's lot
--- is made for, by the path of exact.fGetMfgLotCustomerType.
+-- is made for (its first order's first release, as exact.fGetMfgLotCustomerType takes it).
 CREATE OR REPLACE FUNCTION exact.fGetOperPartner(p_od bigint) RETURNS integer LANGUAGE sql STABLE AS $$
-  SELECT h.PartnersID FROM OperationDetail od
-    JOIN MfgOrder2MfgLot ml ON ml.MfgLotID = od.MfgLotID
-    JOIN MfgOrder2Release mr ON mr.MfgOrderID = ml.MfgOrderID
-    JOIN SalesOrderRelease r ON r.SalesOrderReleaseID = mr.SalesOrderReleaseID
-    JOIN SalesOrderDetail d ON d.SalesOrderDetailID = r.SalesOrderDetailID
-    JOIN SalesOrderHeader h ON h.SalesOrderHeaderID = d.SalesOrderHeaderID
-  WHERE od.ID = p_od AND h.PartnersID IS NOT NULL ORDER BY ml.MfgOrderID, mr.SalesOrderReleaseID LIMIT 1 $$;
+  SELECT c.PartnersID FROM OperationDetail od JOIN vMfgLotCustomers c ON c.MfgLotID = od.MfgLotID
+  WHERE od.ID = p_od AND c.PartnersID IS NOT NULL ORDER BY c.MfgOrderID, c.SalesOrderReleaseID LIMIT 1 $$;
 
 -- exact.fGetAvailableQty(entity, entity type): the stock on hand (exact.fGetQtyOnHand) less what is reserved
 -- of it (ProductAllocations; a material is 'Matl' or 'Mats').
