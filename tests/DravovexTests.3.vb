@@ -190,30 +190,32 @@ Public Class DravovexTests3
         Assert.Equal({"1:D7.A:10:108:2:80:0", "2:D7.B:4:52:2:60:1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("LineNo"), r("ComponentID"), r("Qty"), r("Amount"), r("UnitPricePerM"), r("AmountCost"), r("UnderCost")})).ToArray())
     End Sub
 
+    ''' <summary>
+    ''' Today's invoice id*10+1 to partner id from warehouse id: 5 pieces of the component for 100; price profile id lists
+    ''' the component at the price.
+    ''' </summary>
+    Private Sub SaleOfFivePiecesFor100(id As Integer, componentID As String, price As Decimal)
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=@PARAM0; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=@PARAM0; DELETE FROM exact.ComponentAttr WHERE ComponentID=@PARAM1; DELETE FROM Component WHERE ID=@PARAM1", id, componentID)
+        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=@PARAM0", id)
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName) VALUES (@PARAM0, 'Buyer'); INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (@PARAM0, 'Shop')", id)
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES (@PARAM0, 'Sash', 'pcs')", componentID)
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceNo, InvoiceDate, CompanyID, PartnersID, WarehouseMasterID) VALUES (@PARAM1, 'I', @PARAM1, CURRENT_DATE, 1, @PARAM0, @PARAM0)", id, id * 10 + 1)
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityType, EntityID, Qty, AmountBGN) VALUES (@PARAM1 * 10 + 1, @PARAM1, 'Comp', @PARAM2, 5, 100)", id, id * 10 + 1, componentID)
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (@PARAM0, 'Profile', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (@PARAM0, @PARAM1, @PARAM2, '2020-01-01')", id, componentID, price)
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (@PARAM0, 'Profile'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (@PARAM0, @PARAM0, 1)", id)
+    End Sub
+
     <Fact>
     Public Sub TheTurnoverDetailCostsEachSaleAtTheCostProfilesPriceInItsUnit()
-        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=62; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=62; DELETE FROM Component WHERE ID='D11.C'")
-        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=62")
-        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName) VALUES (62, 'Buyer'); INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (62, 'Shop')")
-        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D11.C', 'Sash', 'pcs')")
-        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceNo, InvoiceDate, CompanyID, PartnersID, WarehouseMasterID) VALUES (621, 'I', '621', CURRENT_DATE, 1, 62, 62)")
-        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityType, EntityID, Qty, AmountBGN) VALUES (6211, 621, 'Comp', 'D11.C', 5, 100)")
-        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (62, 'Cost', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (62, 'D11.C', 12, '2020-01-01')")
-        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (62, 'Cost'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (62, 62, 1)")
+        SaleOfFivePiecesFor100(62, "D11.C", 12)
         Dim dt As DataTable = DravovexCommon.OborotDetail(Nothing, Date.Today.AddDays(-1), Date.Today, 1, 62, 0, 0, "D11.C", Nothing, Nothing, Nothing, 62, Nothing, Nothing, Nothing)
         Assert.Equal({"D11.C:pcs:5:12:60:40"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("UnitCode"), r("Qty"), r("UnitCost"), r("CostAmount"), r("Margin")})).ToArray())
     End Sub
 
     <Fact>
     Public Sub TheTurnoverDetailRepricesEachSaleAtTheSalesProfileWithItsKgAndMetrePrices()
-        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners WHERE PartnersID=63; DELETE FROM WarehouseMaster WHERE WarehouseMasterID=63; DELETE FROM exact.ComponentAttr WHERE ComponentID='D11.K'; DELETE FROM Component WHERE ID='D11.K'")
-        db.Sql.ExecuteNonQuery("DELETE FROM PriceList2Component; DELETE FROM PriceListHeader; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList; DELETE FROM PriceProfile WHERE ID=63")
-        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName) VALUES (63, 'Buyer'); INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (63, 'Shop')")
-        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('D11.K', 'Sash', 'pcs'); INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D11.K', 'NET_WEIGHT', '2')")
-        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, InvoiceType, InvoiceNo, InvoiceDate, CompanyID, PartnersID, WarehouseMasterID) VALUES (631, 'I', '631', CURRENT_DATE, 1, 63, 63)")
-        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityType, EntityID, Qty, AmountBGN) VALUES (6311, 631, 'Comp', 'D11.K', 5, 100)")
-        db.Sql.ExecuteNonQuery("INSERT INTO PriceListHeader (ID, Name, Type, Status, Currency) VALUES (63, 'Sales', 'S', 1, 'BGN'); INSERT INTO PriceList2Component (PriceListID, ComponentID, Price, StartDate) VALUES (63, 'D11.K', 30, '2020-01-01')")
-        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (63, 'Sales'); INSERT INTO PriceProfile2PriceList (PriceProfileID, PriceListID, Serial) VALUES (63, 63, 1)")
+        SaleOfFivePiecesFor100(63, "D11.K", 30)
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('D11.K', 'NET_WEIGHT', '2')")
         Dim dt As DataTable = DravovexCommon.OborotDetail(Nothing, Date.Today.AddDays(-1), Date.Today, 1, 63, 0, 0, "D11.K", Nothing, Nothing, Nothing, 63, 63, Nothing, Nothing)
         ' 30 a piece of 2 kg and no length
         Assert.Equal({"D11.K:30:150:15:"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("UnitPrice"), r("Amount"), r("UnitPriceKg"), r("UnitPriceM")})).ToArray())
