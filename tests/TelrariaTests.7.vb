@@ -167,6 +167,34 @@ Partial Public Class TelrariaTests
     End Sub
 
     <Fact>
+    Public Sub SupplInvoiceCountingAgainstAProformaPostsItsLinesAdjustmentsAndNonDeductibleVat()
+        db.Sql.ExecuteNonQuery("DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster; DELETE FROM SupplierInvoiceToProform")
+        db.Sql.ExecuteNonQuery("INSERT INTO AccountMaster (AccountKey, Year, CompanyCode) VALUES ('409', @PARAM0, 1)", Day.Year)
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, CountingType, InvoiceType, CompanyID, InvoiceDate) VALUES (41, 'BG', 'P', 1, @PARAM0), (42, 'BG', 'I', 1, @PARAM0)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceToProform (SupplierInvoiceID, ProformID, AmountCoveredFromInv) VALUES (42, 41, 50)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, SupplierInvoiceID, ProdAccKey, AmountBGN, ProfAdjAmt, ProfAdjQty, NoDC, VATAmountBGN) VALUES (421, 42, '302', 50, 8, 1, 0, 10), (422, 42, '304', 10, 0, 0, 1, 2)")
+        Dim ds = Doc("Purchasing", "SupplierInvoice", 42)
+        SetView(ds, {"SupplAccKey", "401", "SupplAmtCt", 70D, "SupplQtyCt", 70D, "VATAmtDCBG", 10D, "SupplProfAccKey", "409", "SupplProfAmtDt", 50D, "SupplProfQtyDt", 50D})
+        Assert.True(TelrariaCommon.SupplInvoiceCounting(ds))
+        Assert.Equal("C 401 70, D 409 50, D 4531 10, D 302 8, D 304 2", Journal("SupplInv", 42))
+        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = 42"))
+    End Sub
+
+    <Fact>
+    Public Sub SupplInvoiceCountingSpreadsACostInvoiceOverTheLinesOfItsMainInvoicesAndItsOwn()
+        db.Sql.ExecuteNonQuery("DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster; DELETE FROM SupplierInvoiceToProform; DELETE FROM AddExpSupplInv")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, CountingType, InvoiceType, CompanyID, InvoiceDate) VALUES (43, 'BG', 'I', 1, @PARAM0), (44, 'BG', 'I', 1, @PARAM0), (45, 'BG', 'I', 1, @PARAM0)", Day)
+        ' The transport lines (IsTransport 1) take no share and are not posted with the cost invoice's own lines.
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, SupplierInvoiceID, ProdAccKey, AmountBGN, Qty, IsTransport) VALUES (431, 43, '602', 20, 1, 0), (432, 43, '601', 50, 1, 1), (441, 44, '302', 300, 3, 0), (442, 44, '304', 100, 1, 0), (443, 44, '601', 50, 1, 1), (451, 45, '303', 200, 2, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO AddExpSupplInv (AddExpInvoiceID, MainInvoiceID, Amount) VALUES (43, 44, 40), (43, 45, 30)")
+        Dim ds = Doc("Purchasing", "SupplierInvoice", 43)
+        SetView(ds, {"SupplAccKey", "401", "SupplAmtCt", 104D, "SupplQtyCt", 104D, "VATAmtDCBG", 14D, "PartialDistFlag", True})
+        Assert.True(TelrariaCommon.SupplInvoiceCounting(ds))
+        Assert.Equal("C 401 104, D 4531 14, D 302 30, D 304 10, D 303 30, D 602 20", Journal("SupplInv", 43))
+        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = 43"))
+    End Sub
+
+    <Fact>
     Public Sub ProtocolCountingMovesTheVatOfAProtocolToTheCashAccountingVatAccount()
         db.Sql.ExecuteNonQuery("DELETE FROM AccProtocolDetail; DELETE FROM AccProtocol")
         db.Sql.ExecuteNonQuery("UPDATE Company SET CAPurchaseVatAccKey = '401'")
