@@ -60,6 +60,10 @@ INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, Count
 -- A memo line's amount before discount, which LorrobexCommon.CDMemoCounting books on the product account.
 ALTER TABLE InvoiceDetail ADD COLUMN IF NOT EXISTS InvAmtNoDisc numeric;
 
+-- A receipt line's unit, which RenlalorCommon.ReceiptPosting gives the stock receipt it books into a department with
+-- inventory control (a receipt with no warehouse that is put in the department).
+ALTER TABLE ReceiptToRelease ADD COLUMN IF NOT EXISTS UnitCode citext;
+
 ALTER TABLE ScaleNote ADD COLUMN IF NOT EXISTS UnitPrice numeric, ADD COLUMN IF NOT EXISTS UnitPrice2 numeric,
   ADD COLUMN IF NOT EXISTS UnitPrice3 numeric;
 

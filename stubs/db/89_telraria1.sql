@@ -85,6 +85,9 @@ CREATE OR REPLACE FUNCTION exact.fGetCashSalesWrhStatus(p_id integer) RETURNS in
 ALTER TABLE CustomsEntryHeader ADD COLUMN IF NOT EXISTS Date timestamp, ADD COLUMN IF NOT EXISTS Type citext,
   ADD COLUMN IF NOT EXISTS TransportDocID integer, ADD COLUMN IF NOT EXISTS DimGroupID integer, ADD COLUMN IF NOT EXISTS MainDimension citext,
   ADD COLUMN IF NOT EXISTS TotalCustom numeric, ADD COLUMN IF NOT EXISTS TotalAmount numeric, ADD COLUMN IF NOT EXISTS VATAmount numeric;
+-- The company whose customs and VAT accounts the posting uses (AlrenorCommon.CustomsEntryCounting: company 1 when
+-- empty; DravovexCommon._CustomsEntryCounting).
+ALTER TABLE CustomsEntryHeader ADD COLUMN IF NOT EXISTS CompanyID integer;
 ALTER TABLE CustomsEntryDetail ADD COLUMN IF NOT EXISTS CustomsEntryHeaderID integer, ADD COLUMN IF NOT EXISTS ProdAccKey citext,
   ADD COLUMN IF NOT EXISTS AddAmount numeric, ADD COLUMN IF NOT EXISTS Dimensions citext, ADD COLUMN IF NOT EXISTS EntityID citext;
 DELETE FROM FormTables WHERE Module = 'Purchasing' AND Form = 'CustomsEntry';
