@@ -154,16 +154,22 @@ Partial Public Class TelrariaTests
         Assert.Equal("5 2, 6 4", Rows("SELECT WarehouseMasterID, Qty FROM vLotMasterByDate WHERE EntityID = 'P9' ORDER BY 1"))
     End Sub
 
+    ''' <summary>Posts a supplier invoice read as the host reads it, with its form's fields; checks that it returns True
+    ''' and closes the invoice, and gives the invoice's journal.</summary>
+    Private Function PostSupplierInvoice(id As Integer, view As Object()) As String
+        Dim ds = Doc("Purchasing", "SupplierInvoice", id)
+        SetView(ds, view)
+        Assert.True(TelrariaCommon.SupplInvoiceCounting(ds))
+        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = @PARAM0", id))
+        Return Journal("SupplInv", id)
+    End Function
+
     <Fact>
     Public Sub SupplInvoiceCountingPostsTheSupplierTheVatAndTheGoods()
         db.Sql.ExecuteNonQuery("DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster; DELETE FROM SupplierInvoiceToProform")
         db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, CountingType, InvoiceType, CompanyID, InvoiceDate) VALUES (81, 'BG', 'I', 1, @PARAM0)", Day)
         db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, SupplierInvoiceID, ProdAccKey, AmountBGN, Qty, IsTransport, EntityID) VALUES (811, 81, '302', 100, 5, 0, 'M1')")
-        Dim ds = Doc("Purchasing", "SupplierInvoice", 81)
-        SetView(ds, {"Reference", "F 81", "SupplAccKey", "401", "SupplAmtCt", 120D, "SupplQtyCt", 120D, "VATAmtDCBG", 20D})
-        Assert.True(TelrariaCommon.SupplInvoiceCounting(ds))
-        Assert.Equal("C 401 120, D 4531 20, D 302 100", Journal("SupplInv", 81))
-        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = 81"))
+        Assert.Equal("C 401 120, D 4531 20, D 302 100", PostSupplierInvoice(81, {"Reference", "F 81", "SupplAccKey", "401", "SupplAmtCt", 120D, "SupplQtyCt", 120D, "VATAmtDCBG", 20D}))
     End Sub
 
     <Fact>
@@ -173,11 +179,7 @@ Partial Public Class TelrariaTests
         db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, CountingType, InvoiceType, CompanyID, InvoiceDate) VALUES (41, 'BG', 'P', 1, @PARAM0), (42, 'BG', 'I', 1, @PARAM0)", Day)
         db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceToProform (SupplierInvoiceID, ProformID, AmountCoveredFromInv) VALUES (42, 41, 50)")
         db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, SupplierInvoiceID, ProdAccKey, AmountBGN, ProfAdjAmt, ProfAdjQty, NoDC, VATAmountBGN) VALUES (421, 42, '302', 50, 8, 1, 0, 10), (422, 42, '304', 10, 0, 0, 1, 2)")
-        Dim ds = Doc("Purchasing", "SupplierInvoice", 42)
-        SetView(ds, {"SupplAccKey", "401", "SupplAmtCt", 70D, "SupplQtyCt", 70D, "VATAmtDCBG", 10D, "SupplProfAccKey", "409", "SupplProfAmtDt", 50D, "SupplProfQtyDt", 50D})
-        Assert.True(TelrariaCommon.SupplInvoiceCounting(ds))
-        Assert.Equal("C 401 70, D 409 50, D 4531 10, D 302 8, D 304 2", Journal("SupplInv", 42))
-        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = 42"))
+        Assert.Equal("C 401 70, D 409 50, D 4531 10, D 302 8, D 304 2", PostSupplierInvoice(42, {"SupplAccKey", "401", "SupplAmtCt", 70D, "SupplQtyCt", 70D, "VATAmtDCBG", 10D, "SupplProfAccKey", "409", "SupplProfAmtDt", 50D, "SupplProfQtyDt", 50D}))
     End Sub
 
     <Fact>
@@ -187,11 +189,7 @@ Partial Public Class TelrariaTests
         ' The transport lines (IsTransport 1) take no share and are not posted with the cost invoice's own lines.
         db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, SupplierInvoiceID, ProdAccKey, AmountBGN, Qty, IsTransport) VALUES (431, 43, '602', 20, 1, 0), (432, 43, '601', 50, 1, 1), (441, 44, '302', 300, 3, 0), (442, 44, '304', 100, 1, 0), (443, 44, '601', 50, 1, 1), (451, 45, '303', 200, 2, 0)")
         db.Sql.ExecuteNonQuery("INSERT INTO AddExpSupplInv (AddExpInvoiceID, MainInvoiceID, Amount) VALUES (43, 44, 40), (43, 45, 30)")
-        Dim ds = Doc("Purchasing", "SupplierInvoice", 43)
-        SetView(ds, {"SupplAccKey", "401", "SupplAmtCt", 104D, "SupplQtyCt", 104D, "VATAmtDCBG", 14D, "PartialDistFlag", True})
-        Assert.True(TelrariaCommon.SupplInvoiceCounting(ds))
-        Assert.Equal("C 401 104, D 4531 14, D 302 30, D 304 10, D 303 30, D 602 20", Journal("SupplInv", 43))
-        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = 43"))
+        Assert.Equal("C 401 104, D 4531 14, D 302 30, D 304 10, D 303 30, D 602 20", PostSupplierInvoice(43, {"SupplAccKey", "401", "SupplAmtCt", 104D, "SupplQtyCt", 104D, "VATAmtDCBG", 14D, "PartialDistFlag", True}))
     End Sub
 
     <Fact>
