@@ -2,7 +2,7 @@
 ' named on the command line.
 '   call Namespace.Class.Member [arg...]                      a Shared member, or one of a new instance (a list
 '                                                             argument comma-separated)
-'   action Class.Member "<SELECT giving the grid rows>" [parameter...]   a grid action, every row selected
+'   action Class.Member "<SELECT giving the grid rows>" [Name[:Type]=Value[..End]...]   a grid action, every row selected
 '   form FormClass [Member=Value...]                          a form, its properties or fields set, shown as a dialog
 '   hook Class.Member FormName DocumentID [arg...] [Table.Field=Value...]   a document hook, given the document the ERP
 '                                                             has open, with the fields its form fills
@@ -22,9 +22,16 @@ Module Program
             Case "action"
                 Dim dot = args(1).LastIndexOf("."c)
                 Dim data As New ActionData(MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(args(2), False).DefaultView)
+                ' Name[:Type]=Value[..Value2]: a Parameter(Of Type) when a type is given (Integer?, Date, ...), else the
+                ' text; a period (KDatePeriod) gives its end after "..".
                 For Each p In args.Skip(3)
-                    data.Parameters.Add(New Parameter With {.Name = p.Split("="c)(0)})
-                    data.Parameters.Last().SetValue(p.Substring(p.IndexOf("="c) + 1))
+                    Dim name = p.Substring(0, p.IndexOf("="c)), values = p.Substring(p.IndexOf("="c) + 1).Split({".."}, 2, StringSplitOptions.None)
+                    Dim type = If(name.Contains(":"), ParameterType(name.Substring(name.IndexOf(":"c) + 1)), Nothing)
+                    Dim prm = If(type Is Nothing, New Parameter(), CType(Activator.CreateInstance(GetType(Parameter(Of )).MakeGenericType(type)), Parameter))
+                    prm.Name = name.Split(":"c)(0)
+                    prm.SetValue(If(type Is Nothing, values(0), Arg(values(0), type)))
+                    If values.Length > 1 Then prm.SetValue2(If(type Is Nothing, values(1), Arg(values(1), type)))
+                    data.Parameters.Add(prm)
                 Next
                 Show(Invoke(FindType(args(1).Substring(0, dot)), args(1).Substring(dot + 1), {data}))
             Case "form"
@@ -140,6 +147,14 @@ Module Program
         If (Nullable.GetUnderlyingType(type) IsNot Nothing OrElse Not (type.IsValueType OrElse type Is GetType(String))) AndAlso Equals(value, "") Then Return Nothing
         If type Is GetType(Object) OrElse type.IsInstanceOfType(value) Then Return value
         Return Convert.ChangeType(value, If(Nullable.GetUnderlyingType(type), type), Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>A parameter's type by its Visual Basic or System name, "?" after it for a nullable one.</summary>
+    Private Function ParameterType(name As String) As Type
+        Dim vbNames As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {{"Integer", "Int32"}, {"Long", "Int64"}, {"Short", "Int16"}, {"Date", "DateTime"}}
+        Dim base = name.TrimEnd("?"c)
+        Dim t = Type.GetType("System." & If(vbNames.ContainsKey(base), vbNames(base), base), True, True)
+        Return If(name.EndsWith("?"), GetType(Nullable(Of )).MakeGenericType(t), t)
     End Function
 
     Private Function IsList(type As Type) As Boolean

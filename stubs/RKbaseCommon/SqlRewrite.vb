@@ -40,11 +40,10 @@ Namespace RKbaseCommon
             ' INSERT ... OUTPUT inserted.X VALUES/SELECT ... returns X with RETURNING at the statement's end.
             s = Regex.Replace(s, "\bOUTPUT\s+(inserted\.\w+(?:\s*,\s*inserted\.\w+)*)\s+((?:VALUES|SELECT)\b(?:[^()';]|\([^()]*(?:\([^()]*\)[^()]*)*\))*)",
                               Function(m) m.Groups(2).Value.TrimEnd() & " RETURNING " & Regex.Replace(m.Groups(1).Value, "inserted\.", "", RegexOptions.IgnoreCase) & " ", RegexOptions.IgnoreCase)
-            ' UPDATE alias SET ... FROM Table alias WHERE (the one table) becomes UPDATE Table alias SET ... WHERE.
-            s = Regex.Replace(s, "\bUPDATE\s+(\w+)\s+SET\s+((?:(?!\bFROM\b).)+?)\s+FROM\s+([\w\.""]+)\s+(?:AS\s+)?\1\s+WHERE\b", AddressOf UpdateFrom, RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            ' UPDATE alias SET ... FROM Table alias JOIN Other o ON cond WHERE becomes UPDATE Table alias SET ... FROM Other o WHERE (cond) AND.
-            s = Regex.Replace(s, "\bUPDATE\s+(\w+)\s+SET\s+((?:(?!\bFROM\b).)+?)\s+FROM\s+([\w\.""]+)\s+(?:AS\s+)?\1\s+(?:INNER\s+)?JOIN\s+([\w\.""]+\s+(?:AS\s+)?\w+)\s+ON\s+((?:(?!\bWHERE\b).)+?)\s+WHERE\b",
-                              Function(m) UpdateFrom(m) & " (" & m.Groups(5).Value & ") AND", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            ' UPDATE alias SET ... FROM Table alias [JOIN A a ON cond1 JOIN B b ON cond2 ...] WHERE becomes
+            ' UPDATE Table alias SET ... [FROM A a, B b] WHERE [(cond1) AND (cond2) AND].
+            s = Regex.Replace(s, "\bUPDATE\s+(\w+)\s+SET\s+((?:(?!\bFROM\b).)+?)\s+FROM\s+([\w\.""]+)\s+(?:AS\s+)?\1((?:\s+(?:INNER\s+)?JOIN\s+[\w\.""]+\s+(?:AS\s+)?\w+\s+ON\s+(?:(?!\b(?:WHERE|INNER|JOIN)\b).)+?)*)\s+WHERE\b",
+                              AddressOf UpdateFrom, RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             ' CONVERT(type, expr[, style]) is a CAST (the style is left out); TRY_CAST(expr AS INT) is try_cast_int(expr).
             s = Regex.Replace(s, "\bCONVERT\s*\(\s*(\w+(?:\s*\(\s*\d+\s*\))?)\s*,\s*((?:[^(),]|\([^()]*\))+?)\s*(?:,\s*\d+\s*)?\)", "CAST($2 AS $1)", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bTRY_CAST\s*\(\s*((?:[^()]|\([^()]*\))+?)\s+AS\s+INT\s*\)", "try_cast_int($1)", RegexOptions.IgnoreCase)
@@ -176,7 +175,13 @@ Namespace RKbaseCommon
         Private Function UpdateFrom(ByVal m As Match) As String
             Dim a = m.Groups(1).Value
             Dim sets = Regex.Replace(m.Groups(2).Value, "(^|,)\s*" & a & "\.(\w+)\s*=", "$1$2=", RegexOptions.IgnoreCase)
-            Return "UPDATE " & m.Groups(3).Value & " " & a & " SET " & sets & If(m.Groups(4).Success, " FROM " & m.Groups(4).Value, "") & " WHERE"
+            Dim tables As New List(Of String), conds As New List(Of String)
+            For Each j In Regex.Split(m.Groups(4).Value, "\b(?:INNER\s+)?JOIN\b", RegexOptions.IgnoreCase).Skip(1)
+                Dim onAt = Regex.Match(j, "\bON\b", RegexOptions.IgnoreCase)
+                tables.Add(j.Substring(0, onAt.Index).Trim())
+                conds.Add(" (" & j.Substring(onAt.Index + 2).Trim() & ") AND")
+            Next
+            Return "UPDATE " & m.Groups(3).Value & " " & a & " SET " & sets & If(tables.Count > 0, " FROM " & String.Join(", ", tables), "") & " WHERE" & String.Join("", conds)
         End Function
 
         ''' <summary>SELECT [DISTINCT] TOP n ... becomes SELECT [DISTINCT] ... LIMIT n at the end of its scope.</summary>

@@ -252,7 +252,7 @@ ALTER TABLE OperationDetail
   ADD COLUMN IF NOT EXISTS TimeToPayPc numeric,
   ADD COLUMN IF NOT EXISTS RouteType citext,
   ADD COLUMN IF NOT EXISTS RouteDefID integer,
-  ADD COLUMN IF NOT EXISTS IsOptional integer,
+  ADD COLUMN IF NOT EXISTS IsOptional boolean,
   ADD COLUMN IF NOT EXISTS MultValue numeric,
   ADD COLUMN IF NOT EXISTS EstWorkUnitsID integer,
   ADD COLUMN IF NOT EXISTS EstProdHrs numeric;

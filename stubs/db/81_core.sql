@@ -117,14 +117,19 @@ DROP TRIGGER IF EXISTS WarehouseOperationsSignQty ON WarehouseOperations;
 CREATE TRIGGER WarehouseOperationsSignQty BEFORE INSERT ON WarehouseOperations FOR EACH ROW EXECUTE FUNCTION exact.tWHOperSignQty();
 
 -- SQL Server compares an int column with a varchar value by converting the value (CommonDAL's work-centre
--- look-ups pass group IDs as text, GetSubWorkcenters compares with <>): integer = text and integer <> text.
+-- look-ups pass group IDs as text, GetSubWorkcenters compares with <>, CheckAsmOperInventory's quality with <=):
+-- integer = text, integer <> text and integer <= text.
 CREATE OR REPLACE FUNCTION int_eq_text(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = $2::integer';
 CREATE OR REPLACE FUNCTION int_ne_text(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> $2::integer';
+CREATE OR REPLACE FUNCTION int_le_text(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <= $2::integer';
 DO $$ BEGIN
   IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '=' AND oprleft = 'integer'::regtype AND oprright = 'text'::regtype) THEN
     CREATE OPERATOR = (LEFTARG = integer, RIGHTARG = text, FUNCTION = int_eq_text);
   END IF;
   IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '<>' AND oprleft = 'integer'::regtype AND oprright = 'text'::regtype) THEN
     CREATE OPERATOR <> (LEFTARG = integer, RIGHTARG = text, FUNCTION = int_ne_text);
+  END IF;
+  IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '<=' AND oprleft = 'integer'::regtype AND oprright = 'text'::regtype) THEN
+    CREATE OPERATOR <= (LEFTARG = integer, RIGHTARG = text, FUNCTION = int_le_text);
   END IF;
 END $$;

@@ -48,7 +48,7 @@ ALTER TABLE CashOrder ADD COLUMN IF NOT EXISTS Date timestamp, ADD COLUMN IF NOT
   ADD COLUMN IF NOT EXISTS Type citext, ADD COLUMN IF NOT EXISTS PaymentType citext, ADD COLUMN IF NOT EXISTS CashAccKey citext,
   ADD COLUMN IF NOT EXISTS BankAccountID integer, ADD COLUMN IF NOT EXISTS DepartmentID integer,
   ADD COLUMN IF NOT EXISTS EmployeeID integer, ADD COLUMN IF NOT EXISTS Notes citext, ADD COLUMN IF NOT EXISTS CompanyID integer,
-  ADD COLUMN IF NOT EXISTS IsKAOPayment integer;
+  ADD COLUMN IF NOT EXISTS IsKAOPayment boolean;
 
 -- MONTH() and YEAR() of a date (the VAT return, TelrariaCommon.16).
 CREATE OR REPLACE FUNCTION month(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT extract(month FROM $1)::integer';

@@ -36,6 +36,10 @@ RETURNS TABLE (FolderID integer, Depth integer, ProductGroupID integer, ProductC
   SELECT up.ID, up.Depth, f.ProductGroupID, f.ProductCategoryID FROM up LEFT JOIN f ON f.ID = up.ID AND f.Kind = up.Kind
   WHERE up.ID IS NOT NULL ORDER BY up.Depth $$;
 
+-- An entity's own folder (in its type's folder tree), where the walk up its folders starts.
+CREATE OR REPLACE FUNCTION exact.fGetProductFolder(p_id text, p_type text) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT FolderID FROM exact.fEntityFolders(p_id, p_type) WHERE Depth = 0 $$;
+
 -- The product group and the product category of an entity: set on its folder or the nearest folder above it.
 CREATE OR REPLACE FUNCTION exact.fGetProductGroup(p_id text) RETURNS integer LANGUAGE sql STABLE AS $$
   SELECT ProductGroupID FROM exact.fEntityFolders(p_id, NULL) WHERE ProductGroupID IS NOT NULL ORDER BY Depth LIMIT 1 $$;

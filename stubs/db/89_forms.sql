@@ -2,8 +2,13 @@
 -- ERP's customer discounts that frmCalcPrice reads.
 
 -- SQL Server stores an integer given for a bit column (the SQL helper passes a Boolean as 1/0): integer to
--- boolean is an assignment cast here (EmployeeRights' flags are boolean, as frmEmployeeRights binds them).
+-- boolean is an assignment cast here (EmployeeRights' flags are boolean, as frmEmployeeRights binds them, and so
+-- are the flags the code compares with True: OperationDetail.IsOptional, Receipt.PutInDepartment,
+-- CashOrder.IsKAOPayment). ISNULL(flag, 0) gives the flag as 1/0, to be compared with a number; ISNULL of two
+-- untyped values (a NULL parameter and a text) stays text, as case-insensitive as the columns.
 UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'integer'::regtype AND casttarget = 'boolean'::regtype;
+CREATE OR REPLACE FUNCTION isnull(boolean, integer) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1::integer, $2)';
+CREATE OR REPLACE FUNCTION isnull(citext, citext) RETURNS citext LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1, $2)';
 
 -- Customer discounts (exact.fGetCustomerDiscount, read by frmCalcPrice for each price group): a partner's
 -- discount in percent and/or an amount per unit (a negative amount is a surcharge), on one component or on

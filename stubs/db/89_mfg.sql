@@ -129,7 +129,7 @@ CREATE OR REPLACE FUNCTION exact.fCheckFirstOperIsActive(p_oper bigint, p_lot bi
 -- exact.fGetNextOper: the operations with the lowest OrderNum above it in its lot, and for the last operation
 --   of a lot the first operations of the lots taking its output.
 CREATE OR REPLACE FUNCTION exact.fGetPrevOperInLot(p_oper bigint, p_lot bigint, p_ordernum integer)
-RETURNS TABLE (OperationDetailID integer, MfgLotID integer, LotNo citext, OrderNum integer, Status citext, OperationID integer, IsOptional integer)
+RETURNS TABLE (OperationDetailID integer, MfgLotID integer, LotNo citext, OrderNum integer, Status citext, OperationID integer, IsOptional boolean)
 LANGUAGE sql STABLE AS $$
   WITH cur AS (SELECT coalesce(p_lot, d.MfgLotID) AS MfgLotID, coalesce(p_ordernum, d.OrderNum) AS OrderNum
                FROM (SELECT 1) x LEFT JOIN OperationDetail d ON d.ID = p_oper)
@@ -139,7 +139,7 @@ LANGUAGE sql STABLE AS $$
   ORDER BY d.ID $$;
 
 CREATE OR REPLACE FUNCTION exact.fGetPrevOper(p_oper bigint, p_lot bigint, p_ordernum integer)
-RETURNS TABLE (OperationDetailID integer, MfgLotID integer, LotNo citext, OrderNum integer, Status citext, OperationID integer, IsOptional integer)
+RETURNS TABLE (OperationDetailID integer, MfgLotID integer, LotNo citext, OrderNum integer, Status citext, OperationID integer, IsOptional boolean)
 LANGUAGE sql STABLE AS $$
   WITH inlot AS (SELECT * FROM exact.fGetPrevOperInLot(p_oper, p_lot, p_ordernum)),
   cur AS (SELECT coalesce(p_lot, d.MfgLotID) AS MfgLotID FROM (SELECT 1) x LEFT JOIN OperationDetail d ON d.ID = p_oper)
@@ -152,7 +152,7 @@ LANGUAGE sql STABLE AS $$
     AND d.OrderNum = (SELECT max(o.OrderNum) FROM OperationDetail o WHERE o.MfgLotID = m.PrevMfgLotID) $$;
 
 CREATE OR REPLACE FUNCTION exact.fGetNextOper(p_oper bigint, p_lot bigint, p_ordernum integer)
-RETURNS TABLE (OperationDetailID integer, MfgLotID integer, LotNo citext, OrderNum integer, Status citext, OperationID integer, IsOptional integer)
+RETURNS TABLE (OperationDetailID integer, MfgLotID integer, LotNo citext, OrderNum integer, Status citext, OperationID integer, IsOptional boolean)
 LANGUAGE sql STABLE AS $$
   WITH cur AS (SELECT coalesce(p_lot, d.MfgLotID) AS MfgLotID, coalesce(p_ordernum, d.OrderNum) AS OrderNum
                FROM (SELECT 1) x LEFT JOIN OperationDetail d ON d.ID = p_oper),
