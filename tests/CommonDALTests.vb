@@ -22,6 +22,15 @@ Public Class CommonDALTests
         Assert.Equal("IN (1)", CommonDAL.InClauseList(Of Integer)(dt, "ID"))
     End Sub
 
+    ' The nearest folder up from the component's own that sets a scrap warehouse, or makes it controllable, decides.
+    <Fact>
+    Public Sub ProductConsumeRestrTakesTheNearestFolderUpFromTheComponentsOwnThatSetsIt()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder WHERE ID IN (501, 502, 503)")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, ParentID, SentToScrapWrhID, Controllable) VALUES (501, NULL, 9, 1), (502, 501, 4, 0), (503, 502, NULL, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, FolderID) VALUES ('CR1', 503)")
+        Assert.Equal({4, -1}, {CommonDAL.ProductConsumeRestr("Comp", "CR1", "W"), CommonDAL.ProductConsumeRestr("Comp", "CR1", "C")})
+    End Sub
+
     <Fact>
     Public Sub GetMaxIDCountsOnFromTheHighestNumberOfTheKind()
         db.Sql.ExecuteNonQuery("DELETE FROM Component")

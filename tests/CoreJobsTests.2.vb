@@ -145,6 +145,35 @@ Public Class CoreJobsMfgTests
         Assert.Equal({"A:5", "C:15"}, ds.Tables("MissTech").Rows.Cast(Of DataRow).Select(Function(r) $"{r("ComponentID")}:{CDbl(r("Qty"))}"))
     End Sub
 
+    ' An optional operation has no count of its own: it books the previous operation's good pieces less its own scrap.
+    <Fact>
+    Public Sub AnOptionalLastOperationBooksThePreviousOperationsPiecesLessItsScrap()
+        OneLot("InProc", "InProc")
+        Exec("INSERT INTO RouteDef (RouteID, MoveToWrhID, StoreAlways) VALUES (1, 3, 1)")
+        Exec("UPDATE OperationDetail SET RouteDefID = 1, Status = 'Close', IsOptional = CASE ID WHEN 12 THEN 1 ELSE 0 END")
+        Exec("INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, ScrapQty, EndTime) VALUES (1, 11, 9, 0, '2026-03-02 10:00'), (2, 12, 0, 1, '2026-03-04 15:30')")
+        Assert.True(CommonDAL.OperDetailPosting(Ledger.Load("Manufacturing", "OperDetail", 12)))
+        Assert.Equal({"PART:3:Manufac:8"}, Rows("SELECT l.EntityID, l.WarehouseMasterID, o.OperationCode, o.Qty FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID = l.LotMasterID"))
+    End Sub
+
+    ' An assembly counts only the department's receipts of the quality the customer needs (3 or better): 15 of the 20 bars.
+    <Fact>
+    Public Sub AnAssemblyCheckCountsOnlyTheDepartmentsReceiptsOfTheNeededQuality()
+        OneLot("InProc", "InProc")
+        Exec("INSERT INTO ComponentStructure (ID, ParentID, ChildID, Quantity) VALUES (1, 'PART', 'BAR', 2)")
+        Exec("INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, EndTime) VALUES (1, 11, 10, '2026-03-02 10:00')")
+        Exec("INSERT INTO InventoryOperations (ID, EntityType, EntityID, UnitCode, Status, Date, DepartmentID, OperationCode, Qty, SignQty, Quality) VALUES " &
+             "(901, 'Comp', 'BAR', 'pc', '1', '2026-01-05', 5, 'DeptRecv', 30, 30, 4), (902, 'Comp', 'BAR', 'pc', '1', '2026-01-05', 5, 'DeptRecv', 15, 15, 2)")
+        Dim department As Integer, missing As String = Nothing
+        CommonRes.GlobalSettings("GetAsmInvOnLast") = "1"
+        Try
+            Assert.False(CommonDAL.CheckAsmOperInventory(11, "A", department, missing))
+        Finally
+            CommonRes.GlobalSettings.Remove("GetAsmInvOnLast")
+        End Try
+        Assert.Equal("5 BAR", $"{department} {missing}")
+    End Sub
+
     ' The output of a lot's last operation, posted again, replaces the lot it made before and no other.
     <Fact>
     Public Sub TheLastOperationsOutputReplacesOnlyTheLotItMadeBefore()

@@ -2,6 +2,18 @@ Imports CustCommon
 Imports RKbaseCommon
 
 Partial Public Class LorrobexTests2
+    ' A certificate of a request line opens as a new document of the QC view, tied to the line.
+    <Fact>
+    Public Sub CreateCertificateOpensANewCertificateOfTheRequestLine()
+        LorrobexCommon.CreateCertificate(31)
+        Dim view = Windows.Forms.Application.OpenForms.OfType(Of RKbaseControlLib.frmView)().Single(Function(f) f.ViewName = "Certificate")
+        Try
+            Assert.Equal("QC 31", $"{view.ModuleName} {view.DS.SafeGet("Certificate", "WarehouseRequestDetailID", 0)}")
+        Finally
+            view.Close()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AMoveTicketGathersTheApprovedLotsPostsTheirContainerAndSendsThePartsToTheNextDepartment()
         db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader; DELETE FROM TimeCard; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgLot; DELETE FROM MfgOrder; DELETE FROM OperationDef; DELETE FROM WorkUnitGroups; DELETE FROM WorkUnits; DELETE FROM Component; DELETE FROM ComponentStructure")

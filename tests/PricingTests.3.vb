@@ -72,4 +72,29 @@ Public Class PricingTests3
         ' only the main production's line: 24 sold against 20 by the list
         Assert.Equal({"P1 Cust list 10 20 4 0.2 1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r("EntityID")} {r("PriceListName")} {r("PriceListUnitPrice")} {r("PriceListAmount")} {r("AmountDiff")} {Math.Round(CDbl(r("PctDiff")), 6)} {r("HasDiff")}"))
     End Sub
+
+    ' Prices taken from another list times the coefficient: a component on the grid gets the new price, one not on it
+    ' becomes a new line of the grid's list (the action's PriceListID parameter).
+    <Fact>
+    Public Sub ImportPricesFromAnotherListUpdatesTheGridsLinesAndAddsTheMissingOnesToItsList()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM PriceList2Component; DELETE FROM PriceListHeader")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description) VALUES ('P1', 'one'), ('P2', 'two'); INSERT INTO PriceListHeader (ID, Name, Currency) VALUES (2, 'source', 'BGN'), (4, 'target', 'BGN')")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceList2Component (ID, PriceListID, ComponentID, EntityType, Price, StartDate) VALUES (101, 2, 'P1', 'Comp', 12, '2026-01-01'), (102, 2, 'P2', 'Comp', 20, '2026-01-01'), (103, 4, 'P1', 'Comp', 10, '2026-01-01')")
+        Dim grid = db.Sql.LoadDataTable("SELECT PriceListID, ComponentID, CAST(NULL AS citext) AS Description, Price, StartDate, CAST('' AS citext) AS RowState, false AS KeepFuturePrices FROM PriceList2Component WHERE PriceListID = 4", False)
+        Dim data As New ActionData(grid.DefaultView)
+        data.Parameters.Add(New Parameter(Of Integer?) With {.Name = "PriceListID", .Value = 4})
+        UserAnswers.Answering(Sub() PriceHelper.ImportPrices(data),
+                              Sub(f)
+                                  Dim boxes = Editors(f).ToList()
+                                  boxes.OfType(Of Windows.Forms.DateTimePicker)().First().Value = #2026-03-01#
+                                  boxes.OfType(Of RKbaseControlLib.RKbaseLookup)().First().Text = "2"
+                                  boxes.OfType(Of Windows.Forms.TextBox)().First().Text = "1.5"
+                                  f.DialogResult = Windows.Forms.DialogResult.OK
+                              End Sub)
+        Assert.Equal({"4 P1  18 2026-03-01 Modified True", "4 P2 two 30 2026-03-01 Modified True"}, grid.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(v) If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString()))))))
+    End Sub
+
+    Private Shared Function Editors(c As Windows.Forms.Control) As IEnumerable(Of Windows.Forms.Control)
+        Return c.Controls.Cast(Of Windows.Forms.Control).SelectMany(Function(x) {x}.Concat(Editors(x)))
+    End Function
 End Class

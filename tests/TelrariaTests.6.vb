@@ -229,4 +229,16 @@ Partial Public Class TelrariaTests
         Assert.Equal("M1 W-1 Darvar 3 20 10 3 14 Active Main", String.Join(", ", dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ",
             {r("EntityID"), r("SupplierEntityCode"), r("SupplierID"), r("CostPerUnit"), r("CurrentInventory"), r("ConsumptionPerYear"), r("CurrentSO"), r("LeadTime"), r("StatusFlag1"), r("Warehouse")}))))
     End Sub
+
+    ' A sales order on cash terms is paid in cash without a bank account; on other terms by check on the order's bank account.
+    <Fact>
+    Public Sub CreatePaymentFromSOPaysInCashWhenTheOrdersTermsAreCash()
+        db.Sql.ExecuteNonQuery("DELETE FROM CustomerPayDetl; DELETE FROM CustomerPay; DELETE FROM SalesOrderHeader; DELETE FROM TermsOfPayCustomer")
+        db.Sql.ExecuteNonQuery("INSERT INTO TermsOfPayCustomer (TermsCode, PaymentType) VALUES ('CASH', 'cash'), ('BANK30', 'check')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID, PartnersID, CompanyID, CurrencyID, BankAccountID, TermsOfPayment) VALUES (71, 5, 1, 'BGN', 3, 'CASH'), (72, 5, 1, 'BGN', 3, 'BANK30')")
+        For Each id In {71, 72}
+            TelrariaCommon.CreatePaymentFromSO(Ledger.Load("OrderProcessing", "SalesOrder", id), 40, Day, 0)
+        Next
+        Assert.Equal("cash  5 71 40, check 3 5 72 40", Rows("SELECT p.PaymentType, p.BankAccountID, p.CustomerID, d.SalesOrderHeaderID, d.Amount FROM CustomerPay p JOIN CustomerPayDetl d ON d.CustomerPayID = p.CustomerPayID ORDER BY d.SalesOrderHeaderID"))
+    End Sub
 End Class
