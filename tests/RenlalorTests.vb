@@ -80,6 +80,24 @@ Public Class RenlalorTests
     End Sub
 
     <Fact>
+    Public Sub ReceiptPostingWithoutAWarehousePutsTheGoodsInTheDepartment()
+        ' A receipt with no warehouse, put in a department with inventory control: each non-material line becomes an approved PartnerRecv of the department.
+        db.Sql.ExecuteNonQuery("DELETE FROM ReceiptToRelease; DELETE FROM Receipt; DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM Departments WHERE DepartmentID=6")
+        db.Sql.ExecuteNonQuery("INSERT INTO Departments (DepartmentID, HasInventoryControl) VALUES (6, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO Receipt (ReceiptID, ReceiptType, DepartmentID, PutInDepartment, Date, Notes) VALUES (22, 'T', 6, 1, '2024-05-07', 'to the line')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ReceiptToRelease (ReceiptToReleaseID, ReceiptID, EntityType, EntityID, UnitCode, Qty, Rejected) VALUES " &
+            "(221, 22, 'Comp', 'S1', 'pc', 5, 0), (222, 22, 'Mats', 'M1', 'kg', 3, 0)")
+        Dim deleted As New DataTable()
+        For Each c In {"POReleaseID", "LotMasterID", "ReceiptToReleaseID", "Qty", "MfgLotID", "OperationDetailID", "SupplierInvoiceDetailID"}
+            deleted.Columns.Add(c)
+        Next
+        Call New RenlalorCommon().ReceiptPosting(Ledger.Load("Warehouse", "Receipt", 22), deleted)
+        Assert.Equal({"S1:pc:5:6:PartnerRecv:221:1:2024-05-07:to the line"},
+                     Look.Rows(db, "SELECT EntityID, UnitCode, Qty, DepartmentID, OperationCode, SourceID, Status, Date, Notes FROM InventoryOperations"))
+        Assert.Equal(0L, db.Sql.ExecuteScalar("SELECT COUNT(*) FROM WarehouseOperations"))
+    End Sub
+
+    <Fact>
     Public Sub ContainerPostingDrawsTheMaterialFromWhatTheLotsHeldThatDayAndStoresTheGoodParts()
         db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgLotAddComp; DELETE FROM MfgLot; DELETE FROM RouteDef WHERE RouteID=5")
         db.Sql.ExecuteNonQuery("DELETE FROM Component WHERE ID='RC-P'; DELETE FROM Materials WHERE MaterialCode='RC-M'")

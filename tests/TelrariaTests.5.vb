@@ -1,4 +1,5 @@
 Imports CustCommon
+Imports RKbaseCommon
 
 Partial Public Class TelrariaTests
 
@@ -49,5 +50,27 @@ Partial Public Class TelrariaTests
 
         Dim roles = TelrariaCommon.UserRolesReport(901)
         Assert.Equal({"BOSS=", "CLERK=Y"}, roles.Rows.Cast(Of DataRow).OrderBy(Function(x) x("Code").ToString()).Select(Function(x) x("Code") & "=" & x("[901]").ToString()).ToArray())
+    End Sub
+
+    ' ---- E. Ledger postings
+
+    <Fact>
+    Public Sub CashOrderCountingMirrorsAnOutgoingKaoPaymentIntoTheConsolidatingCompany()
+        ' For JALTETIA an outgoing KAO payment is also booked in the consolidating company: its KAO account credited, the client account debited.
+        db.Sql.ExecuteNonQuery("DELETE FROM CashOrder; UPDATE Company SET ConsolidationCompanyID = 2; INSERT INTO Company (CompanyID) VALUES (2)")
+        db.Sql.ExecuteNonQuery("INSERT INTO AccountMaster (AccountKey, Year, CompanyCode) VALUES ('412', @PARAM0, 2), ('498', @PARAM0, 2)", Day.Year)
+        db.Sql.ExecuteNonQuery("INSERT INTO CashOrder (ID, Date, Status, Type, PaymentType, CashAccKey, DepartmentID, CompanyID, IsKAOPayment) VALUES (83, @PARAM0, 'CLOSE', 'OUT', 'cash', '501', 4, 1, 1)", Day)
+        Dim client = CommonRes.CurrentClient
+        CommonRes.CurrentClient = New CommonRes.ClientInfo With {.Client = CType(AllClientsEnum.JALTETIA, CommonRes.RKBaseClients)}
+        Try
+            Dim ds = Doc("Accounting", "CashOrder", 83)
+            SetView(ds, {"ClientAccKey", "412", "ClientAmt", 30D, "ClientQty", 30D, "KAOAccKey", "498"})
+            Assert.True(TelrariaCommon.CashOrderCounting(ds))
+        Finally
+            CommonRes.CurrentClient = client
+        End Try
+        Assert.Equal({"1::C:501:30", "1::D:412:30", "2:KAO_Copy:C:498:30", "2:KAO_Copy:D:412:30"},
+                     Look.Rows(db, "SELECT h.CompanyCode, h.Reference, CASE WHEN d.DebitAmount <> 0 THEN 'D' ELSE 'C' END, d.AccountKey, coalesce(nullif(d.DebitAmount, 0), d.CreditAmount) " &
+                                   "FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID WHERE h.JournalCode = 'CashOrder' AND h.ReferenceID = 83 ORDER BY h.ID, d.ID"))
     End Sub
 End Class
