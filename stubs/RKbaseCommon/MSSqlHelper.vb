@@ -130,7 +130,7 @@ Namespace RKbaseCommon
             If v Is Nothing Then Return DBNull.Value
             If TypeOf v Is StringAsVarChar Then Return If(DirectCast(v, StringAsVarChar).Value, CObj(DBNull.Value))
             If TypeOf v Is [Enum] Then Return Convert.ToInt32(v)
-            ' SQL Server takes a Boolean as a bit, and bit columns are integer here.
+            ' SQL Server takes a Boolean as a bit; bit columns are integer here (the few boolean ones take 1/0 too).
             If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
             If TypeOf v Is Char Then Return v.ToString()
             If TypeOf v Is UInteger OrElse TypeOf v Is UShort Then Return Convert.ToInt64(v)
