@@ -64,17 +64,22 @@ Public Class RenlalorTests
         Assert.Equal("1 APPR 1,2 APPR 1", String.Join(",", db.Sql.LoadDataTable("SELECT SupplierInvoiceID || ' ' || SecurityStatus || ' ' || AcctApprovedBy FROM SupplierInvoiceMaster WHERE AcctApprovedOn IS NOT NULL ORDER BY 1", False).Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub
 
+    ''' <summary>Posts the receipt as the ERP does, no lines deleted.</summary>
+    Private Shared Sub PostReceipt(id As Integer)
+        Dim deleted As New DataTable()
+        For Each c In {"POReleaseID", "LotMasterID", "ReceiptToReleaseID", "Qty", "MfgLotID", "OperationDetailID", "SupplierInvoiceDetailID"}
+            deleted.Columns.Add(c)
+        Next
+        Call New RenlalorCommon().ReceiptPosting(Ledger.Load("Warehouse", "Receipt", id), deleted)
+    End Sub
+
     <Fact>
     Public Sub ReceiptPostingPutsEachEntityAndVendorLotInItsOwnLot()
         db.Sql.ExecuteNonQuery("DELETE FROM ReceiptToRelease; DELETE FROM Receipt; DELETE FROM WarehouseOperations; DELETE FROM LotMaster")
         db.Sql.ExecuteNonQuery("INSERT INTO Receipt (ReceiptID, ReceiptType, WarehouseMasterID, Date) VALUES (21, 'T', 3, '2024-05-06')")
         db.Sql.ExecuteNonQuery("INSERT INTO ReceiptToRelease (ReceiptToReleaseID, ReceiptID, EntityType, EntityID, Qty, VendorLotNo, LotNo, Rejected) VALUES " &
             "(211, 21, 'Comp', 'S1', 5, 'L-A', 'L-A', 0), (212, 21, 'Comp', 'S2', 2, 'L-B', 'L-B', 0), (213, 21, 'Comp', 'S1', 1, 'L-A', 'L-A', 0)")
-        Dim deleted As New DataTable()
-        For Each c In {"POReleaseID", "LotMasterID", "ReceiptToReleaseID", "Qty", "MfgLotID", "OperationDetailID", "SupplierInvoiceDetailID"}
-            deleted.Columns.Add(c)
-        Next
-        Call New RenlalorCommon().ReceiptPosting(Ledger.Load("Warehouse", "Receipt", 21), deleted)
+        PostReceipt(21)
         Assert.Equal({"211:L-A:S1:WHRecv:5", "212:L-B:S2:WHRecv:2", "213:L-A:S1:WHRecv:1"},
                      Look.Rows(db, "SELECT r.ReceiptToReleaseID, l.LotNo, l.EntityID, o.OperationCode, o.Qty FROM ReceiptToRelease r JOIN LotMaster l ON l.LotMasterID=r.LotMasterID JOIN WarehouseOperations o ON o.SourceID=r.ReceiptToReleaseID AND o.LotMasterID=l.LotMasterID ORDER BY 1"))
     End Sub
@@ -87,11 +92,7 @@ Public Class RenlalorTests
         db.Sql.ExecuteNonQuery("INSERT INTO Receipt (ReceiptID, ReceiptType, DepartmentID, PutInDepartment, Date, Notes) VALUES (22, 'T', 6, 1, '2024-05-07', 'to the line')")
         db.Sql.ExecuteNonQuery("INSERT INTO ReceiptToRelease (ReceiptToReleaseID, ReceiptID, EntityType, EntityID, UnitCode, Qty, Rejected) VALUES " &
             "(221, 22, 'Comp', 'S1', 'pc', 5, 0), (222, 22, 'Mats', 'M1', 'kg', 3, 0)")
-        Dim deleted As New DataTable()
-        For Each c In {"POReleaseID", "LotMasterID", "ReceiptToReleaseID", "Qty", "MfgLotID", "OperationDetailID", "SupplierInvoiceDetailID"}
-            deleted.Columns.Add(c)
-        Next
-        Call New RenlalorCommon().ReceiptPosting(Ledger.Load("Warehouse", "Receipt", 22), deleted)
+        PostReceipt(22)
         Assert.Equal({"S1:pc:5:6:PartnerRecv:221:1:2024-05-07:to the line"},
                      Look.Rows(db, "SELECT EntityID, UnitCode, Qty, DepartmentID, OperationCode, SourceID, Status, Date, Notes FROM InventoryOperations"))
         Assert.Equal(0L, db.Sql.ExecuteScalar("SELECT COUNT(*) FROM WarehouseOperations"))
