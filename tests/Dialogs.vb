@@ -26,7 +26,8 @@ Public Module Dialogs
         End Using
     End Sub
 
-    Private Function Controls(ByVal c As Control) As IEnumerable(Of Control)
+    ''' <summary>The control's controls and theirs, all the way down.</summary>
+    Friend Function Controls(ByVal c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Controls(x)))
     End Function
 End Module

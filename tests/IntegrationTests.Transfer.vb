@@ -125,7 +125,7 @@ Public Class TransferIntegrationTests
         Using answers As New DialogAnswers(file), t As New Timer With {.Interval = 50}
             AddHandler t.Tick, Sub()
                                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible).ToList()
-                                       Dim all = AllControls(f).ToList()
+                                       Dim all = Dialogs.Controls(f).ToList()
                                        If TypeOf f Is RKbaseControlLib.ParamPrompt Then
                                            Dim lookups = all.OfType(Of RKbaseControlLib.RKbaseLookup)().ToList()
                                            lookups(0).Text = "601"
@@ -146,10 +146,6 @@ Public Class TransferIntegrationTests
             Call New ExcelOrder().Import()
         End Using
         Return errors
-    End Function
-
-    Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x)))
     End Function
 
     <Fact>

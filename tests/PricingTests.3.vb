@@ -10,7 +10,11 @@ Public Class PricingTests3
     End Sub
 
     Private Function Rows(sql As String) As String()
-        Return db.Sql.LoadDataTable(sql, False).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(v) If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString()))))).ToArray()
+        Return Rows(db.Sql.LoadDataTable(sql, False))
+    End Function
+
+    Private Shared Function Rows(table As DataTable) As String()
+        Return table.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(v) If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString()))))).ToArray()
     End Function
 
     <Fact>
@@ -85,16 +89,12 @@ Public Class PricingTests3
         data.Parameters.Add(New Parameter(Of Integer?) With {.Name = "PriceListID", .Value = 4})
         UserAnswers.Answering(Sub() PriceHelper.ImportPrices(data),
                               Sub(f)
-                                  Dim boxes = Editors(f).ToList()
+                                  Dim boxes = Dialogs.Controls(f).ToList()
                                   boxes.OfType(Of Windows.Forms.DateTimePicker)().First().Value = #2026-03-01#
                                   boxes.OfType(Of RKbaseControlLib.RKbaseLookup)().First().Text = "2"
                                   boxes.OfType(Of Windows.Forms.TextBox)().First().Text = "1.5"
                                   f.DialogResult = Windows.Forms.DialogResult.OK
                               End Sub)
-        Assert.Equal({"4 P1  18 2026-03-01 Modified True", "4 P2 two 30 2026-03-01 Modified True"}, grid.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(v) If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), If(TypeOf v Is Decimal, CDbl(v).ToString(), v.ToString()))))))
+        Assert.Equal({"4 P1  18 2026-03-01 Modified True", "4 P2 two 30 2026-03-01 Modified True"}, Rows(grid))
     End Sub
-
-    Private Shared Function Editors(c As Windows.Forms.Control) As IEnumerable(Of Windows.Forms.Control)
-        Return c.Controls.Cast(Of Windows.Forms.Control).SelectMany(Function(x) {x}.Concat(Editors(x)))
-    End Function
 End Class

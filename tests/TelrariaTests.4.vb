@@ -14,9 +14,9 @@ Partial Public Class TelrariaTests
         Using answers As New DialogAnswers(path, DialogResult.Yes), t As New Timer With {.Interval = 50}
             AddHandler t.Tick, Sub()
                                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible).ToList()
-                                       Dim buttons = AllControls(f).OfType(Of Button)().ToList()
+                                       Dim buttons = Dialogs.Controls(f).OfType(Of Button)().ToList()
                                        If TypeOf f Is RKbaseControlLib.ParamPrompt Then
-                                           AllControls(f).OfType(Of DateTimePicker)().First().Value = month
+                                           Dialogs.Controls(f).OfType(Of DateTimePicker)().First().Value = month
                                            buttons.First(Function(b) b.Text = "OK").PerformClick()
                                        ElseIf TypeOf f Is RKbaseControlLib.frmImportExcel AndAlso Not picked Then
                                            picked = True
@@ -30,10 +30,6 @@ Partial Public Class TelrariaTests
             Assert.Contains("Бяха импортирани успешно", answers.Messages.Last())
         End Using
     End Sub
-
-    Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x)))
-    End Function
 
     <Fact>
     Public Sub ImportTERESPostsThePayrollAndReplacesItOnARerun()
