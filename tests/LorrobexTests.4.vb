@@ -14,6 +14,19 @@ Partial Public Class LorrobexTests2
         End Try
     End Sub
 
+    ' A standard material opens by its code: the BOM view on the material's row.
+    <Fact>
+    Public Sub ShowStandartMaterialOpensTheViewOnTheMaterialOfTheCode()
+        db.Sql.ExecuteNonQuery("DELETE FROM StandartMaterialMaster; INSERT INTO StandartMaterialMaster (ID, MaterialID, MaterialDescription) VALUES (1, 'ST-37', 'bar'), (2, 'ST-52', 'plate')")
+        LorrobexCommon.ShowStandartMaterial("ST-52")
+        Dim view = Windows.Forms.Application.OpenForms.OfType(Of RKbaseControlLib.frmView)().Single(Function(f) f.ViewName = "StandartMaterialMaster")
+        Try
+            Assert.Equal({"BOM 2 plate"}, view.DS.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) $"{view.ModuleName} {r("ID")} {r("MaterialDescription")}"))
+        Finally
+            view.Close()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AMoveTicketGathersTheApprovedLotsPostsTheirContainerAndSendsThePartsToTheNextDepartment()
         db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM FinalInspectionRun; DELETE FROM FinalInspectionHeader; DELETE FROM TimeCard; DELETE FROM OperationDetailToMatl; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgLot; DELETE FROM MfgOrder; DELETE FROM OperationDef; DELETE FROM WorkUnitGroups; DELETE FROM WorkUnits; DELETE FROM Component; DELETE FROM ComponentStructure")

@@ -2,6 +2,8 @@
 -- Only the columns the project's SQL uses. Written so that files naming the same table combine:
 -- CREATE TABLE IF NOT EXISTS with the key, then ADD COLUMN IF NOT EXISTS for the rest.
 
+CREATE TABLE IF NOT EXISTS CycleCount (ID integer PRIMARY KEY);
+
 CREATE TABLE IF NOT EXISTS DepartmentMOL ();
 ALTER TABLE DepartmentMOL
   ADD COLUMN IF NOT EXISTS DepartmentID integer,

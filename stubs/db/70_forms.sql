@@ -370,7 +370,9 @@ DELETE FROM FormTables WHERE (Module, Form) IN (('Manufacturing', 'MfgLot'), ('M
   ('Warehouse', 'WarehouseOperations'), ('Warehouse', 'WarehouseRequest'), ('Warehouse', 'Receipt'),
   ('OrderProcessing', 'SalesOrder'), ('OrderProcessing', 'PackingNote'), ('OrderProcessing', 'Invoice'),
   ('OrderProcessing', 'CreditDebitMemoNew'), ('OrderProcessing', 'CustomerPay'), ('Purchasing', 'SupplierInvoice'),
-  ('Purchasing', 'SupplierPayment'), ('Accounting', 'Protocol'), ('QC', 'Reject'), ('QC', 'Certificate'), ('DMS', 'ComponentOrder'));
+  ('Purchasing', 'SupplierPayment'), ('Accounting', 'Protocol'), ('QC', 'Reject'), ('QC', 'Certificate'), ('DMS', 'ComponentOrder'),
+  ('Purchasing', 'Receipt'), ('Warehouse', 'CycleCount'), ('Purchasing', 'POGoods'), ('OrderProcessing', 'BillOfLading'),
+  ('BOM', 'StandartMaterialMaster'), ('Manufacturing', 'FinalInspectionRun'), ('QC', 'FirstPiece'), ('Manufacturing', 'TimeCard'));
 
 INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, CounterField) VALUES
 -- A manufacturing lot: its orders with the run, the extra output components, the alternatives of its components
@@ -474,7 +476,19 @@ INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, Count
 ('QC', 'Certificate', 1, 'Certificate', 'SELECT * FROM Certificate WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
 -- A component order (stop of components) and the components it names.
 ('DMS', 'ComponentOrder', 1, 'ComponentOrder', 'SELECT * FROM ComponentOrder WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
-('DMS', 'ComponentOrder', 2, 'CompOrderRelatedComp', 'SELECT * FROM CompOrderRelatedComp WHERE ComponentOrderID = CAST(@PARAM0 AS integer) ORDER BY ID', 'ComponentOrderID', NULL);
+('DMS', 'ComponentOrder', 2, 'CompOrderRelatedComp', 'SELECT * FROM CompOrderRelatedComp WHERE ComponentOrderID = CAST(@PARAM0 AS integer) ORDER BY ID', 'ComponentOrderID', NULL),
+-- The documents the viewers (LorrobexCommon.Show...) open, one row each; a standard material is opened by its
+-- MaterialID, which the view turns into its ID.
+('Warehouse', 'CycleCount', 1, 'CycleCount', 'SELECT * FROM CycleCount WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('Purchasing', 'POGoods', 1, 'POHeader', 'SELECT * FROM POHeader WHERE POHeaderID = CAST(@PARAM0 AS integer)', 'POHeaderID', NULL),
+('OrderProcessing', 'BillOfLading', 1, 'BillOfLading', 'SELECT * FROM BillOfLading WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('BOM', 'StandartMaterialMaster', 1, 'StandartMaterialMaster', 'SELECT * FROM StandartMaterialMaster WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('Manufacturing', 'FinalInspectionRun', 1, 'FinalInspectionRun', 'SELECT * FROM FinalInspectionRun WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('QC', 'FirstPiece', 1, 'FirstPieceInspectionHeader', 'SELECT * FROM FirstPieceInspectionHeader WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL),
+('Manufacturing', 'TimeCard', 1, 'TimeCard', 'SELECT * FROM TimeCard WHERE ID = CAST(@PARAM0 AS integer)', 'ID', NULL);
+-- Purchasing's receipt view is laid out as the warehouse's.
+INSERT INTO FormTables SELECT 'Purchasing', Form, Ord, TableName, SelectSql, KeyField, CounterField, ParentTable, ParentKey
+FROM FormTables WHERE Module = 'Warehouse' AND Form = 'Receipt';
 -- Tables whose rows belong to a row of another table of the form (a relation ParentTableToTableName).
 UPDATE FormTables SET ParentTable = 'SalesOrderDetail', ParentKey = 'SalesOrderDetailID'
 WHERE Module = 'OrderProcessing' AND Form = 'SalesOrder' AND TableName = 'SalesOrderRelease';
