@@ -155,4 +155,15 @@ Public Class AlrenorTests2
         Assert.Equal("FOIL", insufficient)
         Assert.Equal({"901:BOX:-2:50:3:1", "902:BOX:-1:50:3:0", "904:FOIL:-4:50:3:1"}, Look.Rows(db, "SELECT SourceOperID, EntityID, SignQty, OperationDetailID, ContainerID, s.Closed FROM InventoryOperations o JOIN (SELECT ID AS SID, Closed FROM InventoryOperations) s ON s.SID=o.SourceOperID WHERE OperationCode='ManufacUsed' ORDER BY 1"))
     End Sub
+    <Fact>
+    Public Sub TheOperationsUnderWayShareAMaterialByWhatTheirLotsNeedOfItAndSayWhatTheyUsed()
+        db.Sql.ExecuteNonQuery("DELETE FROM ComponentStructure; DELETE FROM OperationDetail; DELETE FROM MfgLot; DELETE FROM InventoryOperations")
+        Attrs("GP", "LOT_CODE", "G")
+        Attrs("GB", "MATERIAL", "M1")
+        ' A piece of GP takes 2 blanks GB of M1 (3 at most); operation 11 used 5 of M1 and gave 1 back.
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentStructure (ParentID, ChildID, Quantity, MaxQuantity) VALUES ('GP', 'GB', 2, 3); INSERT INTO MfgLot (MfgLotID, ComponentFinish) VALUES (1, 'GP'), (2, 'GP');
+            INSERT INTO OperationDetail (ID, MfgLotID, Status, ProcessQty) VALUES (11, 1, 'Ready', 10), (12, 2, 'Started', 30), (13, 2, 'Done', 30);
+            INSERT INTO InventoryOperations (EntityID, OperationCode, OperationDetailID, SignQty) VALUES ('M1', 'ManufacUsed', 11, -5), ('M1', 'ManufacComp', 11, 1)")
+        Assert.Equal({"11:0.25:4:30", "12:0.75:0:90"}, AlrenorCommon.GetCurrentMfgOperationsForMaterial("M1").Select(Function(kv) kv.Key & ":" & String.Join(":", kv.Value)))
+    End Sub
 End Class

@@ -10,16 +10,19 @@ Public Class LorrobexTests3
     End Sub
 
     <Fact>
-    Public Sub ATransferWarnsTheRequesterToAcceptTheNewLotInTheTargetWarehouse()
-        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM WarehouseMaster WHERE WarehouseMasterID IN (5, 6); DELETE FROM Warnings")
+    Public Sub ATransferWarnsTheRequesterToAcceptTheNewLotInTheTargetWarehouseNamingTheSalesOrderItWasMadeFor()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM WarehouseMaster WHERE WarehouseMasterID IN (5, 6); DELETE FROM Warnings; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgOrder2Release")
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (5, 'Main'), (6, 'Shop')")
-        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, LotNo, EntityType, EntityID, WarehouseMasterID) VALUES (701, 'L7', 'Comp', 'P1', 5)")
+        ' The lot was made by manufacturing lot 3, whose order makes release 8-1-1.
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, LotNo, EntityType, EntityID, WarehouseMasterID, MfgLotID) VALUES (701, 'L7', 'Comp', 'P1', 5, 3)")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgOrder2MfgLot (MfgOrderID, MfgLotID) VALUES (300, 3); INSERT INTO MfgOrder2Release (MfgOrderID, SalesOrderReleaseID) VALUES (300, '8-1-1')")
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty) VALUES (701, 'Recv', 10, 10)")
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, WarehouseMasterID, NewWarehouseMasterID, GivenBy, RequestFrom) VALUES (13, 'T', '2024-05-02', 5, 6, 1, '2')")
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty, LotMasterID) VALUES (131, 13, 'Comp', 'P1', 10, 701)")
         Assert.True(New LorrobexCommon().WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 13)))
         Assert.Equal({"2:L7:6"}, Look.Rows(db, "SELECT w.EmplID, l.LotNo, l.WarehouseMasterID FROM Warnings w JOIN LotMaster l ON CAST(l.LotMasterID AS text)=w.Params"))
         Assert.Contains("склад Shop", CStr(db.Sql.ExecuteScalar("SELECT Text FROM Warnings")))
+        Assert.EndsWith(" 8-1-1.", CStr(db.Sql.ExecuteScalar("SELECT Text FROM Warnings")))
     End Sub
 
 End Class

@@ -52,7 +52,7 @@ Public Class LotsTests
     End Sub
 
     <Fact>
-    Public Sub ADepartmentReceiptFromAWarehouseOperationClosesWhenUsedUp()
+    Public Sub ADepartmentReceiptFromAWarehouseOperationClosesWhenUsedUpAndKeepsWhatWasLeftOnEachDay()
         Dim lotID = NewLot("FREE", 0)
         Dim op As New WHOperation() With {.LotMasterID = lotID, .Qty = 8, .OperDate = New Date(2024, 5, 2)}
         Dim recv = LotHelper.CreateInvOperFromWHOper(op, "DeptRecv", 300, 55, "1")
@@ -65,6 +65,7 @@ Public Class LotsTests
         db.Sql.ExecuteNonQuery("UPDATE InventoryOperations SET SignQty=-Qty WHERE ID=@PARAM0", used)
         Assert.Equal(3.0, LotHelper.GetInvOperAvailableQty2(recv))
         Assert.Equal(8.0, LotHelper.GetInvOperAvailableQty(recv, used))
+        Assert.Equal({0.0, 8.0, 3.0}, {LotHelper.GetInvOperAvailableQty(recv, #5/1/2024#), LotHelper.GetInvOperAvailableQty(recv, #5/2/2024#), LotHelper.GetInvOperAvailableQty(recv, #5/3/2024#)})
         LotHelper.SetInvOperClosedStatus(recv)
         Assert.Equal(0, CommonRes.GetInt(db.Sql.ExecuteScalar("SELECT Closed FROM InventoryOperations WHERE ID=@PARAM0", recv)))
         db.Sql.ExecuteNonQuery("UPDATE InventoryOperations SET Qty=8, SignQty=-8 WHERE ID=@PARAM0", used)

@@ -58,8 +58,8 @@ Partial Public Class TelrariaTests
                      Rows("SELECT AttrKey, AmountBal FROM GLYearEntity WHERE AccountKey = '501' AND Date = @PARAM0 ORDER BY 1", Day.AddDays(5)))
     End Sub
 
-    <Fact>
-    Public Sub WrhInventCompareValuesTheStockInWarehousesDepartmentsAndProductionAtTheAccountsAverage()
+    <Theory, InlineData(CommonRes.RKBaseClients.None), InlineData(CommonRes.RKBaseClients.Dalraren)>
+    Public Sub WrhInventCompareValuesTheStockInWarehousesDepartmentsAndProductionAtTheAccountsAverage(client As CommonRes.RKBaseClients)
         db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ComponentFolderAccKeys; DELETE FROM LotMaster; DELETE FROM WarehouseOperations; DELETE FROM InventoryOperations; DELETE FROM MfgLot")
         db.Sql.ExecuteNonQuery("INSERT INTO ComponentFolder (ID, Name) VALUES (1, 'Goods'); INSERT INTO ComponentFolderAccKeys (ComponentFolderID, CompanyID, MaterialsAccKey) VALUES (1, 1, '302');
             INSERT INTO Component (ID, Description, FolderID) VALUES ('P1', 'Steel', 1), ('P2', 'Idle', 1); INSERT INTO LotMaster (LotMasterID, EntityID, EntityType) VALUES (1, 'P1', 'Comp');
@@ -71,7 +71,14 @@ Partial Public Class TelrariaTests
         j.AddDetail("D", "302", 150, 15, "", 0, "P1")
         j.AddDetail("C", "401", 150, 0)
         j.Save()
-        Dim dt = TelrariaCommon.WrhInventCompare(Day, "Comp", 1, False, Nothing)
+        ' Dalraren takes the stock from exact.fInventoryRepSum3, the others from exact.procInventoryRepByDateSum2.
+        Dim host = CommonRes.CurrentClient, dt As DataTable
+        CommonRes.CurrentClient = New CommonRes.ClientInfo With {.Client = client}
+        Try
+            dt = TelrariaCommon.WrhInventCompare(Day, "Comp", 1, False, Nothing)
+        Finally
+            CommonRes.CurrentClient = host
+        End Try
         Assert.Equal("P1 10 3 2 302 150 15 150", String.Join(", ", dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ",
             {r("EntityID"), CDbl(r("EndQty")), CDbl(r("EndQtyDept")), CDbl(r("QtyInProc")), r("AccID"), r("AccAmount"), r("AccSaldo"), r("AccAmount2")}))))
     End Sub

@@ -213,6 +213,7 @@ ALTER TABLE ComponentStructure
   ADD COLUMN IF NOT EXISTS Serial integer,
   ADD COLUMN IF NOT EXISTS IsOption integer,
   ADD COLUMN IF NOT EXISTS Quantity numeric,
+  ADD COLUMN IF NOT EXISTS MaxQuantity numeric,
   ADD COLUMN IF NOT EXISTS AddPrice numeric,
   ADD COLUMN IF NOT EXISTS Quantity_FormulaID integer,
   ADD COLUMN IF NOT EXISTS Compatibility_FormulaID integer;

@@ -22,14 +22,17 @@ CREATE OR REPLACE FUNCTION exact.fGetSIBalQty(p_detail integer) RETURNS numeric 
   FROM SupplierInvoiceDetail d WHERE d.SupplierInvoiceDetailID = p_detail $$;
 
 -- exact.fGetComponentTreeGrouped(component, qty): every component of the structure tree under the component
--- (itself included), once each, with the quantity needed in all for qty of the top and its lowest level.
-CREATE OR REPLACE FUNCTION exact.fGetComponentTreeGrouped(p_comp text, p_qty numeric)
-RETURNS TABLE (ComponentID citext, Qty numeric, Level integer) LANGUAGE sql STABLE AS $$
-  WITH RECURSIVE t(ComponentID, Qty, Level) AS (
-    SELECT p_comp::citext, p_qty, 0
+-- (itself included), once each, with the quantity needed in all for qty of the top, the most it may take (the
+-- lines' MaxQuantity where set) and its lowest level.
+DROP FUNCTION IF EXISTS exact.fGetComponentTreeGrouped(text, numeric);
+CREATE FUNCTION exact.fGetComponentTreeGrouped(p_comp text, p_qty numeric)
+RETURNS TABLE (ComponentID citext, Qty numeric, QtyMax numeric, Level integer) LANGUAGE sql STABLE AS $$
+  WITH RECURSIVE t(ComponentID, Qty, QtyMax, Level) AS (
+    SELECT p_comp::citext, p_qty, p_qty, 0
     UNION ALL
-    SELECT s.ChildID, t.Qty * coalesce(s.Quantity, 1), t.Level + 1 FROM t JOIN ComponentStructure s ON s.ParentID = t.ComponentID)
-  SELECT ComponentID, sum(Qty), min(Level) FROM t GROUP BY ComponentID $$;
+    SELECT s.ChildID, t.Qty * coalesce(s.Quantity, 1), t.QtyMax * coalesce(s.MaxQuantity, s.Quantity, 1), t.Level + 1
+    FROM t JOIN ComponentStructure s ON s.ParentID = t.ComponentID)
+  SELECT ComponentID, sum(Qty), sum(QtyMax), min(Level) FROM t GROUP BY ComponentID $$;
 
 -- exact.fGetProductCategoryCode(component): the Code of the product category set on the component's folder or
 -- the nearest folder above it.

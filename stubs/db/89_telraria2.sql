@@ -326,3 +326,10 @@ CREATE OR REPLACE FUNCTION exact.fEntitySalesUnitPrice(p_id text, p_from timesta
 CREATE OR REPLACE FUNCTION exact.fGetQtyOnHandAllDepartments(p_id text, p_type text, p_dept integer) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT coalesce(sum(SignQty), 0) FROM InventoryOperations
   WHERE EntityID = p_id AND coalesce(EntityType, 'Comp') = p_type AND (p_dept IS NULL OR DepartmentID = p_dept) $$;
+
+-- exact.fInventoryRepSum3(date, folder, entity type): the stock of each entity of the type in the folder, in the
+-- warehouses and in the departments, at the end of the date, as exact.procInventoryRepByDateSum2 gives it.
+CREATE OR REPLACE FUNCTION exact.fInventoryRepSum3(p_date timestamp, p_folder integer, p_type text)
+RETURNS TABLE (EntityID citext, EntityType citext, Description citext, UnitCode citext, EndQty numeric, EndQtyDept numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT * FROM exact.procInventoryRepByDateSum2(p_date, p_folder, p_type) $$;
