@@ -105,7 +105,9 @@ Module Program
             Dim ps = m.GetParameters().Where(Function(p) given(p) Is Nothing).ToArray()
             Dim rest = ps.LastOrDefault(Function(p) p.IsDefined(GetType(ParamArrayAttribute), False))
             If ps.Count(Function(p) Not p.IsOptional AndAlso p IsNot rest AndAlso Not fillable(p)) > args.Length OrElse (rest Is Nothing AndAlso ps.Length < args.Length) Then Continue For
-            Dim values = m.GetParameters().Select(Function(p) As Object
+            Dim values As Object()
+            Try
+                values = m.GetParameters().Select(Function(p) As Object
                                                       Dim i = Array.IndexOf(ps, p)
                                                       If given(p) IsNot Nothing Then Return given(p)
                                                       If p Is rest Then
@@ -118,6 +120,9 @@ Module Program
                                                       If i >= args.Length AndAlso fillable(p) AndAlso Not p.IsOptional Then Return Activator.CreateInstance(p.ParameterType)
                                                       Return If(i < args.Length, Arg(args(i), p.ParameterType), Type.Missing)
                                                   End Function).ToArray()
+            Catch ex As FormatException
+                Continue For ' the arguments are for another overload (a date where this one takes a number)
+            End Try
             Dim target = If(m.IsStatic, Nothing, Activator.CreateInstance(t))
             If target IsNot Nothing Then
                 For Each prop In {"Connection", "Transaction"}
@@ -168,7 +173,7 @@ Module Program
             Next
         ElseIf TypeOf result Is Collections.IDictionary Then
             For Each e As Collections.DictionaryEntry In CType(result, Collections.IDictionary)
-                Console.WriteLine("{0}{1}{2}", e.Key, vbTab, e.Value)
+                Console.WriteLine("{0}{1}{2}", e.Key, vbTab, If(TypeOf e.Value Is Array, String.Join(vbTab, CType(e.Value, Array).Cast(Of Object)), e.Value))
             Next
         ElseIf TypeOf result Is DataTable Then
             Dim dt = CType(result, DataTable)
