@@ -40,4 +40,34 @@ Public Class PricingTests2
         Assert.Equal(Tuple.Create(0.0, "Нулево количество във фактурата"), PriceHelper.CalculateSupplierInvoiceDetailUnitCost(db.Sql, 14, False, False, Nothing))
         Assert.Equal(0.0, PriceHelper.CalculateSupplierInvoiceDetailUnitCost(db.Sql, 99, False, False, Nothing).Item1)
     End Sub
+
+    ' A1 bought 10 at 10 BGN in January and 30 at 6 EUR (rate 2, with 30 EUR transport) in February; the rejected
+    ' invoice after them counts for nothing. A profile with the one price source asked prices it on 1 March.
+    Private Function PurchasePrice(source As String, Optional months As Integer? = Nothing) As Price
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM Partners; DELETE FROM SupplierInvoiceMaster; DELETE FROM SupplierInvoiceDetail; DELETE FROM CustomsEntryDetail; DELETE FROM AddExpSupplInv; DELETE FROM CurrencyRates; DELETE FROM PriceProfile; DELETE FROM PriceProfileDetail; DELETE FROM PriceProfile2PriceList")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, UnitCode) VALUES ('A1', 'бр'); INSERT INTO Partners (PartnersID, PartnerName) VALUES (5, 'Supplier'); INSERT INTO CurrencyRates (CurrencyID, Date, Rate, RateSell) VALUES ('EUR', '2026-02-27', 2.4, 2.5)")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, InvoiceType, InvoiceDate, SupplierID, CompanyID, CurrencyID, CurrencyRate, SecurityStatus) VALUES (1, 'I', '2026-01-10', 5, 1, 'BGN', 1, 'APPROVED'), (2, 'I', '2026-02-20', 5, 1, 'EUR', 2, 'APPROVED'), (3, 'I', '2026-02-25', 5, 1, 'BGN', 1, 'REJECTED')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, SupplierInvoiceID, EntityID, EntityType, Qty, UnitPrice, IsTransport) VALUES (11, 1, 'A1', 'Comp', 10, 10, 0), (21, 2, 'A1', 'Comp', 30, 6, 0), (22, 2, NULL, 'Mats', 1, 30, 1), (31, 3, 'A1', 'Comp', 1, 100, 0)")
+        db.Sql.ExecuteNonQuery("INSERT INTO PriceProfile (ID, Name) VALUES (1, 'Purchases'); INSERT INTO PriceProfile2PriceList (PriceProfileID, Serial, SourceType, ParameterF) VALUES (1, 1, @PARAM0, @PARAM1)", source, months)
+        Return PriceHelper.FindSalePrice(db.Sql, 1, Nothing, Nothing, "A1", "BGN", #2026-03-01#, 1, Nothing, 1)
+    End Function
+
+    <Fact>
+    Public Sub SalePriceFromTheLastPurchaseIsTheLatestInvoicesUnitPriceInLeva()
+        Dim price = PurchasePrice("LASTPURCHASEPRICE")
+        Assert.Equal(12D, price.PriceValue.Value)
+        Assert.StartsWith("Фактура 2 от ", price.Notes)
+    End Sub
+
+    <Fact>
+    Public Sub SalePriceFromThePurchasesOfThePastMonthsIsTheirAveragePriceWeightedByQuantity()
+        ' (10 * 10 + 30 * 12) / 40
+        Assert.Equal(11.5D, PurchasePrice("PURCHASEPRICEPERIOD", 2).PriceValue.Value)
+    End Sub
+
+    <Fact>
+    Public Sub SalePriceFromTheLastDeliveryIsItsLandedUnitCostAtTheInvoicesRateOrTheSellRateOfTheDay()
+        ' 6 EUR and the transport's 30 EUR over 30 pieces at the invoice's 2, or at the sell rate 2.5
+        Assert.Equal({14D, 17.5D}, {PurchasePrice("LASTDELIVEREDVALUE").PriceValue.Value, PurchasePrice("LASTDELIVEREDVALUECUR").PriceValue.Value})
+    End Sub
 End Class

@@ -377,3 +377,51 @@ RETURNS integer LANGUAGE sql IMMUTABLE AS $$
 -- The sales-against-price-list comparison (TelrariaReports.SalesComparePriceListPrice) lists an invoice line's
 -- description.
 ALTER TABLE InvoiceDetail ADD COLUMN IF NOT EXISTS EntityDesc citext;
+
+-- exact.fLastPricePaidToDate(component, date, company): the last price paid for the component up to the date: the
+-- line of the latest supplier invoice (type I, not rejected, of the company when one is given) dated on or before
+-- it, its unit price in BGN at the invoice's rate.
+CREATE OR REPLACE FUNCTION exact.fLastPricePaidToDate(p_comp text, p_date timestamp, p_company integer)
+RETURNS TABLE (SupplierInvoiceID integer, SupplierInvoiceDetailID integer, InvoiceDate timestamp, UnitPrice numeric,
+  CurrencyID citext, UnitPriceBGN numeric) LANGUAGE sql STABLE AS $$
+  SELECT m.SupplierInvoiceID, d.SupplierInvoiceDetailID, m.InvoiceDate, d.UnitPrice, m.CurrencyID, d.UnitPrice * coalesce(m.CurrencyRate, 1)
+  FROM SupplierInvoiceMaster m JOIN SupplierInvoiceDetail d ON d.SupplierInvoiceID = m.SupplierInvoiceID
+  WHERE d.EntityID = p_comp AND coalesce(m.InvoiceType, 'I') = 'I' AND coalesce(m.SecurityStatus, '') <> 'REJECTED'
+    AND m.InvoiceDate < p_date::date + 1 AND (p_company IS NULL OR m.CompanyID = p_company)
+  ORDER BY m.InvoiceDate DESC, m.SupplierInvoiceID DESC, d.SupplierInvoiceDetailID DESC
+  LIMIT 1 $$;
+
+-- exact.fAvgPurchasePricePeriod(component, from, to, company): the weighted average price in BGN at which the
+-- component was bought over the period: its lines on the supplier invoices (type I, not rejected, of the company
+-- when one is given) dated in it, their amount at the invoice's rate over their quantity.
+CREATE OR REPLACE FUNCTION exact.fAvgPurchasePricePeriod(p_comp text, p_from timestamp, p_to timestamp, p_company integer)
+RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(d.Qty * d.UnitPrice * coalesce(m.CurrencyRate, 1)) / nullif(sum(d.Qty), 0)
+  FROM SupplierInvoiceMaster m JOIN SupplierInvoiceDetail d ON d.SupplierInvoiceID = m.SupplierInvoiceID
+  WHERE d.EntityID = p_comp AND coalesce(m.InvoiceType, 'I') = 'I' AND coalesce(m.SecurityStatus, '') <> 'REJECTED'
+    AND m.InvoiceDate >= p_from::date AND m.InvoiceDate < p_to::date + 1 AND (p_company IS NULL OR m.CompanyID = p_company) $$;
+
+-- dbo.SupplierInvoiceDetailUnitCost(line, with VAT, same invoice's services by type, rate date): the landed unit
+-- cost in BGN of a supplier invoice line, as PriceHelper.CalculateSupplierInvoiceDetailUnitCost computes it: its
+-- unit price at the invoice's rate (the sell rate on the date when one is given), its customs (and customs VAT)
+-- a piece, and its share (its amount over the goods' amount; none for a service line) of the extra invoices and
+-- the invoice's other service lines, over its quantity. No line or no quantity: 0.
+CREATE OR REPLACE FUNCTION dbo.SupplierInvoiceDetailUnitCost(p_detail integer, p_vat integer, p_by_type integer, p_rate_date timestamp)
+RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce((
+    SELECT d.UnitPrice * r.cr + coalesce(ce.CustomAmount / ce.Qty, 0) + CASE WHEN p_vat = 1 THEN coalesce(ce.VATAmount / ce.Qty, 0) ELSE 0 END
+           + (x.it + x.servs * r.cr) * CASE WHEN d.EntityType = 'Mats' THEN 0 WHEN x.gt > 0 THEN d.Qty * d.UnitPrice / x.gt ELSE 1 END / d.Qty
+    FROM SupplierInvoiceDetail d JOIN SupplierInvoiceMaster m ON m.SupplierInvoiceID = d.SupplierInvoiceID
+    CROSS JOIN LATERAL (SELECT coalesce(CASE WHEN p_rate_date IS NULL THEN coalesce(m.CurrencyRate, 1)
+                                             ELSE exact.fGetCurencyRateSell(m.CurrencyID, p_rate_date) END, 0) AS cr) r
+    LEFT JOIN LATERAL (SELECT c.* FROM CustomsEntryDetail c WHERE c.InvoiceDetailID = d.SupplierInvoiceDetailID LIMIT 1) ce ON true
+    CROSS JOIN LATERAL (SELECT
+      coalesce((SELECT sum(o.Qty * o.UnitPrice) FROM SupplierInvoiceDetail o WHERE o.SupplierInvoiceID = d.SupplierInvoiceID
+                AND o.SupplierInvoiceDetailID <> d.SupplierInvoiceDetailID
+                AND CASE WHEN p_by_type = 1 THEN o.EntityType = 'Mats' AND d.EntityType <> 'Mats' ELSE coalesce(o.IsTransport, 0) = 1 END), 0) AS servs,
+      coalesce((SELECT sum(o.Qty * o.UnitPrice) FROM SupplierInvoiceDetail o WHERE o.SupplierInvoiceID = d.SupplierInvoiceID
+                AND CASE WHEN p_by_type = 1 THEN o.EntityType IN ('Comp', 'Matl') ELSE coalesce(o.IsTransport, 0) = 0 END), 0) AS gt,
+      coalesce((SELECT sum(CASE WHEN p_vat = 1 THEN (e.InvAmtPlusDisc + e.VATAmt) * coalesce(e.CurrencyRate, 0) ELSE a.Amount END)
+                FROM AddExpSupplInv a JOIN SupplierInvoiceMaster e ON e.SupplierInvoiceID = a.AddExpInvoiceID
+                WHERE a.MainInvoiceID = d.SupplierInvoiceID), 0) AS it) x
+    WHERE d.SupplierInvoiceDetailID = p_detail AND p_detail > 0 AND coalesce(d.Qty, 0) <> 0), 0) $$;
