@@ -13,6 +13,36 @@ Partial Public Class CoreJobsTests
     End Sub
 
     <Fact>
+    Public Sub AFolderWithoutIncompleteComponentsLeavesOutThoseLackingAValueTheirClassAsksFor()
+        Exec("DELETE FROM ComponentAttr; DELETE FROM Component")
+        Exec("INSERT INTO Component (ID, FolderID, ClassID) VALUES ('BOLT', 9, NULL), ('B1', 4, 'BOLT'), ('B2', 4, 'BOLT'), ('N1', 4, NULL)")
+        Exec("INSERT INTO ComponentAttr (ComponentID, AttrID, Value) VALUES ('BOLT', 'DIA', NULL), ('BOLT', 'LEN', NULL), ('B1', 'DIA', '8'), ('B1', 'LEN', '40'), ('B2', 'DIA', '8'), ('B2', 'LEN', '')")
+        Assert.Equal({"B1", "N1"}, CommonDAL.GetComponentsInFolder(4, Incomplete:=False).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ID"))).OrderBy(Function(i) i))
+    End Sub
+
+    <Fact>
+    Public Sub FolderAttributesAreTheValuesTheComponentsOfEitherFolderCarry()
+        Exec("DELETE FROM ComponentAttr; DELETE FROM Component; DELETE FROM Attributes WHERE ID IN ('DIA', 'LEN')")
+        Exec("INSERT INTO Attributes (ID, Name) VALUES ('DIA', 'Diameter'), ('LEN', 'Length')")
+        Exec("INSERT INTO Component (ID, FolderID) VALUES ('B1', 4), ('B2', 4), ('W1', 5), ('X1', 6)")
+        Exec("INSERT INTO ComponentAttr (ComponentID, AttrID, Value) VALUES ('B1', 'DIA', '8'), ('B2', 'DIA', '8'), ('B1', 'LEN', '40'), ('W1', 'DIA', '10'), ('X1', 'DIA', '12')")
+        Dim dt = CommonDAL.GetFolderAttributes(4, 5).Tables.Cast(Of DataTable).Single()
+        Assert.Equal({"4 DIA Diameter 8", "4 LEN Length 40", "5 DIA Diameter 10"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
+    End Sub
+
+    ' Groups (Type 3) are looked into at any depth; a component of another type is not.
+    <Fact>
+    Public Sub ChildComponentAttributesAreThoseOfTheComponentsInItsGroups()
+        Exec("DELETE FROM ComponentAttr; DELETE FROM ComponentStructure; DELETE FROM Component")
+        Exec("INSERT INTO Component (ID, Type) VALUES ('KIT', 3), ('G1', 3), ('G2', 3), ('S6', 0), ('S8', 0), ('P9', 0), ('SET', 1), ('P7', 0)")
+        Exec("INSERT INTO ComponentStructure (ID, ParentID, ChildID) VALUES (1, 'KIT', 'G1'), (2, 'G1', 'G2'), (3, 'G2', 'S6'), (4, 'G1', 'S8'), (5, 'KIT', 'P9'), (6, 'KIT', 'SET'), (7, 'SET', 'P7')")
+        Exec("INSERT INTO ComponentAttr (ComponentID, AttrID, Value) VALUES ('S6', 'DIA', '6'), ('S8', 'DIA', '8'), ('S8', 'LEN', '20'), ('P9', 'DIA', '8'), ('P7', 'DIA', '7')")
+        Dim dt As New DataTable()
+        CommonDAL.GetChildComponentAttributes(dt, "KIT")
+        Assert.Equal({"DIA 6", "DIA 8", "LEN 20"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r("AttrID") & " " & r("Value")).OrderBy(Function(v) v))
+    End Sub
+
+    <Fact>
     Public Sub ProductGroupAndCategoryComeFromTheNearestFolderThatSetsThem()
         Exec("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM Materials; DELETE FROM MaterialFolders")
         Exec("INSERT INTO ComponentFolder (ID, ParentID, ProductGroupID, ProductCategoryID) VALUES (1, NULL, 7, 2), (2, 1, NULL, 3), (3, 2, NULL, NULL)")
@@ -188,5 +218,16 @@ Partial Public Class CoreJobsTests
         Assert.Contains(">Zinc<", xml)
         Assert.Contains(">30<", xml)
         Assert.DoesNotContain(">Cut<", xml)
+    End Sub
+
+    ' A started operation with set-up: running while a time card other than the set-up's is open, else as its
+    ' latest first-piece inspection stands.
+    <Fact>
+    Public Sub AStartedOperationsStatusFollowsItsSetUpInspectionAndItsOpenTimeCards()
+        Exec("DELETE FROM FirstPieceInspectionHeader; DELETE FROM TimeCard; DELETE FROM OperationDetail")
+        Exec("INSERT INTO OperationDetail (ID, Status, EstSetupMin) VALUES (71, 'Started', 30), (72, 'Started', 30), (73, 'Started', 30)")
+        Exec("INSERT INTO TimeCard (ID, OperationDetailID, StartTime, EndTime) VALUES (81, 71, '2026-03-02 07:00', NULL), (82, 72, '2026-03-02 07:00', '2026-03-02 07:30'), (83, 72, '2026-03-02 08:00', NULL), (84, 73, '2026-03-02 07:00', '2026-03-02 07:30')")
+        Exec("INSERT INTO FirstPieceInspectionHeader (ID, OperationDetailID, Status, TimeCardID) VALUES (1, 71, 'S', 81), (2, 72, 'A', 82), (3, 73, 'N', 84), (4, 73, 'R', 84)")
+        Assert.Equal({"SetupStarted", "Running", "SetupRejected"}, {71, 72, 73}.Select(Function(id) CommonDAL.GetOperationDetailStatus(CLng(id)).ToString()))
     End Sub
 End Class

@@ -191,3 +191,28 @@ RETURNS TABLE (PartnerName citext, FolderName citext, OperName citext, EntityID 
   WHERE coalesce(d.IsCoop, 0) = 1 AND t.EndTime >= p_from AND t.EndTime < p_to::date + 1
     AND (coalesce(p_supplier, '') = '' OR o.EstSupplierID = p_supplier::integer)
   GROUP BY p.PartnerName, c.ID, f.Name, d.Name, l.ComponentFinish, c.Name, c.Description, o.UnitPrice, o.CurrencyID $$;
+
+-- exact.fIsComplete(component): 1 when the component has a value for every attribute its class sets (the class's
+-- own ComponentAttr rows), else 0; a component without a class is complete.
+CREATE OR REPLACE FUNCTION exact.fIsComplete(p_comp text) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN EXISTS (SELECT 1 FROM Component c JOIN ComponentAttr k ON k.ComponentID = c.ClassID
+                           WHERE c.ID = p_comp AND c.ClassID <> c.ID
+                             AND NOT EXISTS (SELECT 1 FROM ComponentAttr a WHERE a.ComponentID = c.ID
+                                             AND a.AttrID = k.AttrID AND coalesce(a.Value, '') <> ''))
+              THEN 0 ELSE 1 END $$;
+
+-- EXEC exact.ComponentFolderAttr @ID, @ID2: the attributes the components of a folder carry, and those of a second
+-- folder: a row per folder, attribute and value, with the attribute's name (one set, told apart by FolderID).
+CREATE OR REPLACE FUNCTION exact.ComponentFolderAttr(id integer, id2 integer)
+RETURNS TABLE (FolderID integer, AttrID citext, Name citext, Value citext) LANGUAGE sql STABLE AS $$
+  SELECT DISTINCT c.FolderID, a.AttrID, t.Name, a.Value FROM Component c JOIN ComponentAttr a ON a.ComponentID = c.ID
+  LEFT JOIN Attributes t ON t.ID = a.AttrID WHERE c.FolderID IN ($1, $2) ORDER BY 1, 2, 4 $$;
+
+-- exact.GetChildGroups(component): the component and the groups (Type 3) under it in the structure, at any depth.
+CREATE OR REPLACE FUNCTION exact.GetChildGroups(p_parent text) RETURNS TABLE (ID citext) LANGUAGE sql STABLE AS $$
+  WITH RECURSIVE g(ID, Depth) AS (
+    SELECT p_parent::citext, 0
+    UNION
+    SELECT s.ChildID, g.Depth + 1 FROM g JOIN ComponentStructure s ON s.ParentID = g.ID
+      JOIN Component c ON c.ID = s.ChildID WHERE c.Type = 3 AND g.Depth < 50)
+  SELECT DISTINCT ID FROM g $$;

@@ -219,3 +219,15 @@ CREATE OR REPLACE FUNCTION exact.fGetAvailableQty(p_id text, p_type text) RETURN
                    WHERE a.EntityID = p_id
                      AND (coalesce(a.EntityType, p_type) = p_type
                           OR (a.EntityType IN ('Matl', 'Mats') AND p_type IN ('Matl', 'Mats')))), 0) $$;
+
+-- The set-up of an operation is checked by a first-piece inspection made for the set-up's time card:
+-- exact.fSetupStatus(operation detail): the status letter of its latest first-piece inspection (N when made, waiting
+-- for QC; A approved; R rejected; NULL: none yet); exact.fOperRunning(operation detail): 1 while a time card of the
+-- operation other than a set-up's is open (started, not ended), else 0.
+CREATE OR REPLACE FUNCTION exact.fSetupStatus(p_od bigint) RETURNS citext LANGUAGE sql STABLE AS $$
+  SELECT Status FROM FirstPieceInspectionHeader WHERE OperationDetailID = p_od ORDER BY ID DESC LIMIT 1 $$;
+CREATE OR REPLACE FUNCTION exact.fOperRunning(p_od bigint) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN EXISTS (SELECT 1 FROM TimeCard t WHERE t.OperationDetailID = p_od AND t.StartTime IS NOT NULL
+                             AND t.EndTime IS NULL
+                             AND NOT EXISTS (SELECT 1 FROM FirstPieceInspectionHeader h WHERE h.TimeCardID = t.ID))
+              THEN 1 ELSE 0 END $$;
