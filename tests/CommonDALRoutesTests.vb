@@ -101,6 +101,21 @@ Public Class CommonDALRoutesTests
         Assert.Equal(5.0 / 2 + 1.25, dispatcher.CalcRouteSummaryWorkload(route, New List(Of Route), New List(Of Route), stopped))
     End Sub
 
+    ' A route's input named by its class is the class's component that has the output's values of the attributes the
+    ' class's components have values of.
+    <Fact>
+    Public Sub AnInputNamedByItsClassIsTheClasssComponentWithTheOutputsValues()
+        db.Sql.ExecuteNonQuery("DELETE FROM ComponentAttr WHERE ComponentID LIKE 'RT-%'; DELETE FROM RouteDef2InComponent WHERE RouteDefID BETWEEN 9000 AND 9099")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Type, ClassID) VALUES ('RT-OUT', 0, NULL), ('RT-PIPE', 1, NULL), ('RT-P1', 0, 'RT-PIPE'), ('RT-P2', 0, 'RT-PIPE')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentAttr (ComponentID, ClassID, AttrID, Value) VALUES ('RT-OUT', NULL, 'COLOR', 'blue'), ('RT-OUT', NULL, 'LEN', '5'), " &
+                               "('RT-P1', 'RT-PIPE', 'COLOR', 'red'), ('RT-P2', 'RT-PIPE', 'COLOR', 'blue'), ('RT-P2', 'RT-PIPE', 'LEN', '6')")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDef (OperationID) VALUES (9120)")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDef (RouteID, Name, RouteType, Rank) VALUES (9020, 'cut', 'M', 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDef2OutComponent (ID, RouteDefID, ComponentID) VALUES (9020, 9020, 'RT-OUT'); INSERT INTO RouteDef2InComponent (ID, RouteDefID, ComponentID) VALUES (9020, 9020, 'RT-PIPE')")
+        AddGraph(9020, 9120)
+        Assert.Equal({"RT-P2"}, New RouteMap("RT-OUT", 1).BaseRoutes(0).InComponents)
+    End Sub
+
     Private Shared Function NewRun(runNo As Integer, begin As String, finish As String, qty As Double) As MfgRun
         Dim run As New MfgRun With {.RunNo = runNo, .ComponentBegin = begin, .ComponentFinish = finish}
         run.Orders.Add(New ArrayList From {7, runNo, qty, Date.Today}, 7)

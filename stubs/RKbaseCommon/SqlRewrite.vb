@@ -22,7 +22,7 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "\[(varchar|nvarchar|int|bit|float|datetime)\](?=\s*[(,)]|\s+(NOT\s+)?NULL\b)", Function(m) TypeNames(m.Groups(1).Value.ToLowerInvariant()), RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\[([^\]\u0001]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "@@IDENTITY|SCOPE_IDENTITY\s*\(\s*\)", "lastval()", RegexOptions.IgnoreCase)
-            s = Regex.Replace(s, "\bWITH\s*\(\s*NOLOCK\s*\)", "", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bWITH\s*\(\s*(NOLOCK|NOEXPAND)\s*\)", "", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bn?varchar\s*\(\s*(max|\d+)\s*\)", "text", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bCROSS\s+APPLY\b", "CROSS JOIN LATERAL", RegexOptions.IgnoreCase)

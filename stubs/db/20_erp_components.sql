@@ -91,7 +91,8 @@ ALTER TABLE ComponentAttr
   ADD COLUMN IF NOT EXISTS Value citext,
   ADD COLUMN IF NOT EXISTS ValueID integer,
   ADD COLUMN IF NOT EXISTS Value_FormulaID integer,
-  ADD COLUMN IF NOT EXISTS IsDefaultValue integer;
+  ADD COLUMN IF NOT EXISTS IsDefaultValue integer,
+  ADD COLUMN IF NOT EXISTS ClassID citext;
 
 CREATE TABLE IF NOT EXISTS ComponentAttrMap (ID integer PRIMARY KEY);
 ALTER TABLE ComponentAttrMap

@@ -152,3 +152,8 @@ CREATE OR REPLACE VIEW vDDSJDelivBase AS
   SELECT s.SupplierInvoiceID, s.InvoiceDate AS Date, NULL::numeric AS DONoDC, s.TaxBase AS DOWithDC, NULL::numeric AS DOPartDC,
          s.VATAmt AS DDSWithDC, NULL::numeric AS DDSPartDC, NULL::numeric AS AnualAdj
   FROM SupplierInvoiceMaster s;
+
+-- Every value an attribute has among the components of a class (ComponentAttr.ClassID: the class of the component
+-- the value is of), once.
+CREATE OR REPLACE VIEW vAllClassAttr AS
+  SELECT DISTINCT ClassID, AttrID, Value FROM ComponentAttr WHERE ClassID IS NOT NULL;
