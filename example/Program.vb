@@ -129,6 +129,10 @@ Module Program
             For Each p In m.GetParameters().Where(Function(x) x.ParameterType.IsByRef)
                 Console.WriteLine("{0} = {1}", p.Name, values(p.Position))
             Next
+            ' A table the member filled ("" given for it: an empty one) is printed after the call.
+            For Each filled In values.OfType(Of DataTable)().Where(Function(x) x.Rows.Count > 0)
+                Show(filled)
+            Next
             Return result
         Next
         Throw New MissingMethodException(t.FullName, name)
@@ -137,6 +141,7 @@ Module Program
     Private Function Arg(value As Object, type As Type) As Object
         If type.IsByRef Then type = type.GetElementType()
         If type.IsEnum Then Return [Enum].Parse(type, CStr(value), True)
+        If type Is GetType(DataTable) AndAlso Equals(value, "") Then Return New DataTable()
         If IsList(type) AndAlso TypeOf value Is String Then
             Dim list = CType(Activator.CreateInstance(type), Collections.IList)
             For Each item In CStr(value).Split({","c}, StringSplitOptions.RemoveEmptyEntries)
@@ -180,7 +185,7 @@ Module Program
             For Each item In CType(result, Collections.IList)
                 Show(item)
             Next
-        ElseIf result IsNot Nothing AndAlso result.GetType().Assembly Is Library Then
+        ElseIf result IsNot Nothing AndAlso result.GetType().Assembly Is Library AndAlso Not result.GetType().IsEnum Then
             Dim props = result.GetType().GetProperties().Where(Function(p) p.GetIndexParameters().Length = 0)
             Console.WriteLine(String.Join(vbTab, props.Select(Function(p) p.Name & "=" & Convert.ToString(p.GetValue(result)))))
         Else
