@@ -9,8 +9,9 @@ Public Class LorrobexTests3
         Me.db = db
     End Sub
 
-    <Fact>
-    Public Sub ATransferWarnsTheRequesterToAcceptTheNewLotInTheTargetWarehouseNamingTheSalesOrderItWasMadeFor()
+    ' Each posting looks up the sales order the lot was made for; Renlalor's sends no warning.
+    <Theory, InlineData("Lorrobex", True), InlineData("Alrenor", True), InlineData("Renlalor", False)>
+    Public Sub ATransferWarnsTheRequesterToAcceptTheNewLotInTheTargetWarehouseNamingTheSalesOrderItWasMadeFor(client As String, warns As Boolean)
         db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM WarehouseMaster WHERE WarehouseMasterID IN (5, 6); DELETE FROM Warnings; DELETE FROM MfgOrder2MfgLot; DELETE FROM MfgOrder2Release")
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (5, 'Main'), (6, 'Shop')")
         ' The lot was made by manufacturing lot 3, whose order makes release 8-1-1.
@@ -19,10 +20,9 @@ Public Class LorrobexTests3
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty) VALUES (701, 'Recv', 10, 10)")
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, WarehouseMasterID, NewWarehouseMasterID, GivenBy, RequestFrom) VALUES (13, 'T', '2024-05-02', 5, 6, 1, '2')")
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty, LotMasterID) VALUES (131, 13, 'Comp', 'P1', 10, 701)")
-        Assert.True(New LorrobexCommon().WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 13)))
-        Assert.Equal({"2:L7:6"}, Look.Rows(db, "SELECT w.EmplID, l.LotNo, l.WarehouseMasterID FROM Warnings w JOIN LotMaster l ON CAST(l.LotMasterID AS text)=w.Params"))
-        Assert.Contains("склад Shop", CStr(db.Sql.ExecuteScalar("SELECT Text FROM Warnings")))
-        Assert.EndsWith(" 8-1-1.", CStr(db.Sql.ExecuteScalar("SELECT Text FROM Warnings")))
+        Dim posting = Activator.CreateInstance(GetType(LorrobexCommon).Assembly.GetType("CustCommon." & client & "Common"))
+        Assert.True(posting.WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 13)))
+        Assert.Equal(If(warns, {"2:L7:6:склад Shop:8-1-1."}, {}), Look.Rows(db, "SELECT w.EmplID, l.LotNo, l.WarehouseMasterID, substring(w.Text from 'склад \w+'), right(w.Text, 6) FROM Warnings w JOIN LotMaster l ON CAST(l.LotMasterID AS text)=w.Params"))
     End Sub
 
 End Class
