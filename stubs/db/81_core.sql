@@ -90,12 +90,17 @@ CREATE OR REPLACE FUNCTION exact.GetEntityOTKControl(p_type text, p_id text) RET
 CREATE OR REPLACE FUNCTION exact.fGetLotWeight(p_lot integer) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT coalesce(sum(NetWeightSignQty), 0) FROM WarehouseOperations WHERE LotMasterID = p_lot $$;
 
--- exact.fGetInvOperAvailableQty2(department receipt, current operation): what is left of the receipt after
--- the operations drawn from it (SourceOperID), the current one left out.
-CREATE OR REPLACE FUNCTION exact.fGetInvOperAvailableQty2(p_id integer, p_curr integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+-- exact.fGetInvOperAvailQtyByDate(date, department receipt, current operation): what was left of the receipt at
+-- the end of the date after the operations drawn from it by then (SourceOperID), the current one left out
+-- (nothing when the receipt came later; a NULL date: whatever their dates). exact.fGetInvOperAvailableQty2
+-- (receipt, current operation): what is left of it now.
+CREATE OR REPLACE FUNCTION exact.fGetInvOperAvailQtyByDate(p_date timestamp, p_id integer, p_curr integer) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT coalesce(r.SignQty, r.Qty, 0) + coalesce((SELECT sum(coalesce(u.SignQty, -u.Qty)) FROM InventoryOperations u
-                                                 WHERE u.SourceOperID = r.ID AND u.ID <> coalesce(p_curr, 0)), 0)
-  FROM InventoryOperations r WHERE r.ID = p_id $$;
+                                                 WHERE u.SourceOperID = r.ID AND u.ID <> coalesce(p_curr, 0)
+                                                   AND (p_date IS NULL OR u.Date < p_date::date + 1)), 0)
+  FROM InventoryOperations r WHERE r.ID = p_id AND (p_date IS NULL OR r.Date < p_date::date + 1) $$;
+CREATE OR REPLACE FUNCTION exact.fGetInvOperAvailableQty2(p_id integer, p_curr integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT exact.fGetInvOperAvailQtyByDate(NULL, p_id, p_curr) $$;
 
 -- EXEC ComponentAttributes @component: the component's own attribute rows.
 CREATE OR REPLACE FUNCTION ComponentAttributes(p_comp text) RETURNS SETOF exact.ComponentAttr LANGUAGE sql STABLE AS $$

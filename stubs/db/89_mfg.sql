@@ -226,14 +226,6 @@ CREATE OR REPLACE FUNCTION exact.fGetMaterialConsum(p_oper bigint, p_id text) RE
   SELECT coalesce(sum(-SignQty), 0) FROM InventoryOperations
   WHERE OperationDetailID = p_oper AND EntityID = p_id AND OperationCode IN ('ManufacUsed', 'ManufacComp') $$;
 
--- exact.fGetInvOperAvailQtyByDate(date, department receipt, current operation): what was left of the receipt at
--- the end of the date: as exact.fGetInvOperAvailableQty2, counting only the operations drawn from it by then
--- (nothing when the receipt came later).
-CREATE OR REPLACE FUNCTION exact.fGetInvOperAvailQtyByDate(p_date timestamp, p_id integer, p_curr integer) RETURNS numeric LANGUAGE sql STABLE AS $$
-  SELECT coalesce(r.SignQty, r.Qty, 0) + coalesce((SELECT sum(coalesce(u.SignQty, -u.Qty)) FROM InventoryOperations u
-                                                 WHERE u.SourceOperID = r.ID AND u.ID <> coalesce(p_curr, 0) AND u.Date < p_date::date + 1), 0)
-  FROM InventoryOperations r WHERE r.ID = p_id AND r.Date < p_date::date + 1 $$;
-
 -- exact.fMfgLotSOStr(lot): the sales order releases the lot's orders make, comma-separated ('' when none).
 CREATE OR REPLACE FUNCTION exact.fMfgLotSOStr(p_lot bigint) RETURNS citext LANGUAGE sql STABLE AS $$
   SELECT coalesce(string_agg(DISTINCT r.SalesOrderReleaseID, ', ' ORDER BY r.SalesOrderReleaseID), '')::citext
