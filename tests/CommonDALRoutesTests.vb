@@ -107,8 +107,8 @@ Public Class CommonDALRoutesTests
     Public Sub AnInputNamedByItsClassIsTheClasssComponentWithTheOutputsValues()
         db.Sql.ExecuteNonQuery("DELETE FROM ComponentAttr WHERE ComponentID LIKE 'RT-%'; DELETE FROM RouteDef2InComponent WHERE RouteDefID BETWEEN 9000 AND 9099")
         db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Type, ClassID) VALUES ('RT-OUT', 0, NULL), ('RT-PIPE', 1, NULL), ('RT-P1', 0, 'RT-PIPE'), ('RT-P2', 0, 'RT-PIPE')")
-        db.Sql.ExecuteNonQuery("INSERT INTO ComponentAttr (ComponentID, ClassID, AttrID, Value) VALUES ('RT-OUT', NULL, 'COLOR', 'blue'), ('RT-OUT', NULL, 'LEN', '5'), " &
-                               "('RT-P1', 'RT-PIPE', 'COLOR', 'red'), ('RT-P2', 'RT-PIPE', 'COLOR', 'blue'), ('RT-P2', 'RT-PIPE', 'LEN', '6')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ComponentAttr (ComponentID, AttrID, Value) VALUES ('RT-OUT', 'COLOR', 'blue'), ('RT-OUT', 'LEN', '5'), " &
+                               "('RT-P1', 'COLOR', 'red'), ('RT-P2', 'COLOR', 'blue'), ('RT-P2', 'LEN', '6')")
         db.Sql.ExecuteNonQuery("INSERT INTO OperationDef (OperationID) VALUES (9120)")
         db.Sql.ExecuteNonQuery("INSERT INTO RouteDef (RouteID, Name, RouteType, Rank) VALUES (9020, 'cut', 'M', 1)")
         db.Sql.ExecuteNonQuery("INSERT INTO RouteDef2OutComponent (ID, RouteDefID, ComponentID) VALUES (9020, 9020, 'RT-OUT'); INSERT INTO RouteDef2InComponent (ID, RouteDefID, ComponentID) VALUES (9020, 9020, 'RT-PIPE')")

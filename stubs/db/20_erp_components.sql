@@ -94,6 +94,15 @@ ALTER TABLE ComponentAttr
   ADD COLUMN IF NOT EXISTS IsDefaultValue integer,
   ADD COLUMN IF NOT EXISTS ClassID citext;
 
+-- ComponentAttr.ClassID is the class of the row's component, kept by the database when a row is added or moved to another component.
+CREATE OR REPLACE FUNCTION exact.tComponentAttrClass() RETURNS trigger LANGUAGE plpgsql AS $$
+BEGIN
+  NEW.ClassID := (SELECT c.ClassID FROM Component c WHERE c.ID = NEW.ComponentID);
+  RETURN NEW;
+END $$;
+DROP TRIGGER IF EXISTS ComponentAttrClass ON ComponentAttr;
+CREATE TRIGGER ComponentAttrClass BEFORE INSERT OR UPDATE OF ComponentID ON ComponentAttr FOR EACH ROW EXECUTE FUNCTION exact.tComponentAttrClass();
+
 CREATE TABLE IF NOT EXISTS ComponentAttrMap (ID integer PRIMARY KEY);
 ALTER TABLE ComponentAttrMap
   ADD COLUMN IF NOT EXISTS AttrID citext,
