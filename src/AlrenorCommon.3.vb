@@ -309,6 +309,7 @@ Partial Public Class AlrenorCommon
                                     sPart = "мерител"
                             End Select
                             ' sWarMes is set only when a manufacturing lot is present.
+                            sWarMes = Nothing
                             If CType(newLM, Lot).MfgLotID <> Nothing Then
                                 sWarMes = MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("select exact.fMfgLotSOStr(@PARAM0)", CType(newLM, Lot).MfgLotID)
                             End If
