@@ -166,6 +166,7 @@ Partial Public Class LorrobexCommon
                     If Not skipOpers Then
 
                         found = 0
+                        ro = Nothing
 
                         dt.Rows.Clear()
                         Dim q As Double
@@ -203,7 +204,14 @@ Partial Public Class LorrobexCommon
                         MSSqlHelper.GlobalMSSqlHelper.FillDataTable(dt, sql, False, ds.SafeGet("WarehouseRequestHeader", "WarehouseMasterID", 0),
                                                                     ds.SafeGet("EntityType", r), ds.SafeGet("EntityID", r), ds.SafeGet("Quality", r))
                         ' The candidate lots must together hold at least the line quantity.
-                        ' Otherwise found runs past the last row of dt and Rows(found) throws.
+                        ' Otherwise the line is refused before any operation is created for it.
+                        Dim lotStock As Double = 0
+                        For Each lotRow As DataRow In dt.Rows
+                            lotStock += CommonRes.GetDbl(lotRow("Qty"))
+                        Next
+                        If CDbl(ExternalFunc.afRound(lotStock, 5)) < q Then
+                            Throw New Exception(My.Resources.CustCommon.strNotEnough & CommonRes.GetStr(ds.SafeGet("EntityID", r)))
+                        End If
                         Do While q > 0
 
                             ro = dt.Rows(found)
@@ -257,7 +265,7 @@ Partial Public Class LorrobexCommon
 
                                 If CommonRes.GetStr(r("MachineMasterID")) <> Nothing Then
                                     LotHelper.CreateInvOperFromWHOper(ds.LocalSqlHelper, OperCommand, "RepairUsed", ds.SafeGet("WarehouseRequestHeader", "DepartmentID", 0),
-                                                                       CommonRes.GetLong(r("WarehouseRequestDetailID")), ConfirmedFalse, 0)
+                                                                       CommonRes.GetLong(r("WarehouseRequestDetailID")), ConfirmedFalse, RecvID)
                                 End If
 
                                 ConfirmationString = My.Resources.CustCommon.strOper & RecvID.ToString() & My.Resources.CustCommon.strForReceiving &
@@ -295,7 +303,7 @@ Partial Public Class LorrobexCommon
 
                 ' A transfer creates one new lot per line in the target warehouse and books the
                 ' receipt there.
-                If ds.SafeGet("WarehouseRequestHeader", "Type", 0) = "T" Then
+                If ds.SafeGet("WarehouseRequestHeader", "Type", 0) = "T" AndAlso (OneRec OrElse ro IsNot Nothing) Then
 
                     l = New Lot()
                     If OneRec Then
