@@ -159,12 +159,14 @@ Public Class NRJHelper
 
                 ' The target folder lies under TrackAccessPath, so this must come after the
                 ' connection is made. Any existing file of the same name is overwritten.
-                File.WriteAllText(UpdateLogFile, data.ToString)
+                Try
+                    File.WriteAllText(UpdateLogFile, data.ToString)
+                Finally
+                    ' A failed disconnect is ignored.
+                    If WNetCancelConnection2(SettingStr("TrackAccessPath"), 0, True) <> NO_ERROR Then
 
-                ' A failed disconnect is ignored because the file has already been written.
-                If WNetCancelConnection2(SettingStr("TrackAccessPath"), 0, True) <> NO_ERROR Then
-
-                End If
+                    End If
+                End Try
             End If
         Catch ex As Exception
             ErrHandler.ShowErr(ex, "")
@@ -199,8 +201,8 @@ Public Class NRJHelper
         d.DepartmentName AS Department1 ,d2.DepartmentName AS Department2,d3.DepartmentName AS Department3,
         p.PositionName,e.StartOn,e.VacateOn,e.[Status] 
         FROM EmployeeMaster e 
-        JOIN PositionToDepartments p ON p.PositionID=e.PositionID
-        JOIN Departments d ON d.DepartmentID=p.DepartmentID
+        LEFT JOIN PositionToDepartments p ON p.PositionID=e.PositionID
+        LEFT JOIN Departments d ON d.DepartmentID=p.DepartmentID
         LEFT JOIN Departments d2 ON d.ParentID=d2.DepartmentID
         LEFT JOIN Departments d3 ON d2.ParentID=d3.DepartmentID 
         WHERE e.EmployeeNo=@PARAM0"
