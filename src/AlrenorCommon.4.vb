@@ -115,8 +115,9 @@ Partial Public Class AlrenorCommon
             For i As Integer = 1 To CommonRes.GetInt(row("Shifts"))
                 ' Each shift counts as running until 1.5 hours after its EndHour, and only the
                 ' time of day is compared.
-                Dim start As Date = CommonRes.GetDate(row("EndHour" & i.ToString)).AddHours(1.5)
+                Dim start As Date = CommonRes.GetDate(row("EndHour" & i.ToString))
                 If start <> Nothing Then
+                    start = start.AddHours(1.5)
                     ' The first shift whose extended end is not before the time wins, and later
                     ' times fall to the last shift. With ends at 14:00 and 22:00, 15:00 is shift
                     ' 1, while 16:00 and 23:45 are shift 2.
