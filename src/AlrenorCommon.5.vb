@@ -53,9 +53,9 @@ Partial Public Class AlrenorCommon
         ) v
         JOIN exact.OperationDetail o ON o.id=v.OperationDetailID
         JOIN exact.MfgLot l ON l.MfgLotID=o.MfgLotID
-        JOIN exact.TimeCard t2 ON t2.ID=v.SourceContainerID
-        JOIN exact.OperationDetail o2 ON o2.id=t2.OperationDetailID
-        JOIN exact.MfgLot l2 ON l2.MfgLotID=o2.MfgLotID
+        LEFT JOIN exact.TimeCard t2 ON t2.ID=v.SourceContainerID
+        LEFT JOIN exact.OperationDetail o2 ON o2.id=t2.OperationDetailID
+        LEFT JOIN exact.MfgLot l2 ON l2.MfgLotID=o2.MfgLotID
         CROSS APPLY exact.fGetComponentRawMaterials2(l.ComponentFinish,ISNULL(v.GoodQty,0)+ISNULL(v.ScrapQty,0),o.ID) f
         WHERE f.Distrib=1
         ORDER BY v.MaxEndTime"
@@ -313,6 +313,7 @@ WHERE t.name<>'Component' and t.name<>'_nkpd2016' and t.name<>'JobPositions' and
                 Data.GlobalMSSqlHelper.ExecuteNonQuery(CStr(col("query")), oldID, newID)
             Next
             Data.GlobalMSSqlHelper.CommitTransaction()
+            Return True
 
         Catch ex As Exception
             ' Any failure undoes every change made so far. The exception is not passed on to the
