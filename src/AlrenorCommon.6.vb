@@ -511,6 +511,7 @@ NOT EXISTS (SELECT * FROM MfgLotAddComp ma where ma.MfgLotID=l.MfgLotID) and ca.
         progress = 0
         'get UnitPrice
 
+        Dim lastPackRow As DataRow = Nothing
         sql = "select exact.fGetEntityPackUnitPricePeriodBGN(@PARAM0,@PARAM1,@PARAM2)"
         For Each r3 As DataRow In costDt.Rows
             progress += 1
@@ -537,6 +538,7 @@ NOT EXISTS (SELECT * FROM MfgLotAddComp ma where ma.MfgLotID=l.MfgLotID) and ca.
                 ' tonnage the pool below is split by.
                 r3("QtyWeightT") = CommonRes.GetDbl(r3("Qty")) * CommonRes.GetDbl(r3("NetWeight")) / 1000000
                 d8 += r3("QtyWeightT")
+                lastPackRow = r3
 
             End If
 
@@ -547,7 +549,7 @@ NOT EXISTS (SELECT * FROM MfgLotAddComp ma where ma.MfgLotID=l.MfgLotID) and ca.
 
         progress = 0
         ' Each row but the last gets its rounded share, which is taken off objC8. The last row of
-        ' costDt takes whatever is left, so the shares add up to c4. E.g. 100.00 over three
+        ' costDt above 0.001 units takes whatever is left, so the shares add up to c4. E.g. 100.00 over three
         ' products of 1 t each gives 33.33, 33.33, 33.34. progress counts skipped rows too.
         Dim objC8 As Double
         'shte nameri proizvedenata produkcia v tonove, raztrevovame si po tonove
@@ -560,7 +562,7 @@ NOT EXISTS (SELECT * FROM MfgLotAddComp ma where ma.MfgLotID=l.MfgLotID) and ca.
                 ShowProgress("Обработка VIII ...", costDt.Rows.Count, progress)
                 If CommonRes.GetDbl(r3("Qty")) > 0.001 Then
 
-                    If progress < costDt.Rows.Count Then
+                    If r3 IsNot lastPackRow Then
                         c8 = Math.Round(c4 * CommonRes.GetDbl(r3("QtyWeightT")) / d8, 2)
                         objC8 -= c8
                     Else
