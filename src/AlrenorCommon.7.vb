@@ -128,7 +128,7 @@ Partial Public Class AlrenorCommon
         ii = 0
         For Each MData In lots
             ii += 1
-            ShowProgress($"Обработка II...", distinctlots.Rows.Count, ii)
+            ShowProgress($"Обработка II...", lots.Count, ii)
             ' OrderedDictionary keeps first-seen order, so sglots and the result rows follow the
             ' order of the lots.
             If groupedData.Contains(MData.EntityKey) Then
