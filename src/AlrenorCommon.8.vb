@@ -160,7 +160,7 @@ Partial Public Class AlrenorCommon
 
                 For Each lot In lots
                     i = i + 1
-                    ShowProgress("Обработка II...", dt.Rows.Count, i)
+                    ShowProgress("Обработка II...", lots.Count, i)
                     ' Lots are grouped by EntityKey. Qty, LabourCost and CoopCost are summed,
                     ' while NetWeight stays as it was when the entry was created.
                     If slots.Contains(lot.EntityKey) Then
@@ -330,7 +330,9 @@ Partial Public Class AlrenorCommon
                         Next
 
                         _frm.dgItems.DataSource = drsl
-                        If _frm.ShowDialog() = DialogResult.OK Then
+                        Dim dlgRes As DialogResult = _frm.ShowDialog()
+                        _frm.Dispose()
+                        If dlgRes = DialogResult.OK Then
                             For Each dr In drsl.Rows
                                 If GetBool(dr("Selected")) Then
                                     sglots.Add(slots.Item(GetStr(dr("EntityKey"))))
@@ -384,7 +386,7 @@ Partial Public Class AlrenorCommon
                             im = New MatlData
                             im.EntityID = dr("EntityID")
                             im.EntityType = dr("EntityType")
-                            im.Qty = dr("SumQty") * CommonRes.GetDbl(mlot("CostPct")) / 100
+                            im.Qty = CommonRes.GetDbl(dr("SumQty")) * CommonRes.GetDbl(mlot("CostPct")) / 100
                             im.UnitCode = dr("UnitCode")
                             lot.MData.Add(im)
                         Next
@@ -397,7 +399,7 @@ Partial Public Class AlrenorCommon
                 For Each lot In lots
                     i = i + 1
 
-                    ShowProgress("Обработка IIa...", dt.Rows.Count, i)
+                    ShowProgress("Обработка IIa...", lots.Count, i)
                     slot = Nothing
                     ' Matching is by EntityID rather than EntityKey, and the first match wins.
                     ' Only quantity and materials are added to an existing entry.
@@ -866,7 +868,7 @@ Partial Public Class AlrenorCommon
                 ' ExpDistribCosts. Both passes use the weight total from step III, and in each
                 ' pass the last slot takes the remainder.
                 For Each distKey As String In matlValues2.Keys
-                    distLots = sglots.Where(Function(sg) sg.ExpDistribAccKey = distKey).ToList()
+                    distLots = sglots.Where(Function(sg) sg.ExpMainAccKey <> Nothing AndAlso sg.ExpDistribAccKey = distKey).ToList()
                     sumDct = matlValues2(distKey)(1)
                     oamt = matlValues2(distKey)(0)
                     If sumDct > 0.001 Then
@@ -881,7 +883,7 @@ Partial Public Class AlrenorCommon
                             End If
                         Next
                     End If
-                    distLots = sglots.Where(Function(sg) sg.ExpDistribAccKeys.Contains(distKey)).ToList()
+                    distLots = sglots.Where(Function(sg) sg.ExpMainAccKey <> Nothing AndAlso sg.ExpDistribAccKeys.Contains(distKey)).ToList()
                     oamt = matlValues2(distKey)(0)
                     If sumDct > 0.001 Then
                         i = 0
