@@ -135,6 +135,7 @@ VALUES(@PARAM0, @PARAM1, @PARAM2, @PARAM3, @PARAM4)", priceListID, folderID, dr(
                     skippedNoPrices += 1
                 End If
             Next
+            Return True
         End If
     End Function
 
