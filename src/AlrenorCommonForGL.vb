@@ -127,18 +127,24 @@ Partial Public Class AlrenorCommon
             mCompID = ds.SafeGet("CustomerPay", "CompanyID", 0)
         End If
 
+        ' Every payment type needs the cash/bank account, so without it the method returns False.
+        bChain = ds.SafeGet("VIEW", "CashAccKey", 0)
+        If (bChain = Nothing) Then
+            Return False
+        End If
+        If (ds.SafeGet("CustomerPay", "PaymentType", 0) = "FAC" OrElse afABS(ds.SafeGet("VIEW", "ClientQty", 0)) > 0.001) AndAlso ds.SafeGet("VIEW", "ClientAccKey", 0) = Nothing Then
+            Return False
+        End If
+        If ds.SafeGet("CustomerPay", "PaymentType", 0) <> "FAC" AndAlso afABS(ds.SafeGet("VIEW", "SupplierQty", 0)) > 0.001 AndAlso ds.SafeGet("VIEW", "SupplierAccKey", 0) = Nothing Then
+            Return False
+        End If
+
         ' Old "Payment" entries for this payment are removed before reposting. A closed period
         ' returns before anything is deleted.
         If Not IsYPClosed(ds.SafeGet("CustomerPay", "PaymentDate", 0)) Then
             cmdText = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
             MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(cmdText, CommonRes.GetStr(ds.SafeGet("CustomerPay", "CustomerPayID", 0)), "Payment")
         Else
-            Return False
-        End If
-
-        ' Every payment type needs the cash/bank account, so without it the method returns False.
-        bChain = ds.SafeGet("VIEW", "CashAccKey", 0)
-        If (bChain = Nothing) Then
             Return False
         End If
 

@@ -111,6 +111,10 @@ Public Class AlrenorTests
         ds = Ledger.Load("OrderProcessing", "CustomerPay", 6, "Reference", "R", "CashAccKey", "501", "ClientAccKey", "411", "ClientAmt", 1234.5, "ClientQty", 1234.5, "BankAmt", 1234.5, "BankQty", 1234.5)
         Assert.True(AlrenorCommon.CustomerPayCounting(ds))
         Assert.Equal({"C 411 1234.5", "D 491 1111.05", "D 501 123.45"}, Ledger.Journal(db, "Payment", "6"))
+        ' a repost without the client's account is refused and keeps the posted journal
+        ds = Ledger.Load("OrderProcessing", "CustomerPay", 5, "Reference", "R", "CashAccKey", "501", "ClientAmt", 300, "ClientQty", 300, "SupplierAmt", 0, "SupplierQty", 0)
+        Assert.False(AlrenorCommon.CustomerPayCounting(ds))
+        Assert.Equal({"D 501 300", "C 411 300"}, Ledger.Journal(db, "Payment", "5"))
     End Sub
 
     <Fact>
