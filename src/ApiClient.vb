@@ -82,9 +82,9 @@ Module ApiClient
         Dim paramType As Object = sourceParam.GetType.Name
         Dim paramValue As String = String.Empty
         Select Case paramType
-            Case "Int16", "Int32", "Int64"
+            Case "Int16", "Int32", "Int64", "Byte", "SByte", "UInt16", "UInt32", "UInt64", "Char"
                 paramValue = sourceParam.ToString
-            Case "Double"
+            Case "Double", "Single"
                 paramValue = sourceParam.ToString
                 ' ToString uses the current culture, so "3,5" becomes "3.5" and spaces are
                 ' removed.
