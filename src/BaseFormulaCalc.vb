@@ -186,7 +186,7 @@ Public Class BaseFormulaCalc
         Value_MaterialDimensions = ""
         Value_MaterialUnitWeight = 0
         Value_WorkUnitGroupBarRemnant = 0
-        Value_MaterialUnitCode = 0
+        Value_MaterialUnitCode = ""
         Value_Density = 0
     End Sub
 

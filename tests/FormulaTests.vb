@@ -38,6 +38,9 @@ Public Class FormulaTests
         Assert.Equal(1.9, calc.EvaluateDouble("currencyratebuy(""EUR"")"))
         Assert.Equal(0.0, calc.EvaluateDouble("attrvalue(""LEN"") / 0"))
         Assert.Equal("", calc.EvaluateString("nosuchfunction(1)"))
+        calc.Value_MaterialUnitCode = "kg"
+        calc.ClearContext()
+        Assert.Equal("", calc.EvaluateString("materialunitcode()"))
     End Sub
 
     <Fact>
