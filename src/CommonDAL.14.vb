@@ -292,6 +292,7 @@ Partial Public Class CommonDAL
 
                     ' Each LotIDs key is a source LotMasterID. Its value holds the source quantity
                     ' at index 0 and an InventoryOperations ID at index 1.
+                    TotalLotQty = 0
                     For Each LotKey As Integer In LotIDs.Keys
                         TotalLotQty += LotIDs(LotKey)(0)
                     Next
@@ -300,6 +301,7 @@ Partial Public Class CommonDAL
                     ' so the parts add up to GoodQty. Example: 100 units over three sources of 1
                     ' each give 33, 33 and 34.
                     RemainingQty = GoodQty
+                    LotCount = 0
                     For Each LotMasterID As Integer In LotIDs.Keys
                         LotCount += 1
                         LotNo = ""
@@ -488,11 +490,11 @@ Partial Public Class CommonDAL
     '---------------------------------
 
     Public Shared Function GetLastNotQCOperDep(ByVal OperationDetailID As Long) As Integer
-        ' Returns the department of the non-QC operation with the lowest OrderNum at or before the
+        ' Returns the department of the non-QC operation with the highest OrderNum at or before the
         ' given one in the same manufacturing lot, or 0 when there is none.
         Dim sqlstr As String = "select top 1 g.DepartmentID from WorkUnitGroups g,OperationDef d,OperationDetail o1,OperationDetail o2 " & _
                                "where o2.OrderNum<=o1.OrderNum and o1.MfgLotID=o2.MfgLotID and isnull(d.IsQC,0)=0 " & _
-                               "and o1.ID=@PARAM0 and o2.OperationID=d.OperationID and d.MachineGroupID=g.ID order by o2.OrderNum"
+                               "and o1.ID=@PARAM0 and o2.OperationID=d.OperationID and d.MachineGroupID=g.ID order by o2.OrderNum desc"
         Return GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(sqlstr, OperationDetailID))
     End Function
     ''' <summary>
