@@ -33,7 +33,7 @@ Partial Public Class CommonDAL
         dtOpers.Columns.Add("SupplierCost", GetType(Double))
         dtOpers.Columns("SupplierCost").Expression = "ActQty*UnitPrice"
 
-        Dim Routetype As String = GetStr(dtOpers.Rows(0)("RouteType"))
+        Dim Routetype As String = If(dtOpers.Rows.Count > 0, GetStr(dtOpers.Rows(0)("RouteType")), "")
         For Each r As DataRow In dtOpers.Rows
             If Not GetBool(r("IsCoop")) Then
                 ' Same formula as the LabourCost column: 100 pieces × 30 s × 0.01 per second = 30.
