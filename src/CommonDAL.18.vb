@@ -147,10 +147,14 @@ Partial Public Class CommonDAL
                     MfgLots.DS.SafeSet(Lot1.ComponentFinish, "MfgLot", "ComponentFinish", 0)
                     MfgLots.DS.SafeSet("InProc", "MfgLot", "LotStatus", 0)
                     MfgLots.DS.SafeSet(Lot1.Run.Route.Type, "VIEW", "MfgType", 0)
-                    ' PrevMfgLotID takes the ID given below to the previous lot when that lot was
-                    ' written earlier in this loop.
+                    ' PrevMfgLotID takes the ID given below to the previous lot, or to the master
+                    ' lot that absorbed it, when that lot was written earlier in this loop.
                     If Lot1.PrevMfgLot IsNot Nothing Then
-                        MfgLots.DS.SafeSet(Lot1.PrevMfgLot.MfgLotID, "MfgLot", "PrevMfgLotID", 0)
+                        If Lot1.PrevMfgLot.UseFlag OrElse Lot1.PrevMfgLot.MasterMfgLot Is Nothing Then
+                            MfgLots.DS.SafeSet(Lot1.PrevMfgLot.MfgLotID, "MfgLot", "PrevMfgLotID", 0)
+                        Else
+                            MfgLots.DS.SafeSet(Lot1.PrevMfgLot.MasterMfgLot.MfgLotID, "MfgLot", "PrevMfgLotID", 0)
+                        End If
                     End If
                     ' The ID is read right after AddNew, before saving, so later lots can refer to
                     ' it as their previous lot.
@@ -218,11 +222,11 @@ Partial Public Class CommonDAL
                             tw1.Save()
                             'проведение
                             If Not OperDetailPosting(tw1.DS, False, False) Then
-                                ' If posting fails, the shared transaction is rolled back and the
-                                ' method returns. The remaining lots and orders are not processed,
+                                ' If posting fails, the shared transaction is rolled back and an
+                                ' exception is raised. The remaining lots and orders are not processed,
                                 ' and this order is not posted.
                                 MSSqlHelper.GlobalMSSqlHelper.RollbackTransaction()
-                                Return
+                                Throw New InvalidOperationException("Operation detail posting failed.")
                             End If
                         Else
                             colOperDetl.Add(tw1.DS)
