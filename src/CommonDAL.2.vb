@@ -114,7 +114,7 @@ Partial Public Class CommonDAL
         GlobalMSSqlHelper.FillDataSet(ds, sqlCmd, False, folderID, folderID2)
         ' The loop bound is fixed when the loop starts, but RemoveAt shrinks the collection, so
         ' the count is checked again on every pass to keep the index in range.
-        For i As Integer = 1 To ds.Tables.Count
+        For i As Integer = ds.Tables.Count - 1 To 1 Step -1
             If i < ds.Tables.Count Then
                 If ds.Tables(i).Rows.Count = 0 Then
                     ds.Tables.RemoveAt(i)
@@ -345,7 +345,7 @@ OUTER APPLY (select top 1 v.Description, v.DescriptionEng from AttrValueSetValue
         ' With an empty classID the class probe is skipped and attributes of all Type 0 children
         ' in the child groups are loaded.
         If classID <> "" Then
-            isoknic = GlobalMSSqlHelper.ExecuteNonQuery(sqlConfirm, parentID, classID) > 0
+            isoknic = CommonRes.GetStr(GlobalMSSqlHelper.ExecuteScalar(sqlConfirm, parentID, classID)) <> ""
         End If
         sqlRels = "select DISTINCT ca.AttrID, ca.Value from Component c " _
             & "join ComponentStructure cs on cs.ChildID=c.ID " _
