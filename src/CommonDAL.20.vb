@@ -282,8 +282,8 @@ Partial Public Class CommonDAL
         Dim pricePerUnit As Decimal
         For Each rw As DataRow In wrdTable.Rows
             rw("LotMasterID") = DBNull.Value
-            ' Weight per unit. A Qty of zero throws here, even when percent is Nothing.
-            pricePerUnit = CommonRes.GetDecimal(rw("NetWeight")) / CommonRes.GetDecimal(rw("Qty"))
+            ' Weight per unit, needed only when percent is given. A Qty of zero then throws.
+            If percent.HasValue Then pricePerUnit = CommonRes.GetDecimal(rw("NetWeight")) / CommonRes.GetDecimal(rw("Qty"))
             If percent.HasValue Then
                 ' Math.Round on Decimal rounds halves to even. Qty 7 with NetWeight 14 at 50%
                 ' becomes Qty 4 (from 3.5) and NetWeight 8, while Qty 5 at 50% becomes 2.
