@@ -11,13 +11,13 @@ Partial Public Class CommonDAL
 
     Public Shared Sub MakeSOReleaseMfgAllocation(SOReleaseID As String, BalQty As Integer, EntityType As String, EntityID As String, Optional MfgLotID As Int64 = 0, Optional Quality As Integer = 0)
         If MfgLotID > 0 Then
-            GlobalMSSqlHelper.ExecuteNonQuery("insert into ProductAllocations (SalesOrderReleaseID,MfgOrderID,Qty,EntityType,EntityID,Quality) values(@PARAM0,@PARAM1,@PARAM2,@PARAM3,@PARAM4,@PARAM5)", SOReleaseID, MfgLotID, BalQty, EntityType, EntityID, IIf(Quality = 0, DBNull.Value, Quality))
+            GlobalMSSqlHelper.ExecuteNonQuery("insert into ProductAllocations (SalesOrderReleaseID,MfgLotID,Qty,EntityType,EntityID,Quality) values(@PARAM0,@PARAM1,@PARAM2,@PARAM3,@PARAM4,@PARAM5)", SOReleaseID, MfgLotID, BalQty, EntityType, EntityID, IIf(Quality = 0, DBNull.Value, Quality))
         Else
             ' With no lot given, the first lot found for any manufacturing order linked to the
             ' release is used. If none exists, nothing is reserved.
             MfgLotID = GetInt(GlobalMSSqlHelper.ExecuteScalar("select top 1 ml.MfgLotID from MfgOrder2Release mr,MfgOrder2MfgLot ml where mr.MfgOrderID=ml.MfgOrderID and mr.SalesOrderReleaseID=@PARAM0", SOReleaseID))
             If MfgLotID > 0 Then
-                GlobalMSSqlHelper.ExecuteNonQuery("insert into ProductAllocations (SalesOrderReleaseID,MfgOrderID,Qty,EntityType,EntityID,Quality) values(@PARAM0,@PARAM1,@PARAM2,@PARAM3,@PARAM4,@PARAM5)", SOReleaseID, MfgLotID, BalQty, EntityType, EntityID, IIf(Quality = 0, DBNull.Value, Quality))
+                GlobalMSSqlHelper.ExecuteNonQuery("insert into ProductAllocations (SalesOrderReleaseID,MfgLotID,Qty,EntityType,EntityID,Quality) values(@PARAM0,@PARAM1,@PARAM2,@PARAM3,@PARAM4,@PARAM5)", SOReleaseID, MfgLotID, BalQty, EntityType, EntityID, IIf(Quality = 0, DBNull.Value, Quality))
             End If
         End If
     End Sub
