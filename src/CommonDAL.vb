@@ -33,7 +33,8 @@ Partial Public Class CommonDAL
             ' a number. For example, with IDs G7 and G12 the maximum is 12 and the result is G13,
             ' and PG.41 gives 41 because LEN('PG.') is 3.
             strSql = "SELECT MAX(exact.ParseFloat(RIGHT(c.ID, LEN(c.ID)-LEN(@PARAM0)))) FROM Component c WHERE c.ID LIKE @PARAM0 + '%'"
-            Dim maxVal As Integer = CInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(strSql, prefix))
+            Dim maxObj As Object = MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(strSql, prefix)
+            Dim maxVal As Integer = If(maxObj Is Nothing OrElse IsDBNull(maxObj), 0, CInt(maxObj))
             ' The patterns chosen above have no zero padding, so the number is written as-is (G13,
             ' not G00013).
             res = String.Format(CStr(pattern), maxVal + 1)
@@ -409,7 +410,7 @@ Partial Public Class CommonDAL
         ' @PARAM0 is used for both DocumentID and VersionID, so a new document starts as its own
         ' first version.
         Dim strSQL As String = "INSERT INTO Documents(DocumentID,VersionID,Title,Description,CreatedBy,CreatedOn,DocumentLanguage,FolderID) VALUES(@PARAM0, @PARAM0, @PARAM1, @PARAM2, @PARAM3, @PARAM4, @PARAM5, @PARAM6)"
-        MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(strSQL, documentID, title, description, createdBy, createdOn, "EN", folderID)
+        MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(strSQL, documentID, title, description, createdBy, createdOn, language, folderID)
         Return documentID
     End Function
 

@@ -34,6 +34,7 @@ Public Class CommonDALTests
     <Fact>
     Public Sub GetMaxIDCountsOnFromTheHighestNumberOfTheKind()
         db.Sql.ExecuteNonQuery("DELETE FROM Component")
+        Assert.Equal("G1", CommonDAL.GetMaxID(CommonDAL.NodeType.Group))
         db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Name) VALUES ('G7', 'a'), ('G12', 'b'), ('PG.41', 'c'), ('P3', 'd')")
         Assert.Equal("G13", CommonDAL.GetMaxID(CommonDAL.NodeType.Group))
         Assert.Equal("PG.42", CommonDAL.GetMaxID(CommonDAL.NodeType.PriceGroup))
