@@ -1,5 +1,6 @@
 Option Compare Text
 
+Imports System.Collections.Generic
 Imports RKbaseCommon
 Imports RKbaseCommon.CommonRes
 
@@ -69,7 +70,12 @@ Public Class DistribCostInfo
     Public Property ParentDistribCost As DistribCostInfo
 
     Public Sub New(distAccKey As String, startDate As Date, endDate As Date)
+        Me.New(distAccKey, startDate, endDate, New List(Of String))
+    End Sub
+
+    Private Sub New(distAccKey As String, startDate As Date, endDate As Date, ancestors As List(Of String))
         DistribAccKey = distAccKey
+        ancestors.Add(distAccKey)
         ' Debits to this account in journals touching no other 6110-99 account; the next query
         ' takes those that do, which are split by the parent's percentages.
         Dim sql = "SELECT SUM(d.DebitAmount) FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID=d.GLJournalHeaderID
@@ -93,10 +99,10 @@ Public Class DistribCostInfo
             WHERE h.Date between @PARAM0 and @PARAM1 and d.AccountKey=@PARAM2 And h.CompanyCode=@PARAM3
             and d.DebitAmount>0.001 and isnull(h.Rejected,0)=0)"
         ' The first other 6110-99 account in this account's journals becomes the parent, built
-        ' recursively by this same constructor.
+        ' recursively by this same constructor, unless it is already in this chain of parents.
         Dim parentDistAcc As String = GetStr(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(sql, startDate, endDate, distAccKey, CompanyID))
         ' Under VB string comparison Nothing equals an empty string, so both mean no parent.
-        If parentDistAcc <> Nothing Then ParentDistribCost = New DistribCostInfo(parentDistAcc, startDate, endDate)
+        If parentDistAcc <> Nothing AndAlso Not ancestors.Contains(parentDistAcc) Then ParentDistribCost = New DistribCostInfo(parentDistAcc, startDate, endDate, ancestors)
         ' Parameters bind by position: here @PARAM3 is the Property1 pattern and @PARAM4 the
         ' company, unlike the queries above; the AccountMaster year comes from the end date.
         sql = "SELECT sum(d0.CreditAmount) FROM GLJournalDetail d0 
