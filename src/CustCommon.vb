@@ -42,6 +42,8 @@ Public Class StockData
         Me.EntityType = sd.EntityType
         Me.Qty = sd.Qty
         Me.UnitCode = sd.UnitCode
+        Me.MainCompID = sd.MainCompID
+        Me.MainCompQty = sd.MainCompQty
     End Sub
 End Class
 
