@@ -44,7 +44,7 @@ Public Class DocumentLookupColumn
         End Get
         Set(ByVal value As System.Windows.Forms.DataGridViewCell)
             ' A null template passes this check and is stored as is.
-            If value IsNot Nothing AndAlso Not value.GetType().IsAssignableFrom(GetType(DocumentLookupCell)) Then
+            If value IsNot Nothing AndAlso Not GetType(DocumentLookupCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("Must be a DocumentLookupCell")
             End If
             MyBase.CellTemplate = value
@@ -197,7 +197,7 @@ Public Class DocumentLookupCell
                 ctl.DefaultFolder = CType(OwningColumn, DocumentLookupColumn).DefaultFolder
             End If
         Catch ex As Exception
-
+            Call ErrHandler.ShowErr(ex, "")
         End Try
         ' This runs even when copying the values above fails.
         ctl.SetGridMode()
@@ -267,7 +267,7 @@ Public Class DocumentLookupCell
     Protected Overrides Sub OnContentClick(ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         Try
             Dim documentId As Integer
-            documentId = CType(Me.Value, Integer)
+            documentId = If(IsDBNull(Me.Value), 0, CType(Me.Value, Integer))
             ' Only positive ids act. A zero or negative id does nothing beyond the base handling.
             If documentId > 0 Then
                 If My.Computer.Keyboard.CtrlKeyDown Then
