@@ -123,7 +123,8 @@ AND (@PARAM12 IS NULL OR p.DistributorID=@PARAM12)"
             DataRow("UnitCostM") = If(CommonRes.GetDecimal(DataRow("Length")) > 0, CommonRes.GetDecimal(DataRow("UnitCost")) / CommonRes.GetDecimal(DataRow("Length")), 0)
 
             ' Cost is UnitCost*Qty only when the price row's base unit equals its own unit.
-            ' Otherwise it goes through kg or m. Any other unit leaves CostAmount empty, so
+            ' Otherwise it goes through kg or m. With no price row, any other unit uses UnitCost*Qty.
+            ' Any other unit with a price row leaves CostAmount empty, so
             ' Margin, MarginPct and Loss stay empty too.
             If DtPriceRow IsNot Nothing AndAlso BaseUnitCode = CommonRes.GetStr(DtPriceRow("UnitCode")) Then
                 DataRow("CostAmount") = CommonRes.GetDecimal(DataRow("UnitCost")) * CommonRes.GetDecimal(DataRow("Qty"))
@@ -131,6 +132,8 @@ AND (@PARAM12 IS NULL OR p.DistributorID=@PARAM12)"
                 DataRow("CostAmount") = CommonRes.GetDecimal(DataRow("NetWeight")) * CommonRes.GetDecimal(DataRow("UnitCostKg")) * CommonRes.GetDecimal(DataRow("Qty"))
             ElseIf BaseUnitCode = "m" Then
                 DataRow("CostAmount") = CommonRes.GetDecimal(DataRow("Length")) * CommonRes.GetDecimal(DataRow("UnitCostM")) * CommonRes.GetDecimal(DataRow("Qty"))
+            ElseIf DtPriceRow Is Nothing Then
+                DataRow("CostAmount") = CommonRes.GetDecimal(DataRow("UnitCost")) * CommonRes.GetDecimal(DataRow("Qty"))
             End If
             If CommonRes.GetDecimal(DataRow("CostAmount")) > 0 Then
                 DataRow("Margin") = CommonRes.GetDecimal(DataRow("Amount")) - CommonRes.GetDecimal(DataRow("CostAmount"))

@@ -83,7 +83,7 @@ Public Class DravovexTests3
         db.Sql.ExecuteNonQuery("INSERT INTO GLJournalHeader (ID, Date, CompanyCode, Rejected, JournalCode) VALUES (961, CURRENT_DATE, 1, 0, 'Recv')")
         db.Sql.ExecuteNonQuery("INSERT INTO GLJournalDetail (GLJournalHeaderID, AccountKey, DebitAmount, DebitQty, CreditAmount, CreditQty, EntityID) VALUES (961, '304', 40, 4, 0, 0, 'D11.S')")
         Dim dt As DataTable = DravovexCommon.OborotDetail(Nothing, Date.Today.AddDays(-1), Date.Today, 1, Nothing, 0, 0, "D11.S", 611, 611, 612, Nothing, Nothing, "SASH", 7)
-        Assert.Equal({"D11.S:Buyer:Shop:5:100:10:5"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("PartnerName"), r("WarehouseName"), r("Qty"), r("Amount"), r("UnitCost"), r("UnitCostKg")})).ToArray())
+        Assert.Equal({"D11.S:Buyer:Shop:5:100:10:5:50:50"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("PartnerName"), r("WarehouseName"), r("Qty"), r("Amount"), r("UnitCost"), r("UnitCostKg"), r("CostAmount"), r("Margin")})).ToArray())
     End Sub
 
     <Fact>
