@@ -224,7 +224,7 @@ Partial Public Class DravovexCommon
 
                 jHead.Save()
                 MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("update InvoiceMaster set AccStatus='Close' where InvoiceID=@PARAM0", ds.SafeGet("InvoiceMaster", "InvoiceID", 0))
-            ' This branch posts no VAT line, whatever VATPct is.
+            ' This branch posts a VAT line only when VATPct is above zero.
             Case "VOD", "Export", "VOD21", "VOD69"
                 jHead.AddDetail(AccountHelper.DebitStr, ds.SafeGet("VIEW", "ClientAccKey", 0), mult * ds.SafeGet("VIEW", "ClientAmtDt", 0), mult * ds.SafeGet("VIEW", "ClientQtyDt", 0), Nothing, 0, Nothing, jdaHead)
 
@@ -233,6 +233,10 @@ Partial Public Class DravovexCommon
                         jHead.AddDetail(AccountHelper.CreditStr, ds.SafeGet("ProdAccKey", dr), mult * ds.SafeGet("AmountBGN", dr), mult * ds.SafeGet("CorrQty", dr), Nothing, 0, CStr(ds.SafeGet("EntityID", dr)), jdaLine)
                     End If
                 Next
+
+                If ds.SafeGet("InvoiceMaster", "VATPct", 0) > 0.000001 Then
+                    jHead.AddDetail(AccountHelper.CreditStr, CompanyAccInfo.SalesVATAccKey(ds.SafeGet("InvoiceMaster", "CompanyID", 0)), mult * CDbl(afRound(ds.SafeGet("InvoiceMaster", "VATAmt", 0) * ds.SafeGet("InvoiceMaster", "CurrencyRate", 0), 2)), mult * CDbl(afRound(ds.SafeGet("InvoiceMaster", "VATAmt", 0) * ds.SafeGet("InvoiceMaster", "CurrencyRate", 0), 2)), "", 0, "", Nothing)
+                End If
 
                 jHead.Save()
                 MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("update InvoiceMaster set AccStatus='Close' where InvoiceID=@PARAM0", ds.SafeGet("InvoiceMaster", "InvoiceID", 0))

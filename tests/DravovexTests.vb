@@ -109,6 +109,16 @@ Public Class DravovexTests
     End Sub
 
     <Fact>
+    Public Sub ACreditMemoInCurrencyReversesTheClientTheLinesAndTheVAT()
+        Ledger.Prepare(db, "411", "702", "4532")
+        db.Sql.ExecuteNonQuery("DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceMaster (InvoiceID, CompanyID, PartnersID, WarehouseMasterID, InvoiceDate, InvoiceType, CountingType, VATAmt, VATPct, CurrencyRate) VALUES (2, 1, 8, 3, CURRENT_DATE, 'C', 'VOD', 100, 20, 1.95583)")
+        db.Sql.ExecuteNonQuery("INSERT INTO InvoiceDetail (InvoiceDetailID, InvoiceID, EntityID, ProdAccKey, AmountBGN, CorrQty) VALUES (2, 2, 'P1', '702', 978, 2)")
+        Assert.True(DravovexCommon.CDMemoCounting(Ledger.Load("OrderProcessing", "CreditDebitMemoNew", 2, "Reference", "R", "ClientAccKey", "411", "ClientAmtDt", 1173.58, "ClientQtyDt", 600)))
+        Assert.Equal({"D 411 -1173.58", "C 702 -978 P1", "C 4532 -195.58"}, Ledger.Journal(db, "DCMemo", "2"))
+    End Sub
+
+    <Fact>
     Public Sub ANonCashPaymentIsRefusedOnlyForCashTerms()
         db.Sql.ExecuteNonQuery("DELETE FROM InvoiceMaster; DELETE FROM TermsOfPayCustomer")
         db.Sql.ExecuteNonQuery("INSERT INTO TermsOfPayCustomer (TermsCode, PaymentType) VALUES ('C0', 'Cash'), ('B30', 'bank')")
