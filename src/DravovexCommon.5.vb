@@ -59,12 +59,12 @@ Partial Public Class DravovexCommon
         ' rel and EntityRel are filled in step, one entry per accepted line, so index j refers to
         ' the same line in both.
         For Each dr In ds.Tables("ReceiptToRelease").Rows
-            If dr.RowState <> DataRowState.Deleted And Not CommonRes.GetBool(dr("Rejected")) Then
+            If dr.RowState <> DataRowState.Deleted AndAlso Not CommonRes.GetBool(dr("Rejected")) Then
                 quality.Add(ds.SafeGet("SupplierInvoiceDetailID", dr))
                 ' Each entry holds EntityID, Quality and EntityType. An empty Quality is stored as
                 ' 1, the same default the filters below use in isnull(Quality,1).
                 rel.Add(New ArrayList({ds.SafeGet("EntityID", dr), IIf(ds.SafeGet("Quality", dr) = Nothing, 1, CommonRes.GetInt(dr("Quality"))), CommonRes.GetStr(dr("EntityType"))}))
-                EntityRel.Add(ds.SafeGet(ReferenceFldName, dr))
+                EntityRel.Add(CommonRes.GetStr(ds.SafeGet(ReferenceFldName, dr)).Replace("'", "''"))
                 If Not CommonRes.SettingBool("DoNotUseEntityToSupplier") Then
                     If ds.SafeGet("Receipt", "ReceiptType", 0) = "I" Then
 
@@ -74,13 +74,11 @@ Partial Public Class DravovexCommon
                         VendorDesc = IIf(CommonRes.GetStr(dr("VendorDesc")) <> Nothing, CommonRes.GetStr(dr("VendorDesc")), CommonRes.GetStr(dr("EntityDesc")))
 
                         ' A supplier code row is inserted only when none exists for this entity,
-                        ' supplier and code. Otherwise the line keeps its current
-                        ' EntityToSupplierID.
-                        If CommonRes.GetInt(GlobalMSSqlHelper.ExecuteScalar("select id from EntityToSupplier where EntityID=@PARAM0 and SupplierID=@PARAM1 and VendorCode=@PARAM2", dr("EntityID"), ds.SafeGet("Receipt", "SupplierID", 0), VendorCode)) <= 0 Then
+                        ' supplier and code. Otherwise the line is linked to the existing row.
+                        EntityToSupplierID = CommonRes.GetInt(GlobalMSSqlHelper.ExecuteScalar("select id from EntityToSupplier where EntityID=@PARAM0 and SupplierID=@PARAM1 and VendorCode=@PARAM2", dr("EntityID"), ds.SafeGet("Receipt", "SupplierID", 0), VendorCode))
+                        If EntityToSupplierID <= 0 Then
                             EntityToSupplierID = CommonRes.GetTableCounter("EntityToSupplier", GlobalMSSqlHelper.Connection, GlobalMSSqlHelper.Transaction)
                             GlobalMSSqlHelper.ExecuteNonQuery("insert into EntityToSupplier (ID,EntityID,EntityType,SupplierID,VendorCode,VendorDesc) values(@PARAM0,@PARAM1,'Comp',@PARAM2,@PARAM3,@PARAM4)", EntityToSupplierID, dr("EntityID"), ds.SafeGet("Receipt", "SupplierID", 0), VendorCode, VendorDesc)
-                        Else
-                            EntityToSupplierID = CommonRes.GetInt(dr("EntityToSupplierID"))
                         End If
                         GlobalMSSqlHelper.ExecuteNonQuery("update ReceiptToRelease set EntityToSupplierID=@PARAM1 where ReceiptToReleaseID=@PARAM0", dr("ReceiptToReleaseID"), EntityToSupplierID)
                     End If
@@ -98,10 +96,10 @@ Partial Public Class DravovexCommon
                 End If
                 ' This always matches at least the line the entry came from, so drsLotNrs(0)
                 ' exists. It also supplies LotNo and Quality for a new lot.
-                drsLotNrs = ds.Tables("ReceiptToRelease").Select("EntityID='" & rel(j)(0) & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and isnull(Rejected,0)=0 and isnull(Quality,1)=" & rel(j)(1))
+                drsLotNrs = ds.Tables("ReceiptToRelease").Select("EntityID='" & CommonRes.GetStr(rel(j)(0)).Replace("'", "''") & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and isnull(Rejected,0)=0 and isnull(Quality,1)=" & rel(j)(1))
                 ' Largest lot already assigned within the group. 0 means no line of the group has
                 ' a lot yet.
-                LotID = CommonRes.GetInt(ds.Tables("ReceiptToRelease").Compute("max(LotMasterID)", "EntityID='" & rel(j)(0) & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and not isnull(LotMasterID,0)=0 and isnull(Rejected,0)=0 
+                LotID = CommonRes.GetInt(ds.Tables("ReceiptToRelease").Compute("max(LotMasterID)", "EntityID='" & CommonRes.GetStr(rel(j)(0)).Replace("'", "''") & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and not isnull(LotMasterID,0)=0 and isnull(Rejected,0)=0 
                         and isnull(Quality,1)=" & rel(j)(1)))
                 If LotID = 0 Then
                     LotID = AddLot(drsLotNrs(0), ds.SafeGet("Receipt", "WarehouseMasterID", 0), CommonRes.GetStr(drsLotNrs(0)("LotNo")), CommonRes.GetInt(drsLotNrs(0)("Quality")))
@@ -123,8 +121,8 @@ Partial Public Class DravovexCommon
                 If rel(j)(2) = "Mats" Then
                     Continue For
                 End If
-                drsLotNrs = ds.Tables("ReceiptToRelease").Select("EntityID='" & rel(j)(0) & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and isnull(Rejected,0)=0 and isnull(Quality,1)=" & rel(j)(1))
-                LotID = CommonRes.GetInt(ds.Tables("ReceiptToRelease").Compute("max(LotMasterID)", "EntityID='" & rel(j)(0) & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and not isnull(LotMasterID,0)=0 and isnull(Rejected,0)=0 
+                drsLotNrs = ds.Tables("ReceiptToRelease").Select("EntityID='" & CommonRes.GetStr(rel(j)(0)).Replace("'", "''") & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and isnull(Rejected,0)=0 and isnull(Quality,1)=" & rel(j)(1))
+                LotID = CommonRes.GetInt(ds.Tables("ReceiptToRelease").Compute("max(LotMasterID)", "EntityID='" & CommonRes.GetStr(rel(j)(0)).Replace("'", "''") & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and not isnull(LotMasterID,0)=0 and isnull(Rejected,0)=0 
                         and isnull(Quality,1)=" & rel(j)(1)))
                 If LotID = 0 Then
                     LotID = AddLot(drsLotNrs(0), ds.SafeGet("Receipt", "WarehouseMasterID", 0), CommonRes.GetStr(drsLotNrs(0)("LotNo")), CommonRes.GetInt(drsLotNrs(0)("Quality")))
@@ -145,7 +143,7 @@ Partial Public Class DravovexCommon
                 If rel(j)(2) = "Mats" Then
                     Continue For
                 End If
-                drsLotNrs = ds.Tables("ReceiptToRelease").Select("EntityID='" & rel(j)(0) & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and isnull(Rejected,0)=0 
+                drsLotNrs = ds.Tables("ReceiptToRelease").Select("EntityID='" & CommonRes.GetStr(rel(j)(0)).Replace("'", "''") & "' and isnull(" & ReferenceFldName & ",'')='" & EntityRel(j) & "' and isnull(Rejected,0)=0 
                          and isnull(Quality,1)=" & rel(j)(1))
                 ' For type M the lot is looked up in the database by lot number, warehouse and
                 ' item, not within the receipt. An existing lot is reused without updating its
@@ -169,12 +167,12 @@ Partial Public Class DravovexCommon
 
             If dr.RowState <> DataRowState.Deleted AndAlso CommonRes.GetLong(dr("MfgLotID")) = Nothing _
                 AndAlso ds.SafeGet("Receipt", "ReceiptType", 0) = "I" _
-                AndAlso CommonRes.GetStr(dr("EntityType")) <> "Comp" And Not CommonRes.GetBool(dr("Rejected")) Then
+                AndAlso CommonRes.GetStr(dr("EntityType")) <> "Comp" AndAlso Not CommonRes.GetBool(dr("Rejected")) Then
                 CommonDAL.SetEntityDefSuppl(CommonRes.GetStr(dr("EntityType")), CommonRes.GetStr(dr("EntityID")), ds.SafeGet("Receipt", "SupplierID", 0))
             End If
             ' For type C, an accepted line marks its operation as received and a rejected line
             ' marks it as not received.
-            If ds.SafeGet("Receipt", "ReceiptType", 0) = "C" And ds.SafeGet("OperationDetailID", dr) <> Nothing And Not CommonRes.GetBool(dr("Rejected")) Then
+            If ds.SafeGet("Receipt", "ReceiptType", 0) = "C" AndAlso ds.SafeGet("OperationDetailID", dr) <> Nothing AndAlso Not CommonRes.GetBool(dr("Rejected")) Then
                 UpdateOperStatus(ds.SafeGet("OperationDetailID", dr), True)
             ElseIf ds.SafeGet("Receipt", "ReceiptType", 0) = "C" And ds.SafeGet("OperationDetailID", dr) <> Nothing Then
                 UpdateOperStatus(ds.SafeGet("OperationDetailID", dr), False)
