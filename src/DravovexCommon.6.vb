@@ -64,13 +64,12 @@ Partial Public Class DravovexCommon : Inherits AlrenorCommon
                         VendorDesc = IIf(GetStr(rowRecTORel("VendorDesc")) <> Nothing, GetStr(rowRecTORel("VendorDesc")), GetStr(rowRecTORel("EntityDesc")))
                         ' A supplier item code is inserted only when no record matches this
                         ' entity, supplier and vendor code.
-                        If GetInt(GlobalMSSqlHelper.ExecuteScalar("select id from EntityToSupplier where EntityID=@PARAM0 and SupplierID=@PARAM1 and VendorCode=@PARAM2",
-                                   rowRecTORel("EntityID"), ds.SafeGet("Receipt", "SupplierID", 0), VendorCode)) <= 0 Then
+                        i = GetInt(GlobalMSSqlHelper.ExecuteScalar("select id from EntityToSupplier where EntityID=@PARAM0 and SupplierID=@PARAM1 and VendorCode=@PARAM2",
+                                   rowRecTORel("EntityID"), ds.SafeGet("Receipt", "SupplierID", 0), VendorCode))
+                        If i <= 0 Then
                             i = GetTableCounter("EntityToSupplier", GlobalMSSqlHelper.Connection, GlobalMSSqlHelper.Transaction)
                             LocalSqlHelper.ExecuteNonQuery("insert into EntityToSupplier (ID,EntityID,EntityType,SupplierID,VendorCode,VendorDesc) values(@PARAM0,@PARAM1,'Comp',@PARAM2,@PARAM3,@PARAM4)",
                                         i, rowRecTORel("EntityID"), ds.SafeGet("Receipt", "SupplierID", 0), VendorCode, VendorDesc)
-                        Else
-                            i = GetInt(rowRecTORel("EntityToSupplierID"))
                         End If
                         LocalSqlHelper.ExecuteNonQuery("update ReceiptToRelease set EntityToSupplierID=@PARAM1 where ReceiptToReleaseID=@PARAM0", rowRecTORel("ReceiptToReleaseID"), i)
                     End If
@@ -134,7 +133,7 @@ Partial Public Class DravovexCommon : Inherits AlrenorCommon
 
             ' For type C the operation is marked received for accepted lines and reset for
             ' rejected ones.
-            If ds.SafeGet("Receipt", "ReceiptType", 0) = "C" And ds.SafeGet("OperationDetailID", rowRecTORel) <> Nothing And Not GetBool(rowRecTORel("Rejected")) Then
+            If ds.SafeGet("Receipt", "ReceiptType", 0) = "C" AndAlso ds.SafeGet("OperationDetailID", rowRecTORel) <> Nothing AndAlso Not GetBool(rowRecTORel("Rejected")) Then
                 UpdateOperStatus(ds.SafeGet("OperationDetailID", rowRecTORel), True)
             ElseIf ds.SafeGet("Receipt", "ReceiptType", 0) = "C" And ds.SafeGet("OperationDetailID", rowRecTORel) <> Nothing Then
                 UpdateOperStatus(ds.SafeGet("OperationDetailID", rowRecTORel), False)

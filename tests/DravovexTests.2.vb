@@ -105,6 +105,24 @@ Public Class DravovexTests2
     End Sub
 
     <Fact>
+    Public Sub AReceiptLineTheUserRemovedIsLeftOutOfThePosting()
+        db.Sql.ExecuteNonQuery("DELETE FROM ReceiptToRelease; DELETE FROM Receipt; DELETE FROM WarehouseOperations; DELETE FROM LotMaster")
+        db.Sql.ExecuteNonQuery("INSERT INTO Receipt (ReceiptID, ReceiptType, WarehouseMasterID, Date) VALUES (21, 'T', 3, '2024-05-06')")
+        db.Sql.ExecuteNonQuery("INSERT INTO ReceiptToRelease (ReceiptToReleaseID, ReceiptID, EntityType, EntityID, Qty, VendorLotNo, LotNo, Rejected) VALUES " &
+            "(211, 21, 'Comp', 'P1', 5, 'L1', 'L1', 0), (212, 21, 'Comp', 'P2', 2, 'L2', 'L2', 0)")
+        Dim deleted As New DataTable()
+        For Each c In {"POReleaseID", "LotMasterID", "ReceiptToReleaseID", "Qty", "MfgLotID", "OperationDetailID", "SupplierInvoiceDetailID"}
+            deleted.Columns.Add(c)
+        Next
+        deleted.Rows.Add(Nothing, Nothing, 212, 2)
+        Dim ds = Ledger.Load("Warehouse", "Receipt", 21)
+        ds.Tables("ReceiptToRelease").Select("ReceiptToReleaseID=212")(0).Delete()
+        UserAnswers.Answering(Sub() Call New DravovexCommon().ReceiptPosting(ds, deleted), UserAnswers.Reply(DialogResult.OK))
+        Assert.Equal({"211:L1:P1:WHRecv:5", "212::::"},
+                     Look.Rows(db, "SELECT r.ReceiptToReleaseID, l.LotNo, l.EntityID, o.OperationCode, o.Qty FROM ReceiptToRelease r LEFT JOIN LotMaster l ON l.LotMasterID=r.LotMasterID LEFT JOIN WarehouseOperations o ON o.SourceID=r.ReceiptToReleaseID ORDER BY 1"))
+    End Sub
+
+    <Fact>
     Public Sub SelectedSupplierBalancesAreImportedAsInvoicesOfTheSupplierFoundByEIK()
         db.Sql.ExecuteNonQuery("DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster; DELETE FROM Partners")
         db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, PartnerName, EIK, Status) VALUES (8, 'Acme Ltd', '123', 'A')")
