@@ -161,10 +161,10 @@ AND (ISNULL(@PARAM2, '')='' OR c.ID LIKE @PARAM2 + '%' OR c.ABB_Value LIKE  @PAR
                     dr("PriceSource2") = dtResult2.Rows(0)("PriceSource")
                 End If
 
-                ' DiffPct is the ratio Price2 / Price1, so 10 against 12 gives 1.2. It is set
-                ' only when Price1 is positive.
+                ' DiffPct is the percent difference of Price2 against Price1, so 10 against 12
+                ' gives 20. It is set only when Price1 is positive.
                 If CommonRes.GetDbl(dr("Price1")) > 0 Then
-                    dr("DiffPct") = CommonRes.GetDbl(dr("Price2")) / CommonRes.GetDbl(dr("Price1"))
+                    dr("DiffPct") = (CommonRes.GetDbl(dr("Price2")) / CommonRes.GetDbl(dr("Price1")) - 1) * 100
                 End If
                 ' DiffAmt = Price2 - Price1, e.g. 12 - 10 = 2.
                 dr("DiffAmt") = CommonRes.GetDbl(dr("Price2")) - CommonRes.GetDbl(dr("Price1"))
@@ -327,14 +327,14 @@ OPTION (RECOMPILE)"
                 dr("UnitCostPerM") = priceResUomEval
             Else
                 If CommonRes.GetDbl(dr("LENGTH")) > 0 Then
-                    dr("UnitCostPerM") = CommonRes.GetDbl(dr("UnitCost")) / CommonRes.GetDbl(dr("LENGTH"))
+                    dr("UnitCostPerM") = CDbl(result.UnitCost.GetValueOrDefault()) / CommonRes.GetDbl(dr("LENGTH"))
                 End If
             End If
             If qtyUOM = "kg" Then
                 dr("UnitCostPerKg") = priceResUomEval
             Else
                 If CommonRes.GetDbl(dr("NET_WEIGHT")) > 0 Then
-                    dr("UnitCostPerKg") = CommonRes.GetDbl(dr("UnitCost")) / CommonRes.GetDbl(dr("NET_WEIGHT"))
+                    dr("UnitCostPerKg") = CDbl(result.UnitCost.GetValueOrDefault()) / CommonRes.GetDbl(dr("NET_WEIGHT"))
                 End If
             End If
 
@@ -347,6 +347,7 @@ OPTION (RECOMPILE)"
                 dr("BaseUnitCode") = dr("UnitCode")
                 dr("BaseQty") = dr("Qty")
                 dr("BaseUnitPrice") = dr("UnitPrice")
+                dr("BaseUnitPriceAfterDiscount") = dr("UnitPriceAfterDiscount")
                 dr("BaseUnitCost") = dr("UnitCost")
 
             ElseIf qtyUOM = "m" Then
