@@ -152,7 +152,7 @@ WHERE
 (ISNULL(@PARAM1, '')='' OR c.ID=@PARAM1)
 AND (ISNULL(@PARAM2, 0)=0 OR exact.ContainedInFolder(@PARAM2, c.ID)=1)
 AND (ISNULL(@PARAM3, 0)=0 OR pc.ID=@PARAM3)
-AND (ISNULL(@PARAM5, '')='' OR c.ID LIKE @PARAM5 + '%')
+AND (ISNULL(@PARAM5, '')='' OR c.Name_Pref LIKE @PARAM5 + '%')
 AND (ISNULL(@PARAM4, 0)=0 OR EXISTS (SELECT * FROM EntityToSupplier e WHERE e.EntityID=c.ID AND e.SupplierID=@PARAM4))"
 
         ' Parameter order is cutDate, componentID, folderID, productCategoryCode, supplierID,
@@ -168,7 +168,7 @@ AND (ISNULL(@PARAM4, 0)=0 OR EXISTS (SELECT * FROM EntityToSupplier e WHERE e.En
                 correction = CommonRes.GetDbl(dr("LengthPerPc"))
                 dr("OutUnitCode") = unitCode
             ElseIf unitCode = "kg" Then
-                correction = dr("WeightPerPcs")
+                correction = CommonRes.GetDbl(dr("WeightPerPcs"))
                 dr("OutUnitCode") = unitCode
             Else
                 dr("OutUnitCode") = dr("UnitCode")
