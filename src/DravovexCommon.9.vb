@@ -302,7 +302,7 @@ WHERE m.SupplierID=@PARAM0 AND m.SupplierInvoiceNo IN (@PARAM1, @PARAM2)", False
             warehouseMasterID = CommonRes.GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT WarehouseMasterID FROM WarehouseMaster WHERE ExternalID=@PARAM0", accountingCode))
             ' Falls back to warehouse 101 when the code is 0 or no warehouse has that
             ' ExternalID.
-            If accountingCode = 0 Or warehouseMasterID = 0 Then
+            If accountingCode = "0" Or warehouseMasterID = 0 Then
                 warehouseMasterID = 101
             End If
 
