@@ -127,12 +127,12 @@ OTKStatus IN('APPROVED','DONOTAPPR','APPRCIRC') AND LotDate<=@PARAM4 "
                         If ds.SafeGet("Quality", dr) <> Nothing Then sql += " and (Quality<=@PARAM3 or Quality is null) "
 
                         ' The row order decides which lots are drawn first. "LIFO" sorts by
-                        ' LotDate ascending, "FIFO" (the default) descending, "SMF" by smallest
+                        ' LotDate descending, "FIFO" (the default) ascending, "SMF" by smallest
                         ' quantity. Any other value adds no ORDER BY.
                         If CommonRes.SettingStr("WhOperLotPriority", "FIFO") = "LIFO" Then
-                            sql += " ORDER BY LotDate"
-                        ElseIf CommonRes.SettingStr("WhOperLotPriority", "FIFO") = "FIFO" Then
                             sql += " ORDER BY LotDate DESC"
+                        ElseIf CommonRes.SettingStr("WhOperLotPriority", "FIFO") = "FIFO" Then
+                            sql += " ORDER BY LotDate"
                         ElseIf CommonRes.SettingStr("WhOperLotPriority") = "SMF" Then
                             sql += " ORDER BY Qty"
                         End If
@@ -239,6 +239,7 @@ OTKStatus IN('APPROVED','DONOTAPPR','APPRCIRC') AND LotDate<=@PARAM4 "
                     dmTelrariaR.DS.Tables("ReceiptToRelease").Rows.Clear()
                     Dim drR As DataRow
                     For Each dr In ds.Tables("WarehouseRequestDetail").Rows
+                        If dr.RowState = DataRowState.Deleted Then Continue For
                         drR = dmTelrariaR.DS.Tables("ReceiptToRelease").NewRow
                         drR("WarehouseRequestDetailID") = dr("WarehouseRequestDetailID")
                         drR("EntityID") = dr("EntityID")

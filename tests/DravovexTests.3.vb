@@ -53,6 +53,17 @@ Public Class DravovexTests3
     End Sub
 
     <Fact>
+    Public Sub ALineWithoutALotIsShippedFromTheOldestLotsFirst()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, LotNo, EntityType, EntityID, WarehouseMasterID, Closed, OTKStatus) VALUES (611, 'N', 'Comp', 'P1', 302, 0, 'APPROVED'), (612, 'O', 'Comp', 'P1', 302, 0, 'APPROVED')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Date, Qty, SignQty) VALUES (611, 'Recv', '2024-04-01', 10, 10), (612, 'Recv', '2024-02-01', 10, 10)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, WarehouseMasterID, GivenBy) VALUES (14, 'I', '2024-05-02', 302, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty) VALUES (141, 14, 'Comp', 'P1', 12)")
+        Assert.True(New DravovexCommon().WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 14)))
+        Assert.Equal({"612:Ship:-10", "611:Ship:-2"}, Look.Rows(db, "SELECT LotMasterID, OperationCode, SignQty FROM WarehouseOperations WHERE SourceID IS NOT NULL ORDER BY WarehouseOperationID"))
+    End Sub
+
+    <Fact>
     Public Sub TheInventoryOfEachOfTheUsersWarehousesStandsBesideTheComponentOnTheCutDate()
         db.Sql.ExecuteNonQuery("DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WHEmplInCharge; DELETE FROM WarehouseMaster WHERE WarehouseMasterID IN (51, 52); DELETE FROM exact.ComponentAttr WHERE ComponentID='D11.P'; DELETE FROM Component WHERE ID='D11.P'")
         db.Sql.ExecuteNonQuery("INSERT INTO WarehouseMaster (WarehouseMasterID, WarehouseName) VALUES (51, 'North'), (52, 'South')")
