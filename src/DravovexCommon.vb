@@ -184,6 +184,7 @@ Partial Public Class DravovexCommon
         Dim currentAmount As Double
         Dim currentClientAmountDB As Double
         For Each dr As DataRow In resDT.Rows
+            ink += 1
             Try
                 ' Grouping works only because the query orders rows by warehouse and then partner.
                 ' Each warehouse and partner pair must arrive as one unbroken run, or it would be
@@ -212,7 +213,6 @@ Partial Public Class DravovexCommon
                 currentAmount = CDbl(ExternalFunc.afRound(CommonRes.GetDbl(dr("Amount")), 2))
                 currentJournal.AddDetail(AccountHelper.CreditStr, CommonRes.GetStr(dr("IncomeAccKey")), currentAmount, currentAmount, Nothing, 0, dr("EntityID"), currentAttributes)
                 currentClientAmountDB += currentAmount
-                ink += 1
                 ' The last group is never followed by a change of warehouse or partner, so its
                 ' client debit and save happen here. Without this, the final journal would stay
                 ' unsaved.
