@@ -199,10 +199,12 @@ WHERE PartnersID=@PARAM0"
             lines.Add(line)
         Next
         Dim fr = BriteTec.Common.FillSalesOrder(dsm, lines, True, AddressOf ImportOrderProgressCallback, AddressOf MapComponent)
-        ' When filling fails the order is not saved or allocated, and nothing is reported here.
+        ' When filling fails the order is not saved or allocated, and the user is told which order was skipped.
         If fr.Success Then
             dsm.Save()
             CommonDAL.MakeSOAllocation(dsm.DS)
+        Else
+            MessageBox.Show(String.Format("Поръчката за адрес {0} (PO No {1}) не беше създадена.", deliveryAddressID, poNumber))
         End If
     End Sub
 

@@ -111,8 +111,8 @@ Public Class TransferIntegrationTests
         Assert.Equal({id & "-001", "XO-1", "urgent", "15.5", id & "-001-01", "12"}, lines(0).ItemArray.Select(Function(v) CStr(v)))
         Assert.Equal({id & "-002", "XO-2", "M8 bolt", "", id & "-002-01", "100"}, lines(1).ItemArray.Select(Function(v) If(IsDBNull(v), "", CStr(v))))
 
-        ' A line that names no component refuses the whole order.
-        import.CreateSalesOrder(601, 0, "31", "PO-78", "", New List(Of ExcelOrder.OrderDetailTemplate) From {Item("XO-1", 1, 0, ""), Item("XO-9", 1, 0, "")})
+        ' A line that names no component refuses the whole order, and the user is told.
+        Assert.Contains("PO-78", String.Join("", Look.Said(Sub() import.CreateSalesOrder(601, 0, "31", "PO-78", "", New List(Of ExcelOrder.OrderDetailTemplate) From {Item("XO-1", 1, 0, ""), Item("XO-9", 1, 0, "")}), DialogResult.OK)))
         Assert.Equal(1L, db.Sql.ExecuteScalar("SELECT count(*) FROM SalesOrderHeader"))
     End Sub
 
