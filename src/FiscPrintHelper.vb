@@ -53,6 +53,7 @@ Public Class FiscPrintHelper
         End If
 
         InitConn()
+        Try
         no = mPrt.StartBon(2, 0, 156, "Operator", "", 1, "", "", "", "", "", "", "", "")
         For Each row As DataRow In ds.Tables("InvoiceDetail").Rows
             If row.RowState = DataRowState.Deleted Then Continue For
@@ -72,7 +73,9 @@ Public Class FiscPrintHelper
         mPrt.AddPayment(pType, "xxx", BonTotal, 1)
         no = mPrt.EndBon
         Meno = mPrt.LastUniqueSellNo
-        mPrt.Close()
+        Finally
+            mPrt.Close()
+        End Try
     End Sub
 
     Private Function GetSalesUID() As Object
