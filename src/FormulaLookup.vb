@@ -20,15 +20,25 @@ Imports RKbaseCommon.CommonRes
 
 	''' <summary>
 	''' Every instance registers itself here so UpdateCache can refresh all lookups showing the same
-	''' formula. An instance leaves the list only when its form raises FormClosed.
+	''' formula. An instance is listed once it has a parent, and leaves the list when its form raises
+	''' FormClosed or when it is disposed.
 	''' </summary>
 	Private Shared Instances As New List(Of FormulaLookup)
 
 	Sub New ()
 		' This call is required by the designer.
 		InitializeComponent()
+	End Sub
 
-		Instances.Add(Me)
+	Protected Overrides Sub OnParentChanged(e As EventArgs)
+		MyBase.OnParentChanged(e)
+		If Me.Parent IsNot Nothing AndAlso Not Instances.Contains(Me) Then
+			Instances.Add(Me)
+		End If
+	End Sub
+
+	Private Sub FormulaLookup_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+		Instances.Remove(Me)
 	End Sub
 
 	Private Sub FormulaLookup_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -36,7 +46,7 @@ Imports RKbaseCommon.CommonRes
 
 		If form IsNot Nothing Then
 			' The FormClosed hook is attached only if the control already sits on a form at Load.
-			' Otherwise the instance stays in Instances.
+			' Otherwise the instance leaves Instances when it is disposed.
 			AddHandler form.FormClosed, AddressOf Unloaded
 		End If
 	End Sub
@@ -95,10 +105,12 @@ Imports RKbaseCommon.CommonRes
 
                 id = 0
 
-                ' Only a boxed Integer is looked up. Any other type, including a numeric string
-                ' from the grid, goes to the else branch but is still stored as the value.
+                ' A boxed Integer or a numeric string from the grid is looked up. Any other type
+                ' goes to the else branch but is still stored as the value.
                 If TypeOf value Is Integer Then
                     id = CommonRes.GetInt(value)
+                ElseIf TypeOf value Is String Then
+                    Integer.TryParse(CStr(value), id)
                 End If
 
                 If id > 0 Then
