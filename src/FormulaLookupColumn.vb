@@ -56,7 +56,7 @@ Public Class FormulaLookupColumn
         End Get
         Set(ByVal value As DataGridViewCell)
             If value IsNot Nothing AndAlso _
-                Not value.GetType().IsAssignableFrom(GetType(FormulaLookupCell)) Then
+                Not GetType(FormulaLookupCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("Must be a FormulaLookupCell")
             End If
             MyBase.CellTemplate = value
@@ -280,7 +280,7 @@ Public Class FormulaLookupCell
 
 
     Protected Overrides Sub OnContentClick(e As DataGridViewCellEventArgs)
-        Dim id As Integer = CInt(Value)
+        Dim id As Integer = If(IsDBNull(Value), 0, CInt(Value))
         ' Only positive ids copy or open the dialog; other values fall through to the base
         ' handler.
         If id > 0 Then
@@ -305,7 +305,7 @@ Public Class FormulaLookupCell
     Protected Overrides Sub OnKeyDown(e As KeyEventArgs, rowIndex As Integer)
         ' Only Ctrl alone matches; Ctrl+Shift+C and other combinations go to the base handler.
         If e.KeyCode = Keys.C AndAlso e.Modifiers = Keys.Control Then
-            My.Computer.Clipboard.SetText(CStr(Value))
+            If Not IsDBNull(Value) AndAlso Value IsNot Nothing Then My.Computer.Clipboard.SetText(CStr(Value))
             ' Marking the key handled stops further processing of this Ctrl+C after the formula
             ' number is copied.
             e.Handled = True
