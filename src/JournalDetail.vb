@@ -90,7 +90,7 @@ Public Class JournalDetail
 
         End Get
         Set(ByVal value As Nullable(Of Integer))
-            mRow.Item("FinishGLJournalHeaderNo") = value
+            mRow.Item("FinishGLJournalHeaderNo") = If(value.HasValue, CObj(value.Value), DBNull.Value)
         End Set
     End Property
 
