@@ -118,11 +118,13 @@ Partial Public Class LorrobexCommon
     Public Shared Function CDMemoCounting(ds As RKbaseDataSet) As Boolean
         Dim journal As JournalHeader
         Dim sr As String
-        ' In a closed period the old DCMemo journal is kept, yet a new one is still built and
-        ' saved below.
+        ' In a closed period the old DCMemo journal is kept, nothing is posted and False is
+        ' returned.
         If Not IsYPClosed(CDate(ds.SafeGet("InvoiceMaster", "InvoiceDate", 0))) Then
             sr = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
             MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(sr, CommonRes.GetStr(ds.SafeGet("InvoiceMaster", "InvoiceID", 0)), "DCMemo")
+        Else
+            Return False
         End If
         journal = New JournalHeader("DCMemo", CStr(ds.SafeGet("InvoiceMaster", "InvoiceID", 0)), CDate(ds.SafeGet("InvoiceMaster", "InvoiceDate", 0)), "", "", "1")
         ' A D memo debits the client and credits the products; every other type posts the mirror
