@@ -232,22 +232,19 @@ Public Class FinalInspectionDetails
                 Return runQty
             Case "Mj"
                 For Each drMajor As DataRow In dtMajor.Rows
-                    ' Rows are sorted by MaxLotSize ascending. The loop keeps the SamplingSize of
-                    ' the last row whose MaxLotSize is below runQty, and returns at the first row
-                    ' that is not below it. With rows (50,5), (200,20), (1000,80): runQty 120
-                    ' gives 5, runQty 30 gives 0, and runQty 5000 gives 80 because control falls
-                    ' through the Select.
-                    If CommonRes.GetInt(drMajor("MaxLotSize")) < runQty Then
-                        GetInspectionQty = CommonRes.GetInt(drMajor("SamplingSize"))
-                    Else
+                    ' Rows are sorted by MaxLotSize ascending. The loop returns the SamplingSize of
+                    ' the first row whose MaxLotSize is not below runQty. With rows (50,5),
+                    ' (200,20), (1000,80): runQty 120 gives 20, runQty 30 gives 5, and runQty
+                    ' 5000 gives 80 because control falls through the Select.
+                    GetInspectionQty = CommonRes.GetInt(drMajor("SamplingSize"))
+                    If CommonRes.GetInt(drMajor("MaxLotSize")) >= runQty Then
                         Return GetInspectionQty
                     End If
                 Next
             Case "Mi"
                 For Each drMinor As DataRow In dtMinor.Rows
-                    If CommonRes.GetInt(drMinor("MaxLotSize")) < runQty Then
-                        GetInspectionQty = CommonRes.GetInt(drMinor("SamplingSize"))
-                    Else
+                    GetInspectionQty = CommonRes.GetInt(drMinor("SamplingSize"))
+                    If CommonRes.GetInt(drMinor("MaxLotSize")) >= runQty Then
                         Return GetInspectionQty
                     End If
                 Next

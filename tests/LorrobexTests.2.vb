@@ -57,8 +57,8 @@ Partial Public Class LorrobexTests2
         db.Sql.ExecuteNonQuery("INSERT INTO MajorSamplingRequirements (PartnersID, MaxLotSize, SamplingSize) VALUES (7, 1, 1), (7, 2, 2), (7, 50, 5), (0, 1, 9); INSERT INTO MinorSamplingRequirements (PartnersID, MaxLotSize, SamplingSize) VALUES (7, 1, 1), (7, 50, 3)")
         Dim runs = CommonDAL.CreateFinalInspectionRun(2, 2, New List(Of Integer) From {3, 0})
         Assert.Equal({$"{runs(0)} 1 3", $"{runs(1)} 2 "}, Rows("SELECT ID, RunNo, RunQty FROM FinalInspectionRun ORDER BY RunNo"))
-        ' the customer's plan: critical on the whole run, major and minor by the sizes below the run
-        Assert.Equal({"1 3", "2 2", "3 1"}, Rows($"SELECT InProcessQCDetailID, InspectedQty FROM FinalInspectionDetail WHERE FinalInspectionRunID={runs(0)} ORDER BY 1"))
+        ' the customer's plan: critical on the whole run, major and minor by the first size whose MaxLotSize holds the run
+        Assert.Equal({"1 3", "2 5", "3 3"}, Rows($"SELECT InProcessQCDetailID, InspectedQty FROM FinalInspectionDetail WHERE FinalInspectionRunID={runs(0)} ORDER BY 1"))
     End Sub
 
     <Fact>
