@@ -332,6 +332,7 @@ Public Class LotHelper
             If Tran Is Nothing Then sqlHelper.CommitTransaction()
 
         Catch ex As Exception
+            If Tran IsNot Nothing Then Throw
             sqlHelper.RollbackTransaction()
 
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "DraroVo")
