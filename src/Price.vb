@@ -191,7 +191,7 @@ Public Class Price
         Set(ByVal value As Price)
             mBasePrice = value
             ' Keeps the two-way link that the UnitCode fallback relies on.
-            value.DerivedPrice = Me
+            If value IsNot Nothing Then value.DerivedPrice = Me
         End Set
     End Property
 
