@@ -15,7 +15,7 @@ Public Class PriceEdit
             Return mPrice
         End Get
         Set(value As Decimal?)
-            If Not mPrice.HasValue OrElse mPrice <> value Then
+            If Not mPrice.HasValue OrElse Not Nullable.Equals(mPrice, value) Then
                 mPrice = value
                 If CurrencyRate IsNot Nothing Then
                     ' Writes the field rather than the property so the PriceBGN setter does not
@@ -33,7 +33,7 @@ Public Class PriceEdit
             Return mPercent
         End Get
         Set(value As Decimal?)
-            If Not mPercent.HasValue OrElse mPercent <> value Then
+            If Not mPercent.HasValue OrElse Not Nullable.Equals(mPercent, value) Then
                 mPercent = value
                 RaiseEvent PercentChanged(Me, EventArgs.Empty)
             End If
@@ -76,7 +76,7 @@ Public Class PriceEdit
             Return mPriceBGN
         End Get
         Set(value As Decimal?)
-            If Not mPriceBGN.HasValue OrElse mPriceBGN <> value Then
+            If Not mPriceBGN.HasValue OrElse Not Nullable.Equals(mPriceBGN, value) Then
                 mPriceBGN = value
                 If CurrencyRate IsNot Nothing Then
                     ' Converts back to list currency rounded to 4 places, e.g. 19.5583 / 1.95583 =
