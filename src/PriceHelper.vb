@@ -271,7 +271,7 @@ CASE WHEN h.Currency=@PARAM2 THEN 0 ELSE 1 END"
                             End If
                         Case "PURCHASEPRICEPERIOD"
                             Dim accValue As Decimal = CommonRes.GetDecimal(sqlHelper.ExecuteScalar("SELECT exact.fAvgPurchasePricePeriod(@PARAM0, DATEADD(MONTH, -@PARAM2, @PARAM1),  @PARAM1, @PARAM3)",
-                                                                                                   componentID, saleDate, CommonRes.GetInt(priceSource("ParameterF"), 0), companyID))
+                                                                                                   componentID, saleDate, CommonRes.GetInt(priceSource("ParameterF"), 1), companyID))
                             If accValue > 0 Then
                                 calc.Notes = String.Format("{0} месец(а)", CommonRes.GetInt(priceSource("ParameterF"), 1))
                                 calc.BasePrice = New Price(calc, sqlHelper)
@@ -282,7 +282,7 @@ CASE WHEN h.Currency=@PARAM2 THEN 0 ELSE 1 END"
                                 ' saleDate.Value requires a sale date. Without one it throws
                                 ' InvalidOperationException, which TryFindSalePrice turns into
                                 ' Nothing.
-                                calc.BasePrice.PriceListName = String.Format("Среднопретеглена покупна цена за периода от {0:d} до {1:d}", saleDate.Value.AddMonths(-CommonRes.GetInt(priceSource("ParameterF"), 0)), saleDate.Value)
+                                calc.BasePrice.PriceListName = String.Format("Среднопретеглена покупна цена за периода от {0:d} до {1:d}", saleDate.Value.AddMonths(-CommonRes.GetInt(priceSource("ParameterF"), 1)), saleDate.Value)
                                 calc.IsPriceFixed = False
                                 Exit For
                             End If
@@ -1350,9 +1350,11 @@ VALUES(@PARAM0, @PARAM1, @PARAM2, @PARAM3)", dr("PartnersID"), dr("ComponentID")
                         End If
                     ElseIf (dr("RowState") = "DeletePrice") Then
                         dt = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("EXEC RemovePrice @PARAM0, NULL, NULL, @PARAM1", False, dr("ID"), CommonRes.CurrentUser.EmployeeID)
-                        ' This reads the PartnersID column, so rows marked "DeletePrice" need that
-                        ' column in the table.
-                        MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("DELETE EntityToSupplier WHERE SupplierID=@PARAM0 AND EntityID=@PARAM1", dr("PartnersID"), dr("ComponentID"))
+                        ' The supplier link is removed only when the table has a PartnersID
+                        ' column.
+                        If dr.Table.Columns.Contains("PartnersID") Then
+                            MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("DELETE EntityToSupplier WHERE SupplierID=@PARAM0 AND EntityID=@PARAM1", dr("PartnersID"), dr("ComponentID"))
+                        End If
                     End If
                 End If
             Next

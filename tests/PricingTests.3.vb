@@ -50,6 +50,12 @@ Public Class PricingTests3
         grid.Rows.Add(DBNull.Value, 1, "P9", 3, 0, "2024-06-01", False, "Modified", DBNull.Value)
         Dialogs.Answering(Windows.Forms.DialogResult.OK, Sub() Assert.False(PriceHelper.SavePriceEdits(New ActionData(grid.DefaultView))))
         Assert.Equal(0, CInt(db.Sql.ExecuteScalar("SELECT count(*) FROM PriceList2Component WHERE ComponentID='P9'")))
+        ' a grid without a supplier column drops a price as well
+        grid.Columns.Remove("PartnersID")
+        grid.Rows.Clear()
+        grid.Rows.Add(14, 1, "P3", 7, 0, "2024-01-01", False, "DeletePrice")
+        Assert.True(PriceHelper.SavePriceEdits(New ActionData(grid.DefaultView)))
+        Assert.Equal(0, CInt(db.Sql.ExecuteScalar("SELECT count(*) FROM PriceList2Component WHERE ComponentID='P3' AND coalesce(IsDeleted, 0)=0")))
     End Sub
     <Fact>
     Public Sub SalePriceIsTheProfilesListPriceWithItsFolderMarkupAndThePartnersDiscount()
