@@ -14,7 +14,7 @@ Public Class PriceUpdate
             Return mPercent
         End Get
         Set(value As Decimal?)
-            If Not mPercent.HasValue OrElse mPercent <> value Then
+            If Not mPercent.HasValue OrElse Not Nullable.Equals(mPercent, value) Then
                 mPercent = value
 
                 ' Keeps Coeff in step with Percent. For example, 5 gives 1.05, -20 gives 0.8, and
@@ -35,7 +35,7 @@ Public Class PriceUpdate
             Return mCoeff
         End Get
         Set(value As Decimal?)
-            If Not mCoeff.HasValue OrElse mCoeff <> value Then
+            If Not mCoeff.HasValue OrElse Not Nullable.Equals(mCoeff, value) Then
                 mCoeff = value
 
                 ' Inverse of the Percent setter, so a Coeff of 1.05 gives a Percent of 5.
@@ -54,7 +54,7 @@ Public Class PriceUpdate
             Return mAmount
         End Get
         Set(value As Decimal?)
-            If Not mAmount.HasValue OrElse mAmount <> value Then
+            If Not mAmount.HasValue OrElse Not Nullable.Equals(mAmount, value) Then
                 ' A fixed amount replaces both relative forms.
                 mCoeff = Nothing
                 mPercent = Nothing
