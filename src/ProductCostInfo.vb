@@ -1358,7 +1358,7 @@ Public Class ProductCostInfo
             If prods.ContainsKey(CommonRes.GetStr(dr!EntityID)) Then
                 prod = prods(CommonRes.GetStr(dr!EntityID))
             Else
-                prod = New ProductCostInfo(CommonRes.GetStr(dr!EntityID), CommonRes.GetStr(dr!EntityType), CommonRes.GetStr(dr!AccountKey), StartDate, EndDate, prods, CommonRes.GetStr(dr!IncomeAccKey))
+                prod = New ProductCostInfo(CommonRes.GetStr(dr!EntityID), CommonRes.GetStr(dr!EntityType), CommonRes.GetStr(dr!AccountKey), StartDate, EndDate, prods, "")
                 If prod.ExpDistribAccKey <> Nothing AndAlso Not accDistr.ContainsKey(prod.ExpDistribAccKey) Then _
                     accDistr.Add(prod.ExpDistribAccKey, New DistribCostInfo(prod.ExpDistribAccKey, StartDate, EndDate))
                 prods.Add(CommonRes.GetStr(dr!EntityID), prod)
@@ -1378,7 +1378,6 @@ Public Class ProductCostInfo
                     Else
                         prod.SalesAmt += revenueAmt
                         prod.SalesQty += revenueQty
-                        prod.SalesIg = 0
                     End If
                 Next
             ElseIf prod.IncomeAccKey <> Nothing Then
@@ -1456,6 +1455,7 @@ Public Class ProductCostInfo
         Dim dic As New Dictionary(Of String, ProductCostInfo)
         ' A null or zero qty counts as 1, so quantities are then per single parent.
         If qty Is Nothing OrElse qty = 0 Then qty = 1
+        DeadLockStack.Clear()
 
         TelrariaCommon.ShowProgress("Обработка на данните. Моля изчакайте.", 0)
         Dim prod As ProductCostInfo

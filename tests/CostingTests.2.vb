@@ -66,6 +66,22 @@ Public Class CostingTests2
     End Sub
 
     <Fact>
+    Public Sub MarginReportSetsTheSalesCreditedOnIncomeAgainstTheCostOfTheProductsShippedFromTheAccount()
+        SellThePartMadeInMarch()
+        ' P's income account 7021: 2 sold for 50 in March, shipped from 3021
+        db.Sql.ExecuteNonQuery("UPDATE ComponentFolderAccKeys SET IncomeAccKey='7021' WHERE ComponentFolderID=9100; DELETE FROM AccountMaster; INSERT INTO AccountMaster (AccountKey, Year, CompanyCode) VALUES ('7021', 2024, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO GLJournalHeader (ID, Date) VALUES (2, '2024-03-20'); INSERT INTO GLJournalDetail (ID, GLJournalHeaderID, AccountKey, EntityID, DebitAmount, CreditAmount, DebitQty, CreditQty) VALUES (4, 2, '7021', 'P', 0, 50, 0, 2), (5, 2, '3021', 'P', 0, 20, 0, 2)")
+        CommonRes.GlobalSettings("Company") = "telraria"
+        Dim dt As DataTable
+        Try
+            dt = ProductCostInfo.MarginData("3021", "", #2024-03-01#, #2024-03-31#, 0, "", "")
+        Finally
+            CommonRes.GlobalSettings.Remove("Company")
+        End Try
+        Assert.Equal({"3021 P 50 2 14 6"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r("AccKey")} {r("EntityID")} {r("Sales")} {r("SalesQty")} {r("DirectMatl")} {r("DirectLabor")}"))
+    End Sub
+
+    <Fact>
     Public Sub MarginReport2TellsTheSalesToAPartnerWithAnExternalIDAsInternal()
         SellThePartMadeInMarch()
         ' partner 5 has an external ID (and is of customer type I), partner 6 none; P sold in March 2 for 50 to 5 and 1 for 30 to 6, credited to income 7021
