@@ -124,9 +124,9 @@ Public Class ProductCostInfoManCom
             dt = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(sqlstr, , StartDate, EndDate, ProductAccKey, EntityID)
             DebitQty = CommonRes.GetDbl(dt.Rows(0)("qty"))
             DebitAmt = CommonRes.GetDbl(dt.Rows(0)("amt"))
-            ' This runs even after the last query, so the start ends up one month earlier than the
-            ' last month searched.
-            If DebitQty < 0.001 Then StartDate = StartDate.AddMonths(-1)
+            ' This runs only when another query follows, so the start stays at the last month
+            ' searched.
+            If DebitQty < 0.001 AndAlso cnt <= 6 Then StartDate = StartDate.AddMonths(-1)
         Loop While DebitQty < 0.001 AndAlso cnt <= 6
 
         ''' Вътрешно прихващане на разходи.....
@@ -455,8 +455,8 @@ Public Class ProductCostInfoManCom
         dt = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(sqlstr, , prm.ToArray)
         Dim DistribCostInfoColl As New Dictionary(Of String, DistribCostInfo)
         ' This query gives the total scrap weight sold in the period, split by IsLion. It has no
-        ' unit or invoice type filter, so sales of every unit count toward the denominators used
-        ' at 466 and 539.
+        ' unit filter and takes only sales invoice types, so sales of every unit count toward the
+        ' denominators used at 466 and 539.
         sqlstr = "SELECT v.IsLion, SUM(exact.fComponentScrapWeight(v.EntityID)*v.CreditQty) as ScrapQty
             FROM (SELECT di.EntityID,
             sum(CASE WHEN m.InvoiceType='I' THEN di.Qty ELSE exact.fInvDetlCDMemoCorrQty(di.InvoiceDetailID) END) as CreditQty, 
@@ -464,6 +464,7 @@ Public Class ProductCostInfoManCom
             FROM InvoiceDetail di JOIN exact.InvoiceMaster m ON di.InvoiceID=m.InvoiceID
             JOIN Component c ON c.ID=di.EntityID
             WHERE m.InvoiceDate BETWEEN @PARAM0 and @PARAM1 AND isnull(m.Rejected,0)=0
+            AND m.InvoiceType IN ('I','C','D')
             AND c.EntityAccKey like '30%'
             GROUP BY di.EntityID,c.IsLion) v GROUP BY v.IsLion"
 
@@ -511,15 +512,15 @@ Public Class ProductCostInfoManCom
             Else
                 prod = New ProductCostInfoManCom(CommonRes.GetStr(dr("EntityID")), CommonRes.GetStr(dr("EntityType")),
                                                  CommonRes.GetStr(dr("AccountKey")), StartDate, EndDate, prods, "MAN")
-                ' One DistribCostInfo is created per distribution account and shared by all
-                ' products that use it. Lookups at 508 index this collection by
-                ' prod.ExpDistribAccKey.
-                If prod.ExpDistribAccKey <> Nothing Then
-                    If Not DistribCostInfoColl.ContainsKey(prod.ExpDistribAccKey) Then
-                        DistribCostInfoColl.Add(prod.ExpDistribAccKey, New DistribCostInfo(prod.ExpDistribAccKey, StartDate, EndDate))
-                    End If
-                End If
                 prods.Add(key, prod)
+            End If
+            ' One DistribCostInfo is created per distribution account and shared by all
+            ' products that use it. Lookups at 508 index this collection by
+            ' prod.ExpDistribAccKey.
+            If prod.ExpDistribAccKey <> Nothing Then
+                If Not DistribCostInfoColl.ContainsKey(prod.ExpDistribAccKey) Then
+                    DistribCostInfoColl.Add(prod.ExpDistribAccKey, New DistribCostInfo(prod.ExpDistribAccKey, StartDate, EndDate))
+                End If
             End If
             prod.SalesAmt = CommonRes.GetDbl(dr("CrAmt"))
             prod.SalesQty = CommonRes.GetDbl(dr("CrQty"))
