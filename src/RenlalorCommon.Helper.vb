@@ -147,10 +147,11 @@ Partial Public Class RenlalorCommon
                     ' description.
                     Dim currVendorCode As String = IIf(GetStr(drRTR("VendorCode")) <> Nothing, GetStr(drRTR("VendorCode")), GetStr(drRTR("EntityID")))
                     Dim currVendorDesc As String = IIf(GetStr(drRTR("VendorDesc")) <> Nothing, GetStr(drRTR("VendorDesc")), GetStr(drRTR("EntityDesc")))
-                    If GetInt(GlobalMSSqlHelper.ExecuteScalar("select id from EntityToSupplier where EntityID=@PARAM0 and SupplierID=@PARAM1 and VendorCode=@PARAM2", drRTR("EntityID"), ds.SafeGet("Receipt", "SupplierID", 0), currVendorCode)) <= 0 Then
+                    Dim existingETSID As Integer = GetInt(GlobalMSSqlHelper.ExecuteScalar("select id from EntityToSupplier where EntityID=@PARAM0 and SupplierID=@PARAM1 and VendorCode=@PARAM2", drRTR("EntityID"), ds.SafeGet("Receipt", "SupplierID", 0), currVendorCode))
+                    If existingETSID <= 0 Then
                         addRTRID = CInt(GlobalMSSqlHelper.ExecuteScalar("INSERT INTO EntityToSupplier (EntityID,EntityType,SupplierID,VendorCode,VendorDesc)  OUTPUT INSERTED.ID VALUES(@PARAM0,'Comp',@PARAM1,@PARAM2,@PARAM3)", drRTR("EntityID"), ds.SafeGet("Receipt", "SupplierID", 0), currVendorCode, currVendorDesc))
                     Else
-                        addRTRID = GetInt(drRTR("EntityToSupplierID"))
+                        addRTRID = existingETSID
                     End If
                     GlobalMSSqlHelper.ExecuteNonQuery("update ReceiptToRelease set EntityToSupplierID=@PARAM1 where ReceiptToReleaseID=@PARAM0", drRTR("ReceiptToReleaseID"), addRTRID)
                 End If
@@ -1031,6 +1032,7 @@ OperationCode='Manufac' AND SourceID=@PARAM0 AND ContainerID>0"
                     End If
                 Else
                     Dim ind As Integer = 0
+                    drLotMaster = Nothing
                     dtmp.Rows.Clear()
                     ' The wanted quantity and every remainder are rounded to 5 decimals, so float
                     ' residue does not demand another lot.
@@ -1057,9 +1059,9 @@ OTKStatus IN('APPROVED','DONOTAPPR','APPRCIRC')"
                     ' After SOMatch, lots are ordered by the WhOperLotPriority setting. Any other
                     ' value leaves the order to the server.
                     If SettingStr("WhOperLotPriority", "LIFO") = "LIFO" Then
-                        sql &= " ORDER BY SOMatch DESC,LotDate"
-                    ElseIf SettingStr("WhOperLotPriority", "LIFO") = "FIFO" Then
                         sql &= " ORDER BY SOMatch DESC,LotDate DESC"
+                    ElseIf SettingStr("WhOperLotPriority", "LIFO") = "FIFO" Then
+                        sql &= " ORDER BY SOMatch DESC,LotDate"
                     ElseIf SettingStr("WhOperLotPriority") = "SMF" Then
                         sql &= " ORDER BY SOMatch DESC,Qty"
                     End If
@@ -1141,7 +1143,7 @@ OTKStatus IN('APPROVED','DONOTAPPR','APPRCIRC')"
 
                 ' In a transfer, one new lot is created in NewWarehouseMasterID for the full line
                 ' quantity, however many source lots were drawn. Its Location is left empty.
-                If ds.SafeGet("WarehouseRequestHeader", "Type", 0) = "T" Then
+                If ds.SafeGet("WarehouseRequestHeader", "Type", 0) = "T" AndAlso (nonComplitePostingFlag OrElse drLotMaster IsNot Nothing) Then
                     newLot = New Lot
 
                     If nonComplitePostingFlag Then
