@@ -520,7 +520,7 @@ Public Class Route
                     For Each dr As DataRow In dt.Rows
                         If Not (CommonRes.GetInt(dr("Type")) = 0 OrElse CommonRes.GetInt(dr("Type")) = 2) Then
                             BestMatch = BestMatchInGroup(dr("ComponentID").ToString, dr("Text").ToString)
-                            If Not BestMatch = OutComponentID Then mAdditionalOutComponentIDs.Add(BestMatch, CommonRes.GetDbl(dr("CostPct")))
+                            If Not BestMatch Is Nothing AndAlso Not BestMatch = OutComponentID Then mAdditionalOutComponentIDs.Add(BestMatch, CommonRes.GetDbl(dr("CostPct")))
                         Else
                             If Not CommonRes.GetStr(dr("ComponentID")) = OutComponentID Then mAdditionalOutComponentIDs.Add(CType(dr("ComponentID"), String), CommonRes.GetDbl(dr("CostPct")))
                         End If
@@ -909,6 +909,7 @@ Public Class Route
         For Each drComp As DataRow In dtComp.Rows
             cntr = CommonRes.GetInt(GlobalMSSqlHelper.ExecuteScalar(sSQL, mComponentID, drComp("ComponentID")))
             If cntr > max Then
+                foundComp.Clear()
                 foundComp.Add(drComp("ComponentID"))
                 max = cntr
             End If
@@ -1281,7 +1282,7 @@ Public Class Route
                 dr("Price") = FormulaCalc.EvaluateDouble(CommonDAL.GetFormula(CType(dr("Price_FormulaID"), Integer), False).Rows(0)("Text").ToString)
             End If
             If dr.IsNull("Term") AndAlso Not dr.IsNull("Term_FormulaID") Then
-                dr("Term") = FormulaCalc.EvaluateDouble(CommonDAL.GetFormula(CType(dr("Term_Formula"), Integer), False).Rows(0)("Text").ToString)
+                dr("Term") = FormulaCalc.EvaluateDouble(CommonDAL.GetFormula(CType(dr("Term_FormulaID"), Integer), False).Rows(0)("Text").ToString)
             End If
         Next
     End Sub

@@ -116,6 +116,21 @@ Public Class CommonDALRoutesTests
         Assert.Equal({"RT-P2"}, New RouteMap("RT-OUT", 1).BaseRoutes(0).InComponents)
     End Sub
 
+    ' A supplier's missing price and term come from their formulas.
+    <Fact>
+    Public Sub ASuppliersMissingTermComesFromItsFormula()
+        db.Sql.ExecuteNonQuery("DELETE FROM OperationDefToSupplier; DELETE FROM FormulaDef WHERE ID IN (9801, 9802)")
+        db.Sql.ExecuteNonQuery("INSERT INTO FormulaDef (ID, Text) VALUES (9801, '12'), (9802, '5')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID) VALUES ('RT-S')")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDef (OperationID) VALUES (9130)")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDefToSupplier (ID, OperationID, SupplierID, Price, Price_FormulaID, Term, Term_FormulaID) VALUES (9130, 9130, 7, NULL, 9801, NULL, 9802)")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDef (RouteID, Name, RouteType, Rank) VALUES (9030, 'S', 'M', 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO RouteDef2OutComponent (ID, RouteDefID, ComponentID) VALUES (9030, 9030, 'RT-S')")
+        AddGraph(9030, 9130)
+        Dim r = New RouteMap("RT-S", 1).BaseRoutes(0).Suppliers.Rows(0)
+        Assert.Equal({12.0, 5.0}, {CDbl(r("Price")), CDbl(r("Term"))})
+    End Sub
+
     Private Shared Function NewRun(runNo As Integer, begin As String, finish As String, qty As Double) As MfgRun
         Dim run As New MfgRun With {.RunNo = runNo, .ComponentBegin = begin, .ComponentFinish = finish}
         run.Orders.Add(New ArrayList From {7, runNo, qty, Date.Today}, 7)
