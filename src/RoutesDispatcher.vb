@@ -67,7 +67,7 @@ Public Class RoutesDispatcher
                 ' Example: qty 120, 30 per piece, 2 machines, setup 45 gives 0.5 + 0.75 = 1.25.
                 ' With no machines this Double division gives Infinity or NaN, not an error.
                 wlAdd = CommonRes.GetInt(row.Item("ProcessQty")) * CommonRes.GetDbl(row.Item("TimeToProcess")) / 3600 / machCount + CommonRes.GetDbl(row.Item("TimeToSetup")) / 60
-                wl += WC.WorkLoad / machCount + wlAdd
+                wl += WC.WorkLoad + wlAdd
                 ' Example: 1 stopped unit of 4 machines gives 0.25; the largest share over the
                 ' route's centres wins.
                 TempStoppedCoeff = Math.Max(TempStoppedCoeff, CDbl(WC.NumOfTempStoppedWUs()) / CDbl(WC.Machines.Count))

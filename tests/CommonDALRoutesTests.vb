@@ -98,7 +98,7 @@ Public Class CommonDALRoutesTests
         ' 120 pieces × 30 s over 2 presses and 45 min set-up: 0.5 + 0.75 hours; 1 press of 2 stopped.
         Assert.Equal(1.25, dispatcher.CalcRouteWorkload(route, stopped))
         Assert.Equal(0.5, stopped)
-        Assert.Equal(5.0 / 2 + 1.25, dispatcher.CalcRouteSummaryWorkload(route, New List(Of Route), New List(Of Route), stopped))
+        Assert.Equal(5.0 + 1.25, dispatcher.CalcRouteSummaryWorkload(route, New List(Of Route), New List(Of Route), stopped))
     End Sub
 
     ' A route's input named by its class is the class's component that has the output's values of the attributes the
