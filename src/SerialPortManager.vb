@@ -76,6 +76,10 @@ Public Class SerialPortManager : Implements IDisposable
                 Return
             End If
 
+            If intDataRead < dataLength Then
+                ReDim Preserve data(intDataRead - 1)
+            End If
+
             ' Fire the new SerialData Event
             RaiseEvent NewSerialDataRecieved(Me, New SerialDataEventArgs(data))
 
@@ -113,16 +117,16 @@ Public Class SerialPortManager : Implements IDisposable
 
     Private Sub UpdateBaudRateCollection()
         ' Temporarily create a new SerialPort to interogate for available baud rate settings
-        _serialPort = New SerialPort(_currentSerialSettings.PortName)
-        _serialPort.Open()
+        Dim tempPort As New SerialPort(_currentSerialSettings.PortName)
+        tempPort.Open()
 
         ' Reads the private commProp field of the port's stream through reflection, so it depends
         ' on .NET Framework internal field names.
-        Dim commProp As Object = _serialPort.BaseStream.[GetType]().GetField("commProp", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(_serialPort.BaseStream)
+        Dim commProp As Object = tempPort.BaseStream.[GetType]().GetField("commProp", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(tempPort.BaseStream)
 
         Dim dwSettableBaud As Integer = CInt(commProp.[GetType]().GetField("dwSettableBaud", System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(commProp))
 
-        _serialPort.Close()
+        tempPort.Close()
 
         ' dwSettableBaud is the Win32 COMMPROP bitmask of baud rates the device supports.
         _currentSerialSettings.UpdateBaudRateCollection(dwSettableBaud)
