@@ -20,18 +20,6 @@ Partial Public Class TelrariaCommon
 		Dim ClientSupplDimensions As JournalDetailAttributeCollection
 		Dim tmpAmt As Double
 		Dim RowIdx As Integer
-		' When the period is closed, nothing is deleted or posted. Otherwise existing entries
-		' for this payment are deleted first, and this happens before the account checks
-		' below. A later Return False therefore leaves the payment with no entries.
-		If Not IsYPClosed(CDate(ds.SafeGet("SupplierPay", "PaymentDate", 0))) Then
-			Dim strSQL As String
-			' The delete matches only ReferenceID and JournalCode, so it also removes the
-			' consolidation copy saved under another company.
-			strSQL = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
-			MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(strSQL, CommonRes.GetStr(ds.SafeGet("SupplierPay", "SupplierPayID", 0)), "SPayment")
-		Else
-			Return False
-		End If
 		If ds.SafeGet("SupplierPay", "PaymentType", 0) = "cash" Then
 			' A string compared to Nothing is also equal for an empty string, so an empty
 			' argument falls back to the currency's cash account.
@@ -61,7 +49,7 @@ Partial Public Class TelrariaCommon
 		' differences add up exactly. For example, with BankAmt 100.00 and SupplAmt 99.97 the
 		' total is 0.03. Row 1 posts 0.01, leaving 0.02, and row 2, if it is last, posts that
 		' 0.02.
-		Dim LastAmt As Double = Round(ds.SafeGet("VIEW", "BankAmt", 0) - ds.SafeGet("VIEW", "SupplAmt", 0), 2)
+		Dim LastAmt As Double = Round(ds.SafeGet("VIEW", "BankAmt", 0) - (ds.SafeGet("VIEW", "SupplProfAmt", 0) + ds.SafeGet("VIEW", "SupplAmt", 0)), 2)
 		Dim RowCnt As Integer = CType(ds, DataSet).Tables("SupplierPayDetl").Rows.Count
 
 		For Each dr As Data.DataRow In CType(ds, DataSet).Tables("SupplierPayDetl").Rows
@@ -136,9 +124,9 @@ Partial Public Class TelrariaCommon
 		If ds.SafeGet("SupplierPay", "BankAccountID", 0) <> Nothing And ds.SafeGet("SupplierPay", "BankRate", 0) <> Nothing Then
 			tmpDbl = ds.SafeGet("VIEW", "BankAmt", 0) - (ds.SafeGet("VIEW", "SupplProfAmt", 0) + ds.SafeGet("VIEW", "SupplAmt", 0))
 			If tmpDbl <= -0.01 Then
-				JournalHeader.AddDetail(AccountHelper.CreditStr, CompanyAccInfo.RateIncomAccKey(1), AfABS(tmpDbl), AfABS(tmpDbl), , , , AccRF)
+				JournalHeader.AddDetail(AccountHelper.CreditStr, CompanyAccInfo.RateIncomAccKey(CInt(ds.SafeGet("SupplierPay", "CompanyID", 0))), AfABS(tmpDbl), AfABS(tmpDbl), , , , AccRF)
 			ElseIf tmpDbl >= 0.01 Then
-				JournalHeader.AddDetail(AccountHelper.DebitStr, CompanyAccInfo.RateExpenseKey(1), AfABS(tmpDbl), AfABS(tmpDbl), , , , AccRF)
+				JournalHeader.AddDetail(AccountHelper.DebitStr, CompanyAccInfo.RateExpenseKey(CInt(ds.SafeGet("SupplierPay", "CompanyID", 0))), AfABS(tmpDbl), AfABS(tmpDbl), , , , AccRF)
 			End If
 		End If
 		Dim OtherSupplDimension As JournalDetailAttributeCollection
@@ -151,6 +139,18 @@ Partial Public Class TelrariaCommon
 			JournalHeader.AddDetail(AccountHelper.CreditStr, CashAcc, ds.SafeGet("VIEW", "SupplAmt", 0) + ds.SafeGet("VIEW", "SupplProfAmt", 0) - ds.SafeGet("VIEW", "ClientAmt", 0), ds.SafeGet("VIEW", "SupplQty", 0) + ds.SafeGet("VIEW", "SupplProfQty", 0) - ds.SafeGet("VIEW", "ClientQty", 0), , , , OtherSupplDimension)
 		Else
 			JournalHeader.AddDetail(AccountHelper.CreditStr, CashAcc, CDbl(ds.SafeGet("VIEW", "BankAmt", 0)), CDbl(ds.SafeGet("VIEW", "BankQty", 0)), , , , OtherSupplDimension)
+		End If
+		' When the period is closed, nothing is deleted or posted. Otherwise existing entries
+		' for this payment are deleted here, after the account checks above, so a Return False
+		' leaves them as they were.
+		If Not IsYPClosed(CDate(ds.SafeGet("SupplierPay", "PaymentDate", 0))) Then
+			Dim strSQL As String
+			' The delete matches only ReferenceID and JournalCode, so it also removes the
+			' consolidation copy saved under another company.
+			strSQL = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
+			MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(strSQL, CommonRes.GetStr(ds.SafeGet("SupplierPay", "SupplierPayID", 0)), "SPayment")
+		Else
+			Return False
 		End If
 		' The cash line is always added, so a journal is saved only when at least one other
 		' line exists.
@@ -171,16 +171,19 @@ Partial Public Class TelrariaCommon
 					JournalHeader2.AddDetail(AccountHelper.DebitStr, JournalDetail.AccountKey, JournalDetail.Amount, JournalDetail.Qty,  , , , AccRF)
 				End If
 			Next
-			JournalHeader2.Save()
+			If JournalHeader2.Details.Count > 1 Then JournalHeader2.Save()
 		End If
 		Return True
 	End Function
 
 	''' <summary>
 	''' Returns False when the period is closed or an account key is missing. Existing entries
-	''' are already deleted before the key checks.
+	''' are deleted only after the key checks.
 	''' </summary>
 	Public Shared Function CustomerPayCounting(ByVal ds As RKbaseDataSet) As Boolean
+		If CStr(ds.SafeGet("VIEW", "CashAccKey", 0)) = Nothing Then Return False
+		If AfABS(ds.SafeGet("VIEW", "ClientQty", 0)) > 0.001 AndAlso ds.SafeGet("VIEW", "ClientAccKey", 0) = Nothing Then Return False
+		If AfABS(ds.SafeGet("VIEW", "SupplierQty", 0)) > 0.001 AndAlso ds.SafeGet("VIEW", "SupplierAccKey", 0) = Nothing Then Return False
 		If Not IsYPClosed(CDate(ds.SafeGet("CustomerPay", "PaymentDate", 0))) Then
 			Dim strSQL As String
 			strSQL = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
