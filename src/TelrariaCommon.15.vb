@@ -80,7 +80,7 @@ Partial Public Class TelrariaCommon
                     dh1.AddDetail(AccountHelper.DebitStr, dr.AccountKey, dr.Amount, dr.Qty, "", 0, "", departmentDimension)
                 End If
             Next
-            dh1.Save()
+            If dh1.Details.Count > 1 Then dh1.Save()
         End If
         Return True
     End Function
