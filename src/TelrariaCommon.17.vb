@@ -114,7 +114,7 @@ Partial Public Class TelrariaCommon
         rowidx = 0
         For Each md1 In lst1
             rowidx += 1
-            ShowProgress("Обработка II...", dt1.Rows.Count, rowidx)
+            ShowProgress("Обработка II...", lst1.Count, rowidx)
 
             ' Lots are grouped by EntityKey: quantities add up and materials merge by EntityID.
             ' Account keys are looked up only when a material first enters the group.
@@ -238,7 +238,9 @@ Partial Public Class TelrariaCommon
 
                 CType(frmsort.dgItems, DataGridView).DataSource = dtsort
 
-                If frmsort.ShowDialog() = DialogResult.OK Then
+                Dim dlgres As DialogResult = frmsort.ShowDialog()
+                frmsort.Dispose()
+                If dlgres = DialogResult.OK Then
                     For Each row As DataRow In dtsort.Rows
                         If GetBool(row("Selected")) = True Then
                             ' A String argument reads htb by key, here the selected group's
@@ -291,7 +293,7 @@ Partial Public Class TelrariaCommon
                     md2.EntityType = row2("EntityType")
                     ' Each output carries only its percentage of the lot's materials. Example: 200
                     ' units consumed with CostPct 25 give 50.
-                    md2.Qty = row2("SumQty") * CommonRes.GetDbl(row("CostPct")) / 100
+                    md2.Qty = CommonRes.GetDbl(row2("SumQty")) * CommonRes.GetDbl(row("CostPct")) / 100
                     md2.UnitCode = row2("UnitCode")
                     md1.MData.Add(md2)
                 Next
@@ -303,7 +305,7 @@ Partial Public Class TelrariaCommon
         rowidx = 0
         For Each md1 In lst1
             rowidx += 1
-            ShowProgress("Обработка IIa...", dt1.Rows.Count, rowidx)
+            ShowProgress("Обработка IIa...", lst1.Count, rowidx)
 
             ggd = Nothing
 
