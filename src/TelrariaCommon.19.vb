@@ -122,7 +122,7 @@ Partial Public Class TelrariaCommon
         ' first enters the group.
         For Each lot In lots
             cnt += 1
-            ShowProgress("Обработка II...", dt.Rows.Count, cnt)
+            ShowProgress("Обработка II...", lots.Count, cnt)
             If dic.Contains(lot.EntityKey) Then
                 mlot = dic(lot.EntityKey)
                 mlot.Qty += lot.Qty
@@ -188,7 +188,7 @@ Partial Public Class TelrariaCommon
                 ret = False
                 For Each mdd As GroupedMfgData In grLot.MData.Values
                     For Each mlot2 As GroupedMfgData In dic.Values
-                        If grLot.EntityID = mdd.EntityID Or mdd.EntityID = mlot2.EntityID Then
+                        If mdd.EntityID = mlot2.EntityID Then
                             If mlot2.MatlAccKey <> "" AndAlso mlot2.MatlAccKey = mdd.MatlAccKey AndAlso grLot.MatlAccKey <> mdd.MatlAccKey Then
                                 ret = True
                                 Exit For
@@ -231,7 +231,9 @@ Partial Public Class TelrariaCommon
                     dtSort.Rows.Add(dr)
                 Next
                 frm.dgItems.DataSource = dtSort
-                If frm.ShowDialog = Windows.Forms.DialogResult.OK Then
+                Dim dlgRes As Windows.Forms.DialogResult = frm.ShowDialog
+                frm.Dispose()
+                If dlgRes = Windows.Forms.DialogResult.OK Then
                     For Each dr In dtSort.Rows
                         If RKbaseCommon.CommonRes.GetBool(dr("Selected")) Then
                             sglots.Add(dic(RKbaseCommon.CommonRes.GetStr(dr("EntityKey"))))
@@ -275,7 +277,7 @@ Partial Public Class TelrariaCommon
                     ' The lot's material is shared out by percentage. Example: SumQty 200 with
                     ' CostPct 25 gives 50. The main product and each additional component take
                     ' their own share of the same rows.
-                    md.Qty = dr_stock2("SumQty") * RKbaseCommon.CommonRes.GetDbl(dr_lot("CostPct")) / 100
+                    md.Qty = RKbaseCommon.CommonRes.GetDbl(dr_stock2("SumQty")) * RKbaseCommon.CommonRes.GetDbl(dr_lot("CostPct")) / 100
                     md.UnitCode = dr_stock2("UnitCode")
                     lot.MData.Add(md)
                 Next
@@ -285,7 +287,7 @@ Partial Public Class TelrariaCommon
         cnt = 0
         For Each lot In lots
             cnt += 1
-            ShowProgress("Обработка IIa...", dt.Rows.Count, cnt)
+            ShowProgress("Обработка IIa...", lots.Count, cnt)
             ' Lots with additional components join the first sorted group with the same EntityID.
             ' If there is none, a new group is appended after all the sorted groups and is not
             ' dependency-sorted. These lots carry no labour or coop cost, so only Qty and

@@ -191,6 +191,31 @@ Partial Public Class TelrariaTests
     End Sub
 
     <Fact>
+    Public Sub MonthEndCostWarnsOfAnAdditionalComponentLotsMaterialWithNoNormAndCostsTheLot()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ComponentFolderAccKeys; DELETE FROM MfgLot; DELETE FROM MfgLotAddComp; DELETE FROM OperationDef;
+            DELETE FROM OperationDetail; DELETE FROM TimeCard; DELETE FROM InventoryOperations; DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster")
+        ' Lot 3 makes 5 chairs and a stool (40 % of its cost); the wood it drew has no quantity (no norm).
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('P1', 'Chair', 'pcs'), ('P2', 'Stool', 'pcs'), ('M1', 'Wood', 'kg');
+            INSERT INTO MfgLot (MfgLotID, LotStatus, MfgDate, ComponentFinish) VALUES (3, 'Close', @PARAM0, 'P1'); INSERT INTO MfgLotAddComp (MfgLotID, AddComponentID, Qty, CostPct) VALUES (3, 'P2', 1, 40);
+            INSERT INTO OperationDef (OperationID, IsCoop) VALUES (1, 0); INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, OperationID) VALUES (31, 3, 1, 1);
+            INSERT INTO TimeCard (ID, OperationDetailID, GoodQty, ScrapQty) VALUES (3, 31, 5, 0);
+            INSERT INTO InventoryOperations (EntityType, EntityID, OperationCode, Date, SignQty, MfgLotID) VALUES ('Comp', 'M1', 'ManufacUsed', @PARAM0, NULL, 3)", Day.AddDays(3))
+        Dim lots As List(Of GroupedMfgData) = Nothing
+        Dim log As String = Nothing
+        Using answers As New DialogAnswers()
+            Try
+                Assert.NotNull(TelrariaCommon.MonthEndCost3(Day.Year, Day.Month, False, lots, log))
+            Finally
+                GroupedMfgData.IsNewProcedure = False
+            End Try
+            Assert.Equal("P1 5, P2 5", String.Join(", ", lots.Select(Function(g) g.EntityID & " " & g.Qty).OrderBy(Function(x) x)))
+            Assert.NotNull(TelrariaCommon.MonthEndCost(Day.Year, Day.Month, lots))
+            Assert.Equal("P1 5, P2 5", String.Join(", ", lots.Select(Function(g) g.EntityID & " " & g.Qty).OrderBy(Function(x) x)))
+            Assert.Contains("Не е зададена разходна норма за продукт M1", answers.Messages.First())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DMEstimateValuesTheMaterialsOfTheOpenOrdersAtTheirWeightedPrice()
         db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentFolder; DELETE FROM ComponentFolderAccKeys; DELETE FROM ComponentStructure; DELETE FROM CurrencyRates;
             DELETE FROM SalesOrderHeader; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderRelease")
