@@ -112,7 +112,7 @@ Partial Public Class TelrariaCommon
                 LCntr.Connection = MSSqlHelper.GlobalMSSqlHelper.Connection
                 LCntr.Transaction = MSSqlHelper.GlobalMSSqlHelper.Transaction
 
-                LCntr.AssignChecks(data.SelectedRows, frm.CompanyID, frm.Currency, frm.dtStartDate.Value, frm.PaymentType, frm.BankAccountID, frm.BankRate, frm.CashAccKey)
+                If Not LCntr.AssignChecks(data.SelectedRows, frm.CompanyID, frm.Currency, frm.dtStartDate.Value, frm.PaymentType, frm.BankAccountID, frm.BankRate, frm.CashAccKey) Then Return False
                 Return True
             Else
                 Exit Function
@@ -192,6 +192,9 @@ Partial Public Class TelrariaCommon
         Catch ex As SqlException
             Transaction.Rollback()
             ErrHandler.ShowErr(ex, "")
+        Catch ex As Exception
+            Transaction.Rollback()
+            Throw
         Finally
             ' This runs in Finally, so the message also appears after a rollback.
             If CorrectCntr = False Then
@@ -268,9 +271,8 @@ Partial Public Class TelrariaCommon
     Public Shared Function GetDefaultMaterialID(folderid As Integer) As String
         Dim matID As String
         Dim s = "select max(MaterialCode) from Materials where MaterialCode like @PARAM0"
-        ' Codes are "10", the folder id, and three digits. Longer codes also match because of the
-        ' trailing %.
-        matID = MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(s, "10" & folderid.ToString & "[0-9][0-9][0-9]%").ToString
+        ' Codes are "10", the folder id, and exactly three digits.
+        matID = MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(s, "10" & folderid.ToString & "[0-9][0-9][0-9]").ToString
         If matID = "" Then
             Return "10" & folderid.ToString & "001"
         Else
@@ -406,6 +408,7 @@ Partial Public Class TelrariaCommon
             CreateAdvInvoiceFromPayment(DSMng.DS.SafeGet("CustomerPay", "CustomerPayID", 0), handler, Amount, VATPerc, WarehouseID)
         End If
 
+        PayInvoiceID = True
         Return PayInvoiceID
     End Function
     Public Shared Function CreatePaymentFromCashSales(ds As RKbaseDataSet, Amount As Double, Optional BankAccountID As Integer = 0) As RKbaseDataSet
