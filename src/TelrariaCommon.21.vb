@@ -125,7 +125,7 @@ Partial Public Class TelrariaCommon
         (AccountKey LIKE '50%' OR AccountKey LIKE '401%' OR AccountKey LIKE '411%' OR AccountKey LIKE '402%' OR AccountKey LIKE '412%')
         AND Currency<>'BGN' ORDER BY AccountKey"
         dt = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(sql, False, yr)
-        If progress IsNot Nothing Then progress.Maximum = dt.Rows.Count
+        If progress IsNot Nothing Then progress.Value = progress.Minimum : progress.Maximum = dt.Rows.Count
         Try
             For Each dr As DataRow In dt.Rows
                 ' Maximum equals the row count, so one step per row never overruns it. DoEvents
