@@ -6,7 +6,7 @@ Partial Public Class TelrariaCommon
 
     ''' <summary>
     ''' Reposts fixed-asset depreciation for the month of amortDate. In a closed period nothing is
-    ''' deleted or posted. Otherwise the month's earlier MEAMO journals are deleted first, so
+    ''' deleted or posted. Otherwise the month's earlier MEAMO journals are deleted before posting, so
     ''' running it again replaces them rather than adding to them.
     ''' </summary>
     Public Shared Sub AmortCounting(amortDate As Date)
@@ -21,9 +21,7 @@ Partial Public Class TelrariaCommon
         Dim dDMA As New Dictionary(Of Integer, List(Of DataRow))
         Dim dr_l As List(Of DataRow)
 
-        If IsYPClosed(amortDate) = False Then
-            DeleteAmortCounting(amortDate.Year, amortDate.Month)
-        Else
+        If IsYPClosed(amortDate) Then
             Return
         End If
 
@@ -52,8 +50,8 @@ Partial Public Class TelrariaCommon
         tbAct.Columns.Add("CorrAmount", GetType(Double))
 
         ' Every asset lacking an account is collected before throwing, so a single message lists
-        ' them all. The month's postings are already deleted by this point, so a throw leaves the
-        ' month without MEAMO journals.
+        ' them all. The month's postings are deleted only after this check, so a throw leaves the
+        ' month's earlier MEAMO journals in place.
         Dim svals As String = ""
         For Each dr As DataRow In tbAct.Rows
             If CommonRes.GetBool(dr("HasAllAccounts")) = False Then
@@ -74,6 +72,8 @@ Partial Public Class TelrariaCommon
         If svals <> "" Then
             Throw New Exception($"За активи № {svals} не са дефинирани всички счетоводни сметки. Осчетоводяването не може да продължи!")
         End If
+
+        DeleteAmortCounting(amortDate.Year, amortDate.Month)
 
 
         For Each iDMAID In dDMA.Keys

@@ -42,6 +42,8 @@ Partial Public Class TelrariaTests
         ' an asset without all its accounts stops the posting
         db.Sql.ExecuteNonQuery("UPDATE DMAFolder SET EndAccKey = NULL")
         Assert.Contains("A-5,A-6", Assert.Throws(Of Exception)(Sub() TelrariaCommon.AmortCounting(Day)).Message)
+        ' and the month's earlier postings stay
+        Assert.Equal("241 0 150, 603 120 120, 6031 18 18, 6032 12 12, 790 150 0", Rows("SELECT d.AccountKey, sum(coalesce(d.DebitAmount, 0)), sum(coalesce(d.CreditAmount, 0)) FROM GLJournalDetail d JOIN GLJournalHeader h ON h.ID = d.GLJournalHeaderID WHERE h.JournalCode = 'MEAMO' AND h.Reference = @PARAM0 GROUP BY d.AccountKey ORDER BY 1", Day.ToString("MM-yy")))
     End Sub
 
     <Fact>
