@@ -143,7 +143,8 @@ Partial Public Class TelrariaCommon
                     LocalSqlHelper.FillDataTable(dtLots, str, False,
                                       ds.SafeGet("WarehouseRequestHeader", "WarehouseMasterID", 0), ds.SafeGet("EntityType", dr), ds.SafeGet("EntityID", dr), ds.SafeGet("Quality", dr))
 
-                    While dQty > 0
+                    drLot = Nothing
+                    While dQty > 0 AndAlso iLots < dtLots.Rows.Count
                         drLot = dtLots.Rows(iLots)
                         ' Every picked lot must have no unfinished production operations.
                         ' Operations already written for earlier lots or lines stay in place when
@@ -200,6 +201,9 @@ Partial Public Class TelrariaCommon
                         dQty = IIf(afRound(dQty, 5) < afRound((CommonRes.GetDbl(drLot("Qty"))), 5), 0, afRound(dQty - CommonRes.GetDbl(drLot("Qty")), 5))
                         iLots += 1
                     End While
+                    If afRound(dQty, 5) > 0 Then
+                        Return False
+                    End If
                     ' After the loop, drLot holds the last lot used. When a single lot covered the
                     ' line, its quantity before this issue and its ID feed the transfer block.
                     If iLots = 1 Then
@@ -260,7 +264,7 @@ Partial Public Class TelrariaCommon
                     CommonDAL.UpdateSORelStatus(CommonRes.GetStr(dr("SalesOrderReleaseID")))
                 End If
 
-                If ds.SafeGet("WarehouseRequestHeader", "Type", 0) = "T" Then 'Internal movement
+                If ds.SafeGet("WarehouseRequestHeader", "Type", 0) = "T" AndAlso (IsSingleLot2 OrElse drLot IsNot Nothing) Then 'Internal movement
                     Dim newLot As New Lot
                     Dim singleLot As Lot
                     If IsSingleLot2 Then
