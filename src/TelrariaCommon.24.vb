@@ -40,7 +40,7 @@ Partial Public Class TelrariaCommon
             Dim QtyRemaining As Double
             ' Details go by ascending ID, the same tie-break the date window uses for invoices
             ' with equal dates.
-            For Each row As DataRow In ds.Tables("SupplierInvoiceDetail").Select("1=1", "SupplierInvoiceDetailID ASC")
+            For Each row As DataRow In ds.Tables("SupplierInvoiceDetail").Select("1=1", "SupplierInvoiceDetailID ASC", DataViewRowState.CurrentRows Or DataViewRowState.Deleted)
                 If row.RowState <> DataRowState.Deleted Then
                     ' Earlier SIQty rows of this detail are removed, so posting again rebuilds the
                     ' allocation instead of adding to it.
