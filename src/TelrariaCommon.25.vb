@@ -91,6 +91,7 @@ Partial Public Class TelrariaCommon
                     Else
 
                         query = "SELECT * FROM WarehouseOperations WHERE OperationCode='Ship' and SourceID=@PARAM0"
+                        dtOpers.Rows.Clear()
                         MSSqlHelper.GlobalMSSqlHelper.FillDataTable(dtOpers, query, False, ds.SafeGet("InvoiceDetailID", detRow))
                         Dim q As Double
                         i = 0

@@ -113,6 +113,10 @@ Partial Public Class TelrariaTests
         Dim w = Rows("SELECT EmplID, Text FROM Warnings")
         Assert.StartsWith("3 ", w)
         Assert.EndsWith("партида No B-2", w)
+        ' both lines lowered by one: each line's own shipment is reduced
+        db.Sql.ExecuteNonQuery("UPDATE InvoiceDetail SET Qty = Qty - 1")
+        Assert.True(New TelrariaCommon().InvoiceCreateLotOper(Doc("OrderProcessing", "Invoice", 611)))
+        Assert.Equal("811 -1, 812 0", Rows("SELECT LotMasterID, SignQty FROM WarehouseOperations WHERE OperationCode = 'Ship' ORDER BY LotMasterID"))
     End Sub
 
     <Fact>
