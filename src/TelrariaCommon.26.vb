@@ -22,8 +22,12 @@ Partial Public Class TelrariaCommon
         ' A command on a connection with a pending transaction must be enlisted in it, or
         ' SqlCommand refuses to run.
         If Not (mTrans Is Nothing) Then cm.Transaction = mTrans
-        Dim r As String = CommonRes.GetStr(cm.ExecuteScalar)
-        If flagOpen Then cm.Connection.Close()
+        Dim r As String = Nothing
+        Try
+            r = CommonRes.GetStr(cm.ExecuteScalar)
+        Finally
+            If flagOpen Then cm.Connection.Close()
+        End Try
         Return r
     End Function
     ''' <summary>
@@ -151,6 +155,7 @@ Partial Public Class TelrariaCommon
 			Case "OrderDetail"
 				Dim s As String = "SELECT * FROM TRANSACT WHERE [MasterID]=@PARAM1 AND [Tran ID]='OrderDetail'"
 				mdaTrans.SelectCommand.CommandText = s
+				mdaTrans.SelectCommand.Parameters.Clear()
 				mdaTrans.SelectCommand.Parameters.Add("@PARAM1", MasterID)
 				mtbTrans.Clear()
 				mdaTrans.Fill(mtbTrans)
@@ -211,6 +216,7 @@ Partial Public Class TelrariaCommon
 				'check transactions
 				Dim s As String = "SELECT * FROM TRANSACT WHERE [MasterID]=@PARAM1 AND [Tran ID]='WareH'"
 				mdaTrans.SelectCommand.CommandText = s
+				mdaTrans.SelectCommand.Parameters.Clear()
 				mdaTrans.SelectCommand.Parameters.AddWithValue("@PARAM1", MasterID)
 				mtbTrans.Clear()
 				mdaTrans.Fill(mtbTrans)
