@@ -127,12 +127,12 @@ Partial Public Class TelrariaCommon
             If ds.SafeGet("POReleaseID", rTo) <> Nothing Then CommonDAL.UpdatePORecvStatus(ds.SafeGet("POReleaseID", rTo))
             ' The default supplier is set only for accepted non-C rows without a MfgLotID whose
             ' entity type is not Comp.
-            If Not rTo.RowState = DataRowState.Deleted AndAlso GetLong(rTo("MfgLotID")) = 0 AndAlso ds.SafeGet("Receipt", "ReceiptType", 0) <> "C" AndAlso Not GetStr(rTo("EntityType")) = "Comp" And Not GetBool(rTo("Rejected")) Then
+            If Not rTo.RowState = DataRowState.Deleted AndAlso GetLong(rTo("MfgLotID")) = 0 AndAlso ds.SafeGet("Receipt", "ReceiptType", 0) <> "C" AndAlso Not GetStr(rTo("EntityType")) = "Comp" AndAlso Not GetBool(rTo("Rejected")) Then
                 CommonDAL.SetEntityDefSuppl(GetStr(rTo("EntityType")), GetStr(rTo("EntityID")), CInt(ds.SafeGet("Receipt", "SupplierID", 0)))
             End If
             ' On type C receipts, accepted rows may close their operation, and rejected rows put
             ' it back to Started.
-            If ds.SafeGet("Receipt", "ReceiptType", 0) = "C" And ds.SafeGet("OperationDetailID", rTo) <> Nothing And Not GetBool(rTo("Rejected")) Then
+            If ds.SafeGet("Receipt", "ReceiptType", 0) = "C" AndAlso ds.SafeGet("OperationDetailID", rTo) <> Nothing AndAlso Not GetBool(rTo("Rejected")) Then
                 UpdateOperStatus(ds.SafeGet("OperationDetailID", rTo), True)
             ElseIf ds.SafeGet("Receipt", "ReceiptType", 0) = "C" And ds.SafeGet("OperationDetailID", rTo) <> Nothing Then
                 UpdateOperStatus(ds.SafeGet("OperationDetailID", rTo), False)
@@ -191,8 +191,8 @@ Partial Public Class TelrariaCommon
     'returns the id of the found record in EntityToSupplier, or 0
     Public Shared Function UpdateEntityToSupplier(ByVal entityID As String, ByVal supplierID As Integer, ByVal vendorCode As String, ByVal vendorDescription As String, Optional ByRef relationType As String = Nothing) As Integer
 
-        ' This throws rather than returning 0 when the setting disables supplier links.
-        If CommonRes.SettingBool("DoNotUseEntityToSupplier") Then Throw New Exception("DoNotUseEntityToSupplier")
+        ' This returns 0 when the setting disables supplier links.
+        If CommonRes.SettingBool("DoNotUseEntityToSupplier") Then Return 0
 
         entityID = GetStr(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT ID FROM Component WHERE ID=@PARAM0", entityID))
 
