@@ -234,7 +234,7 @@ Partial Public Class TelrariaCommon
             If GetBool(r("CreateTask")) Then
 
                 prid = GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(s, r("PlanStart")))
-                If prid = 0 Then Return
+                If prid <> 0 Then
                 ' The parent task for a machine is found by Tag = MachineMasterID, so it is
                 ' created once per project and reused.
                 task = MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("select TaskID from Tasks where ProjectID=@PARAM0 and Tag=@PARAM1", prid, r("MachineMasterID"))
@@ -255,6 +255,7 @@ Partial Public Class TelrariaCommon
                     values(@PARAM0,@PARAM1,@PARAM2,@PARAM2,@PARAM3,'Нормален','Нов',@PARAM4,@PARAM5,@PARAM6,@PARAM7)",
                         prid, task, r("Notes"), r("EmployeeID"), r("PlanStart"), r("PlanEnd"), CurrentUser.EmployeeID,
                         r("ID"))
+                End If
             End If
 
             ' Runs whether or not a task was created. The PARAMS key is "MachineMasterID,ID"; for
@@ -322,10 +323,10 @@ Partial Public Class TelrariaCommon
                 Dim dt2 As DataTable = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("SELECT DISTINCT Level2 FROM _AAProductCodes WHERE Level1=@PARAM0", True, r1("Level1"))
                 For Each r2 As DataRow In dt2.Rows
                     Dim parent3 As Integer = GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(insertSql1, parent2, GetStr(r2("Level2")).Trim()))
-                    Dim dt3 As DataTable = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("SELECT DISTINCT Level3 FROM _AAProductCodes WHERE Level2=@PARAM0", True, r2("Level2"))
+                    Dim dt3 As DataTable = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("SELECT DISTINCT Level3 FROM _AAProductCodes WHERE Level2=@PARAM0 and Level1=@PARAM1", True, r2("Level2"), r1("Level1"))
                     For Each r3 As DataRow In dt3.Rows
                         Dim parent4 As Integer = GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(insertSql1, parent3, GetStr(r3("Level3")).Trim()))
-                        Dim dt4 As DataTable = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("SELECT DISTINCT Level4, CategoryID FROM _AAProductCodes WHERE Level3=@PARAM0", True, r3("Level3"))
+                        Dim dt4 As DataTable = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("SELECT DISTINCT Level4, CategoryID FROM _AAProductCodes WHERE Level3=@PARAM0 and Level2=@PARAM1 and Level1=@PARAM2", True, r3("Level3"), r2("Level2"), r1("Level1"))
                         For Each r4 As DataRow In dt4.Rows
                             MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(insertSql, parent4, GetStr(r4("Level4")).Trim(), GetInt(r4("CategoryID")))
                         Next
@@ -335,6 +336,7 @@ Partial Public Class TelrariaCommon
             MSSqlHelper.GlobalMSSqlHelper.CommitTransaction()
         Catch ex As Exception
             MSSqlHelper.GlobalMSSqlHelper.RollbackTransaction()
+            Throw
         End Try
     End Sub
 
