@@ -153,9 +153,9 @@ Partial Public Class TelrariaCommon
         '-- Compile Period Collection
         workingTime = subtractor.SubtractPeriods(shiftColl, pauseColl)
 
-        ' Only the Hours component of the TimeSpan is returned. 7 h 45 min gives 7, and a span of
-        ' 25 h gives 1.
-        Return workingTime.Duration.Hours
+        ' The summed length of the working periods is returned in hours, so 7 h 45 min gives
+        ' 7.75 and pauses are not counted.
+        Return workingTime.TotalDuration.TotalHours
     End Function
     ''' <summary>
     ''' Builds stopped periods from Stop, RepBegin and RepEnd journal entries of the unit's
@@ -189,7 +189,7 @@ Partial Public Class TelrariaCommon
             sw = False
         End If
         For Each rw In dt.Rows
-            If GetStr(rw("ActionType")) = "RepEnd" Then
+            If Not sw AndAlso GetStr(rw("ActionType")) = "RepEnd" Then
                 timeRange.End = GetDate(rw("ActionTime"))
                 stoppedTime.Add(timeRange)
                 sw = True
@@ -247,7 +247,7 @@ Partial Public Class TelrariaCommon
             sw = False
         End If
         For Each rw In dt.Rows
-            If GetStr(rw("ActionType")) = "PlanEnd" Then
+            If Not sw AndAlso GetStr(rw("ActionType")) = "PlanEnd" Then
                 timeRange.End = GetDate(rw("ActionTime"))
                 planTime.Add(timeRange)
                 sw = True

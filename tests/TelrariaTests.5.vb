@@ -13,8 +13,8 @@ Partial Public Class TelrariaTests
         ' 08:00-16:30 with a 30-minute pause: 8 working hours.
         db.Sql.ExecuteNonQuery("INSERT INTO WorkCalendar (WorkUnitsID, CalendarDate, Shifts, StartHour1, EndHour1, Pause1Start, Pause1Length)
             VALUES (71, @PARAM0, 1, @PARAM1, @PARAM2, @PARAM3, 30)", #2026-03-02#, #2026-03-02 08:00#, #2026-03-02 16:30#, #2026-03-02 12:00#)
-        ' Stopped 11:00-13:00 (1.5 h of it working time), one signal, a CHECK maintenance 14:00-15:00.
-        For Each e In {({"Stop", #2026-03-02 11:00#, ""}), ({"RepEnd", #2026-03-02 13:00#, ""}), ({"Signal", #2026-03-02 10:00#, ""}),
+        ' Stopped 11:00-13:00 (1.5 h of it working time; the second repair end closes nothing), one signal, a CHECK maintenance 14:00-15:00.
+        For Each e In {({"Stop", #2026-03-02 11:00#, ""}), ({"RepEnd", #2026-03-02 13:00#, ""}), ({"RepEnd", #2026-03-02 13:30#, ""}), ({"Signal", #2026-03-02 10:00#, ""}),
                        ({"PlanBegin", #2026-03-02 14:00#, "CHECK"}), ({"PlanEnd", #2026-03-02 15:00#, "CHECK"})}
             db.Sql.ExecuteNonQuery("INSERT INTO MachineJournal (MachineID, ActionType, ActionTime, MaintenanceType) VALUES ('M71', @PARAM0, @PARAM1, NULLIF(@PARAM2, ''))", e(0), e(1), e(2))
         Next
