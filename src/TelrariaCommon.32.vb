@@ -251,7 +251,7 @@ end)='Active'"
 
             invDR("StatusFlag2") = dr("EntityType")
             invDR("StatusFlag3") = dr("IsNewEntity")
-            invDR("StatusFlag4") = dr("EntityType")
+            invDR("StatusFlag4") = dr("Flag4")
             invDR("StatusFlag5") = accNum
             invDR("StatusFlag6") = accNumOLD
             If dr.IsNull("FirstTransactionDate") Then
