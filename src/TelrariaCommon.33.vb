@@ -121,7 +121,7 @@ Partial Public Class TelrariaCommon
             "exact.GetEntityUnitCodeEN(v1.EntityType,v1.EntityID) AS UnitCodeEN," & vbCrLf &
             "v1.ProductGroup, v1.EntityAccKey, v1.IsMKS," & vbCrLf &
             "CASE WHEN DATEADD(MONTH, -12, @PARAM0) > v1.MinWHDate THEN 'N' ELSE 'Y' END as IsNewEntity," & vbCrLf &
-            "CASE WHEN isnull(v1.Obsolete,0)=1 THEN 'Active' ELSE 'Obsolete' END AS ActiveStatus, " & vbCrLf &
+            "CASE WHEN isnull(v1.Obsolete,0)=1 THEN 'Obsolete' ELSE 'Active' END AS ActiveStatus, " & vbCrLf &
             "CASE v1.EntityType WHEN 'Comp' THEN v1.[Status]" & vbCrLf &
             "WHEN 'Matl' THEN" & vbCrLf &
             "CASE WHEN isnull(v1.Obsolete,0)=1 THEN 4 ELSE 5 END " & vbCrLf &
@@ -236,7 +236,7 @@ Partial Public Class TelrariaCommon
             dr("StatusFlag1") = row0("ActiveStatus")
             dr("StatusFlag2") = row0("EntityType")
             dr("StatusFlag3") = row0("IsNewEntity")
-            dr("StatusFlag4") = row0("EntityType")
+            dr("StatusFlag4") = row0("Flag4")
             dr("StatusFlag5") = accKey
             dr("StatusFlag6") = localBOMID
 
