@@ -363,11 +363,12 @@ GROUP BY EntityID, EntityDescEN,EntityProductGroup,Currency,AVFXRate,Price"
 
         If Not InList(priceListHeaderID, 83, 91) Then
             For Each row As DataRow In dt.Rows
-                If GetDbl(row("ManPrice")) = 0 Then
-                    row("ManPrice") = PriceHelper.FindComponentUnitPrice(GlobalMSSqlHelper, priceListHeaderID, CStr(row("EntityID")), endDate, False, True, True)
-                    If GetDbl(row("ManPrice")) > 0 Then
+                If GetDbl(row("ManPrev")) = 0 OrElse GetDbl(row("ManCurrent")) = 0 Then
+                    row("Price") = PriceHelper.FindComponentUnitPrice(GlobalMSSqlHelper, priceListHeaderID, CStr(row("EntityID")), endDate, False, True, True)
+                    If GetDbl(row("Price")) > 0 Then
 
-                        row("ManAmount") = GetDbl(row("ManPrice")) * GetDbl(row("Qty"))
+                        If GetDbl(row("ManPrev")) = 0 Then row("ManPrev") = GetDbl(row("Price")) * GetDbl(row("QtyPrev"))
+                        If GetDbl(row("ManCurrent")) = 0 Then row("ManCurrent") = GetDbl(row("Price")) * GetDbl(row("QtyCurrent"))
 
                     End If
                 End If
