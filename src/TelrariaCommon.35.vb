@@ -55,6 +55,7 @@ Partial Public Class TelrariaCommon
 
         MessageBox.Show(String.Format("Добавени цени: {0}" & vbCrLf & "Изделия с нулева или отрицателна цена: {1}", addedCount, failedCount),
                         "DraroVo", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Return True
     End Function
 
     Public Shared Function UpdateManPriceList(actionData As ActionData) As Boolean
@@ -99,6 +100,7 @@ Partial Public Class TelrariaCommon
 
         MessageBox.Show(String.Format("Добавени цени: {0}" & vbCrLf & "Акуализирани цени: {1}" & vbCrLf & "Изделия с нулева или отрицателна цена: {2}", addCount, updatedCount, failedCount),
                         "DraroVo", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Return True
     End Function
 
     ''' <summary>
@@ -125,7 +127,7 @@ Partial Public Class TelrariaCommon
         Dim rows As DataTable =
                 MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(
                     "SELECT h.*, " & vbCrLf &
-                    "isnull(h.BGNRate, exact.fCurrencyRate(h.Currency, 'BGN', @PARAM2)) * exact.fCurrencyRate('BGN', @PARAM1, @PARAM2) AS CurrencyRate FROM PriceListHeader h" & vbCrLf &
+                    "isnull(nullif(h.BGNRate, 0), exact.fCurrencyRate(h.Currency, 'BGN', @PARAM2)) * exact.fCurrencyRate('BGN', @PARAM1, @PARAM2) AS CurrencyRate FROM PriceListHeader h" & vbCrLf &
                     "WHERE h.ID=@PARAM0" & vbCrLf &
                     "ORDER BY CASE WHEN h.Currency=@PARAM1 THEN 0 ELSE 1 END",
                     False, {priceListID, currency, [date]})

@@ -149,13 +149,15 @@ Partial Public Class TelrariaTests
     <Fact>
     Public Sub FindComponentPriceInPriceListConvertsTheListsPriceToTheCurrencyAsked()
         db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM PriceListHeader; DELETE FROM PriceList2Component; DELETE FROM CurrencyRates")
-        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Type) VALUES ('P1', 2); INSERT INTO PriceListHeader (ID, Name, Currency, BGNRate) VALUES (5, 'EUR list', 'EUR', NULL), (6, 'Fixed', 'EUR', 2);
-            INSERT INTO PriceList2Component (ID, PriceListID, ComponentID, Price, StartDate) VALUES (902, 5, 'P1', 10, @PARAM0), (903, 6, 'P1', 10, @PARAM0);
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Type) VALUES ('P1', 2); INSERT INTO PriceListHeader (ID, Name, Currency, BGNRate) VALUES (5, 'EUR list', 'EUR', NULL), (6, 'Fixed', 'EUR', 2), (7, 'Zero rate', 'EUR', 0);
+            INSERT INTO PriceList2Component (ID, PriceListID, ComponentID, Price, StartDate) VALUES (902, 5, 'P1', 10, @PARAM0), (903, 6, 'P1', 10, @PARAM0), (904, 7, 'P1', 10, @PARAM0);
             INSERT INTO CurrencyRates (CurrencyID, Date, Rate) VALUES ('EUR', @PARAM0, 1.95583), ('USD', @PARAM0, 1.7)", Day.AddDays(-10))
         ' 10 EUR in USD through BGN; in BGN at the list's own rate; in its own currency as it is
         Assert.Equal(10 * 1.95583 / 1.7, TelrariaCommon.FindComponentPriceInPriceList(5, "P1", "USD", Day, True), 6)
         Assert.Equal(20.0, TelrariaCommon.FindComponentPriceInPriceList(6, "P1", "BGN", Day, True), 6)
         Assert.Equal(10.0, TelrariaCommon.FindComponentPriceInPriceList(5, "P1", "EUR", Day, False), 6)
+        ' a stored rate of zero counts as none: the rate of the day
+        Assert.Equal(10 * 1.95583 / 1.7, TelrariaCommon.FindComponentPriceInPriceList(7, "P1", "USD", Day, True), 6)
     End Sub
 
     <Fact>
