@@ -118,6 +118,8 @@ Partial Public Class TelrariaCommon
 
             Next
 
+            Return True
+
         Catch ex As Exception
             ' This method opens no transaction. An exception ends the loop, and rows already
             ' updated keep their changes and log entries.
@@ -125,7 +127,7 @@ Partial Public Class TelrariaCommon
 
         End Try
 
-        ' Nothing converts to False for a Boolean result, so callers always receive False.
+        ' Nothing converts to False for a Boolean result, so callers receive False after an error.
         Return Nothing
 
     End Function
@@ -291,6 +293,7 @@ Partial Public Class TelrariaCommon
         progress.CancelButtonVisible = False
         progress.Maximum = 0
         progress.Message = "Обработка на данните моля изчакайте..."
+        Try
         progress.Show(parentForm)
         Application.DoEvents()
 
@@ -492,7 +495,10 @@ Partial Public Class TelrariaCommon
             Next
 
         Next dataRow
-        progress.Close()
+        Return True
+        Finally
+            progress.Close()
+        End Try
     End Function
 
     Public Shared Function AfterSep(source As String, sep As String) As String
