@@ -54,6 +54,7 @@ Partial Public Class TelrariaCommon
         frm.Maximum = dt.Rows.Count
         frm.Message = "Обработка на данните, моля изчакайте..."
         frm.Show(ParentForm)
+        Try
 
         For Each RowPointer As DataRow In dt.Rows
             frm.Value += 1
@@ -123,7 +124,9 @@ Partial Public Class TelrariaCommon
                 RowPointer("AccAmount2") = TypeSum2
             End If
         Next
-        frm.Close()
+        Finally
+            frm.Close()
+        End Try
         ' Commits the added columns and physically removes rows deleted in short mode.
         dt.AcceptChanges()
 
@@ -284,6 +287,7 @@ AND EntityGroupType=@PARAM2"
         Next
 
         msSQL.Update(dtEmptyResults)
+        Result = True
 
         Return Result
     End Function
