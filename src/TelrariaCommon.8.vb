@@ -30,6 +30,9 @@ Partial Public Class TelrariaCommon
         End If 'ddst по дебит
 
         For Each dr As DataRow In ds.Tables("SupplierInvoiceDetail").Rows
+            If dr.RowState = DataRowState.Deleted Then
+                Continue For
+            End If
             Dim dimDetails As JournalDetailAttributeCollection = JournalDetailAttributeCollection.FromXML(CommonRes.GetStr(dr("Dimensions"))) 'дименсии
             dimDetails.MergeDimensions(dimGroups, True) 'към дименсиите се добалят NoDC и VOPDistType от  dimGroups
             ' Amounts within 0.0000001 of zero count as zero, so rounding residue does not produce
