@@ -55,7 +55,7 @@ Partial Public Class TelrariaCommon
                     ' Only non-rejected SupplInv or DCMemoSupp journals of the main invoice are
                     ' searched. TOP 1 takes a single matching account.
                     Dim prodAccKey = GetStr(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(qryProd, GetStr(dsManager.DS.SafeGet("SupplierInvoiceMaster", "SupplierInvoiceID", 0))))
-                    jh.AddDetail(AccountHelper.DebitStr, prodAccKey, GetDbl(dr.Item("Amount")), GetDbl(dr.Item("Amount")), , , , distribDims)
+                    jh.AddDetail(AccountHelper.DebitStr, prodAccKey, GetDbl(dr.Item("Amount")), 0, , , , distribDims)
                     Continue For
                 End If
             End If
