@@ -103,8 +103,8 @@ WHERE EntityGroupID=@PARAM0", groupID)) = 0 Then
         Dim ind As String = String.Empty
 
         ' Each later section wraps the whole result built so far. Class uses the group's
-        ' ClassIDOperation, filter groups use AND and components use OR, so moving a section
-        ' changes operator precedence.
+        ' ClassIDOperation, filter groups use AND and components use OR (AND when excluded), so
+        ' moving a section changes operator precedence.
         Dim operationsList As List(Of String) = New List(Of String)({"Y", "N"})
         'EntityGroupDetail Main WHERE clause Component details
         'ProductCategoryID
@@ -296,13 +296,13 @@ AND g.Status='ACTIVE'", False, groupID, op)
             Dim filterEGIDs As New List(Of Integer)
             If dt.Rows.Count > 0 Then
                 For Each dr As DataRow In dt.Rows
-                    ' Throws when a filter group is already in entityGroupStack. As called from
-                    ' BuildSingleEntityGroupQuery, the stack holds only groupID, so this catches a
-                    ' group filtering on itself.
+                    ' Throws when a filter group is already in entityGroupStack. Each new filter
+                    ' group is walked with a copy of the stack, so a cycle of any length is caught.
                     If entityGroupStack.Contains(GetInt(dr("FilterEntityGroupID"))) Then Throw New Exception("Непозволена цикличност в продуктовите разрези.")
 
                     If Not filterEGIDs.Contains(GetInt(dr("FilterEntityGroupID"))) Then
                         filterEGIDs.Add(GetInt(dr("FilterEntityGroupID")))
+                        BuildSingleEntityGroupWhereClause(GetInt(dr("FilterEntityGroupID")), New List(Of Integer)(entityGroupStack))
                     End If
 
                 Next
@@ -346,15 +346,23 @@ WHERE ceg.ComponentID=c.ID AND ceg.EntityGroupID {1})", operatorIsNot, CommonDAL
                 If String.IsNullOrEmpty(result.Trim()) Then
                     result = val
                 Else
-                    ' Component rows are ORed with everything before, so an included component ID
-                    ' is selected whatever the other conditions say.
+                    ' Included component rows are ORed with everything before, so an included
+                    ' component ID is selected whatever the other conditions say. Excluded ones are ANDed.
                     result = String.Format("({0}) 
-OR ({1})", result, val)
+{2} ({1})", result, val, If(op = "N", "AND", "OR"))
                 End If
 
                 sep = String.Format("{0}AND ", Environment.NewLine)
             End If
         Next
+
+        ' With no folder rows of its own, the type's scope folder (the "folders" CTE) limits the
+        ' whole result, included components too.
+        If cnt = 0 AndAlso Not String.IsNullOrEmpty(result.Trim()) AndAlso GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("SELECT t.ScopeFolderID FROM exact.EntityGroup g
+JOIN exact.EntityGroupType t ON t.ID=g.Type
+WHERE g.ID=@PARAM0", groupID)) > 0 Then
+            result = String.Format("({0}){1}AND EXISTS (SELECT * FROM folders WHERE folders.ID=ISNULL(c.FolderID, c.InheritedFolderID))", result, Environment.NewLine)
+        End If
 
         ' A group whose details produce no condition selects no components.
         If String.IsNullOrEmpty(result.Trim()) Then
@@ -414,8 +422,8 @@ AND ISNULL(ComponentFolderID, 0)>0 AND Condition=@PARAM1", False, groupID, op)
 
         Dim includedInString As String
         If included Is Nothing OrElse included.Count = 0 Then
-            ' "(-1)" keeps the IN list valid SQL when this list is empty.
-            includedInString = "(-1)"
+            ' With only excluded folders, the search starts from the top-level folders that are not excluded.
+            includedInString = String.Format("(SELECT r.ID FROM exact.ComponentFolder r WHERE r.ID NOT IN ({0}) AND NOT EXISTS (SELECT * FROM exact.ComponentFolder p WHERE p.ID=r.ParentID))", Concatenate(excluded, ",", ""))
         Else
             includedInString = String.Format("({0})", Concatenate(included, ",", ""))
         End If
@@ -536,11 +544,19 @@ SELECT ComponentID, EntityGroupType, EntityGroupID, 0 FROM exact.ComponentEntity
     ''' category and cover/color columns for display.
     ''' </summary>
     Public Shared Function Report_DuplicateEntityGroups(type As String)
-        Dim groupsQuery As String = BuildEntityGroupQuery(type)
+        Dim groupsQuery As String = String.Empty
+        Dim tb As DataTable = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("SELECT * FROM exact.EntityGroup g
+    WHERE
+    Type=@PARAM0
+    AND Status='Active'
+    AND EXISTS (SELECT * FROM exact.EntityGroupDetail d WHERE d.EntityGroupID=g.ID)", False, type)
+        ' Each group gets its own INSERT, because a group query may begin with a WITH header.
+        For Each dr As DataRow In tb.Rows
+            groupsQuery &= BuildSingleEntityGroupQuery(dr("ID"), dr("Name")).Replace("--SELECT STATEMENT", "INSERT INTO @groups") & Environment.NewLine
+        Next
         Dim qry As String = String.Format("DECLARE @groups TABLE (ID VARCHAR(40), EntityGroupID int)
 
-INSERT INTO @groups
-    {0}
+{0}
 
 DECLARE @repeats TABLE (ID VARCHAR(40), NumberOfGroups INT)
 

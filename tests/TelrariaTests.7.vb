@@ -28,13 +28,16 @@ Partial Public Class TelrariaTests
     <Fact>
     Public Sub ReportDuplicateEntityGroupsListsTheComponentsInSeveralGroupsOfTheType()
         db.Sql.ExecuteNonQuery("DELETE FROM exact.ComponentEntityGroups; DELETE FROM exact.EntityGroup; DELETE FROM exact.EntityGroupType; DELETE FROM exact.EntityGroupDetail; DELETE FROM exact.ComponentAttr; DELETE FROM Component")
-        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Name, Description) VALUES ('P1', 'P1', 'Bike one'), ('P2', 'P2', 'Part two')")
+        db.Sql.ExecuteNonQuery("DELETE FROM exact.ComponentFolder WHERE ID = 930; INSERT INTO exact.ComponentFolder (ID, Name) VALUES (930, 'Bikes')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Name, Description, FolderID) VALUES ('P1', 'P1', 'Bike one', 930), ('P2', 'P2', 'Part two', NULL)")
         db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('P1', 'COLOR', 'Red')")
         db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroupType (ID, Status, IsUnique) VALUES (1, 1, 1)")
-        db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroup (ID, Type, Name, Status) VALUES (30, 1, 'Bikes', 'ACTIVE'), (31, 1, 'Red', 'ACTIVE'), (32, 1, 'Parts', 'ACTIVE')")
-        db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroupDetail (EntityGroupID, ComponentID, AttrID, AttrValue, Condition) VALUES (30, 'P1', NULL, NULL, 'Y'), (31, NULL, 'COLOR', 'Red', 'Y'), (32, 'P2', NULL, NULL, 'Y')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroup (ID, Type, Name, Status) VALUES (30, 1, 'Bikes', 'ACTIVE'), (31, 1, 'Red', 'ACTIVE'), (32, 1, 'Parts', 'ACTIVE'), (33, 1, 'Bike folder', 'ACTIVE'), (34, 1, 'Red but P1', 'ACTIVE')")
+        ' Group 33 takes a folder (its query opens with a WITH header); group 34 is the red ones less P1: none.
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.EntityGroupDetail (EntityGroupID, ComponentID, AttrID, AttrValue, ComponentFolderID, Condition) VALUES (30, 'P1', NULL, NULL, NULL, 'Y'), (31, NULL, 'COLOR', 'Red', NULL, 'Y'), (32, 'P2', NULL, NULL, NULL, 'Y'),
+            (33, NULL, NULL, NULL, 930, 'Y'), (34, NULL, 'COLOR', 'Red', NULL, 'Y'), (34, 'P1', NULL, NULL, NULL, 'N')")
         Dim dt As DataTable = TelrariaCommon.Report_DuplicateEntityGroups("1")
-        Assert.Equal("P1 Bike one 30 Bikes, P1 Bike one 31 Red", String.Join(", ", dt.Rows.Cast(Of DataRow).OrderBy(Function(r) CInt(r("EntityGroupID"))).Select(Function(r) $"{r("ID")} {r("Description")} {r("EntityGroupID")} {r("EntityGroupName")}")))
+        Assert.Equal("P1 Bike one 30 Bikes, P1 Bike one 31 Red, P1 Bike one 33 Bike folder", String.Join(", ", dt.Rows.Cast(Of DataRow).OrderBy(Function(r) CInt(r("EntityGroupID"))).Select(Function(r) $"{r("ID")} {r("Description")} {r("EntityGroupID")} {r("EntityGroupName")}")))
     End Sub
 
     <Fact>

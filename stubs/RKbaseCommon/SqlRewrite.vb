@@ -23,6 +23,9 @@ Namespace RKbaseCommon
             s = Regex.Replace(s, "\[([^\]\u0001]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "@@IDENTITY|SCOPE_IDENTITY\s*\(\s*\)", "lastval()", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bWITH\s*\(\s*(NOLOCK|NOEXPAND)\s*\)", "", RegexOptions.IgnoreCase)
+            ' A ";WITH" header's CTEs may refer to themselves (the folder tree of the entity groups), which
+            ' PostgreSQL allows only after WITH RECURSIVE; it changes nothing for the others.
+            s = Regex.Replace(s, ";(\s*)WITH\b(?!\s+RECURSIVE\b)", ";$1WITH RECURSIVE", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bn?varchar\s*\(\s*(max|\d+)\s*\)", "text", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bCROSS\s+APPLY\b", "CROSS JOIN LATERAL", RegexOptions.IgnoreCase)

@@ -49,6 +49,10 @@ BEGIN
   RETURN (SELECT count(*) FROM exact.ComponentEntityGroups ceg WHERE p_component IS NULL OR ceg.ComponentID = p_component);
 END $$;
 
+-- The folder a component takes from its class when it has none of its own, which an entity group's folder
+-- condition reads (ISNULL(c.FolderID, c.InheritedFolderID), TelrariaCommon.vb).
+ALTER TABLE Component ADD COLUMN IF NOT EXISTS InheritedFolderID integer;
+
 -- The supplier invoice line's amount as booked (in the company's currency), which CustomsEntryCounting spreads
 -- over the customs entry's quantity (TelrariaCommon.10.vb).
 ALTER TABLE SupplierInvoiceDetail ADD COLUMN IF NOT EXISTS AccAmount numeric;
