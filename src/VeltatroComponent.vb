@@ -365,7 +365,7 @@ Public Class VeltatroComponent
             Try
                 Return Convert.ToDouble(data, nfi)
             Catch ex As Exception
-                Return 0
+                Throw New FormatException(String.Format("Invalid numeric value '{0}' in specification", data), ex)
             End Try
         End If
     End Function
