@@ -80,6 +80,7 @@ Public Class WHOperation
                 mNotes = CommonRes.GetStr(.Item("Notes"))
                 mTechOrderID = CommonRes.GetInt(.Item("TechOrderID"))
                 mScrapStDetlID = CommonRes.GetInt(.Item("ScrapStatementDetailID"))
+                mContainerID = CommonRes.GetInt(.Item("ContainerID"))
                 ContainerQty = CommonRes.GetInt(.Item("ContainerQty"))
                 ContainerSignQty = CommonRes.GetInt(.Item("ContainerSignQty"))
                 SignQty = CommonRes.GetDbl(.Item("SignQty"))
@@ -128,6 +129,12 @@ Public Class WHOperation
         End If
         If r.Table.Columns.Contains("SimpleMfgOrderID") Then
             SimpleMfgOrderID = CommonRes.GetInt(r.Item("SimpleMfgOrderID"))
+        End If
+        If r.Table.Columns.Contains("ReceiptToReleaseID") Then
+            ReceiptToReleaseID = CommonRes.GetInt(r.Item("ReceiptToReleaseID"))
+        End If
+        If r.Table.Columns.Contains("WarehouseRequestDetailID") Then
+            WarehouseRequestDetailID = CommonRes.GetInt(r.Item("WarehouseRequestDetailID"))
         End If
     End Sub
     Public Property ContainerID() As Integer
