@@ -130,7 +130,8 @@ Public Class ZALDEREXMachine
         'специален случай
         idx = mEndHours.BinarySearch(StartBase)
         If idx >= 0 Then
-            Ind = idx
+            Ind = idx + 1
+            If Ind > mStartHours.Count - 1 Then Throw New SchedulingException("Work Calendar for Machine # " & Me.MachineID & " is too short")
             Return mStartHours(idx + 1)
         Else
             idx = Not idx
@@ -209,11 +210,13 @@ Public Class ZALDEREXMachine
         If Interval <= 0 Then Return Interval
         InternalPeriod = Interval
         RealStartDate = Math.Max(GetMachineStartTime(Date.FromOADate(StartTime), ind).ToOADate, StartTime)
+        InternalPeriod -= RealStartDate - StartTime
         i = ind
         Do While InternalPeriod > 0
             If i > ind Then
                 RealStartDate = mStartHours(i).ToOADate
                 InternalPeriod -= RealStartDate - RealIntervalDuration
+                If InternalPeriod <= 0 Then Exit Do
             End If
             RealIntervalDuration = mEndHours(i).ToOADate
             InternalPeriod -= RealIntervalDuration - RealStartDate
@@ -239,6 +242,7 @@ Public Class ZALDEREXMachine
         If Interval < 0 Then Sign = -1
         InternalPeriod = Math.Abs(Interval)
         RealStartDate = Math.Max(GetMachineStartTime(Date.FromOADate(StartTime), ind).ToOADate, StartTime)
+        If Interval > 0 Then RealIntervalWorkingDuration = RealStartDate - StartTime
         i = ind
         Do While InternalPeriod > 0 And i >= 0
             If i <> ind Then

@@ -90,6 +90,17 @@ Public Class SchedulingTests
         ZALDEREXTask.Method = "a"
     End Sub
 
+    ' Working time in a span and the time reached after some working time, from the lunch break or a shift's end.
+    <Fact>
+    Public Sub WorkingTimeSkipsTheBreaksAroundAStartOrAnEndOutsideTheShift()
+        Dim task As New ZALDEREXTask With {.StartBase = Day}
+        Dim m = Machine(task, New ZALDEREXWorkCenter With {.WorkcenterID = "WC"}, "M")
+        ' 12:30-14:30 holds 1.5 working hours, 11:00-12:30 one
+        Assert.Equal({1.5 / 24, 1 / 24}, {m.WorkingTimeOfInterval(At(0, 12.5), 2 / 24), m.WorkingTimeOfInterval(At(0, 11), 1.5 / 24)}, New DoubleEq())
+        ' an hour's work from 12:30 ends at 14:00, from the day's end at 09:00 the next day
+        Assert.Equal({At(0, 14), At(1, 9)}, {m.GetStartTimeOfWorkInterval(At(0, 12.5), 1 / 24), m.GetStartTimeOfWorkInterval(At(0, 17), 1 / 24)}, New DoubleEq())
+    End Sub
+
     Private Class DoubleEq
         Implements IEqualityComparer(Of Double)
         Public Overloads Function Equals(x As Double, y As Double) As Boolean Implements IEqualityComparer(Of Double).Equals
