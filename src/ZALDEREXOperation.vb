@@ -252,6 +252,7 @@ Public Class ZALDEREXOperation
             ' If the start falls outside working hours, the walk begins at the machine's next
             ' working moment, and StartIndex is set to that interval.
             dTime = Math.Max(m.GetMachineStartTime(Date.FromOADate(Me.StartTime), StartIndex).ToOADate, Me.StartTime)
+            dProdTimeSum = dTime - Me.StartTime
             '
             For i = StartIndex To m.StartHours.Count - 1
                 If i > StartIndex Then
@@ -269,6 +270,9 @@ Public Class ZALDEREXOperation
                     Exit For
                 End If
             Next i
+            If dProdTime > 0 Then
+                Throw New SchedulingException()
+            End If
             Return Me.StartTime + dProdTimeSum
         Catch ex As Exception
             MsgBox("Операция # " & OperProperties("ID") & " не може да бъде планирана в рамките на текущия работен календар.", MsgBoxStyle.OkOnly, "Scheduling")
@@ -285,6 +289,7 @@ Public Class ZALDEREXOperation
         Try
             dProdTime = Me.FullTime(m, Ind)
             dTime = Math.Max(m.GetMachineStartTime(Date.FromOADate(dStartTime), StartIndex).ToOADate, dStartTime)
+            dProdTimeSum = dTime - dStartTime
             '
             For i = StartIndex To m.StartHours.Count - 1
                 If i > StartIndex Then
@@ -298,6 +303,9 @@ Public Class ZALDEREXOperation
                     Exit For
                 End If
             Next i
+            If dProdTime > 0 Then
+                Throw New SchedulingException()
+            End If
             Return dStartTime + dProdTimeSum
         Catch ex As Exception
             MsgBox("Operation #" & Me.OperNo & " of Run #" & ParentJob.JobProperties("RunNo") & " MfgOrd #" & ParentJob.JobProperties("MfgOrderNo") & " cannot be scheduled on current Work Calendar.", MsgBoxStyle.OkOnly, "Scheduling")

@@ -99,6 +99,10 @@ Public Class SchedulingTests
         Assert.Equal({1.5 / 24, 1 / 24}, {m.WorkingTimeOfInterval(At(0, 12.5), 2 / 24), m.WorkingTimeOfInterval(At(0, 11), 1.5 / 24)}, New DoubleEq())
         ' an hour's work from 12:30 ends at 14:00, from the day's end at 09:00 the next day
         Assert.Equal({At(0, 14), At(1, 9)}, {m.GetStartTimeOfWorkInterval(At(0, 12.5), 1 / 24), m.GetStartTimeOfWorkInterval(At(0, 17), 1 / 24)}, New DoubleEq())
+        ' an operation of two hours started in the lunch break ends at 15:00
+        Dim op = Job(task, New ZALDEREXWorkCenter With {.WorkcenterID = "WC"}, 1, {2, 0}).AllOperations(0)
+        op.StartTime = At(0, 12.5)
+        Assert.Equal({At(0, 15), At(0, 15)}, {op.EndTime(m, -1), op.EndTime(m, At(0, 12.5), -1)}, New DoubleEq())
     End Sub
 
     Private Class DoubleEq
