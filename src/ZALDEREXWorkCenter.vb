@@ -406,6 +406,8 @@ Public Class ZALDEREXWorkCenter
                 ' Fillers are tried only when op would be appended and would leave more than 0.05
                 ' days (72 minutes) idle.
                 If InterspaceInd2(i) < 0 And Gap > 0.05 Then
+                    MaxPreemptCoeff = Double.MaxValue
+                    FittingOper2 = Nothing
                     'verification if filling gap is beneficial!
                     For Each FitOper In Me.OperToDo
                         If FitOper.SeqFlag = 1 AndAlso FitOper <> op Then
