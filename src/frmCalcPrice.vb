@@ -496,7 +496,7 @@ WHERE gcq.SourceID=@PARAM0 AND gcq.SourceType=@PARAM1", True, SourceID, MasterTa
         Dim foundMatchingComponent As Boolean = True
         Dim differentGroup As Boolean = True
         Dim weightOverride As Boolean = False
-        For i As Integer = 0 To dtPriceGroups.Rows.Count - 1
+        For i As Integer = dtPriceGroups.Rows.Count - 1 To 0 Step -1
             If dtPriceGroups.Rows(i).RowState = DataRowState.Deleted Then Continue For
             foundMatchingComponent = False
             For Each dr As DataRow In DS.Tables(DetailTableName).Rows()
