@@ -71,7 +71,7 @@ Public Class frmDimBegSldCorrection
         lkpAccKey.ReadOnly = True
         lkpDim.Multiline = True
         lkpDim.ReadOnly = True
-        txtAmtNew.ReadOnly = False
+        txtAmtNew.ReadOnly = True
 
         dgDim.ReadOnly = True
         dgDim.AllowNew = False
@@ -171,6 +171,7 @@ values(@PARAM0,@PARAM1,@PARAM2,@PARAM3,@PARAM4,@PARAM5)"
         Catch ex As Exception
             MSSqlHelper.GlobalMSSqlHelper.RollbackTransaction()
             ErrHandler.LogErr(ex)
+            Me.DialogResult = System.Windows.Forms.DialogResult.None
         End Try
     End Sub
 
