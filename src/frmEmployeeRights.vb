@@ -12,7 +12,9 @@ Public Class frmEmployeeRights
             If ds.HasChanges() Then
                 Select Case MessageBox.Show("Искате ли да запазите направените промени?", "DraroVo", MessageBoxButtons.YesNoCancel)
                     Case DialogResult.Yes
+                        e.Cancel = True
                         Call Save()
+                        e.Cancel = False
                     Case DialogResult.No
                     Case DialogResult.Cancel
                         e.Cancel = True
