@@ -510,7 +510,7 @@ Public Class frmExpTest
         ' A formula that nothing uses needs no confirmation.
         If frmFormulaUse.FindFormula(dtFormula.Rows(0)("ID")).Rows.Count = 0 Then Return True
 
-        Dim frm As New frmFormulaUse
+        Using frm As New frmFormulaUse
 
         frm.FormulaID = CInt(dtFormula.Rows(0)("ID"))
         frm.ConfirmChangeMode = True
@@ -537,6 +537,7 @@ Public Class frmExpTest
                 Return False
 
         End Select
+        End Using
 
     End Function
 
@@ -558,9 +559,8 @@ Public Class frmExpTest
                 MessageBox.Show("Сигурни ли сте че искате да запазите формулата, подобна формула вече съществува.",
                                                 "TelrariaERP", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> Windows.Forms.DialogResult.Yes Then Return False
 
-            ' CheckIn writes its log row at once, outside the transaction below, so a later
-            ' failure or refusal does not undo that insert.
-            If checkIn Then Me.CheckIn()
+            ' CheckIn writes its log row inside the transaction below, so a later failure or
+            ' refusal leaves no log row behind.
 
             ' Only updates of an existing row ask about usages. New and cloned rows are Added and
             ' skip this.
@@ -571,6 +571,8 @@ Public Class frmExpTest
             dtFormula.Rows(0)("LastEditBy") = CommonRes.CurrentUser.EmployeeID
 
             MSSqlHelper.GlobalMSSqlHelper.BeginTransaction()
+
+            If checkIn Then Me.CheckIn()
 
             MSSqlHelper.GlobalMSSqlHelper.Update(dtFormula)
             MSSqlHelper.GlobalMSSqlHelper.CommitTransaction()
@@ -1045,10 +1047,9 @@ Public Class frmExpTest
         If MessageBox.Show("Сигурни ли сте че искате да запишете промените и да върнете изделието от редакция?",
                            "DraroVo", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
 
-            Me.SaveChanges(True)
-            ' Setting DialogResult closes a modal dialog, and this happens even when the save
-            ' fails. FormClosing then checks for unsaved changes.
-            Me.DialogResult = Windows.Forms.DialogResult.OK
+            ' Setting DialogResult closes a modal dialog, and this happens only when the save
+            ' succeeds.
+            If Me.SaveChanges(True) Then Me.DialogResult = Windows.Forms.DialogResult.OK
 
         End If
 

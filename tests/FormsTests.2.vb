@@ -121,6 +121,31 @@ Partial Public Class FormsTests
     End Sub
 
     <Fact>
+    Public Sub ExpTestChecksInAUsedFormulaOnlyWhenItsUsagesAreConfirmed()
+        Rows()
+        db.Sql.ExecuteNonQuery("DELETE FROM LogChangesInProd")
+        db.Sql.ExecuteNonQuery("UPDATE FormulaDef SET Locked = 1, PermitChangesTo = '1' WHERE ID = 7")
+        db.Sql.ExecuteNonQuery("UPDATE OperationDef SET Eod_FormulaID = 7 WHERE OperationID = 3")
+        ' The user checks the edited formula in, closes the list of its usages, then discards the edit.
+        Using f As New frmExpTest With {.FormulaID = 7}, answers As New DialogAnswers(DialogResult.Yes, DialogResult.No), t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub()
+                                   For Each u In Application.OpenForms.OfType(Of frmFormulaUse).Where(Function(x) x.Visible).ToList()
+                                       Find(Of Button)(u, "btnClose").PerformClick()
+                                   Next
+                               End Sub
+            t.Start()
+            f.Show()
+            Application.DoEvents()
+            Find(Of RichTextBox)(f, "txtExp").Text = "2*4"
+            Find(Of Button)(f, "btnCheckIn").PerformClick()
+            Assert.NotEqual(DialogResult.OK, f.DialogResult)
+            f.Close()
+        End Using
+        Assert.Equal(0, CInt(db.Sql.ExecuteScalar("SELECT COUNT(*) FROM LogChangesInProd")))
+        Assert.Equal("2*3", CStr(db.Sql.ExecuteScalar("SELECT Text FROM FormulaDef WHERE ID = 7")))
+    End Sub
+
+    <Fact>
     Public Sub FormulaBrowserListsAFolderFindsByNameWithTheFolderPathAndHandsBackTheChoice()
         Rows()
         db.Sql.ExecuteNonQuery("INSERT INTO FormulaDefFolder (ID, ParentID, Name) VALUES (2, 1, 'Profiles')")
