@@ -49,6 +49,7 @@ Public Class frmFolderEditor
 
     Private Sub LoadData()
         Try
+            Me.treeFolder.AddRootNode = False
             ' Option Compare Text makes these string cases match regardless of letter case.
             Select Case Me.cboTables.SelectedValue
                 Case "MaterialFolders"
