@@ -11,6 +11,8 @@ Public Class frmFormulaDefBrowser
     Private mSelectedID As Integer = 0
     Private mSelectedIDs As List(Of String) = New List(Of String)
     Private lastSearchType As Integer
+    Private mBoldFont As Font = Nothing
+    Private mBoldBaseFont As Font = Nothing
 
 
     Private Sub frmFormulaDefBrowser_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -392,12 +394,24 @@ Public Class frmFormulaDefBrowser
                 Else
                     Dim font As Font = e.CellStyle.Font
                     If font Is Nothing Then Exit Sub
-                    e.CellStyle.Font = New Font(font, FontStyle.Bold)
+                    If mBoldFont Is Nothing OrElse mBoldBaseFont IsNot font Then
+                        If mBoldFont IsNot Nothing Then mBoldFont.Dispose()
+                        mBoldFont = New Font(font, FontStyle.Bold)
+                        mBoldBaseFont = font
+                    End If
+                    e.CellStyle.Font = mBoldFont
                 End If
             End If
         Catch ex As Exception
             ErrHandler.ShowErr(ex, "")
         End Try
+    End Sub
+
+    Private Sub frmFormulaDefBrowser_Disposed(sender As Object, e As EventArgs) Handles MyBase.Disposed
+        If mBoldFont IsNot Nothing Then
+            mBoldFont.Dispose()
+            mBoldFont = Nothing
+        End If
     End Sub
 
     Private Sub txtEnterPress_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtName.KeyPress, txtFormulaText.KeyPress, txtDescription.KeyPress
