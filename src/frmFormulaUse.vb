@@ -53,7 +53,7 @@ Public Class frmFormulaUse
     Private Sub frmFormulaUse_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             ' If GetFormula returns no row, Rows(0) throws and the Catch shows the error. Nothing
-            ' after this line runs, so the grid stays empty and all buttons stay visible.
+            ' after this line runs, so the grid stays empty and only btnClose stays visible.
             Dim dt As DataTable = CommonDAL.GetFormula(mFormulaID, False)
             Me.Text = My.Resources.CustCommon.strFormulaUse & dt.Rows(0)("Description") & "'"
 
@@ -77,9 +77,11 @@ Public Class frmFormulaUse
             ' alongside the ones added by hand.
             dgUsage.DataSource = mFormulaUsage
         Catch ex As Exception
-            ' The error is shown, but the form still opens with whatever state was reached before
-            ' the exception.
+            ' The error is shown and only btnClose stays visible, so the caller cannot receive
+            ' Ignore or OK for a list that was not fully loaded.
             ErrHandler.ShowErr(ex, "")
+            btnSave.Visible = False
+            btnClone.Visible = False
         End Try
     End Sub
 
