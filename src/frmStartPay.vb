@@ -76,7 +76,7 @@ Public Class frmStartPay
     End Sub
 
     Private Sub cmbPaymentType_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbPaymentType.SelectionChangeCommitted
-        If cmbPaymentType.SelectedValue = "check" Then
+        If cmbPaymentType.SelectedValue <> "cash" Then
             lkpBankAcc.ReadOnly = False
             lkCashAcc.ReadOnly = True
             txtCashAccName.Text = ""
@@ -104,6 +104,7 @@ Public Class frmStartPay
             txtBIC.Text = ""
             txtIBAN.Text = ""
             txtRate.Text = ""
+            mCurr = Nothing
         End If
     End Sub
 
