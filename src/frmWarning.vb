@@ -5,6 +5,8 @@ Public Class frmWarning
     Dim dtWarnings As DataTable
     Event ActionTaken As EventHandler
     Dim db As RKbaseCommon.MSSqlHelper
+    Dim boldFont As Font
+    Dim boldBaseFont As Font
 
     Sub New()
         InitializeComponent()
@@ -192,7 +194,12 @@ Public Class frmWarning
             If GetInt(DirectCast(dgWarnings.Rows(e.RowIndex).DataBoundItem, DataRowView).Item("Status")) = 0 Then
                 Dim cellFont As Font = e.CellStyle.Font
                 If cellFont Is Nothing Then Exit Sub
-                e.CellStyle.Font = New Font(cellFont, FontStyle.Bold)
+                If boldFont Is Nothing OrElse cellFont IsNot boldBaseFont Then
+                    If boldFont IsNot Nothing Then boldFont.Dispose()
+                    boldFont = New Font(cellFont, FontStyle.Bold)
+                    boldBaseFont = cellFont
+                End If
+                e.CellStyle.Font = boldFont
             End If
 
             ' Recurring warnings are drawn red, with selection colours inverted so they stay
@@ -206,6 +213,13 @@ Public Class frmWarning
         Catch ex As Exception
             RKbaseCommon.ErrHandler.ShowErr(ex)
         End Try
+    End Sub
+
+    Private Sub frmWarning_Disposed(sender As Object, e As EventArgs) Handles MyBase.Disposed
+        If boldFont IsNot Nothing Then
+            boldFont.Dispose()
+            boldFont = Nothing
+        End If
     End Sub
 
     Private Sub btnMarkAsNew_Click(sender As Object, e As EventArgs) Handles btnMarkAsNew.Click
