@@ -255,7 +255,6 @@ Public Class DocumentLookup
     ''' </summary>
     Public Sub New()
         InitializeComponent()
-        Instances.Add(Me)
         Dim path As String = CommonRes.RegistryStr("DocumentLookup", "WatchFolder", System.Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         mWathcer = New System.IO.FileSystemWatcher()
         mWathcer.Path = path
@@ -264,9 +263,18 @@ Public Class DocumentLookup
         mWathcer.EnableRaisingEvents = True
 
     End Sub
+    Protected Overrides Sub OnParentChanged(e As EventArgs)
+        MyBase.OnParentChanged(e)
+        If Me.Parent IsNot Nothing AndAlso Not Instances.Contains(Me) Then
+            Instances.Add(Me)
+        End If
+    End Sub
+    Private Sub DocumentLookup_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        Instances.Remove(Me)
+    End Sub
     ''' <summary>
-    ''' Removal from Instances is tied to the parent form's close, and happens only when the control
-    ''' is already on a form at Load.
+    ''' An instance enters Instances once it has a parent and leaves it when it is disposed, or on
+    ''' the parent form's close when the control is already on a form at Load.
     ''' </summary>
     Private Sub DocumentLookup_Load(sender As Object, e As EventArgs) Handles Me.Load
         Dim parentForm As Form = Me.FindForm()
