@@ -142,6 +142,7 @@ Partial Public Class AlrenorCommon
                         ' qty is the index of the next candidate lot in dt, not a quantity. dt is
                         ' reused across rows, so its rows are cleared each time.
                         qty = 0
+                        dr1 = Nothing
                         dt.Rows.Clear()
                         ' Rounded to 5 decimals, the same precision used when reducing the
                         ' remaining amount.
@@ -249,7 +250,7 @@ Partial Public Class AlrenorCommon
                     ' On a transfer, a new lot is created in NewWarehouseMasterID, or 0 when that
                     ' is empty. It copies lot number, status, approval, quality, incompatibility
                     ' and manufacturing lot from the source lot, is open and has no location.
-                    If ds.SafeGet("WarehouseRequestHeader", "Type") = "T" Then
+                    If ds.SafeGet("WarehouseRequestHeader", "Type") = "T" AndAlso (singleLotNo OrElse dr1 IsNot Nothing) Then
                         newLM = New Lot
                         If singleLotNo Then
                             lmSingle = New Lot(singleLotMasterID)
