@@ -77,7 +77,7 @@ Partial Public Class DravovexCommon
             Dim v As Double = PriceHelper.FindComponentUnitPrice(MSHH, priceListID, componentID, cutDate, False, False, False)
             If v <= 0 Then Return 0
             Dim dt As DataTable = MSHH.LoadDataTable("SELECT h.Currency, h.BGNRate, " &
-                "isnull(h.BGNRate, exact.fCurrencyRate(h.Currency, 'BGN', @PARAM2)) * exact.fCurrencyRate('BGN', @PARAM1, @PARAM2) AS CurrencyRate " &
+                "isnull(nullif(h.BGNRate, 0), exact.fCurrencyRate(h.Currency, 'BGN', @PARAM2)) * exact.fCurrencyRate('BGN', @PARAM1, @PARAM2) AS CurrencyRate " &
                 "FROM PriceListHeader h WHERE h.ID=@PARAM0", False, priceListID, currency, cutDate)
             If dt.Rows.Count = 0 Then Return v
             Dim hdr As DataRow = dt.Rows(0)
