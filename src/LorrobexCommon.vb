@@ -94,6 +94,7 @@ WHERE t.name<>'Component' and t.name<>'_nkpd2016' and t.name<>'JobPositions' and
         MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("update RouteDefFolder set FolderName=@PARAM1 where FolderName=@PARAM0", oldID, newID)
         MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("update OperationDefFolder set FolderName=@PARAM1 where FolderName=@PARAM0", oldID, newID)
       End If
+      Return True
 
     Catch ex As Exception
       RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper.RollbackTransaction()
