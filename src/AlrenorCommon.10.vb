@@ -18,15 +18,6 @@ Partial Public Class AlrenorCommon
         End If
 
 
-        ' Old entries are removed only while the period is open. Any later Return False therefore
-        ' leaves the payment with no entries at all.
-        If Not IsYPClosed(ds.SafeGet("SupplierPay", "PaymentDate", 0)) Then
-            sSQLCmd = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
-            MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(sSQLCmd, CommonRes.GetStr(ds.SafeGet("SupplierPay", "SupplierPayID", 0)), "SPayment")
-        Else
-            Return False
-        End If
-
         ' A caller-supplied account takes priority. Otherwise cash payments use the currency's
         ' cash account and bank payments use the first BankAccounts row.
         If CashAcc = Nothing Then
@@ -73,6 +64,15 @@ Partial Public Class AlrenorCommon
             Dim dif As Double = ds.SafeGet("VIEW", "BankAmt", 0) - (ds.SafeGet("VIEW", "SupplProfAmt", 0) + ds.SafeGet("VIEW", "SupplAmt", 0) - ds.SafeGet("VIEW", "ClientAmt", 0))
             If dif <= -0.01 Then j.AddDetail(AccountHelper.CreditStr, CompanyAccInfo.RateIncomAccKey(CoID), afABS(dif), afABS(dif), "", 0, "", Nothing)
             If dif >= 0.01 Then j.AddDetail(AccountHelper.DebitStr, CompanyAccInfo.RateExpenseKey(CoID), afABS(dif), afABS(dif), "", 0, "", Nothing)
+        End If
+
+        ' Old entries are removed only while the period is open, after the account checks above,
+        ' so a Return False leaves the payment's entries as they were.
+        If Not IsYPClosed(ds.SafeGet("SupplierPay", "PaymentDate", 0)) Then
+            sSQLCmd = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
+            MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(sSQLCmd, CommonRes.GetStr(ds.SafeGet("SupplierPay", "SupplierPayID", 0)), "SPayment")
+        Else
+            Return False
         End If
 
         ' A journal with only the cash or bank line is not saved, yet the method still reports
