@@ -12,21 +12,15 @@ Partial Public Class LorrobexCommon
 #Region "Supplier Payment"
     Public Shared Function SupplierPayCounting(ByVal ds As RKbaseDataSet) As Boolean
         Dim J As JournalHeader
-        ' The old SPayment journal is deleted only while the payment date falls in an open period.
-        ' The rebuilt journal is then saved whether or not the delete ran.
         Dim PostDate As Date = GetDate(ds.SafeGet("SupplierPay", "PaymentDate", 0))
-        If Not IsYPClosed(PostDate) Then
-            Dim sql As String = "DELETE FROM GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
-            MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(sql, GetStr(ds.SafeGet("SupplierPay", "SupplierPayID", 0)), "SPayment")
-        End If
         Dim AcctKey As String
         If InList(ds.SafeGet("SupplierPay", "PaymentType", 0), "cash", "check") Then
             AcctKey = MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar("select CashAccountKey from Currency where ID=@PARAM0", ds.SafeGet("SupplierPay", "Currency", 0))
         Else
             AcctKey = ds.SafeGet("BankAccounts", "AccountKey", 0)
         End If
-        ' Returning here, or at the checks below, happens after the delete, so this payment is
-        ' left without an SPayment journal.
+        ' Returning here, or at the checks below, happens before the delete, so the payment keeps
+        ' its old SPayment journal.
         If AcctKey = Nothing Then Return False
         J = New JournalHeader("SPayment", ds.SafeGet("SupplierPay", "SupplierPayID", 0), PostDate, Nothing, ds.SafeGet("VIEW", "Reference", 0), "1")
         ' Cash and check payments credit the currency's cash account with SupplAmt. Other types
@@ -40,6 +34,12 @@ Partial Public Class LorrobexCommon
         If ds.SafeGet("VIEW", "SupplAccKey", 0) = Nothing Then Return False
         If ds.SafeGet("VIEW", "SupplAmt", 0) = Nothing AndAlso Not ds.SafeGet("VIEW", "BankAmt", 0) = Nothing Then Return False
         J.AddDetail(AccountHelper.DebitStr, ds.SafeGet("VIEW", "SupplAccKey", 0), ds.SafeGet("VIEW", "SupplAmt", 0), ds.SafeGet("VIEW", "SupplAmt", 0), "", 0, "", Nothing)
+        ' The old SPayment journal is deleted only while the payment date falls in an open period.
+        ' The rebuilt journal is then saved whether or not the delete ran.
+        If Not IsYPClosed(PostDate) Then
+            Dim sql As String = "DELETE FROM GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
+            MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(sql, GetStr(ds.SafeGet("SupplierPay", "SupplierPayID", 0)), "SPayment")
+        End If
         J.Save()
 
         ' A voided payment gets a second journal (VSPayment) dated VoidOn. It repeats the lines
