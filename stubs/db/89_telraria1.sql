@@ -2,7 +2,7 @@
 -- the per-component rebuild of the entity groups' components, the supplier invoice line's accounting amount.
 
 -- dbo.RebuildComponentEntityGroups(component, proposed): what EntityGroupHelper.RebuildEntityGroups runs after a
--- component is saved (TelrariaCommon.38.vb). It rebuilds exact.ComponentEntityGroups of the component (every
+-- component is saved (TelrariaCommon.EntityGroups.vb). It rebuilds exact.ComponentEntityGroups of the component (every
 -- component when NULL) from the active groups of the active types: a group holds the component when the group's
 -- stored query (Query for accepted links, ProposedQuery for proposed ones; both when proposed is NULL) returns
 -- it. Groups filtering on other groups come after them. An accepted link of a unique type stays only when the
@@ -54,7 +54,7 @@ END $$;
 ALTER TABLE Component ADD COLUMN IF NOT EXISTS InheritedFolderID integer;
 
 -- The supplier invoice line's amount as booked (in the company's currency), which CustomsEntryCounting spreads
--- over the customs entry's quantity (TelrariaCommon.10.vb).
+-- over the customs entry's quantity (TelrariaCommon.CustomsEntryAccounting.vb).
 ALTER TABLE SupplierInvoiceDetail ADD COLUMN IF NOT EXISTS AccAmount numeric;
 
 -- The cash-sale document the ERP hands to the cash-sale jobs (CreateInvoiceFromCashSales,
@@ -74,7 +74,7 @@ INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, Count
 ('OrderProcessing', 'CashSales', 4, 'VIEW', 'SELECT CAST(NULL AS numeric) AS DCBase', NULL, NULL);
 
 -- exact.fGetCashSalesWrhStatus(cash sale): how many of the sale's goods (lines other than Mats, by entity) its
--- warehouse requests have not issued in full yet; 0 when all is issued (SetCashSalesWarehouseStatus, TC.31.vb).
+-- warehouse requests have not issued in full yet; 0 when all is issued (SetCashSalesWarehouseStatus, TelrariaCommon.CostEstimates.vb).
 CREATE OR REPLACE FUNCTION exact.fGetCashSalesWrhStatus(p_id integer) RETURNS integer LANGUAGE sql STABLE AS $$
   SELECT count(*)::integer FROM (
     SELECT d.EntityID, sum(d.Qty) AS Qty FROM CashSalesDetail d
@@ -83,7 +83,7 @@ CREATE OR REPLACE FUNCTION exact.fGetCashSalesWrhStatus(p_id integer) RETURNS in
                           JOIN WarehouseRequestHeader h ON h.WarehouseRequestHeaderID = r.WarehouseRequestHeaderID
                           WHERE h.CashSalesID = p_id AND r.EntityID = s.EntityID), 0) > 0.0001 $$;
 
--- The customs entry (import declaration) the ERP hands to CustomsEntryCounting (TelrariaCommon.10.vb): the
+-- The customs entry (import declaration) the ERP hands to CustomsEntryCounting (TelrariaCommon.CustomsEntryAccounting.vb): the
 -- header, its lines (each on a supplier invoice line), its transport invoice (TransportDocID) and the form's
 -- own fields (VIEW).
 ALTER TABLE CustomsEntryHeader ADD COLUMN IF NOT EXISTS Date timestamp, ADD COLUMN IF NOT EXISTS Type citext,
@@ -101,7 +101,7 @@ INSERT INTO FormTables (Module, Form, Ord, TableName, SelectSql, KeyField, Count
 ('Purchasing', 'CustomsEntry', 3, 'SupplierInvoiceMaster', 'SELECT * FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = (SELECT TransportDocID FROM CustomsEntryHeader WHERE ID = CAST(@PARAM0 AS integer))', NULL, NULL),
 ('Purchasing', 'CustomsEntry', 4, 'VIEW', 'SELECT CAST(NULL AS citext) AS Reference, CAST(NULL AS citext) AS ForwDeliveryAccKey', NULL, NULL);
 
--- The cash order the ERP hands to CashOrderCounting (TelrariaCommon.15.vb): the order, its bank account (a bank
+-- The cash order the ERP hands to CashOrderCounting (TelrariaCommon.CashOrderAccounting.vb): the order, its bank account (a bank
 -- payment's AccountKey), its company (ConsolidationCompanyID) and the form's own fields (VIEW: the client's
 -- account, amount and quantity, the consolidating company's account).
 DELETE FROM FormTables WHERE Module = 'Accounting' AND Form = 'CashOrder';

@@ -221,7 +221,7 @@ CREATE OR REPLACE FUNCTION exact.fGetEntityAccValue(p_id text, p_date timestamp)
   WHERE d.EntityID = p_id AND coalesce(h.Rejected, 0) = 0 AND h.Date < p_date::date + 1
     AND d.AccountKey = (SELECT e.EntityAccKey FROM vEntities e WHERE e.ID = p_id LIMIT 1) $$;
 
--- The tech (production) order the ERP hands to TechOrderCounting (TelrariaCommon.16.vb): the order, what it drew
+-- The tech (production) order the ERP hands to TechOrderCounting (TelrariaCommon.ProductionOrderAccounting.vb): the order, what it drew
 -- from the departments (vTechOrderInventory: its inventory operations that issue, each on the entity's stock
 -- account at its value there on the day) and the form's own fields (VIEW: how it is booked and its accounts).
 CREATE OR REPLACE VIEW vTechOrderInventory AS
