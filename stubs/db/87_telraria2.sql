@@ -1,4 +1,4 @@
--- TelrariaCommon's jobs (tests/TelrariaTests.3.vb, .4.vb): the tables, columns and functions their month-end,
+-- TelrariaCommon's jobs (tests/TelrariaTests.PaymentsAndMonthEnd.vb, .PayrollAndPayments.vb): the tables, columns and functions their month-end,
 -- payment, import and report jobs read beyond the other schema files, in the mergeable form.
 
 -- Period-closing patterns (MonthClose).

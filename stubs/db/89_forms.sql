@@ -1,4 +1,4 @@
--- The customer screens (tests/FormsTests.2.vb): what SQL Server does for them that PostgreSQL lacks, and the
+-- The customer screens (tests/FormsTests.CustomerScreens.vb): what SQL Server does for them that PostgreSQL lacks, and the
 -- ERP's customer discounts that frmCalcPrice reads.
 
 -- SQL Server stores an integer given for a bit column (the SQL helper passes a Boolean as 1/0): integer to
