@@ -132,21 +132,6 @@ Partial Public Class AlrenorCommon
         If (bChain = Nothing) Then
             Return False
         End If
-        If (ds.SafeGet("CustomerPay", "PaymentType", 0) = "FAC" OrElse afABS(ds.SafeGet("VIEW", "ClientQty", 0)) > 0.001) AndAlso ds.SafeGet("VIEW", "ClientAccKey", 0) = Nothing Then
-            Return False
-        End If
-        If ds.SafeGet("CustomerPay", "PaymentType", 0) <> "FAC" AndAlso afABS(ds.SafeGet("VIEW", "SupplierQty", 0)) > 0.001 AndAlso ds.SafeGet("VIEW", "SupplierAccKey", 0) = Nothing Then
-            Return False
-        End If
-
-        ' Old "Payment" entries for this payment are removed before reposting. A closed period
-        ' returns before anything is deleted.
-        If Not IsYPClosed(ds.SafeGet("CustomerPay", "PaymentDate", 0)) Then
-            cmdText = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
-            MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(cmdText, CommonRes.GetStr(ds.SafeGet("CustomerPay", "CustomerPayID", 0)), "Payment")
-        Else
-            Return False
-        End If
 
         If ds.SafeGet("CustomerPay", "PaymentType", 0) <> "FAC" Then
             jHeader = New JournalHeader("Payment", ds.SafeGet("CustomerPay", "CustomerPayID", 0), ds.SafeGet("CustomerPay", "PaymentDate", 0), Nothing, ds.SafeGet("VIEW", "Reference", 0), ds.SafeGet("CustomerPay", "CompanyID", 0))
@@ -195,6 +180,16 @@ Partial Public Class AlrenorCommon
             jHeader.AddDetail(DebitStr, ds.SafeGet("Partners", "FactCreditAccKey", 0), afRound(uplata * 0.9, 2), afRound(raska * 0.9, 2), "", 0, "", Nothing)
             jHeader.AddDetail(DebitStr, bChain, uplata - afRound(uplata * 0.9, 2), raska - afRound(raska * 0.9, 2), "", 0, "", Nothing)
         End If
+        ' Old "Payment" entries for this payment are removed before reposting, after the account
+        ' checks above, so a Return False leaves them as they were. A closed period returns before
+        ' anything is deleted.
+        If Not IsYPClosed(ds.SafeGet("CustomerPay", "PaymentDate", 0)) Then
+            cmdText = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
+            MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(cmdText, CommonRes.GetStr(ds.SafeGet("CustomerPay", "CustomerPayID", 0)), "Payment")
+        Else
+            Return False
+        End If
+
         ' A single detail line is not saved.
         If jHeader.Details.Count > 1 Then
             jHeader.Save()

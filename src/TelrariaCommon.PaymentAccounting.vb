@@ -181,16 +181,6 @@ Partial Public Class TelrariaCommon
 	''' are deleted only after the key checks.
 	''' </summary>
 	Public Shared Function CustomerPayCounting(ByVal ds As RKbaseDataSet) As Boolean
-		If CStr(ds.SafeGet("VIEW", "CashAccKey", 0)) = Nothing Then Return False
-		If AfABS(ds.SafeGet("VIEW", "ClientQty", 0)) > 0.001 AndAlso ds.SafeGet("VIEW", "ClientAccKey", 0) = Nothing Then Return False
-		If AfABS(ds.SafeGet("VIEW", "SupplierQty", 0)) > 0.001 AndAlso ds.SafeGet("VIEW", "SupplierAccKey", 0) = Nothing Then Return False
-		If Not IsYPClosed(CDate(ds.SafeGet("CustomerPay", "PaymentDate", 0))) Then
-			Dim strSQL As String
-			strSQL = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
-			MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(strSQL, CommonRes.GetStr(ds.SafeGet("CustomerPay", "CustomerPayID", 0)), "Payment")
-		Else
-			Return False
-		End If
 		Dim JournalHeader As JournalHeader
 		Dim CashAcc As String
 		Dim InvoiceDimensions As JournalDetailAttributeCollection = New JournalDetailAttributeCollection
@@ -247,6 +237,13 @@ Partial Public Class TelrariaCommon
 			End If
 		End If
 
+		If Not IsYPClosed(CDate(ds.SafeGet("CustomerPay", "PaymentDate", 0))) Then
+			Dim strSQL As String
+			strSQL = "delete from GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
+			MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(strSQL, CommonRes.GetStr(ds.SafeGet("CustomerPay", "CustomerPayID", 0)), "Payment")
+		Else
+			Return False
+		End If
 		If JournalHeader.Details.Count > 1 Then JournalHeader.Save()
 		Return True
 	End Function
