@@ -282,9 +282,9 @@ Partial Public Class CommonDAL
         Dim pricePerUnit As Decimal
         For Each rw As DataRow In wrdTable.Rows
             rw("LotMasterID") = DBNull.Value
-            ' Weight per unit, needed only when percent is given. A Qty of zero then throws.
-            If percent.HasValue Then pricePerUnit = CommonRes.GetDecimal(rw("NetWeight")) / CommonRes.GetDecimal(rw("Qty"))
             If percent.HasValue Then
+                ' Weight per unit, needed only when percent is given. A Qty of zero then throws.
+                pricePerUnit = CommonRes.GetDecimal(rw("NetWeight")) / CommonRes.GetDecimal(rw("Qty"))
                 ' Math.Round on Decimal rounds halves to even. Qty 7 with NetWeight 14 at 50%
                 ' becomes Qty 4 (from 3.5) and NetWeight 8, while Qty 5 at 50% becomes 2.
                 rw("Qty") = Math.Round(CommonRes.GetDecimal(rw("Qty")) * percent.Value / 100, 0)

@@ -112,15 +112,11 @@ Partial Public Class CommonDAL
         Dim sqlCmd As String
         sqlCmd = "exec exact.ComponentFolderAttr @ID=@PARAM0, @ID2=@PARAM1"
         GlobalMSSqlHelper.FillDataSet(ds, sqlCmd, False, folderID, folderID2)
-        ' The loop bound is fixed when the loop starts, but RemoveAt shrinks the collection, so
-        ' the count is checked again on every pass to keep the index in range.
+        ' The loop runs from the last table down, so RemoveAt never shifts a table that is still
+        ' to be checked.
         For i As Integer = ds.Tables.Count - 1 To 1 Step -1
-            If i < ds.Tables.Count Then
-                If ds.Tables(i).Rows.Count = 0 Then
-                    ds.Tables.RemoveAt(i)
-                End If
-            Else
-                Exit For
+            If ds.Tables(i).Rows.Count = 0 Then
+                ds.Tables.RemoveAt(i)
             End If
         Next
         Return ds
