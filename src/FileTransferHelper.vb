@@ -218,10 +218,10 @@ Public Class FileTransferHelper
         End Try
     End Sub
     Private Shared Sub SetCredetials(ByRef ftpRequest As FtpWebRequest)
-        ' One company setting uses fixed credentials and passive binary keep-alive transfers. All
-        ' others take the user and password from the "arch_usr" and "arch_psw" settings.
+        ' One company setting uses passive binary keep-alive transfers. All take the user and
+        ' password from the "arch_usr" and "arch_psw" settings.
         If CommonRES.SettingStr("Company") = "telraria" Then
-            ftpRequest.Credentials = New NetworkCredential("ftp-user@corp.example", "<FTP_PASSWORD>")
+            ftpRequest.Credentials = New NetworkCredential(CommonRES.GetStr(CommonRES.GlobalSettings("arch_usr")), CommonRES.GetStr(CommonRES.GlobalSettings("arch_psw")))
             ftpRequest.UsePassive = True
             ftpRequest.UseBinary = True
             ftpRequest.KeepAlive = True

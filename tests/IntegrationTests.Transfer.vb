@@ -53,8 +53,11 @@ Public Class TransferIntegrationTests
         FileTransferHelper.GetFile("c.pdf", back)
         Assert.Equal(content, File.ReadAllBytes(back))
         FileTransferHelper.DeleteFile("c.pdf")
-        FileTransferHelper.DeleteFile("docs/d.pdf")
         Assert.False(FileTransferHelper.FileExists("c.pdf"))
+        ' The company with its own transfer mode logs in with the same settings.
+        CommonRes.GlobalSettings("Company") = "telraria"
+        Assert.True(FileTransferHelper.FileExists("docs/d.pdf"))
+        FileTransferHelper.DeleteFile("docs/d.pdf")
         FileTransferHelper.DeleteDir("docs")
         Assert.Empty(Directory.GetFileSystemEntries(ftp.Root))
     End Sub
