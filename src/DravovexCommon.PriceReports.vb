@@ -177,7 +177,7 @@ AND (ISNULL(@PARAM2, '')='' OR c.ID LIKE @PARAM2 + '%' OR c.ABB_Value LIKE  @PAR
     End Function
 
 
-    Public Shared Function Report_SalesOrderPriceCompare(salesOrderHeaderID As Integer?, startDate As Date?, endDate As Date?, partnersID As Date?, additionalSalesOrders As String, unitCostDate As Integer?, unitCostSetDate As Date?, qtyType As String) As DataTable
+    Public Shared Function Report_SalesOrderPriceCompare(salesOrderHeaderID As Integer?, startDate As Date?, endDate As Date?, partnersID As Integer?, additionalSalesOrders As String, unitCostDate As Integer?, unitCostSetDate As Date?, qtyType As String) As DataTable
         Dim cmdStr As String
         Dim SOs() As String
         ' additionalSalesOrders must not be Nothing. Spaces are removed and ";" and "." both

@@ -199,6 +199,9 @@ Public Class DravovexTests3
         Dim dt = DravovexCommon.Report_SalesOrderPriceCompare(71, Nothing, Nothing, Nothing, "", Nothing, Nothing, "A")
         ' 10 at 12 less 10 % is 108, 2 a metre of 6 m; 4 at 13 is 52 against a cost of 60: under cost
         Assert.Equal({"1:D7.A:10:108:2:80:0", "2:D7.B:4:52:2:60:1"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("LineNo"), r("ComponentID"), r("Qty"), r("Amount"), r("UnitPricePerM"), r("AmountCost"), r("UnderCost")})).ToArray())
+        db.Sql.ExecuteNonQuery("UPDATE SalesOrderHeader SET PartnersID=4 WHERE SalesOrderHeaderID=71")
+        Assert.Equal(2, DravovexCommon.Report_SalesOrderPriceCompare(71, Nothing, Nothing, 4, "", Nothing, Nothing, "A").Rows.Count)
+        Assert.Equal(0, DravovexCommon.Report_SalesOrderPriceCompare(71, Nothing, Nothing, 5, "", Nothing, Nothing, "A").Rows.Count)
     End Sub
 
     ''' <summary>
