@@ -40,6 +40,8 @@ Partial Public Class CommonDAL
         ' A missing date takes the server's date. The time part is dropped so operation dates and
         ' daily consumption work on calendar days.
         If ManufacDate <> Nothing Then ManufacDate = ManufacDate.Date Else ManufacDate = GetServerDatePart()
+        ' Without inventory operations given, none are linked to the lot.
+        If InvOpers Is Nothing Then InvOpers = New List(Of Integer)
         If (FCport And 4) > 0 Or (FCport And 8) > 0 Then
             'del all inv oper for mfglot
             sqlstr = "delete from InventoryOperations " & _
@@ -275,8 +277,7 @@ Partial Public Class CommonDAL
                         LotHelper.CreateWHOperation(newOper)
                     End If
                     ' Only the first entity, which is the main product, links the given inventory
-                    ' operations to its lot. InvOpers must not be Nothing whenever a warehouse
-                    ' branch runs, because this loop reads it without a check.
+                    ' operations to its lot.
                     If EntityCount = 1 Then
                         For Each InvOperID As Integer In InvOpers
                             MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("update InventoryOperations set SourceID=@PARAM1 where ID=@PARAM0", InvOperID, newLot.LotMasterID)

@@ -98,6 +98,18 @@ Public Class CoreJobsMfgTests
     End Sub
 
     <Fact>
+    Public Sub AContainerOfTheLastOperationPutWithoutInventoryOperationsIsStoredInTheRoutesWarehouse()
+        OneLot("InProc", "InProc")
+        Exec("INSERT INTO RouteDef (RouteID, MoveToWrhID, StoreAlways) VALUES (1, 2, 1)")
+        CommonDAL.PutContainerResult(12, 3, 10, "PART", 1, 1, ManufacDate:=#2026-01-06#)
+        ' Split over the source lots as well: the source's inventory operation points at the lot.
+        Exec("INSERT INTO InventoryOperations (ID, EntityType, EntityID, OperationCode, Qty) VALUES (901, 'Comp', 'BAR', 'ManufacUsed', 5)")
+        CommonDAL.PutContainerResult(12, 4, 6, "PART", 1, 1, ManufacDate:=#2026-01-06#, LotIDs:=New Dictionary(Of Integer, Object()) From {{77, {5.0, 901}}})
+        Assert.Equal({"PART:2:1:Manufac:10:3", "PART:2:1:Manufac:6:4"}, Rows("SELECT l.EntityID, l.WarehouseMasterID, l.MfgLotID, o.OperationCode, o.Qty, o.ContainerID FROM LotMaster l JOIN WarehouseOperations o ON o.LotMasterID = l.LotMasterID ORDER BY o.ContainerID"))
+        Assert.Equal({"1"}, Rows("SELECT count(*) FROM InventoryOperations i JOIN LotMaster l ON l.LotMasterID = i.SourceID WHERE i.ID = 901"))
+    End Sub
+
+    <Fact>
     Public Sub StockSentFromADepartmentToAWarehouseBecomesALotOfTheManufacturingLotThatMadeIt()
         OneLot("InProc", "InProc")
         Exec("INSERT INTO InventoryOperations (ID, EntityType, EntityID, UnitCode, Status, Date, DepartmentID, OperationCode, Qty, SignQty, OperationDetailID) VALUES " &
