@@ -345,14 +345,14 @@ where w1.GroupID=@PARAM0 and w2.GroupID=@PARAM1"
     Public Shared Function GetOperationScrapQty(operDetailID As Integer) As Integer
         Dim qs As String
         qs = "SELECT Sum(ScrapQty) FROM FinalInspectionRun fir JOIN FinalInspectionHeader fih on fir.FinalInspectionHeaderID=fih.ID WHERE fih.OperationDetailID=@PARAM0 AND IsNull(fir.ParentID,0)=0"
-        Dim cnt As Integer = MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(qs, operDetailID)
+        Dim cnt As Integer = GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(qs, operDetailID))
         Return cnt
     End Function
 
     Public Shared Function GetOperationRejectQty(operDetailID As Integer) As Integer
         Dim qs As String
         qs = "SELECT Sum(RejectQty) FROM FinalInspectionRun fir JOIN FinalInspectionHeader fih on fir.FinalInspectionHeaderID=fih.ID WHERE fih.OperationDetailID=@PARAM0 AND IsNull(fir.ParentID,0)=0"
-        Dim cnt As Integer = MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(qs, operDetailID)
+        Dim cnt As Integer = GetInt(MSSqlHelper.GlobalMSSqlHelper.ExecuteScalar(qs, operDetailID))
         Return cnt
     End Function
 

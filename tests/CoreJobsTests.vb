@@ -190,6 +190,7 @@ Partial Public Class CoreJobsTests
         Assert.Equal(3, CommonDAL.GetMaxFinalInspectionRunNo(70))
         Assert.Equal(13, CommonDAL.GetOperationGoodQty(70))
         Assert.Equal(0, CommonDAL.GetMaxFinalInspectionRunNo(71))
+        Assert.Equal({0, 0}, {CommonDAL.GetOperationScrapQty(71), CommonDAL.GetOperationRejectQty(71)})
     End Sub
 
     <Fact>
