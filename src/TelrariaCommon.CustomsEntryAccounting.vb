@@ -39,6 +39,18 @@ Partial Public Class TelrariaCommon
 
             TCustom = 0
 
+            ' The transport invoice is posted again in place of its journals deleted above: its
+            ' supplier is credited with the total, its VAT and its net amount (the forwarding
+            ' account the goods' extra costs are credited from) are debited.
+            If ds.SafeGet("CustomsEntryHeader", "TransportDocID") <> Nothing Then
+                Dim oSupplAcc As Object
+                oTransportInv = New JournalHeader("SupplInv", GetStr(ds.SafeGet("CustomsEntryHeader", "TransportDocID")), ds.SafeGet("SupplierInvoiceMaster", "InvoiceDate"), Nothing, "", "1")
+                afFileLookUp("Partners", oSupplAcc, "SupplierAccKey", "PartnersID", ds.SafeGet("SupplierInvoiceMaster", "SupplierID"))
+                oTransportInv.AddDetail(AccountHelper.CreditStr, GetStr(oSupplAcc), (ds.SafeGet("SupplierInvoiceMaster", "InvoiceAmt") + ds.SafeGet("SupplierInvoiceMaster", "VATAmt")) * ds.SafeGet("SupplierInvoiceMaster", "CurrencyRate"), ds.SafeGet("SupplierInvoiceMaster", "InvoiceAmt") + ds.SafeGet("SupplierInvoiceMaster", "VATAmt"), Nothing, 0, Nothing, Nothing)
+                oTransportInv.AddDetail(AccountHelper.DebitStr, CompanyAccInfo.PurchaseVATAccKey(1), ds.SafeGet("SupplierInvoiceMaster", "VATAmt") * ds.SafeGet("SupplierInvoiceMaster", "CurrencyRate"), ds.SafeGet("SupplierInvoiceMaster", "VATAmt") * ds.SafeGet("SupplierInvoiceMaster", "CurrencyRate"), Nothing, 0, Nothing, Nothing)
+                oTransportInv.AddDetail(AccountHelper.DebitStr, ds.SafeGet("VIEW", "ForwDeliveryAccKey"), ds.SafeGet("SupplierInvoiceMaster", "InvoiceAmt") * ds.SafeGet("SupplierInvoiceMaster", "CurrencyRate"), ds.SafeGet("SupplierInvoiceMaster", "InvoiceAmt") * ds.SafeGet("SupplierInvoiceMaster", "CurrencyRate"), Nothing, 0, Nothing, Nothing)
+            End If
+
             For Each dr As DataRow In ds.Tables("CustomsEntryDetail").Rows
                 If dr.RowState <> DataRowState.Deleted Then
                     Dim detDims As JournalDetailAttributeCollection = JournalDetailAttributeCollection.FromXML(GetStr(dr("Dimensions")))

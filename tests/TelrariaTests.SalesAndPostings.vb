@@ -137,6 +137,24 @@ Partial Public Class TelrariaTests
     End Sub
 
     <Fact>
+    Public Sub CustomsEntryCountingPostsItsTransportInvoiceAgainAndClosesIt()
+        db.Sql.ExecuteNonQuery("DELETE FROM CustomsEntryDetail; DELETE FROM CustomsEntryHeader; DELETE FROM SupplierInvoiceDetail; DELETE FROM SupplierInvoiceMaster; DELETE FROM Partners")
+        db.Sql.ExecuteNonQuery("UPDATE Company SET CustomAccKey = '4531', ImportVATAccKey = '401', MOSAccKey = '412'; INSERT INTO AccountMaster (AccountKey, Year, CompanyCode) VALUES ('409', @PARAM0, 1)", Day.Year)
+        db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, SupplierAccKey) VALUES (9, '409')")
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceMaster (SupplierInvoiceID, SupplierID, InvoiceDate, InvoiceAmt, VATAmt, CurrencyRate, AccStatus) VALUES (77, 9, @PARAM0, 100, 20, 1, 'Open')", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO SupplierInvoiceDetail (SupplierInvoiceDetailID, Qty, AccAmount) VALUES (71, 4, 1000)")
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomsEntryHeader (ID, Date, Type, TransportDocID, TotalCustom, TotalAmount, VATAmount) VALUES (51, @PARAM0, 'I', 77, 0, 780, 156)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO CustomsEntryDetail (ID, CustomsEntryHeaderID, InvoiceDetailID, Qty, ProdAccKey, CustomAmount, AddAmount, EntityID) VALUES (511, 51, 71, 3, '304', 0, 100, 'G1')")
+        Dim ds = Doc("Purchasing", "CustomsEntry", 51)
+        SetView(ds, {"Reference", "CE 51", "ForwDeliveryAccKey", "302"})
+        Assert.True(TelrariaCommon.CustomsEntryCounting(ds))
+        ' The transport's 100 reaches the goods from the forwarding account, which the invoice debits.
+        Assert.StartsWith("D 304 750, D 304 100, C 302 850, ", Journal("CustEntry", 51))
+        Assert.Equal("C 409 120, D 4531 20, D 302 100", Journal("SupplInv", 77))
+        Assert.Equal("Close", db.Sql.ExecuteScalar("SELECT AccStatus FROM SupplierInvoiceMaster WHERE SupplierInvoiceID = 77"))
+    End Sub
+
+    <Fact>
     Public Sub CustomerPayCountingWeighsThePaymentsDimensionsByTheInvoicesSplit()
         db.Sql.ExecuteNonQuery("DELETE FROM CustomerPayDetl; DELETE FROM CustomerPay; DELETE FROM InvoiceDetail; DELETE FROM InvoiceMaster; DELETE FROM Partners")
         db.Sql.ExecuteNonQuery("INSERT INTO Partners (PartnersID, CustomerType) VALUES (7, 'I')")
