@@ -383,7 +383,7 @@ Partial Public Class TelrariaCommon
         Dim s As String
         ' Operations with an empty, Active, Ready or Started status that are neither optional nor
         ' QC keep the lot unfinished.
-        s = "select count(*) from OperationDetail o,LotMaster l,OperationDef d where l.MfgLotID=o.MfgLotID and 
+        s = "select count(*) from OperationDetail o,LotMaster l,OperationDef d where l.MfgLotID=o.MfgLotID and o.OperationID=d.OperationID and 
             isnull(o.Status,'') in ('','Active','Ready','Started') and isnull(o.IsOptional,0)=0  and isnull(d.IsQC,0)=0 
             and l.LotMasterID=@PARAM0"
         If CommonRes.GetInt(LocalSqlHelper.ExecuteScalar(s, LotMasterID)) > 0 Then Return False

@@ -179,6 +179,22 @@ Partial Public Class TelrariaTests
         Assert.Equal("5 2, 6 4", Rows("SELECT WarehouseMasterID, Qty FROM vLotMasterByDate WHERE EntityID = 'P9' ORDER BY 1"))
     End Sub
 
+    <Fact>
+    Public Sub WHRequestPostShipsAPickedLotWhoseOnlyOpenOperationIsQC()
+        db.Sql.ExecuteNonQuery("DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM OperationDetail; DELETE FROM OperationDef")
+        Lot(822, "T-822", "P9", 5, 6, 4)
+        ' The lot's production has a QC operation open; another, non-QC operation is defined but not on it.
+        db.Sql.ExecuteNonQuery("UPDATE LotMaster SET MfgLotID = 82 WHERE LotMasterID = 822; INSERT INTO OperationDef (OperationID, IsQC) VALUES (1, 0), (2, 1);
+            INSERT INTO OperationDetail (ID, MfgLotID, OrderNum, OperationID, Status) VALUES (821, 82, 1, 2, 'Active')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, WarehouseMasterID, GivenBy) VALUES (93, 'I', @PARAM0, 5, 1)", Day)
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty) VALUES (931, 93, 'Comp', 'P9', 4)")
+        Assert.True(New TelrariaCommon().WHRequestPost(Doc("Warehouse", "WarehouseRequest", 93)))
+        Assert.Equal("822 -4", Rows("SELECT LotMasterID, SignQty FROM WarehouseOperations WHERE OperationCode = 'Ship'"))
+        ' An open operation that is not QC still keeps the lot from being shipped.
+        db.Sql.ExecuteNonQuery("UPDATE OperationDetail SET OperationID = 1")
+        Assert.False(New TelrariaCommon().WHRequestPost(Doc("Warehouse", "WarehouseRequest", 93)))
+    End Sub
+
     ''' <summary>Posts a supplier invoice read as the host reads it, with its form's fields; checks that it returns True
     ''' and closes the invoice, and gives the invoice's journal.</summary>
     Private Function PostSupplierInvoice(id As Integer, view As Object()) As String
