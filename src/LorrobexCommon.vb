@@ -133,6 +133,7 @@ WHERE t.name<>'Component' and (c.name LIKE '%ComponentID%' or  c.name like 'Enti
       MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery("INSERT INTO MergedComponents(ComponentID1, ComponentID2) VALUES(@PARAM0, @PARAM1)", newID, oldID)
 
       MSSqlHelper.GlobalMSSqlHelper.CommitTransaction()
+      Return True
     Catch ex As Exception
       MSSqlHelper.GlobalMSSqlHelper.RollbackTransaction()
 

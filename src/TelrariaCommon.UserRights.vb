@@ -309,6 +309,7 @@ WHERE t.name<>'Component' and  t.temporal_type=0 and (c.name LIKE '%ComponentID%
 
 
             MSSqlHelper.GlobalMSSqlHelper.CommitTransaction()
+            Return True
         Catch ex As Exception
             ' Any failure undoes the whole merge, including the deletes.
             MSSqlHelper.GlobalMSSqlHelper.RollbackTransaction()

@@ -42,7 +42,7 @@ Public Class LorrobexTests
         db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM ComponentStructure; DELETE FROM exact.ComponentAttr; DELETE FROM MfgLot; DELETE FROM MergedComponents")
         db.Sql.ExecuteNonQuery("INSERT INTO Component (ID) VALUES ('P1'), ('P2'); INSERT INTO MfgLot (MfgLotID, ComponentFinish) VALUES (1, 'P1'), (2, 'Q')")
         db.Sql.ExecuteNonQuery("INSERT INTO ComponentStructure (ID, ParentID, ChildID) VALUES (1, 'A', 'P1'), (2, 'P1', 'X'); INSERT INTO exact.ComponentAttr (ComponentID, AttrID) VALUES ('P1', 'LENGTH')")
-        LorrobexCommon.MergeComponents("P1", "P2")
+        Assert.True(LorrobexCommon.MergeComponents("P1", "P2"))
         Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM Component WHERE ID='P1'"))
         Assert.Equal("P2", Scalar("SELECT ComponentFinish FROM MfgLot WHERE MfgLotID=1"))
         Assert.Equal("Q", Scalar("SELECT ComponentFinish FROM MfgLot WHERE MfgLotID=2"))

@@ -91,7 +91,7 @@ Partial Public Class TelrariaTests
         db.Sql.ExecuteNonQuery("INSERT INTO Component (ID) VALUES ('K1'), ('D1'); INSERT INTO ComponentStructure (ParentID, ChildID, Quantity) VALUES ('D1', 'X', 1), ('Y', 'D1', 2);
             INSERT INTO InvoiceDetail (InvoiceDetailID, EntityID) VALUES (1, 'D1'); INSERT INTO ComponentAttr (ComponentID, AttrID, Value) VALUES ('D1', 'A', '1'), ('K1', 'A', '2');
             INSERT INTO Materials (MaterialCode) VALUES ('M9')")
-        TelrariaCommon.MergeComponents("K1", "D1")
+        Assert.True(TelrariaCommon.MergeComponents("K1", "D1"))
         Assert.Equal("K1", Rows("SELECT ID FROM Component"))
         Assert.Equal("K1 X, Y K1", Rows("SELECT ParentID, ChildID FROM ComponentStructure ORDER BY 1"))
         Assert.Equal("K1", Rows("SELECT EntityID FROM InvoiceDetail"))
