@@ -136,6 +136,7 @@ WHERE t.name<>'Component' and (c.name LIKE '%ComponentID%' or  c.name like 'Enti
       Return True
     Catch ex As Exception
       MSSqlHelper.GlobalMSSqlHelper.RollbackTransaction()
+      Throw
 
     End Try
   End Function

@@ -311,8 +311,9 @@ WHERE t.name<>'Component' and  t.temporal_type=0 and (c.name LIKE '%ComponentID%
             MSSqlHelper.GlobalMSSqlHelper.CommitTransaction()
             Return True
         Catch ex As Exception
-            ' Any failure undoes the whole merge, including the deletes.
+            ' Any failure undoes the whole merge, including the deletes, and reaches the caller.
             MSSqlHelper.GlobalMSSqlHelper.RollbackTransaction()
+            Throw
         End Try
     End Function
 

@@ -52,6 +52,19 @@ Public Class LorrobexTests
     End Sub
 
     <Fact>
+    Public Sub MergeComponentsRaisesTheErrorOfAFailedMergeAndKeepsBothParts()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; DELETE FROM MergedComponents; INSERT INTO Component (ID) VALUES ('P1'), ('P2')")
+        ' A table holding each part once: moving P1's row onto P2 breaks its key.
+        db.Sql.ExecuteNonQuery("CREATE TABLE exact.MergeProbe (ComponentID citext PRIMARY KEY); INSERT INTO exact.MergeProbe VALUES ('P1'), ('P2')")
+        Try
+            Assert.ThrowsAny(Of Exception)(Function() LorrobexCommon.MergeComponents("P1", "P2"))
+            Assert.Equal(2L, Scalar("SELECT COUNT(*) FROM Component WHERE ID IN ('P1', 'P2')"))
+        Finally
+            db.Sql.ExecuteNonQuery("DROP TABLE exact.MergeProbe")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PackingNoteTakesTheLotsInTurnAndReportsAShortage()
         db.Sql.ExecuteNonQuery("DELETE FROM LotMaster; DELETE FROM WarehouseOperations; DELETE FROM PackingNotesDetails; DELETE FROM PackingNotes")
         db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID) VALUES (1, 'Comp', 'P1', 5), (2, 'Comp', 'P1', 5), (3, 'Comp', 'P1', 6)")

@@ -102,6 +102,19 @@ Partial Public Class TelrariaTests
     End Sub
 
     <Fact>
+    Public Sub MergeComponentsRaisesTheErrorOfAFailedMergeAndKeepsBothComponents()
+        db.Sql.ExecuteNonQuery("DELETE FROM Component; INSERT INTO Component (ID) VALUES ('K1'), ('D1')")
+        ' A table holding each component once: moving D1's row onto K1 breaks its key.
+        db.Sql.ExecuteNonQuery("CREATE TABLE exact.MergeProbe (ComponentID citext PRIMARY KEY); INSERT INTO exact.MergeProbe VALUES ('K1'), ('D1')")
+        Try
+            Assert.ThrowsAny(Of Exception)(Function() TelrariaCommon.MergeComponents("K1", "D1"))
+            Assert.Equal("D1, K1", Rows("SELECT ID FROM Component ORDER BY ID"))
+        Finally
+            db.Sql.ExecuteNonQuery("DROP TABLE exact.MergeProbe")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SendWarningsForRecurrentAddsTheMachinesTaskAndWarnsTheEmployeeOnce()
         db.Sql.ExecuteNonQuery("DELETE FROM MachineMaster; DELETE FROM RepairsRecurrent; DELETE FROM RepairsPlanned; DELETE FROM Projects; DELETE FROM Tasks; DELETE FROM Warnings")
         db.Sql.ExecuteNonQuery("INSERT INTO MachineMaster (MachineID, Description) VALUES ('12', 'Press'); INSERT INTO RepairsRecurrent (ID, CreateTask) VALUES (3, 1);
