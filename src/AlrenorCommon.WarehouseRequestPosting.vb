@@ -225,11 +225,11 @@ Partial Public Class AlrenorCommon
 
                                 adt = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable("select * from DepartmentMOL where DepartmentID=@PARAM0", False, _
                                                                 ds.SafeGet("WarehouseRequestHeader", "DepartmentID"))
-                                For Each dr1 In adt.Rows
+                                For Each drMOL As DataRow In adt.Rows
                                     If CommonRes.SettingBool("DeptMOLInventoryNotification") And sOper <> "1" Then
                                         WarningHelper.SendWarning(CommonDAL.WarningType.View, "InventoryOperations", _
                                                                     "Manufacturing", "InventoryOperations.ID", _
-                                                                    CommonRes.GetInt(dr1("EmployeeNo")), 0, False, _
+                                                                    CommonRes.GetInt(drMOL("EmployeeNo")), 0, False, _
                                                                     0, sMessage, {invOperID})
                                     End If
                                 Next

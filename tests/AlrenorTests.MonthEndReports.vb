@@ -59,6 +59,20 @@ Public Class AlrenorTests3
     End Sub
 
     <Fact>
+    Public Sub ARequestRowWithoutALotIsTakenFromTheLotsAndReceivedIntoTheDepartmentOfAnMOL()
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM WarehouseOperations; DELETE FROM LotMaster; DELETE FROM WarehouseRequestDetail; DELETE FROM WarehouseRequestHeader; DELETE FROM Departments; DELETE FROM DepartmentMOL; DELETE FROM Warnings")
+        db.Sql.ExecuteNonQuery("INSERT INTO Departments (DepartmentID, HasInventoryControl) VALUES (77, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO DepartmentMOL (DepartmentID, EmployeeNo) VALUES (77, 8)")
+        db.Sql.ExecuteNonQuery("INSERT INTO LotMaster (LotMasterID, EntityType, EntityID, WarehouseMasterID, OTKStatus) VALUES (501, 'Mats', 'M1', 5, 'APPROVED')")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseOperations (LotMasterID, OperationCode, Qty, SignQty) VALUES (501, 'Recv', 10, 10)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, Type, Date, DepartmentID, WarehouseMasterID, GivenBy) VALUES (9, 'R', '2024-05-02', 77, 5, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO WarehouseRequestDetail (WarehouseRequestDetailID, WarehouseRequestHeaderID, EntityType, EntityID, Qty) VALUES (91, 9, 'Mats', 'M1', 4)")
+        Assert.True(New AlrenorCommon().WHRequestPost(Ledger.Load("Warehouse", "WarehouseRequest", 9)))
+        Assert.Equal({"WHRequest:501:-4:91"}, Look.Rows(db, "SELECT OperationCode, LotMasterID, SignQty, SourceID FROM WarehouseOperations WHERE SourceID IS NOT NULL"))
+        Assert.Equal({"WHRecv:77:M1:4"}, Look.Rows(db, "SELECT OperationCode, DepartmentID, EntityID, Qty FROM InventoryOperations"))
+    End Sub
+
+    <Fact>
     Public Sub APackingNoteLineWithoutAReleaseGetsANewReleaseNumberedAfterItsOrderLine()
         db.Sql.ExecuteNonQuery("DELETE FROM GroupPacking; DELETE FROM PackingNoteDetail; DELETE FROM PackingNoteHeader; DELETE FROM SalesOrderRelease; DELETE FROM SalesOrderDetail; DELETE FROM SalesOrderHeader; DELETE FROM DepartmentMOL")
         db.Sql.ExecuteNonQuery("INSERT INTO SalesOrderHeader (SalesOrderHeaderID) VALUES (8)")
