@@ -458,8 +458,8 @@ NOT EXISTS (SELECT * FROM MfgLotAddComp ma where ma.MfgLotID=l.MfgLotID) and ca.
 
                 ' Share of the labour pool by hours, e.g. 10,000 × 120 h / 800 h = 1,500.00. Each
                 ' share is rounded on its own, so the total can differ from c2 by a few cents.
-                ' Every product needs a row in the work-hours query, or the indexer throws
-                ' KeyNotFoundException.
+                ' A product with no row in the work-hours query gets 0 hours and no labour.
+                If Not workhoursCostDC.ContainsKey(CommonRes.GetStr(mdataDr2("EntityID"))) Then workhoursCostDC.Add(CommonRes.GetStr(mdataDr2("EntityID")), 0)
                 mdataDr2("LabourAmount") = If(workhours > 0.001, afRound(c2 * (workhoursCostDC(mdataDr2("EntityID")) / workhours), 2), 0)
                 mdataDr2("LabourHrs") = workhoursCostDC(mdataDr2("EntityID"))
                 ' Amount starts as labour only; material costs are added in the next pass.

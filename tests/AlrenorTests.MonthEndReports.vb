@@ -122,17 +122,17 @@ Public Class AlrenorTests3
 
     <Fact>
     Public Sub ThePackingReportCostsTheMonthsPackedProductsWithTheirMaterialsAndLabourHours()
-        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM TimeCard; DELETE FROM OperationDetail WHERE ID=111; DELETE FROM MfgLot WHERE MfgLotID=111; DELETE FROM WorkUnits WHERE WorkUnitsID=30; DELETE FROM ComponentStructure WHERE ParentID='PK1'; DELETE FROM exact.ComponentAttr WHERE ComponentID IN ('PK1', 'BULK'); DELETE FROM Component WHERE ID IN ('PK1', 'BULK')")
-        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('PK1', 'Packed', 'pcs'), ('BULK', 'Bulk', 'kg')")
+        db.Sql.ExecuteNonQuery("DELETE FROM InventoryOperations; DELETE FROM TimeCard; DELETE FROM OperationDetail WHERE ID IN (111, 112); DELETE FROM MfgLot WHERE MfgLotID IN (111, 112); DELETE FROM WorkUnits WHERE WorkUnitsID=30; DELETE FROM ComponentStructure WHERE ParentID='PK1'; DELETE FROM exact.ComponentAttr WHERE ComponentID IN ('PK1', 'PK2', 'BULK'); DELETE FROM Component WHERE ID IN ('PK1', 'PK2', 'BULK')")
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID, Description, UnitCode) VALUES ('PK1', 'Packed', 'pcs'), ('PK2', 'Packed by hand', 'pcs'), ('BULK', 'Bulk', 'kg')")
         db.Sql.ExecuteNonQuery("INSERT INTO ComponentStructure (ID, ParentID, ChildID, Quantity, Serial) VALUES (111, 'PK1', 'BULK', 0.5, 1)")
-        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('PK1', 'LC_CLIENT', 'X'), ('BULK', 'NET_WEIGHT', '250'), ('BULK', 'LOT_CODE', 'MT')")
+        db.Sql.ExecuteNonQuery("INSERT INTO exact.ComponentAttr (ComponentID, AttrID, Value) VALUES ('PK1', 'LC_CLIENT', 'X'), ('PK2', 'LC_CLIENT', 'X'), ('BULK', 'NET_WEIGHT', '250'), ('BULK', 'LOT_CODE', 'MT')")
         db.Sql.ExecuteNonQuery("INSERT INTO WorkUnits (WorkUnitsID, DepartmentID) VALUES (30, 3002)")
-        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, ComponentFinish, LotStatus) VALUES (111, 'PK1', 'Close')")
-        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum) VALUES (111, 111, 1)")
-        db.Sql.ExecuteNonQuery("INSERT INTO TimeCard (ID, OperationDetailID, WorkUnitsID, GoodQty, ScrapQty, StartTime, EndTime) VALUES (11, 111, 30, 100, 0, '2024-03-10 06:00', '2024-03-10 10:00'), (12, 111, 30, 40, 0, '2024-04-02 06:00', '2024-04-02 07:00')")
+        db.Sql.ExecuteNonQuery("INSERT INTO MfgLot (MfgLotID, ComponentFinish, LotStatus) VALUES (111, 'PK1', 'Close'), (112, 'PK2', 'Close')")
+        db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, OrderNum) VALUES (111, 111, 1), (112, 112, 1)")
+        db.Sql.ExecuteNonQuery("INSERT INTO TimeCard (ID, OperationDetailID, WorkUnitsID, GoodQty, ScrapQty, StartTime, EndTime) VALUES (11, 111, 30, 100, 0, '2024-03-10 06:00', '2024-03-10 10:00'), (12, 111, 30, 40, 0, '2024-04-02 06:00', '2024-04-02 07:00'), (13, 112, NULL, 20, 0, '2024-03-11 06:00', '2024-03-11 08:00')")
         db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (ID, EntityType, EntityID, OperationCode, SignQty, Date, OperationDetailID) VALUES (1, 'Comp', 'BULK', 'ManufacUsed', -50, '2024-03-10', 111), (2, 'Comp', 'BULK', 'ManufacUsed', -20, '2024-04-02', 111)")
         Dim rep = AlrenorCommon.MonthEndPackingReport(#3/1/2024#, #3/31/2024#, 0)
-        Assert.Equal({"PK1:100:BULK:50:4:250"}, rep.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("Qty"), r("MainCompID"), r("MainCompQty"), r("LabourHrs"), r("NetWeight")})).ToArray())
+        Assert.Equal({"PK1:100:BULK:50:4:250", "PK2:20:::0:1000"}, rep.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {r("EntityID"), r("Qty"), r("MainCompID"), r("MainCompQty"), r("LabourHrs"), r("NetWeight")})).ToArray())
     End Sub
 
     <Fact>
