@@ -216,7 +216,7 @@ Partial Public Class AlrenorCommon
          If GetStr(dr("UnitCode")) = "бр" Then qty0 = Math.Ceiling(qty0)
          selstr = "select * from InventoryOperations where EntityID=@PARAM0 and isnull(Closed,'0')='0' and Status='1' and DepartmentID=@PARAM1 and SignQty>0 and SourceOperID is null 
                 and isnull(Quality,0)<=@PARAM2 and Date<=@PARAM3 Order By [ID]"
-         Dim tb As DataTable = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(selstr, False, dr("EntityID"), DepartmentID, NeededQuality, ManufacDate)
+         Dim tb As DataTable = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(selstr, False, dr("EntityID"), DepartmentID, NeededQuality, If(ManufacDate <> Nothing, ManufacDate, GetServerDatePart))
          For Each dr1 As DataRow In tb.Rows
             Dim availableqty As Double = LotHelper.GetInvOperAvailableQty(dr1("ID"))
             ' The small threshold ignores rounding leftovers on receipts.

@@ -154,6 +154,9 @@ Public Class AlrenorTests2
         Assert.False(AlrenorCommon.GetGroupPacks(50, 3, 10, 5, 0, insufficient, False, #2/1/2024#))
         Assert.Equal("FOIL", insufficient)
         Assert.Equal({"901:BOX:-2:50:3:1", "902:BOX:-1:50:3:0", "904:FOIL:-4:50:3:1"}, Look.Rows(db, "SELECT SourceOperID, EntityID, SignQty, OperationDetailID, ContainerID, s.Closed FROM InventoryOperations o JOIN (SELECT ID AS SID, Closed FROM InventoryOperations) s ON s.SID=o.SourceOperID WHERE OperationCode='ManufacUsed' ORDER BY 1"))
+        db.Sql.ExecuteNonQuery("INSERT INTO InventoryOperations (ID, EntityID, DepartmentID, Status, SignQty, Date) VALUES (906, 'FOIL', 5, '1', 4, CURRENT_DATE)")
+        Assert.True(AlrenorCommon.GetGroupPacks(50, 3, 4, 5, 0, insufficient))
+        Assert.Equal({"902:-1", "906:-4"}, Look.Rows(db, "SELECT SourceOperID, SignQty FROM InventoryOperations WHERE OperationCode='ManufacUsed' AND Date=CURRENT_DATE ORDER BY 1"))
     End Sub
     <Fact>
     Public Sub TheOperationsUnderWayShareAMaterialByWhatTheirLotsNeedOfItAndSayWhatTheyUsed()
