@@ -35,10 +35,12 @@ Partial Public Class LorrobexCommon
         If ds.SafeGet("VIEW", "SupplAmt", 0) = Nothing AndAlso Not ds.SafeGet("VIEW", "BankAmt", 0) = Nothing Then Return False
         J.AddDetail(AccountHelper.DebitStr, ds.SafeGet("VIEW", "SupplAccKey", 0), ds.SafeGet("VIEW", "SupplAmt", 0), ds.SafeGet("VIEW", "SupplAmt", 0), "", 0, "", Nothing)
         ' The old SPayment journal is deleted only while the payment date falls in an open period.
-        ' The rebuilt journal is then saved whether or not the delete ran.
+        ' In a closed period nothing is deleted or saved, and False is returned.
         If Not IsYPClosed(PostDate) Then
             Dim sql As String = "DELETE FROM GLJournalHeader where ReferenceID=@PARAM0 and JournalCode=@PARAM1"
             MSSqlHelper.GlobalMSSqlHelper.ExecuteNonQuery(sql, GetStr(ds.SafeGet("SupplierPay", "SupplierPayID", 0)), "SPayment")
+        Else
+            Return False
         End If
         J.Save()
 

@@ -98,6 +98,10 @@ Public Class LorrobexTests
         ' posting again replaces the journals
         LorrobexCommon.SupplierPayCounting(ds)
         Assert.Equal(2L, Scalar("SELECT COUNT(*) FROM GLJournalHeader WHERE ReferenceID='12'"))
+        ' once the period is closed, posting again adds nothing
+        db.Sql.ExecuteNonQuery("UPDATE Company SET ClosedPeriod='2024-02-29'")
+        Assert.False(LorrobexCommon.SupplierPayCounting(ds))
+        Assert.Equal(2L, Scalar("SELECT COUNT(*) FROM GLJournalHeader WHERE ReferenceID='12'"))
     End Sub
 
     <Fact>
