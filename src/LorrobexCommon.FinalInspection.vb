@@ -252,7 +252,7 @@ Public Class FinalInspectionDetails
     End Function
 
     Public Function GetQCDetail(componentID As String, operationDefID As Integer) As DataTable
-        Dim sql As String = "SELECT * FROM InProcessQCDetail WHERE OperationID=@PARAM1"
+        Dim sql As String = "SELECT * FROM InProcessQCDetail WHERE OperationID=@PARAM1 AND InProcessQCHeaderID IN (SELECT ID FROM InProcessQCHeader WHERE ComponentID=@PARAM0)"
         Return MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(sql, True, componentID, operationDefID)
     End Function
 
