@@ -37,10 +37,10 @@ Partial Public Class LorrobexCommon
         ' A result of zero or below removes the on-hand row instead of storing it, so a negative
         ' qty that empties the bin deletes the record.
         If RKbaseCommon.CommonRes.GetDbl(dtM2M.Rows(0)("fonhand")) > 0 Then
-            sql = "update inonhd set fonhand=? where fpartno=? and fbinno=?"
+            sql = "update inonhd set fonhand=? where fpartno=? and fbinno=? and flocation='RM'"
             m2m.ExecuteNonQuery(sql, RKbaseCommon.CommonRes.GetDbl(dtM2M.Rows(0)("fonhand")), dtM2M.Rows(0)("fpartno").ToString(), dtM2M.Rows(0)("fbinno").ToString())
         Else
-            sql = "delete from inonhd where fpartno=? and fbinno=?"
+            sql = "delete from inonhd where fpartno=? and fbinno=? and flocation='RM'"
             m2m.ExecuteNonQuery(sql, dtM2M.Rows(0)("fpartno").ToString(), dtM2M.Rows(0)("fbinno").ToString())
         End If
 

@@ -453,10 +453,10 @@ Partial Public Class LorrobexCommon
         fp.ExecuteNonQuery(sQuery, Date.Now, materialID, "", fPartNo, defLocation, qty, Date.Now, NewOnHand)
         ' An on-hand result of zero or less deletes the stock row instead of storing that value.
         If GetDbl(dtInonhd.Rows(0)("fonhand")) > 0 Then
-            sQuery = "update inonhd set fonhand=? where fpartno=? and fbinno=?"
+            sQuery = "update inonhd set fonhand=? where fpartno=? and fbinno=? and flocation='RM'"
             fp.ExecuteNonQuery(sQuery, GetDbl(dtInonhd.Rows(0)("fonhand")), dtInonhd.Rows(0)("fpartno").ToString(), dtInonhd.Rows(0)("fbinno").ToString())
         Else
-            sQuery = "delete from inonhd where fpartno=? and fbinno=?"
+            sQuery = "delete from inonhd where fpartno=? and fbinno=? and flocation='RM'"
             fp.ExecuteNonQuery(sQuery, dtInonhd.Rows(0)("fpartno").ToString(), dtInonhd.Rows(0)("fbinno").ToString())
         End If
     End Sub

@@ -166,16 +166,35 @@ Public Class LorrobexTests
     Public Sub IssueInM2MBooksTheStockOfTheLotsBinAndDropsAnEmptyBin()
         db.Sql.ExecuteNonQuery("DELETE FROM Settings; DELETE FROM inonhd; DELETE FROM intran; DELETE FROM LotMaster; DELETE FROM OperationDetail; DELETE FROM MfgOrder2MfgLot")
         db.Sql.ExecuteNonQuery("INSERT INTO Settings (Name, Value) VALUES ('IssueInM2M', '1'), ('M2M', @PARAM0)", CommonRes.ConfigStr("Conn.ConnectionString"))
-        db.Sql.ExecuteNonQuery("INSERT INTO inonhd VALUES ('MAT1', 'B1', 'RM', 10), ('MAT1', 'B2', 'RM', 10); INSERT INTO LotMaster (LotMasterID, Location) VALUES (1, 'B1')")
+        db.Sql.ExecuteNonQuery("INSERT INTO inonhd VALUES ('MAT1', 'B1', 'RM', 10), ('MAT1', 'B2', 'RM', 10), ('MAT1', 'B1', 'FG', 3); INSERT INTO LotMaster (LotMasterID, Location) VALUES (1, 'B1')")
         db.Sql.ExecuteNonQuery("INSERT INTO OperationDetail (ID, MfgLotID, EstWorkUnitsID) VALUES (50, 9, 7); INSERT INTO MfgOrder2MfgLot (MfgOrderID, MfgLotID) VALUES (120, 9)")
         CommonRes.GlobalSettings = Nothing
         Try
             LorrobexCommon.IssueInM2M("mat1", -4, 1, 50)
-            Assert.Equal(6D, Scalar("SELECT fonhand FROM inonhd WHERE fbinno='B1'"))
+            Assert.Equal(6D, Scalar("SELECT fonhand FROM inonhd WHERE fbinno='B1' AND flocation='RM'"))
             Assert.Equal(10D, Scalar("SELECT fonhand FROM inonhd WHERE fbinno='B2'"))
             Assert.Equal("x120-7 -4", Scalar("SELECT fcomment || ' ' || fqty::float8 FROM intran"))
             LorrobexCommon.IssueInM2M("mat1", -6, 1, 50)
-            Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM inonhd WHERE fbinno='B1'"))
+            Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM inonhd WHERE fbinno='B1' AND flocation='RM'"))
+            ' the bin's stock in another location is left as it was
+            Assert.Equal(3D, Scalar("SELECT fonhand FROM inonhd WHERE fbinno='B1' AND flocation='FG'"))
+        Finally
+            db.Sql.ExecuteNonQuery("DELETE FROM Settings")
+            CommonRes.GlobalSettings = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReceiveInM2MBooksTheStockOfTheLotsRMBinAndLeavesItsOtherLocations()
+        db.Sql.ExecuteNonQuery("DELETE FROM Settings; DELETE FROM inonhd; DELETE FROM intran; DELETE FROM LotMaster")
+        db.Sql.ExecuteNonQuery("INSERT INTO Settings (Name, Value) VALUES ('ReceiveInM2M', '1'), ('M2M', @PARAM0)", CommonRes.ConfigStr("Conn.ConnectionString"))
+        db.Sql.ExecuteNonQuery("INSERT INTO inonhd VALUES ('MAT1', 'B1', 'RM', 10), ('MAT1', 'B1', 'FG', 3); INSERT INTO LotMaster (LotMasterID, Location) VALUES (1, 'B1')")
+        CommonRes.GlobalSettings = Nothing
+        Try
+            LorrobexCommon.ReceiveInM2M("mat1", 5, 1, 50)
+            Assert.Equal({"FG:3", "RM:15"}, Look.Rows(db, "SELECT flocation, fonhand FROM inonhd ORDER BY 1"))
+            LorrobexCommon.ReceiveInM2M("mat1", -15, 1, 50)
+            Assert.Equal({"FG:3"}, Look.Rows(db, "SELECT flocation, fonhand FROM inonhd ORDER BY 1"))
         Finally
             db.Sql.ExecuteNonQuery("DELETE FROM Settings")
             CommonRes.GlobalSettings = Nothing
