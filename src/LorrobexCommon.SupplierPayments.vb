@@ -93,7 +93,7 @@ Partial Public Class LorrobexCommon
 
                     tran = mtbTrans.NewRow()
                     tran("Tran ID") = "SIPay"
-                    tran("MasterID") = CommonRes.GetInt(row("SupplierInvoiceID"))
+                    tran("MasterID") = ds.SafeGet("SupplierPay", "SupplierPayID", 0)
                     tran("Quantity") = CommonRes.GetDbl(row("Amount"))
                     tran("SourceID") = CommonRes.GetInt(row("SupplierInvoiceID"))
                     tran("Process Date") = Date.Now

@@ -166,7 +166,7 @@ Partial Public Class TelrariaCommon
                     End If
                     drTrans = mtbTrans.NewRow
                     drTrans("Tran ID") = "SIPay"
-                    drTrans("MasterID") = GetLong(drDetl("SupplierInvoiceID"))
+                    drTrans("MasterID") = ds.SafeGet("SupplierPay", "SupplierPayID")
                     drTrans("Quantity") = GetDbl(drDetl("Amount"))
                     drTrans("SourceID") = GetLong(drDetl("SupplierInvoiceID"))
                     drTrans("Process Date") = DateTime.Now
