@@ -13,6 +13,7 @@ Public Class Document
     Public Property ParentDocument As Document
     Public Property Documents As List(Of Document)
     Public Property Graph As DocumentGraph
+    Private mSearching As Boolean
 
     Public Sub New(id As String, type As DocumentType, graph As DocumentGraph)
         Me.ID = id
@@ -139,12 +140,17 @@ Public Class Document
         If doc IsNot Nothing Then
             Return doc
         End If
+        ' Relations run both ways (a cash sale lists its invoice): a document whose children are
+        ' being searched already is not descended again, so the search does not go round in circles.
+        If mSearching Then Return Nothing
+        mSearching = True
         For Each d As Document In Documents
             doc = d.FindDocument(id, type)
             If doc IsNot Nothing Then
-                Return doc
+                Exit For
             End If
         Next
+        mSearching = False
         Return doc
     End Function
 End Class

@@ -281,7 +281,7 @@ Partial Public Class CoreJobsTests
     Public Sub AnInvoicesDocumentGraphReachesItsCashSalesAndTheirRequestsOnce()
         Exec("DELETE FROM WarehouseRequestHeader; DELETE FROM CashSales")
         Exec("INSERT INTO CashSales (ID, InvoiceID) VALUES (31, 5), (32, 5), (33, 6)")
-        Exec("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, CashSalesID) VALUES (51, 31), (52, 31)")
+        Exec("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, CashSalesID) VALUES (51, 31), (52, 31), (54, 32)")
         Dim graph As New DocumentGraph()
         Dim invoice As New Document("5", DocumentType.Invoice, graph)
         Assert.Equal({"31", "32"}, invoice.Documents.Select(Function(d) d.ID).OrderBy(Function(i) i))
@@ -289,6 +289,10 @@ Partial Public Class CoreJobsTests
         Assert.Equal({"51", "52"}, cash.Documents.Where(Function(d) d.DocumentType = DocumentType.WarehouseRequest).Select(Function(d) d.ID))
         Assert.Same(invoice, cash.Documents.Single(Function(d) d.DocumentType = DocumentType.Invoice))
         Assert.Null(graph.FindDocument("33", DocumentType.CashSale))
+        ' A document's own search goes through the back-links without going round in circles.
+        Assert.Equal("32", invoice.FindDocument("54", DocumentType.WarehouseRequest).ParentDocument.ID)
+        Assert.Same(invoice.FindDocument("54", DocumentType.WarehouseRequest), cash.FindDocument("54", DocumentType.WarehouseRequest))
+        Assert.Null(invoice.FindDocument("33", DocumentType.CashSale))
     End Sub
 
     <Fact>
