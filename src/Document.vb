@@ -81,7 +81,7 @@ Public Class Document
             End If
         Next
         '---
-        select_query = "SELECT InvoiceID FROM CashSales WHERE ID=@PARAM0"
+        select_query = "SELECT InvoiceID FROM CashSales WHERE ID=@PARAM0 AND InvoiceID IS NOT NULL"
         ' This link points back to the invoice, which FindDocument usually finds already in the
         ' graph, so it is reused rather than loaded again.
         Dim dt1 As DataTable = RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(select_query, False, {Me.ID})

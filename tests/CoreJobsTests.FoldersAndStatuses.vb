@@ -179,7 +179,7 @@ Partial Public Class CoreJobsTests
     <Fact>
     Public Sub AWarehouseRequestsGraphReachesItsCashSaleItsInvoiceAndAPaymentsDocuments()
         Exec("DELETE FROM WarehouseRequestHeader; DELETE FROM CashSales; DELETE FROM CustomerPayDetl")
-        Exec("INSERT INTO CashSales (ID, InvoiceID) VALUES (31, 5), (32, 5)")
+        Exec("INSERT INTO CashSales (ID, InvoiceID) VALUES (31, 5), (32, 5), (34, NULL)")
         Exec("INSERT INTO WarehouseRequestHeader (WarehouseRequestHeaderID, CashSalesID) VALUES (51, 31), (52, 31), (53, NULL)")
         Dim graph As New DocumentGraph()
         Dim request As New Document("51", DocumentType.WarehouseRequest, graph)
@@ -190,6 +190,7 @@ Partial Public Class CoreJobsTests
         Assert.Equal({"31", "32"}, invoice.Documents.Select(Function(d) d.ID).OrderBy(Function(i) i))
         Assert.Same(cash, graph.FindDocument("31", DocumentType.CashSale))
         Assert.Empty(New Document("53", DocumentType.WarehouseRequest, New DocumentGraph()).Documents)
+        Assert.Empty(New Document("34", DocumentType.CashSale, New DocumentGraph()).Documents)
 
         Exec("INSERT INTO CustomerPayDetl (CustomerPayDetlID, CustomerPayID, InvoiceID, CashSalesID) VALUES (1, 9, 5, NULL), (2, 9, NULL, 32)")
         Dim payment As New Document("9", DocumentType.Payment, New DocumentGraph())
