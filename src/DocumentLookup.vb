@@ -766,13 +766,17 @@ Public Class DocumentLookup
                 ' The file may already be gone by the time the event is handled.
                 If IO.File.Exists(e.FullPath) Then
                     fileName = e.FullPath
+                    Dim held As Object = SelectedValue
 
                     Dim InvokerInstance As New UploadFileCallback(AddressOf UploadFile)
                     ' This is a plain delegate call, not Control.Invoke, so UploadFile runs on the
                     ' watcher's thread-pool thread. That is why the value is set through
                     ' SetControlPropertyThreadSafe.
                     InvokerInstance.Invoke(fileName)
-                    ' One-shot timer. The watched file is deleted 3000 ms (3 s) after the upload
+                    ' An upload skipped (the control holds a document) or failed leaves the value as
+                    ' it was, and the user's file stays.
+                    If Object.Equals(SelectedValue, held) Then Return
+                    ' One-shot timer. The uploaded file is deleted 3000 ms (3 s) after the upload
                     ' call has returned, since that call is synchronous.
                     Dim Timer As New System.Timers.Timer()
                     Timer.AutoReset = False
@@ -790,8 +794,10 @@ Public Class DocumentLookup
             If (e.ChangeType = System.IO.WatcherChangeTypes.Renamed Or e.ChangeType = System.IO.WatcherChangeTypes.Created) Then
                 If IO.File.Exists(e.FullPath) Then
                     fileName = e.FullPath
+                    Dim held As Object = SelectedValue
                     Dim InvokerInstance As New UploadFileCallback(AddressOf UploadFile)
                     InvokerInstance.Invoke(fileName)
+                    If Object.Equals(SelectedValue, held) Then Return
                     Dim Timer As New System.Timers.Timer()
                     Timer.AutoReset = False
                     Timer.Interval = 3000

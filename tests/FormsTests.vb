@@ -289,6 +289,29 @@ Partial Public Class FormsTests
     End Sub
 
     <Fact>
+    Public Sub DocumentLookupTakesAPdfOfTheWatchedFolderIntoAnEmptyControlAndDeletesItOnceUploaded()
+        db.Sql.ExecuteNonQuery("DELETE FROM Documents")
+        db.Sql.ExecuteNonQuery("INSERT INTO Documents (DocumentID, VersionID, Title) VALUES (12, 1, 'Invoice')")
+        Using host As New Form, d As New DocumentLookup
+            host.Controls.Add(d)
+            ' Mono's watcher tells a file renamed into the folder as created: the control reacts to created files.
+            RKbaseCommon.CommonRes.SaveValueInRegistry("DocumentLookup", "Mode", "create")
+            host.Show()
+            d.Focus()
+            Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\RKbase\DocumentLookup", True).DeleteValue("Mode")
+            ' A control holding a document skips the file, and an upload that fails (no archive set) keeps it.
+            d.SelectedValue = 12
+            Dim held = PdfArrives("held")
+            d.Clear()
+            Dim failed As String = Nothing
+            ShownErrors(Sub() failed = PdfArrives("failed"))
+            Assert.Equal(DBNull.Value, d.SelectedValue)
+            Assert.Equal({True, True}, {IO.File.Exists(held), IO.File.Exists(failed)})
+            IO.File.Delete(held) : IO.File.Delete(failed)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AccountControlShowsBalancesAndTurnoversOfThePeriod()
         db.Sql.ExecuteNonQuery("DELETE FROM AccountMaster; DELETE FROM GLJournalDetail; DELETE FROM GLJournalHeader; DELETE FROM GLYearEntity")
         db.Sql.ExecuteNonQuery("INSERT INTO AccountMaster (AccountKey, Year, CompanyCode, AccountDescription, UnitCode) VALUES ('304', 2024, 1, 'Goods', 'kg')")
@@ -307,6 +330,19 @@ Partial Public Class FormsTests
     End Sub
 
     ' ---- helpers ----
+
+    ''' <summary>A pdf renamed into the watched folder (the Desktop), as a browser saves one; gives its path 5 s later, when the control's 3 s timer has run.</summary>
+    Private Shared Function PdfArrives(name As String) As String
+        Dim path = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify), name & Guid.NewGuid().ToString("N") & ".pdf")
+        IO.File.WriteAllBytes(path & ".part", {1, 2, 3})
+        IO.File.Move(path & ".part", path)
+        Dim until = Date.Now.AddSeconds(5)
+        While Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return path
+    End Function
 
     Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
         Return CType(parent.Controls.Find(name, True).Single(), T)
