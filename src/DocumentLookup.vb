@@ -750,7 +750,7 @@ Public Class DocumentLookup
     ''' Runs on a thread-pool thread. Errors are swallowed, so a file still locked after the 3 s is
     ''' left in place.
     ''' </summary>
-    Private Sub timer_Delete(ByVal sender As Object, ByVal e As ElapsedEventArgs)
+    Private Sub timer_Delete(ByVal fileName As String)
         Try
             If Not String.IsNullOrEmpty(fileName) AndAlso IO.File.Exists(fileName) Then
                 IO.File.Delete(fileName)
@@ -765,7 +765,7 @@ Public Class DocumentLookup
             If (e.ChangeType = System.IO.WatcherChangeTypes.Renamed Or e.ChangeType = System.IO.WatcherChangeTypes.Created) Then
                 ' The file may already be gone by the time the event is handled.
                 If IO.File.Exists(e.FullPath) Then
-                    fileName = e.FullPath
+                    Dim fileName As String = e.FullPath
                     Dim held As Object = SelectedValue
 
                     Dim InvokerInstance As New UploadFileCallback(AddressOf UploadFile)
@@ -781,7 +781,7 @@ Public Class DocumentLookup
                     Dim Timer As New System.Timers.Timer()
                     Timer.AutoReset = False
                     Timer.Interval = 3000
-                    AddHandler Timer.Elapsed, AddressOf Me.timer_Delete
+                    AddHandler Timer.Elapsed, Sub() timer_Delete(fileName)
                     Timer.Start()
                 End If
             End If
@@ -793,7 +793,7 @@ Public Class DocumentLookup
         Try
             If (e.ChangeType = System.IO.WatcherChangeTypes.Renamed Or e.ChangeType = System.IO.WatcherChangeTypes.Created) Then
                 If IO.File.Exists(e.FullPath) Then
-                    fileName = e.FullPath
+                    Dim fileName As String = e.FullPath
                     Dim held As Object = SelectedValue
                     Dim InvokerInstance As New UploadFileCallback(AddressOf UploadFile)
                     InvokerInstance.Invoke(fileName)
@@ -801,7 +801,7 @@ Public Class DocumentLookup
                     Dim Timer As New System.Timers.Timer()
                     Timer.AutoReset = False
                     Timer.Interval = 3000
-                    AddHandler Timer.Elapsed, AddressOf Me.timer_Delete
+                    AddHandler Timer.Elapsed, Sub() timer_Delete(fileName)
                     Timer.Start()
                 End If
             End If

@@ -293,21 +293,44 @@ Partial Public Class FormsTests
         db.Sql.ExecuteNonQuery("DELETE FROM Documents")
         db.Sql.ExecuteNonQuery("INSERT INTO Documents (DocumentID, VersionID, Title) VALUES (12, 1, 'Invoice')")
         Using host As New Form, d As New DocumentLookup
-            host.Controls.Add(d)
-            ' Mono's watcher tells a file renamed into the folder as created: the control reacts to created files.
-            RKbaseCommon.CommonRes.SaveValueInRegistry("DocumentLookup", "Mode", "create")
-            host.Show()
-            d.Focus()
-            Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\RKbase\DocumentLookup", True).DeleteValue("Mode")
+            Watching(host, d)
             ' A control holding a document skips the file, and an upload that fails (no archive set) keeps it.
             d.SelectedValue = 12
             Dim held = PdfArrives("held")
+            Pump(5)
             d.Clear()
-            Dim failed As String = Nothing
-            ShownErrors(Sub() failed = PdfArrives("failed"))
+            Dim failed = PdfArrives("failed")
+            ShownErrors(Sub() Pump(5))
             Assert.Equal(DBNull.Value, d.SelectedValue)
             Assert.Equal({True, True}, {IO.File.Exists(held), IO.File.Exists(failed)})
             IO.File.Delete(held) : IO.File.Delete(failed)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DocumentLookupDeletesTheFileItUploadedNotOneDroppedWithinTheThreeSeconds()
+        db.Sql.ExecuteNonQuery("DELETE FROM Documents; DELETE FROM DocumentFolders")
+        Dim dropped = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".pdf")
+        IO.File.WriteAllBytes(dropped, {4, 5, 6})
+        Using ftp As New FtpServer, host As New Form, d As New DocumentLookup
+            RKbaseCommon.CommonRes.GlobalSettings("arch_url_ftp") = "ftp://127.0.0.1:" & ftp.Port & "/"
+            RKbaseCommon.CommonRes.GlobalSettings("arch_usr") = FtpServer.User
+            RKbaseCommon.CommonRes.GlobalSettings("arch_psw") = FtpServer.Password
+            Try
+                Watching(host, d)
+                Dim scanned = PdfArrives("scanned")
+                Pump(3, Function() Not IsDBNull(d.SelectedValue))
+                ' The user drops a file of another folder on the control, which holds a document now: it is skipped and kept.
+                GetType(Control).GetMethod("OnDragDrop", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(d, {New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+                Pump(5)
+                Assert.Equal({IO.Path.GetFileName(scanned)}, IO.Directory.GetFiles(ftp.Root).Select(Function(f) IO.Path.GetFileName(f)))
+                Assert.Equal({False, True}, {IO.File.Exists(scanned), IO.File.Exists(dropped)})
+            Finally
+                For Each key In {"arch_url_ftp", "arch_usr", "arch_psw"}
+                    RKbaseCommon.CommonRes.GlobalSettings.Remove(key)
+                Next
+                IO.File.Delete(dropped)
+            End Try
         End Using
     End Sub
 
@@ -331,18 +354,32 @@ Partial Public Class FormsTests
 
     ' ---- helpers ----
 
-    ''' <summary>A pdf renamed into the watched folder (the Desktop), as a browser saves one; gives its path 5 s later, when the control's 3 s timer has run.</summary>
+    ''' <summary>The control on the shown form has the focus, so it watches its folder (the Desktop).</summary>
+    Private Shared Sub Watching(host As Form, d As DocumentLookup)
+        host.Controls.Add(d)
+        ' Mono's watcher tells a file renamed into the folder as created: the control reacts to created files.
+        RKbaseCommon.CommonRes.SaveValueInRegistry("DocumentLookup", "Mode", "create")
+        host.Show()
+        d.Focus()
+        Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\RKbase\DocumentLookup", True).DeleteValue("Mode")
+    End Sub
+
+    ''' <summary>A pdf renamed into the watched folder (the Desktop), as a browser saves one.</summary>
     Private Shared Function PdfArrives(name As String) As String
         Dim path = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify), name & Guid.NewGuid().ToString("N") & ".pdf")
         IO.File.WriteAllBytes(path & ".part", {1, 2, 3})
         IO.File.Move(path & ".part", path)
-        Dim until = Date.Now.AddSeconds(5)
-        While Date.Now < until
+        Return path
+    End Function
+
+    ''' <summary>Lets the screen work for the seconds given (the control deletes an uploaded file after 3 s), or until done.</summary>
+    Private Shared Sub Pump(seconds As Integer, Optional done As Func(Of Boolean) = Nothing)
+        Dim until = Date.Now.AddSeconds(seconds)
+        While Date.Now < until AndAlso (done Is Nothing OrElse Not done())
             Application.DoEvents()
             Threading.Thread.Sleep(20)
         End While
-        Return path
-    End Function
+    End Sub
 
     Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
         Return CType(parent.Controls.Find(name, True).Single(), T)
