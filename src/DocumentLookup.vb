@@ -48,6 +48,7 @@ Public Class DocumentLookup
         End Get
         Set(ByVal value As Boolean)
             mReadOnly = value
+            mWathcer.EnableRaisingEvents = Not value
         End Set
     End Property
 
@@ -549,7 +550,7 @@ Public Class DocumentLookup
             mnuEditDocument.Enabled = False
             mnuRemoveDocument.Enabled = False
             ' Opening the menu on a read-only control stops the watched folder from raising
-            ' events. Only the non-read-only branch turns it back on.
+            ' events, as setting ReadOnly does. The non-read-only branch turns it back on.
             mWathcer.EnableRaisingEvents = False
         Else
             mnuViewDocument.Enabled = documentID

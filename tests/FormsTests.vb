@@ -308,7 +308,7 @@ Partial Public Class FormsTests
     End Sub
 
     <Fact>
-    Public Sub DocumentLookupDeletesTheFileItUploadedNotOneDroppedWithinTheThreeSeconds()
+    Public Sub DocumentLookupUploadsAWatchedPdfOnlyWhenEditableAndDeletesThatFileAlone()
         db.Sql.ExecuteNonQuery("DELETE FROM Documents; DELETE FROM DocumentFolders")
         Dim dropped = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".pdf")
         IO.File.WriteAllBytes(dropped, {4, 5, 6})
@@ -325,6 +325,17 @@ Partial Public Class FormsTests
                 Pump(5)
                 Assert.Equal({IO.Path.GetFileName(scanned)}, IO.Directory.GetFiles(ftp.Root).Select(Function(f) IO.Path.GetFileName(f)))
                 Assert.Equal({False, True}, {IO.File.Exists(scanned), IO.File.Exists(dropped)})
+                ' A read-only control takes no file of the folder; made editable again, it does.
+                d.Clear()
+                d.ReadOnly = True
+                Dim kept = PdfArrives("readonly")
+                Pump(5)
+                Assert.Equal({True, True}, {IsDBNull(d.SelectedValue), IO.File.Exists(kept)})
+                IO.File.Delete(kept)
+                d.ReadOnly = False
+                Dim taken = PdfArrives("editable")
+                Pump(5)
+                Assert.Equal({False, False}, {IsDBNull(d.SelectedValue), IO.File.Exists(taken)})
             Finally
                 For Each key In {"arch_url_ftp", "arch_usr", "arch_psw"}
                     RKbaseCommon.CommonRes.GlobalSettings.Remove(key)
