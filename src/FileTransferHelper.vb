@@ -218,18 +218,16 @@ Public Class FileTransferHelper
         End Try
     End Sub
     Private Shared Sub SetCredetials(ByRef ftpRequest As FtpWebRequest)
-        ' One company setting uses passive binary keep-alive transfers. All take the user and
-        ' password from the "arch_usr" and "arch_psw" settings.
+        ' All companies take the user and password from the "arch_usr" and "arch_psw" settings.
+        ' A new request has no credentials to fill in, so they are set as a whole.
+        ftpRequest.Credentials = New NetworkCredential(CommonRES.GetStr(CommonRES.GlobalSettings("arch_usr")), CommonRES.GetStr(CommonRES.GlobalSettings("arch_psw")))
+        ' One company setting uses passive binary keep-alive transfers.
         If CommonRES.SettingStr("Company") = "telraria" Then
-            ftpRequest.Credentials = New NetworkCredential(CommonRES.GetStr(CommonRES.GlobalSettings("arch_usr")), CommonRES.GetStr(CommonRES.GlobalSettings("arch_psw")))
             ftpRequest.UsePassive = True
             ftpRequest.UseBinary = True
             ftpRequest.KeepAlive = True
             ftpRequest.Timeout = TIMEOUT
 
-        Else
-            ' A new request has no credentials to fill in, so they are set as a whole.
-            ftpRequest.Credentials = New NetworkCredential(CommonRES.GetStr(CommonRES.GlobalSettings("arch_usr")), CommonRES.GetStr(CommonRES.GlobalSettings("arch_psw")))
         End If
     End Sub
     Public Shared Function FileExists(ByVal fileName As String) As Boolean
