@@ -80,10 +80,11 @@ Public Class ProductCostInfo
         DebitQty = CommonRes.GetDbl(dt.Rows(0)!qty)
         DebitAmt = CommonRes.GetDbl(dt.Rows(0)!amt)
 
-        ' The company setting picks the credit query. Both queries collect the credit lines posted
-        ' in the same journal entries that debited this product. The first branch keeps amounts of
-        ' either sign above 0.001 in absolute value; the second keeps only positive amounts.
-        If CommonRes.SettingStr("Company") = "telraria" Then
+        ' The company setting picks the credit query: alrenor's the second, every other company's
+        ' the first. Both queries collect the credit lines posted in the same journal entries that
+        ' debited this product. The first branch keeps amounts of either sign above 0.001 in
+        ' absolute value; the second keeps only positive amounts.
+        If CommonRes.SettingStr("Company") <> "alrenor" Then
             str = "SELECT d0.AccountKey,d0.EntityID,exact.fGetProductType(d0.EntityID) as EntityType, 
             sum(d0.CreditAmount) as CreditAmount,sum(d0.CreditQty) as CreditQty,
             c.EntityAccKey
@@ -96,7 +97,7 @@ Public Class ProductCostInfo
             GROUP BY d0.AccountKey,d0.EntityID,c.EntityAccKey"
 
             dt = MSSqlHelper.GlobalMSSqlHelper.LoadDataTable(str, False, StartDate, EndDate, ProductAccKey, EntityID)
-        ElseIf CommonRes.SettingStr("Company") = "alrenor" Then
+        Else
             str = "SELECT d0.AccountKey,d0.EntityID,exact.fGetProductType(d0.EntityID) as EntityType, 
             sum(d0.CreditAmount) as CreditAmount,sum(d0.CreditQty) as CreditQty,
             c.EntityAccKey

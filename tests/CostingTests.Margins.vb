@@ -79,6 +79,9 @@ Public Class CostingTests2
             CommonRes.GlobalSettings.Remove("Company")
         End Try
         Assert.Equal({"3021 P 50 2 14 6"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r("AccKey")} {r("EntityID")} {r("Sales")} {r("SalesQty")} {r("DirectMatl")} {r("DirectLabor")}"))
+        ' A company of neither named kind costs with the same credit query.
+        dt = ProductCostInfo.MarginData("3021", "", #2024-03-01#, #2024-03-31#, 0, "", "")
+        Assert.Equal({"3021 P 50 2 14 6"}, dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r("AccKey")} {r("EntityID")} {r("Sales")} {r("SalesQty")} {r("DirectMatl")} {r("DirectLabor")}"))
     End Sub
 
     <Fact>
