@@ -48,7 +48,7 @@ Public Class DocumentLookup
         End Get
         Set(ByVal value As Boolean)
             mReadOnly = value
-            mWathcer.EnableRaisingEvents = Not value
+            mWathcer.EnableRaisingEvents = Not value AndAlso mWathcer.Path <> ""
         End Set
     End Property
 
@@ -252,16 +252,17 @@ Public Class DocumentLookup
 
     ''' <summary>
     ''' One watcher per instance, on the registry folder or else the Desktop. It watches *.pdf name
-    ''' changes only, and raising starts at once, but no handler is attached until Enter.
+    ''' changes only, and raising starts at once, but no handler is attached until Enter. A folder
+    ''' that does not exist leaves the watcher without a path, and it never raises.
     ''' </summary>
     Public Sub New()
         InitializeComponent()
         Dim path As String = CommonRes.RegistryStr("DocumentLookup", "WatchFolder", System.Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         mWathcer = New System.IO.FileSystemWatcher()
-        mWathcer.Path = path
+        If System.IO.Directory.Exists(path) Then mWathcer.Path = path
         mWathcer.Filter = "*.pdf"
         mWathcer.NotifyFilter = System.IO.NotifyFilters.FileName
-        mWathcer.EnableRaisingEvents = True
+        mWathcer.EnableRaisingEvents = mWathcer.Path <> ""
 
     End Sub
     Protected Overrides Sub OnParentChanged(e As EventArgs)
@@ -562,7 +563,7 @@ Public Class DocumentLookup
             mnuEditDocument.Enabled = documentID
             mnuRemoveDocument.Enabled = documentID
 
-            mWathcer.EnableRaisingEvents = True
+            mWathcer.EnableRaisingEvents = mWathcer.Path <> ""
         End If
 
         ' Drops the menu just below the button.

@@ -286,6 +286,15 @@ Partial Public Class FormsTests
             Assert.Equal("abc", d.SelectedValue)
             Assert.Equal("", d.DocumentTitle)
         End Using
+        ' A watch folder that does not exist leaves the control watching nothing.
+        RKbaseCommon.CommonRes.SaveValueInRegistry("DocumentLookup", "WatchFolder", IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N")))
+        Try
+            Using d As New DocumentLookup
+                d.ReadOnly = False
+            End Using
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\RKbase\DocumentLookup", True).DeleteValue("WatchFolder")
+        End Try
     End Sub
 
     <Fact>
