@@ -135,9 +135,9 @@ Public Class FileTransferHelper
     Public Shared Sub CopyFile(ByVal oldPath As String, ByVal newPath As String)
         ' Copying a file onto itself would upload over the source while it is being downloaded, so
         ' identical paths do nothing.
-        If oldPath = newPath Then Exit Sub
         oldPath = oldPath.Replace("\", "/")
         newPath = newPath.Replace("\", "/")
+        If oldPath = newPath Then Exit Sub
 
         Dim response As FtpWebResponse = Nothing
         Dim ftp As FtpWebRequest = WebRequest.Create(CommonRES.GlobalSettings("arch_url_ftp") + oldPath)
@@ -188,9 +188,9 @@ Public Class FileTransferHelper
     End Sub
     Public Shared Sub MoveFile(ByVal oldPath As String, ByVal newPath As String)
         ' The copy runs first. If it throws, the source is kept. If the delete fails, the file
-        ' then exists in both places.
+        ' then exists in both places. A file moved onto its own path stays.
         CopyFile(oldPath, newPath)
-        DeleteFile(oldPath)
+        If oldPath.Replace("\", "/") <> newPath.Replace("\", "/") Then DeleteFile(oldPath)
     End Sub
     Public Shared Sub DeleteFile(ByVal fileName As String)
         fileName = fileName.Replace("\", "/")

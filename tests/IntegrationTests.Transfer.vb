@@ -44,6 +44,8 @@ Public Class TransferIntegrationTests
         FileTransferHelper.SaveFile("docs\a.pdf", local)
         Assert.True(FileTransferHelper.FileExists("docs\a.pdf"))
         FileTransferHelper.CopyFile("docs\a.pdf", "docs\b.pdf")
+        ' A move onto the same path, written with the other slash, leaves the file.
+        FileTransferHelper.MoveFile("docs\b.pdf", "docs/b.pdf")
         FileTransferHelper.MoveFile("docs\b.pdf", "c.pdf")
         FileTransferHelper.Rename("docs\a.pdf", "d.pdf")
         Assert.Equal({"d.pdf"}, Directory.GetFiles(Path.Combine(ftp.Root, "docs")).Select(Function(f) Path.GetFileName(f)))
