@@ -316,9 +316,9 @@ WHERE t.name<>'Component' and t.name<>'_nkpd2016' and t.name<>'JobPositions' and
             Return True
 
         Catch ex As Exception
-            ' Any failure undoes every change made so far. The exception is not passed on to the
-            ' caller.
+            ' Any failure undoes every change made so far and reaches the caller.
             Data.GlobalMSSqlHelper.RollbackTransaction()
+            Throw
         End Try
     End Function
     Public Shared Sub DeleteMEPackingCounting(yr As Integer, mn As Integer)

@@ -98,6 +98,7 @@ WHERE t.name<>'Component' and t.name<>'_nkpd2016' and t.name<>'JobPositions' and
 
     Catch ex As Exception
       RKbaseCommon.MSSqlHelper.GlobalMSSqlHelper.RollbackTransaction()
+      Throw
     End Try
   End Function
 

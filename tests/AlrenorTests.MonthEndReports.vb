@@ -20,6 +20,14 @@ Public Class AlrenorTests3
         Assert.Equal({"A11.NEW"}, Look.Rows(db, "SELECT ComponentID FROM SalesOrderDetail WHERE SalesOrderDetailID='A11'"))
         Assert.Empty(Look.Rows(db, "SELECT ID FROM exact.ComponentAttr WHERE ComponentID='A11.OLD'"))
         Assert.Equal({"A11.NEW-B:Box, B, 10:BoxE, B, 10:1"}, Look.Rows(db, "SELECT Name, Description, DescriptionEng, Type FROM Component WHERE ID='A11.NEW'"))
+        ' A table holding each code once: the rename breaks its key, raises the error and moves nothing.
+        db.Sql.ExecuteNonQuery("UPDATE SalesOrderDetail SET ComponentID='A11.OLD' WHERE SalesOrderDetailID='A11'; CREATE TABLE exact.RenameProbe (ComponentID citext PRIMARY KEY); INSERT INTO exact.RenameProbe VALUES ('A11.OLD'), ('A11.NEW')")
+        Try
+            Assert.ThrowsAny(Of Exception)(Function() AlrenorCommon.UpdateComponentID("A11.OLD", "A11.NEW"))
+            Assert.Equal({"A11.OLD"}, Look.Rows(db, "SELECT ComponentID FROM SalesOrderDetail WHERE SalesOrderDetailID='A11'"))
+        Finally
+            db.Sql.ExecuteNonQuery("DROP TABLE exact.RenameProbe")
+        End Try
     End Sub
 
     <Fact>

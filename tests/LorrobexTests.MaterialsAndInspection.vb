@@ -89,6 +89,10 @@ Partial Public Class LorrobexTests2
         Assert.Equal({"CD34 CD34 CD34 Shaft 2", "CD34-03 CD34 CD34 Shaft 0"}, Rows("SELECT ID, ClassID, Name, Description, Type FROM Component ORDER BY 1"))
         Assert.Equal({"1 CD34-03", "2 X"}, Rows("SELECT MfgLotID, ComponentFinish FROM MfgLot ORDER BY 1"))
         Assert.Equal({"CD34 CD34"}, Rows("SELECT l.EntityID, f.Name FROM LotMaster l, ComponentFolder f WHERE f.ID=9200"))
+        ' A rename onto a code that is taken raises its error and renames nothing.
+        db.Sql.ExecuteNonQuery("INSERT INTO Component (ID) VALUES ('EF56')")
+        Assert.ThrowsAny(Of Exception)(Function() LorrobexCommon.UpdateComponentID("CD34", "EF56", False))
+        Assert.Equal({"1 CD34-03", "2 X"}, Rows("SELECT MfgLotID, ComponentFinish FROM MfgLot ORDER BY 1"))
     End Sub
 
     <Fact>
