@@ -12,6 +12,8 @@ if ! "$bin/pg_isready" -q -h 127.0.0.1 -p "$port"; then
     mkdir -p "$data" && chown postgres "$data"
     su postgres -c "$bin/initdb -A trust -U postgres -E UTF8 -D '$data'" >/dev/null
   fi
+  # No server answers, so a lock file left by one that was stopped without a shutdown is stale.
+  rm -f "$data/postmaster.pid" "/tmp/.s.PGSQL.$port.lock"
   su postgres -c "$bin/pg_ctl -D '$data' -l '$data/log' -o '-h 127.0.0.1 -p $port -k /tmp' -w start" >/dev/null
 fi
 if [ -n "${1:-}" ]; then
